@@ -1,0 +1,2 @@
+Partial Public Module UCClientUi
+End Module 'UCClientUi

@@ -1,0 +1,8 @@
+Public Module TapiGlobal
+#Region "Global Object"
+    ''' <summary>
+    ''' Upper bound 1024 gives 1025 bytes, indexes 0 through 1024.
+    ''' </summary>
+    Public m_ShoretelData(1024) As Byte
+#End Region
+End Module

@@ -1,0 +1,9 @@
+Public Class BaseInstaller
+
+    Public Sub New()
+        MyBase.New()
+        'This call is required by the Component Designer.
+        InitializeComponent()
+    End Sub
+
+End Class

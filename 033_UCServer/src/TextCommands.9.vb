@@ -1,0 +1,38 @@
+Imports System.Data.SqlClient
+Imports System.Threading.Thread
+Imports System.ServiceProcess
+Imports UCServer.modUCServer
+Imports UCServer.dbSQL
+
+Partial Module TextCommands
+
+    Public Sub SendSMDREvent(ByVal Session As TcpSession, ByVal Packet As dbPacket)
+        On Error GoTo ErrHand
+        Dim smdr As String = ""
+        ' Replies only to monitor ids with this prefix.
+        If Left(Packet.Value("MonitorId", Nothing), 12) = "$#SMDRCONNS-" Then
+            SendAPI(Session, smdr, "")
+        End If
+        Return
+ErrHand:
+        DealErrorSvr(Err.Description & "  @  TextCommands.SendSMDREvent")
+        Resume Next
+    End Sub
+
+    Public Function NextMonitorId() As String
+
+        On Error GoTo ErrHand
+        ' Static keeps Seed between calls; starting at 0, the first id is 8001, and 1000 wraps
+        ' back to 8001.
+        Static Seed As Integer
+        Seed += 1
+        If Seed > 999 Then
+            Seed = 1
+        End If
+        ' Pads to three digits, so Seed 7 gives "8007".
+        Return "8" & Right("000" & Seed, 3)
+ErrHand:
+        DealErrorSvr(Err.Description & "  @  TextCommands.SendSMDREvent")
+        Resume Next
+    End Function
+End Module

@@ -1,0 +1,276 @@
+Imports System.Data.SqlServerCe
+Imports Microsoft.Win32
+Imports System.Data.SqlClient
+Imports System.Threading.Thread
+Imports System.Web
+Imports System.Collections.Generic
+Imports System.Management
+Imports System.Security.Cryptography
+Imports System.Xml.Serialization
+Class defExtraData
+    Inherits defBase
+
+    Public Overrides Function ProcessGet(ByRef Msg As QueueMessage) As Response
+        On Error GoTo ErrHandler
+
+        AddTypeFilter(Msg)
+        ' The sort spec is copied out and removed before the base query runs, so the base never
+        ' sees it. Sorting is then done here on the returned Entities.
+        Dim r As dbPacket = Msg.SubPacket("Sort").Clone("")
+        Msg.Packet.Remove("Sort")
+        Dim Res As Response = MyBase.ProcessGet(Msg)
+
+        If r.Count > 0 Then
+            ' Keys are applied from last to first, so the first listed key is applied last. Order
+            ' defaults to ascending when absent.
+            For I As Integer = r.Count To 1 Step -1
+                Dim Sort As dbPacket = r("#" & I)
+                Res.Packet("Entities").Sort(Sort.Name, UCase(Sort.Attribute("Order", "ASC")) = "ASC")
+            Next
+        End If
+        Return Res
+        Exit Function
+' Any error is logged and execution resumes at the next statement, so the method still returns.
+ErrHandler:
+        DealErrorSvr(Err.Description & "  @  " & "ProcessGet(ExtraData)")
+        Resume Next
+    End Function
+    Public Overrides Function ProcessCreate(ByRef Msg As QueueMessage) As Response
+        On Error GoTo ErrHandler
+
+        AddTypeFilter(Msg)
+        Dim Res As Response = MyBase.ProcessCreate(Msg)
+        ' The type written by AddTypeFilter into Values\EntityType is used when the request had no
+        ' type filter.
+        Reload(Msg.Packet.Value("Filter\EntityType", Msg.Packet.Value("Values\EntityType")))
+        Return Res
+        Exit Function
+ErrHandler:
+        DealErrorSvr(Err.Description & "  @  " & "ProcessCreate")
+        Resume Next
+    End Function
+    Public Overrides Function ProcessSet(ByRef Msg As QueueMessage) As Response
+        On Error GoTo ErrHandler
+
+        ' Read before AddTypeFilter can write Filter\EntityType, so Reload gets the type the
+        ' request arrived with.
+        Dim oldEntitType As String = Msg("Filter\EntityType", Msg("Entity"))
+        AddTypeFilter(Msg)
+        Dim Res As Response = MyBase.ProcessSet(Msg)
+        Reload(oldEntitType)
+        Return Res
+        Exit Function
+ErrHandler:
+        DealErrorSvr(Err.Description & "  @  " & "ProcessSet")
+        Resume Next
+    End Function
+    Public Overrides Function ProcessDelete(ByRef Msg As QueueMessage) As Response
+        On Error GoTo ErrHandler
+
+        AddTypeFilter(Msg)
+        Dim Res As Response = MyBase.ProcessDelete(Msg)
+        Reload(Msg.Packet.Value("Filter\EntityType", Msg("Entity")))
+
+        Dim m As QueueMessage = New QueueMessage()
+        ' The deleted record's Id is used as the EnterpriseId of its equipments. An empty Id skips
+        ' equipment removal.
+        Dim path As String = Msg("Filter\Id", Msg("Id"))   'delete descendent entities
+        If Len(path) > 0 Then             'delete equipments
+            m.Packet.Value("Filter\EnterpriseId") = path
+            Dim res2 As Response = gDefEquipment.ProcessGet(m)
+            ' A fresh message is used so the EnterpriseId filter is not carried into the deletes.
+            ' The one message is reused, with Id overwritten for each equipment.
+            m = New QueueMessage()
+            For Each P As dbPacket In res2.Packet("Entities").SubPackets
+                m.Packet.Value("Id") = P.Id
+                Dim Res_ As Response = gDefEquipment.ProcessDelete(m)
+            Next
+        End If
+        Return Res
+        Exit Function
+ErrHandler:
+        DealErrorSvr(Err.Description & "  @  " & "ProcessDelete")
+        Resume Next
+    End Function
+    Public Overrides Function ProcessMonitor(ByRef Msg As QueueMessage) As Response
+        On Error GoTo ErrHandler
+
+        AddTypeFilter(Msg)
+        Dim Res As Response = MyBase.ProcessMonitor(Msg)
+        Return Res
+        Exit Function
+ErrHandler:
+        DealErrorSvr(Err.Description & "  @  " & "ProcessMonitor")
+        Resume Next
+    End Function
+
+    ''' <summary>
+    ''' Maps the singular or plural entity name to its two-letter type code. Other entities leave
+    ''' the message unchanged.
+    ''' </summary>
+    Private Sub AddTypeFilter(ByVal msg As QueueMessage)
+        On Error GoTo ErrHandler
+        Dim s As String
+        Select Case UCase(msg.Packet.Value("Entity"))
+            Case "RULE", "RULES" : s = "RU"
+            Case "FEDERATION", "FEDERATIONS" : s = "FD"
+            Case "GEOLOCATION", "GEOLOCATIONS" : s = "GL"
+            Case "AVAILABILITYEVENT", "AVAILABILITYEVENTS" : s = "AE"
+            Case "CHANNEL", "CHANNELS" : s = "CM"
+            Case Else : Exit Sub
+        End Select
+        Select Case UCase(msg.Packet.Value("Command"))
+            Case "CREATE" : msg.Packet.Value("Values\EntityType") = s
+            Case Else
+                ' The type filter is added only when neither Id nor Filter\Id is given, since an
+                ' id already picks the record.
+                msg.Packet("Filter").Remove("All")
+                If Not msg.HasValue("Id") Then
+                    If msg.HasValue("Filter\Id") Then Exit Sub
+                    msg.Packet.Value("Filter\EntityType") = s
+                End If
+        End Select
+
+        Exit Sub
+ErrHandler:
+        DealErrorSvr(Err.Description & "  @  " & "GetEntityType")
+        Resume Next
+    End Sub
+End Class
+Class defLive
+    Inherits defBase
+
+    Public Overrides Sub Init()
+    End Sub
+
+    ''' <summary>
+    ''' Doubles single quotes so the value can sit inside a quoted SQL literal.
+    ''' </summary>
+    Private Shared Function SqlText(ByVal Value As String) As String
+        Return Replace(Value, "'", "''")
+    End Function
+
+    Public Overrides Sub PreProcessGet(ByVal Msg As QueueMessage)
+        On Error GoTo ErrHandler
+
+        MyBase.PreProcessGet(Msg)
+
+        ' Only connection and call queries get the user, device and number conditions. NoPolicy
+        ' turns them off.
+        If Name <> "CONNECTION" And Name <> "CALL" Then Exit Sub
+        If Msg.HasValue("NoPolicy") Then Exit Sub
+        Dim Filter As dbPacket = Msg.SubPacket("Filter")
+        Dim AsUser As String = Msg.Packet.Value("AsUser", "") 'it is calculated in the user with agent privileges side as if it is done in this side it contains all devices and users
+        Dim com1 As String = "", ContactTel As String = "", com3 As String = ""
+        Dim ClassType As String = ""
+        Dim com4 As String = "", WhereNotInUser As String = "", WhereNotInDevice As String = ""
+
+        If Len(com3) > 0 And Len(com4) > 0 Then
+            com3 = " and ( Connection.UserId in (" & Left(com3, Len(com3) - 2) & ")"
+            com4 = " or Connection.DeviceId in (" & Left(com4, Len(com4) - 2) & ") )"
+        ElseIf Len(com3) > 0 Then
+            com3 = " and Connection.UserId in (" & Left(com3, Len(com3) - 2) & ")"
+        ElseIf Len(com4) > 0 Then
+            com4 = " and Connection.DeviceId in (" & Left(com4, Len(com4) - 2) & ")"
+        End If
+
+        If Len(WhereNotInUser) > 0 Then
+            WhereNotInUser = " and Connection.UserId not in (" & Left(WhereNotInUser, Len(WhereNotInUser) - 2) & ")"
+        End If
+        If Len(WhereNotInDevice) > 0 Then
+            WhereNotInDevice = " and Connection.DeviceId not in (" & Left(WhereNotInDevice, Len(WhereNotInDevice) - 2) & ")"
+        End If
+
+        If Len(com3 & com4 & WhereNotInUser & WhereNotInDevice) > 0 Then
+            com1 = " AND " & IIf(Name = "CALL", " EXISTS (SELECT * FROM CONNECTION WHERE CALL.ID = CONNECTION.CALLID ", "(") & com3 & com4 & WhereNotInUser & WhereNotInDevice
+            ' Drops the " and" that directly follows the opening bracket, e.g. " AND ( and
+            ' Connection.UserId in (...)" becomes " AND ( Connection.UserId in (...)".
+            If UCase(Left(com1, 10)) = " AND ( AND" Then com1 = " AND (" & Mid(com1, 11)
+        End If
+
+        Dim com As dbPacket, sCom As dbPacket, sCom1 As dbPacket
+        Dim I As Integer, J As Integer
+        com3 = "" : com4 = ""
+        I = 1
+        ' Filter.Count is re-read on each pass because a ContactTel entry appends a new Condition
+        ' to Filter.
+        While I <= Filter.Count 'first adds all the filtering options, and removes filter options used for other purpose
+            sCom = Filter(I)
+            If UCase(sCom.Name) = "CONTACTTEL" Then
+                com = New dbPacket("Condition")
+                com.Attribute("Operator") = "Or"
+                sCom1 = sCom.Clone("CallerTel")
+                com.Append(sCom1)
+                sCom1 = sCom.Clone("CalledTel")
+                com.Append(sCom1)
+                Filter.Append(com)
+                Filter.Remove(sCom)
+            ElseIf UCase(sCom.Name) = "CONDITION.OR" Then
+                J = 1
+                While J <= sCom.Count
+                    sCom1 = sCom(J)
+                    If UCase(sCom1.Name) = "CONNECTION.USERID" Then
+                        ' A value already in the list is not added again. Each entry ends with ",
+                        ' ", e.g. "'u1', 'u2', ".
+                        If InStr(com3, "'" & SqlText(sCom1.InnerText)) = 0 Then com3 = com3 & "'" & SqlText(sCom1.InnerText) & "', "
+                        sCom.Remove(sCom1)
+                    ElseIf UCase(sCom1.Name) = "CONNECTION.DEVICEID" Then
+                        If InStr(com4, "'" & SqlText(sCom1.InnerText)) = 0 Then com4 = com4 & "'" & SqlText(sCom1.InnerText) & "', "
+                        sCom.Remove(sCom1)
+                    End If
+                    J = J + 1
+                End While
+            ElseIf UCase(sCom.Name) = "CONNECTION" Then
+                J = 1
+                While J <= sCom.Count
+                    sCom1 = sCom(J)
+                    Select Case UCase(sCom1.Name)
+                        Case "USERID" : If InStr(com3, "'" & SqlText(sCom1.InnerText)) = 0 Then com3 = com3 & "'" & SqlText(sCom1.InnerText) & "', "
+                            sCom.Remove(sCom1)
+                        Case "DEVICEID" : If InStr(com4, "'" & SqlText(sCom1.InnerText)) = 0 Then com4 = com4 & "'" & SqlText(sCom1.InnerText) & "', "
+                            sCom.Remove(sCom1)
+                        Case "CLASSTYPE" : ClassType = SqlText(sCom1.InnerText)
+                            sCom.Remove(sCom1)
+                        ' A comma list becomes quoted items, e.g. "100,200" gives "'100','200', ".
+                        Case "CONTACTTEL" : ContactTel = "'" & Replace(SqlText(sCom1.InnerText), ",", "','") & "', "
+                            sCom.Remove(sCom1)
+                    End Select
+                    J = J + 1
+                End While
+                Filter.Remove(sCom)
+            End If
+            I = I + 1
+        End While
+
+        ' Left(..., Len - 2) strips the trailing ", ", e.g. "'u1', 'u2', " becomes "'u1', 'u2'".
+        If Len(com3) > 0 Then com3 = " and Connection.UserId in (" & Left(com3, Len(com3) - 2) & ") "
+        If Len(com4) > 0 Then com4 = " and Connection.DeviceId in (" & Left(com4, Len(com4) - 2) & ") "
+        If Len(ContactTel) > 0 Then ContactTel = " and Connection.ContactTel in (" & Left(ContactTel, Len(ContactTel) - 2) & ") "
+        If Len(com3 & com4 & ContactTel) > 0 Then
+            If Len(com1) = 0 Then
+                ' For CALL the conditions go inside an EXISTS subquery over that call's
+                ' connections. Otherwise they form a bracketed group, closed on the line below.
+                com1 = " AND " & IIf(Name = "CALL", " EXISTS (SELECT * FROM CONNECTION WHERE CALL.ID = CONNECTION.CALLID ", "(") & com3 & com4 & ContactTel
+            Else
+                com1 = com1 & com3 & com4 & ContactTel
+            End If
+            ' ClassType is only applied together with at least one user, device or number
+            ' condition.
+            If Len(ClassType) > 0 Then com1 = com1 & " AND CONNECTION.CLASSTYPE = '" & ClassType & "' "
+        End If
+        If Len(com1) > 0 Then com1 = com1 & ") "
+        ' Always written, as an empty string when no condition was built.
+        Msg.Packet.Value("Exists") = com1
+
+        If Name = "CALL" Then
+            ' External and Recorded fall back to stored settings when the filter does not give
+            ' them.
+            Filter.Value("External") = Filter.Value("External", GetSetting("External", ""))
+            Filter.Value("Recorded") = Filter.Value("Recorded", GetSetting("Recorded", ""))
+        End If
+        Exit Sub
+ErrHandler:
+        DealErrorSvr(Err.Description & "  @  " & "defLive.PreProcessGet")
+        Resume Next
+    End Sub
+End Class

@@ -1,0 +1,4 @@
+Module modTranslation
+    Public trPool As New Generic.Dictionary(Of String, Translation)
+
+End Module

@@ -1,0 +1,2 @@
+Namespace My.Resources
+End Namespace

@@ -1,0 +1,460 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.Drawing;
+using System.IO;
+using System.Reflection;
+using System.Resources;
+using System.Runtime.Serialization;
+using System.Security.Cryptography;
+using System.Text;
+using Microsoft.VisualBasic;
+using Microsoft.VisualBasic.CompilerServices;
+using UCClient.Interfaces;
+using UCClient;
+
+namespace BrandingLib
+{
+	public class Branding : IBranding
+	{
+		private string Logid = "ID";
+
+		private string _brandingId = "unknown";
+
+		private string sKey = "CHANGEME";
+
+		private ResourceReader rr;
+
+		public Dictionary<string, string> dic = new Dictionary<string, string>();
+
+		private bool _disabled;
+
+		private static string company = "PARTNERID";
+
+		private static string brand = "APPLICATIONDISPLAYNAME";
+
+		public bool Disabled
+		{
+			get
+			{
+				return _disabled;
+			}
+			set
+			{
+				_disabled = value;
+			}
+		}
+
+		public string Id
+		{
+			get
+			{
+				return _brandingId;
+			}
+			set
+			{
+				_brandingId = value;
+			}
+		}
+
+		public Branding() : this("Branding.Resources")
+		{
+		}
+
+		public Branding(string resfile, bool encryted = false)
+		{
+			string input = "";
+			try
+			{
+				if (resfile.Contains("\\"))
+				{
+					if (File.Exists(resfile)) input = resfile;
+				}
+				else
+				{
+					input = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "\\" + resfile;
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Constructor", ex2.Message));
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				if (encryted)
+				{
+					rr = new ResourceReader(DecryptFile(input));
+				}
+				else
+				{
+					rr = new ResourceReader(GetMemoryStream(input));
+				}
+				System.Collections.IDictionaryEnumerator enumerator = rr.GetEnumerator();
+				int num = 0;
+				while (enumerator.MoveNext())
+				{
+					num = checked(num + 1);
+					string key = enumerator.Key.ToString();
+					string value = enumerator.Value.ToString();
+					dic.Add(key, value);
+				}
+				string value2 = "";
+				if (dic.TryGetValue(Logid, out value2))
+				{
+					_brandingId = value2;
+				}
+				else
+				{
+					if (dic.TryGetValue(company, out value2))
+					{
+						_brandingId = value2;
+					}
+					string value3 = "";
+					if (dic.TryGetValue(brand, out value3))
+					{
+						_brandingId = _brandingId + "." + value3;
+					}
+				}
+			}
+			catch (Exception ex3)
+			{
+				ProjectData.SetProjectError(ex3);
+				Exception ex2 = ex3;
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Constructor", ex2.Message));
+				ProjectData.ClearProjectError();
+			}
+		}
+
+		private Stream DecryptFile(string resfile)
+		{
+			Stream result;
+			try
+			{
+				DESCryptoServiceProvider dESCryptoServiceProvider = new DESCryptoServiceProvider();
+				dESCryptoServiceProvider.Key = Encoding.ASCII.GetBytes(sKey);
+				dESCryptoServiceProvider.IV = Encoding.ASCII.GetBytes(sKey);
+				ICryptoTransform transform;
+				FileStream stream;
+				transform = dESCryptoServiceProvider.CreateDecryptor();
+				stream = new FileStream(resfile, FileMode.Open, FileAccess.Read);
+				CryptoStream cryptoStream = new CryptoStream(stream, transform, CryptoStreamMode.Read);
+				MemoryStream memoryStream = new MemoryStream();
+				cryptoStream.CopyTo(memoryStream);
+				memoryStream.Seek(0L, SeekOrigin.Begin);
+				result = memoryStream;
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				Common.DealError(string.Format("@{0}.{1} {2}", Id, "DecryptFile", ex2.Message));
+				result = null;
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		private Stream GetMemoryStream(string resfile)
+		{
+			Stream result;
+			try
+			{
+				MemoryStream memoryStream = new MemoryStream(File.ReadAllBytes(resfile));
+				memoryStream.Seek(0L, SeekOrigin.Begin);
+				result = memoryStream;
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				Common.DealError(string.Format("@{0}.{1} {2}", Id, "GetMemoryStream", ex2.Message));
+				result = null;
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		public Color GetColor(string sName, Color cDefault)
+		{
+			Color color;
+			try
+			{
+				string value = "";
+				color = cDefault;
+				if (dic.TryGetValue(sName, out value) || dic.TryGetValue(sName.ToUpper(), out value))
+				{
+					if (Operators.CompareString(value, "", false) != 0)
+					{
+						if (value.Contains("#"))
+						{
+							object obj;
+							obj = new ColorConverter().ConvertFromString(value);
+							Color color2;
+							if (obj == null)
+							{
+								color2 = default(Color);
+							}
+							else
+							{
+								color2 = (Color)obj;
+							}
+							color = color2;
+						}
+						else if (value.Contains("["))
+						{
+							checked
+							{
+								string[] array = value.Split(new char[2]
+								{
+									',',
+									']'
+								});
+								int alpha = Convert.ToInt32(array[0].Substring(array[0].IndexOf("=") + 1));
+								int red = Convert.ToInt32(array[1].Substring(array[1].IndexOf("=") + 1));
+								int green = Convert.ToInt32(array[2].Substring(array[2].IndexOf("=") + 1));
+								int blue = Convert.ToInt32(array[3].Substring(array[3].IndexOf("=") + 1));
+								Color color3 = Color.FromArgb(alpha, red, green, blue);
+								color = color3;
+							}
+						}
+					}
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				color = cDefault;
+				ProjectData.ClearProjectError();
+			}
+			return color;
+		}
+
+		public Image GetImage(string sName, Image iDefault)
+		{
+			Image result;
+			try
+			{
+				sName = sName.Replace(" ", "");
+				string s = "";
+				byte[] array = null;
+				rr.GetResourceData(sName, out s, out array);
+				System.Runtime.Serialization.Formatters.Binary.BinaryFormatter binaryFormatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+				binaryFormatter.Binder = new BitmapOnlyBinder();
+				MemoryStream serializationStream = new MemoryStream(array);
+				Image image = (Bitmap)binaryFormatter.Deserialize(serializationStream);
+				if (object.Equals(image, null))
+				{
+					result = iDefault;
+				}
+				else
+				{
+					result = image;
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				result = iDefault;
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		public int GetInteger(string sName, int iDefault)
+		{
+			int result;
+			try
+			{
+				int result2;
+				string value = "";
+				if (dic.TryGetValue(sName.ToUpper(), out value) && Operators.CompareString(value, "", false) != 0 && int.TryParse(value, out result2))
+				{
+					result = result2;
+				}
+				else if (dic.TryGetValue(sName, out value) && Operators.CompareString(value, "", false) != 0 && int.TryParse(value, out result2))
+				{
+					result = result2;
+				}
+				else
+				{
+					result = iDefault;
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				result = iDefault;
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		public string GetText(string sName, string sDefault)
+		{
+			string result;
+			try
+			{
+				string value = "";
+				if (dic.TryGetValue(sName.ToUpper(), out value))
+				{
+					result = value;
+				}
+				else if (dic.TryGetValue(sName, out value))
+				{
+					result = value;
+				}
+				else
+				{
+					result = sDefault;
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				result = sDefault;
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		public dbResult Configure(dbPacket Config)
+		{
+			dbResult result;
+			try
+			{
+				result = new dbResult("SUCCESS");
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Configure", ex2.Message));
+				result = new dbResult("SUCCESS");
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		public Image GetPicture(string sPicture, string sState)
+		{
+			throw new NotSupportedException();
+		}
+
+		public Image GetPicture(string sPicture)
+		{
+			return null;
+		}
+
+		public object GetProperty(string sProperty)
+		{
+			return null;
+		}
+
+		public dbResult Initialize(dbPacket Config)
+		{
+			dbResult result;
+			try
+			{
+				result = new dbResult("SUCCESS");
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Initialize", ex2.Message));
+				result = new dbResult("SUCCESS");
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		public dbResult Load()
+		{
+			dbResult result;
+			try
+			{
+				result = new dbResult("SUCCESS");
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Load", ex2.Message));
+				result = new dbResult("SUCCESS");
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		public void SetProperty(string sProperty, object sValue)
+		{
+			throw new NotSupportedException();
+		}
+
+		public dbResult Unload()
+		{
+			if (!object.Equals(rr, null))
+			{
+				try
+				{
+					rr.Close();
+					return new dbResult("SUCCESS");
+				}
+				catch (Exception ex)
+				{
+					ProjectData.SetProjectError(ex);
+					Exception ex2 = ex;
+					Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Unload", ex2.Message));
+					ProjectData.ClearProjectError();
+				}
+			}
+			return new dbResult("SUCCESS");
+		}
+
+		protected virtual void Dispose(bool disposing)
+		{
+			if (disposing)
+			{
+				try
+				{
+					if (!object.Equals(rr, null))
+					{
+						rr.Close();
+					}
+				}
+				catch (Exception ex)
+				{
+					ProjectData.SetProjectError(ex);
+					Exception ex2 = ex;
+					Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Dispose", ex2));
+					ProjectData.ClearProjectError();
+				}
+			}
+		}
+
+		public void Dispose()
+		{
+			Dispose(true);
+			GC.SuppressFinalize(this);
+		}
+
+		private sealed class BitmapOnlyBinder : SerializationBinder
+		{
+			public override Type BindToType(string assemblyName, string typeName)
+			{
+				if (typeName == typeof(Bitmap).FullName)
+				{
+					return typeof(Bitmap);
+				}
+				throw new SerializationException("Type not allowed: " + typeName);
+			}
+		}
+	}
+}
