@@ -525,7 +525,7 @@ PROC_ERR:
                 ElseIf oValue >= (DateAdd(DateInterval.Day, -7, Date.Today)) And oValue <= (DateAdd(DateInterval.Day, -2, Date.Today)) Then
                     oValue = Choose(Weekday(oValue, FirstDayOfWeek.Sunday), "{{Sunday}}", "{{Monday}}", "{{Tuesday}}", "{{Wednesday}}", "{{Thursday}}", "{{Friday}}", "{{Saturday}}")
                 Else
-                    oValue = Day(oValue) & " {{" & Choose(Month(oValue), "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec") & "}} " & Year(oValue)
+                    oValue = DateAndTime.Day(oValue) & " {{" & Choose(Month(oValue), "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec") & "}} " & Year(oValue)
                 End If
             Case "DATE2"
                 If Len(oValue) = 0 Then Return ""
@@ -533,7 +533,7 @@ PROC_ERR:
                     oValue = Mid$(oValue, 2)
                 End If
                 oValue = DateSerial(Val(Mid$(oValue, 1, 4)), Val(Mid$(oValue, 6, 2)), Val(Mid$(oValue, 9, 2)))
-                oValue = Day(oValue) & " {{" & Choose(Month(oValue), "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec") & "}} " & Year(oValue)
+                oValue = DateAndTime.Day(oValue) & " {{" & Choose(Month(oValue), "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec") & "}} " & Year(oValue)
 
             Case "DIRECTION"
                 Select Case UCase$(oValue)
