@@ -211,7 +211,7 @@ Public Class dbFilter : Inherits dbPacket
   End Sub
   Public Sub New(sField As String, oValue As Object, Optional sOperator As String = "EQ")
   End Sub
-  Public Sub Add(sField As String, oValue As Object)
+  Public Sub Add(sField As String, oValue As Object, Optional sOperator As String = "EQ")
   End Sub
   Public Property Data As Byte()
 End Class

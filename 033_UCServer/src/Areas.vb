@@ -502,7 +502,7 @@ Err_:
                 gLocConn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data source=" & gCurrPath & "Areas.lib"
             End If
             gLocConn.Open()
-            If gLocConn.State <> ConnectionState.Open Then
+            If gLocConn.State <> Data.ConnectionState.Open Then
                 gLocConn = Nothing
             End If
         End If

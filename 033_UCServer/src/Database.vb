@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Data.Common
-Imports System.Data.SqlClient
+Imports SqlServerOnMariaDb
 Imports System.Data.SqlServerCe
 Imports System.Data.OleDb
 Imports System.IO
@@ -70,7 +70,7 @@ L1:
                 gTpsConn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data source=" & gCurrPath & "TPS.mdb"
             End If
             gTpsConn.Open()
-            If gTpsConn.State <> ConnectionState.Open Then gTpsConn = Nothing
+            If gTpsConn.State <> Data.ConnectionState.Open Then gTpsConn = Nothing
         End If
 
 
@@ -387,13 +387,13 @@ L0:
 l1:
         Dim oConn As SqlConnection
 
-        dbCommit = IsTrue(GetBrandingText("Commit", GetSetting("Machine\Commit", "1")))
-        dbCommandTimeout = GetSetting("Machine\CommandTimeout", "60")
-        NoDeviceState = IsFalse(GetSetting("Machine\DeviceState", "1"))
+        dbCommit = IsTrue(GetBrandingText("Commit", Common.GetSetting("Machine\Commit", "1")))
+        dbCommandTimeout = Common.GetSetting("Machine\CommandTimeout", "60")
+        NoDeviceState = IsFalse(Common.GetSetting("Machine\DeviceState", "1"))
         If gUseCE Then Return OpenConnectionCE(DbName)
         Dim GivenInstance As String = ""
         oConn = New SqlConnection
-        GivenInstance = GetSetting("Machine\DbInstance", "(local)\UCSERVER")
+        GivenInstance = Common.GetSetting("Machine\DbInstance", "(local)\UCSERVER")
         For Count As Integer = 1 To 2
             If Len(DbName) = 0 Then Return dbConn
 
@@ -407,9 +407,9 @@ l1:
             oConn.Open()
             On Error GoTo L0
 
-            If oConn.State = ConnectionState.Open Then Return oConn
+            If oConn.State = Data.ConnectionState.Open Then Return oConn
             If UCase(DbName) = "MASTER" Then Exit For
-            If Len(GetSetting("Machine\DbInstance", "")) > 0 Then Exit For
+            If Len(Common.GetSetting("Machine\DbInstance", "")) > 0 Then Exit For
             GivenInstance = "(local)\SQLEXPRESS"
         Next
         Return Nothing
@@ -424,7 +424,7 @@ L0:
         Resume Next
 L1:
         Static dbLastTime As Date = Now
-        If dbConn.State = ConnectionState.Open Then Exit Sub
+        If dbConn.State = Data.ConnectionState.Open Then Exit Sub
         If DateDiff(DateInterval.Second, dbLastTime, Now) > 15 Then
             dbConn = Nothing
             dbConn = OpenConnection(dbName)
@@ -910,15 +910,15 @@ L0:
         DealErrorSvr(Err.Description & "  @  OpenConnectionCE")
         Resume Next
 l1:
-        dbCommit = IsTrue(GetBrandingText("Commit", GetSetting("Machine\Commit", "1")))
-        dbCommandTimeout = GetSetting("Machine\CommandTimeout", "60")
-        NoDeviceState = IsFalse(GetSetting("Machine\DeviceState", "1"))
+        dbCommit = IsTrue(GetBrandingText("Commit", Common.GetSetting("Machine\Commit", "1")))
+        dbCommandTimeout = Common.GetSetting("Machine\CommandTimeout", "60")
+        NoDeviceState = IsFalse(Common.GetSetting("Machine\DeviceState", "1"))
         Dim sFileName As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData) & "\" & gAppName & "\" & dbName & ".sdf"
         If Not Exist(sFileName) Then Return Nothing
 
         Dim dbConn As New SqlCeConnection("Data Source='" & sFileName & "';Case Sensitive=true;")
         dbConn.Open()
-        If dbConn.State = ConnectionState.Closed Then
+        If dbConn.State = Data.ConnectionState.Closed Then
             Return Nothing
         Else
             Return dbConn

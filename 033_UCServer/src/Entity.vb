@@ -97,6 +97,35 @@ ErrorHandler:
 
     End Sub
 
+    ''' <summary>
+    ''' New based on the current record of a reader, as New(sType, Row) builds one from a row.
+    ''' </summary>
+    Public Sub New(sType As String, rdr As System.Data.Common.DbDataReader)
+
+        MyBase.New(sType)
+        m_Type = sType
+
+        On Error GoTo ErrorHandler
+
+        Dim i As Integer
+        For i = 0 To rdr.FieldCount - 1
+            If UCase(rdr.GetName(i)) = "SETTINGS" AndAlso Len(rdr.GetValue(i) & "") > 0 Then
+                m_xNode = StringToElement(rdr.GetValue(i) & "")
+                Rename(sType)
+            End If
+        Next
+        For i = 0 To rdr.FieldCount - 1
+            If UCase(rdr.GetName(i)) <> "SETTINGS" Then Me(rdr.GetName(i)) = rdr.GetValue(i)
+        Next
+        State = "UNKNOWN"
+
+        Exit Sub
+ErrorHandler:
+        DealErrorSvr(Err.Description & "  @  dbEntity.New3")
+        Resume Next
+
+    End Sub
+
     Public Overrides Function Equals(_Entity As Object) As Boolean
 
         On Error GoTo ErrorHandler
@@ -188,7 +217,7 @@ ErrorHandler:
     ''' <param name="bDefaultIsMatch">true when packet field has no value, the Filter is used as a Match</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function TestFilter(xFilter As dbPacket, bDefaultIsMatch As Boolean) As Boolean
+    Public Function TestFilter(xFilter As dbPacket, Optional bDefaultIsMatch As Boolean = False) As Boolean
 
         ' Returns False for a null filter. A filter with no entries, or one holding an "All"
         ' entry, matches every record.
@@ -428,6 +457,61 @@ ErrorHandler:
         End Try
 
         Return retval
+    End Function
+
+    ''' <summary>
+    ''' Copies of the records that match xFilter, with only the fields listed in sFields (and Id, State) unless
+    ''' it is empty or holds All, ordered by the comma list sSort (a field may end in " desc"), from the
+    ''' iStart-th (1 first) match, at most iMax of them.
+    ''' </summary>
+    Public Function GetEntities(xFilter As dbPacket, sFields As String, sSort As String, iStart As Integer, iMax As Integer) As dbPacket
+        On Error GoTo ErrorHandler
+
+        Dim oList As New List(Of dbEntity)
+        Dim oResult As New dbPacket("Entities")
+        Dim bAll As Boolean = Len(sFields) = 0 OrElse InStr("," & sFields & ",", ",All,", CompareMethod.Text) > 0
+
+        SyncLock m_Dictionary
+            For Each _Entity As dbEntity In m_Dictionary.Values
+                If _Entity.TestFilter(xFilter, False) Then oList.Add(_Entity.Clone())
+            Next
+        End SyncLock
+
+        Dim aSorts() As String = Split(sSort, ",")
+        For i As Integer = aSorts.Length - 1 To 0 Step -1
+            If Len(Trim(aSorts(i))) > 0 Then oList = SortedBy(oList, Trim(aSorts(i)))
+        Next
+
+        For Each _Entity As dbEntity In oList.Skip(Math.Max(iStart, 1) - 1).Take(IIf(iMax > 0, iMax, Integer.MaxValue))
+            Dim oOut As dbPacket = _Entity
+            If Not bAll Then
+                oOut = New dbPacket(m_Type)
+                oOut.Value("Id") = _Entity.Id
+                For Each sField As String In Split(sFields, ",")
+                    If Len(sField) > 0 AndAlso UCase(sField) <> "ID" Then oOut.Value(sField) = _Entity(sField, "")
+                Next
+            End If
+            oOut.Value("State") = _Entity.State
+            oResult.Append(oOut)
+        Next
+
+        Return oResult
+
+        Exit Function
+ErrorHandler:
+        DealErrorSvr(Err.Description & "  @  dbEntityArray.GetEntities")
+        Resume Next
+    End Function
+
+    ''' <summary>The list ordered by one field (text, ignoring case; "Field desc" turns it round), keeping the order of equal ones.</summary>
+    Private Shared Function SortedBy(oList As List(Of dbEntity), sSort As String) As List(Of dbEntity)
+        Dim bDesc As Boolean = LCase(sSort).EndsWith(" desc")
+        Dim sField As String = IIf(bDesc, Trim(Left(sSort, Len(sSort) - 5)), sSort)
+        Dim aKeys As List(Of String) = oList.Select(Function(e) CStr(e(sField, ""))).ToList()
+        Dim aOrder As IEnumerable(Of Integer) = Enumerable.Range(0, oList.Count)
+        aOrder = If(bDesc, aOrder.OrderByDescending(Function(n) aKeys(n), StringComparer.OrdinalIgnoreCase),
+                           aOrder.OrderBy(Function(n) aKeys(n), StringComparer.OrdinalIgnoreCase))
+        Return aOrder.Select(Function(n) oList(n)).ToList()
     End Function
 
     Public Function Remove(sId As String) As Boolean

@@ -179,6 +179,15 @@ ErrorHandler:
         Resume Next
     End Sub
 
+    ''' <summary>
+    ''' Diagnostics for testing: with Debug set on the session, each request and response it carries is written to
+    ''' the diagnostics output.
+    ''' </summary>
+    Friend Sub DebugCheck(ByVal sKind As String, ByVal Packet As dbPacket)
+        If m_Session Is Nothing OrElse Not IsTrue(m_Session("Debug", "")) Then Exit Sub
+        ServerDiagnostics(UCase(sKind), m_Session.Id & " " & Packet.OuterXml)
+    End Sub
+
     Friend Overrides Sub OnClose()
         On Error GoTo ErrorHandler
         Valid = False

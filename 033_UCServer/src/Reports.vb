@@ -51,7 +51,7 @@ Continue1:
         Dim Report As dbPacket
         Dim Tab As dbPacket
 
-        If gRepConn.State <> ConnectionState.Open Then
+        If gRepConn.State <> Data.ConnectionState.Open Then
             Return New Response("FAILURE", "NOTAVAILABLE")
         End If
 
@@ -103,7 +103,7 @@ Continue1:
         Dim Rp As OleDbDataReader
         Dim Results As New dbPacket
 
-        If gRepConn.State <> ConnectionState.Open Then
+        If gRepConn.State <> Data.ConnectionState.Open Then
             Return New Response("FAILURE", "NOTAVAILABLE")
         End If
 

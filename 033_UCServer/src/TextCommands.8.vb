@@ -1,6 +1,6 @@
 Partial Module TextCommands
     
-    Public Sub SendAPIEvent(Session As TcpSession, Packet As dbPacket, sChanges As String)
+    Public Sub SendAPIEvent(Session As ServerTcpSession, Packet As dbPacket, sChanges As String)
         On Error GoTo debug
         
         Dim bKey As String

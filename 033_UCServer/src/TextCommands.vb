@@ -24,7 +24,7 @@ Partial Module TextCommands
         Dim oDef As defBase
         Dim Key As Byte()
         Dim sValue As String
-        sText = Msg("Text", Nothing)
+        sText = Msg("Text", "")
         Select Case Msg("Tag", "", True)
             Case "TELNET"
                 If Left(sText, 1) = "ÿ" Then sText = Mid(sText, 4)
@@ -116,7 +116,7 @@ Partial Module TextCommands
                     End If
                     If Not oEntity Is Nothing Then
                         Msg.m_TcpSession.m_Session("Transport", Nothing) = "WebSocket"
-                        If Msg("Tag", Nothing) = "WSS" Then
+                        If Msg("Tag", "") = "WSS" Then
                             Msg.m_TcpSession.m_Session("Transport", Nothing) = "Secure WebSocket"
                         End If
                         Msg.m_TcpSession.m_Session("UserId", Nothing) = oEntity("UserId", Nothing)
@@ -124,7 +124,7 @@ Partial Module TextCommands
                         Msg.m_TcpSession.TenantId = oEntity("TenantId", Nothing)
                     ElseIf gV30 Then
                         Msg.m_TcpSession.m_Session("Transport", Nothing) = "WebSocket"
-                        If Msg("Tag", Nothing) = "WSS" Then
+                        If Msg("Tag", "") = "WSS" Then
                             Msg.m_TcpSession.m_Session("Transport", Nothing) = "Secure WebSocket"
                         End If
                     Else

@@ -442,10 +442,13 @@ Continue1:
 
         End Get
     End Property
-    Public ReadOnly Property SubPacket(ByVal sPacket As String, Optional ByVal bCanCreate As Boolean = False) As dbPacket
+    Public Property SubPacket(ByVal sPacket As String, Optional ByVal bCanCreate As Boolean = False) As dbPacket
         Get
             Return Packet(sPacket, bCanCreate)
         End Get
+        Set(value As dbPacket)
+            Packet.SubPacket(sPacket, True) = value
+        End Set
     End Property
     Public Function HasValue(ByRef ValName As String) As Boolean
         On Error GoTo derror

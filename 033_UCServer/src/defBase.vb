@@ -253,7 +253,7 @@ dstart:
                     Dim oD As dbEntity = gDefDevice.Cache.GetItem(New dbFilter("ShortName", xFilter.Value("Device.ShortName")))
                     xFilter.Remove("Device.ShortName")
                     If oD Is Nothing Then
-                        oD = New dbEntity("DEVICE", Nothing)
+                        oD = New dbEntity("DEVICE")
                         oD("Id") = "eeeeeeee-eeee-eeee-eeee-eeeeeeeeeeee"
                     End If
                     xFilter.AppendValues("DeviceId=" & oD.Id)

@@ -265,8 +265,8 @@ Class defLive
         If Name = "CALL" Then
             ' External and Recorded fall back to stored settings when the filter does not give
             ' them.
-            Filter.Value("External") = Filter.Value("External", GetSetting("External", ""))
-            Filter.Value("Recorded") = Filter.Value("Recorded", GetSetting("Recorded", ""))
+            Filter.Value("External") = Filter.Value("External", Common.GetSetting("External", ""))
+            Filter.Value("Recorded") = Filter.Value("Recorded", Common.GetSetting("Recorded", ""))
         End If
         Exit Sub
 ErrHandler:

@@ -168,6 +168,38 @@ ProcError:
         Resume Next
     End Function
 
+    ''' <summary>
+    ''' Delivers a message to one destination: the user of that short name (within the tenant), or the user
+    ''' logged in at the device of that short name. The copy goes into the user's Inbox, unread, and reaches the
+    ''' user's sessions through their monitors.
+    ''' </summary>
+    Public Function SendMessage(ByVal sDestination As String, ByVal Item As dbPacket, ByVal sTenantId As String) As Boolean
+        On Error GoTo ProcError
+        Dim oUser As dbEntity
+        Dim oFilter As New dbFilter("ShortName", UCase(sDestination))
+        If Len(sTenantId) > 0 Then oFilter.Add("TenantId", sTenantId)
+        oUser = gDefUser.GetEntity(oFilter)
+        If oUser Is Nothing Then
+            Dim oDevice As dbEntity = gDefDevice.GetEntity("ShortName", sDestination, "", "")
+            If oDevice IsNot Nothing Then oUser = gDefUser.GetEntity("CurrentDeviceId", oDevice.Id, "", "")
+        End If
+        If oUser Is Nothing Then Return False
+
+        Dim Msg As New QueueMessage
+        Msg.SubPacket("Values") = Item.Clone("Values")
+        Msg.Packet.Value("Values\Id") = GetGuid()
+        Msg.Packet.Value("Values\UserId") = oUser.Id
+        Msg.Packet.Value("Values\FolderId") = GetFolderId(oUser.Id, "FI")
+        Msg.Packet.Value("Values\Unread") = 1
+        Msg.Packet.Value("Values\Received") = Now.ToUniversalTime
+        Dim Rsp As Response = ProcessCreate(Msg)
+        If gLegacyMessaging Then SendV2toV3Message(oUser, Msg)
+        Return Rsp IsNot Nothing AndAlso Rsp.Result = "SUCCESS"
+ProcError:
+        DealErrorSvr(Err.Description & "  @  defMessage.SendMessage")
+        Resume Next
+    End Function
+
     Public Sub SendV2toV3Message(ByVal Usr As dbEntity, ByVal Msg As QueueMessage)
         On Error GoTo ProcError
         Dim Usr1 As String = Usr.Id

@@ -1013,7 +1013,7 @@ ErrorHandler:
                             QMsg.Packet.Value("Custom") = dbConnection.Value("Custom")
                             QMsg.Packet.Value("AccountCode") = dbConnection.Value("AccountCode")
 
-                            gDefConnection.ProcessCommandToHost(sCommand, QMsg, dbPacketConnection)
+                            gDefConnection.ProcessCommandToHost(sCommand, QMsg, dbPacketConnection, "")
 
                             If Len(dbConnection.Value("Custom")) > 0 Then
                                 QMsg = New QueueMessage
@@ -1021,7 +1021,7 @@ ErrorHandler:
                                 QMsg.Packet.Value("ConnectionId") = sConnectionId
                                 QMsg.Packet.Value("DeviceId") = dbPacketConnection.Value("DeviceId")
                                 QMsg.Packet.Value("Data") = dbConnection.Value("Custom")
-                                gDefConnection.ProcessCommandToHost("SetData", QMsg, dbPacketConnection)
+                                gDefConnection.ProcessCommandToHost("SetData", QMsg, dbPacketConnection, "")
                             End If
 
                         End If
@@ -1140,7 +1140,7 @@ ErrorHandler:
         If Sess Is Nothing OrElse Sess.m_Session Is Nothing Then
             Exit Sub
         End If
-        Monitor.CheckMatch("REMOVE", Name, Sess.m_Session)
+        Monitor.CheckMatch("REMOVE", Name, Sess.m_Session, "")
         SyncLock [Cache].m_Dictionary
             If [Cache].m_Dictionary.ContainsKey(Sess.m_Session.Id) Then
                 [Cache].m_Dictionary.Remove(Sess.m_Session.Id)

@@ -117,6 +117,28 @@ Err_:
         Private m_Ids As String = ""
         Private m_CountIds As String = ""
 
+        ''' <summary>The starting value: for COUNT, the live entities of the type that match the filter.</summary>
+        Public Sub Initialize(entStat As dbEntity)
+            On Error GoTo Err_
+
+            m_Ids = ""
+            Me.Value = 0
+            Dim oDef As defBase = GetEntityDef(Me.EntityType)
+            If oDef.Cache Is Nothing Then Exit Sub
+            SyncLock oDef.Cache.m_Dictionary
+                For Each oEnt As dbEntity In oDef.Cache.m_Dictionary.Values
+                    If Me.Calculation = "COUNT" AndAlso oEnt.TestFilter(Me.Filter) Then m_Ids = m_Ids & oEnt.Id & ","
+                Next
+            End SyncLock
+            Me.Value = Occur(m_Ids, ",")
+
+            Exit Sub
+
+Err_:
+            DealErrorSvr(Err.Description & "  @  StatisticMonitor.Initialize")
+            Resume Next
+        End Sub
+
         Public Sub ProcessEvent(sCommand As String, Entity As dbEntity, sFields As String)
             On Error GoTo Err_
 
