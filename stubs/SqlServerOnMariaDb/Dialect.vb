@@ -18,7 +18,7 @@ Namespace SqlServerOnMariaDb
       {"^\s*drop database\s+(\S+?)\s*;?\s*$", "drop database `$1`"}}
 
     ''' <summary>Rewrites one T-SQL statement for MariaDB.</summary>
-    Public Function Translate(sSql As String) As String
+    Public Function Translate(sSql As String, Optional aTables As ICollection(Of String) = Nothing) As String
       If String.IsNullOrEmpty(sSql) Then Return sSql
 
       ' String literals out of the way: 'it''s' becomes §0§ until the end.
@@ -68,6 +68,18 @@ Namespace SqlServerOnMariaDb
       s = Regex.Replace(s, "\blen\(", "char_length(", RX)
       s = Regex.Replace(s, "\bisnull\(", "ifnull(", RX)
       s = Regex.Replace(s, "\[dbo\]\.", "", RX)
+      ' Table definitions: SQL Server's types and clauses
+      s = Regex.Replace(s, "\buniqueidentifier\b", "char(36)", RX)
+      s = Regex.Replace(s, "\b(ntext|text|nvarchar\(max\))", "longtext", RX)
+      s = Regex.Replace(s, "\bn(varchar|char)\(", "$1(", RX)
+      s = Regex.Replace(s, "\bbit\b", "int", RX)
+      s = Regex.Replace(s, "\b(ROWGUIDCOL|NONCLUSTERED|CLUSTERED)\b", "", RX)
+      s = Regex.Replace(s, "\bCONSTRAINT\s+\[[^\]]*\]\s+(?=DEFAULT)", "", RX)
+      s = Regex.Replace(s, "\bWITH\s*\([^()]*\)|\b(TEXTIMAGE_)?ON\s+\[PRIMARY\]", "", RX)
+      ' Table names as the database holds them (MariaDB tells their case apart, SQL Server does not)
+      If aTables IsNot Nothing AndAlso aTables.Count > 0 Then
+        s = Regex.Replace(s, "(?<![\w.§@])[A-Za-z_]\w*", Function(m) CanonicalName(aTables, m.Value))
+      End If
       s = Regex.Replace(s, "\[([^\]]*)\]", "`$1`")
       s = Regex.Replace(s, "\balter\s+column\b", "modify column", RX)
 
@@ -79,6 +91,13 @@ Namespace SqlServerOnMariaDb
       End If
 
       Return Restore(s, aLiterals)
+    End Function
+
+    Private Function CanonicalName(aTables As ICollection(Of String), sWord As String) As String
+      For Each sTable As String In aTables
+        If String.Equals(sTable, sWord, StringComparison.OrdinalIgnoreCase) Then Return sTable
+      Next
+      Return sWord
     End Function
 
     Private Function Unbrace(aLiterals As List(Of String), sMarker As String) As String

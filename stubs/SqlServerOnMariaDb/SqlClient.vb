@@ -5,6 +5,7 @@
 ' runs on a pooled MariaDB connection of its own.
 Imports System.Data
 Imports System.Data.Common
+Imports System.Text.RegularExpressions
 Imports MySqlConnector
 
 Namespace SqlServerOnMariaDb
@@ -62,6 +63,24 @@ Namespace SqlServerOnMariaDb
       Dim v As Object = Nothing
       If o.TryGetValue(sKey1, v) OrElse o.TryGetValue(sKey2, v) Then Return CStr(v).Trim
       Return ""
+    End Function
+
+    Private m_Tables As List(Of String)
+
+    ''' <summary>The tables of the database, read once (and again after a table is created or dropped).</summary>
+    Friend Function Tables(bRead As Boolean) As List(Of String)
+      If Not bRead Then m_Tables = Nothing : Return Nothing
+      If m_Tables IsNot Nothing OrElse String.IsNullOrEmpty(MariaDb.Database) Then Return m_Tables
+      Dim aTables As New List(Of String)
+      Using c As MySqlConnection = OpenMariaDb(), cmd As New MySqlCommand("select table_name from information_schema.tables where table_schema=database()", c)
+        Using r As MySqlDataReader = cmd.ExecuteReader()
+          While r.Read()
+            aTables.Add(r.GetString(0))
+          End While
+        End Using
+      End Using
+      m_Tables = aTables
+      Return m_Tables
     End Function
 
     ''' <summary>A pooled MariaDB connection, opened, for one command.</summary>
@@ -165,13 +184,16 @@ Namespace SqlServerOnMariaDb
 
     Private Function Prepared() As MySqlCommand
       If m_Connection Is Nothing Then Throw New InvalidOperationException("ExecuteReader: Connection property has not been initialized.")
+      Dim aTables As List(Of String) = m_Connection.Tables(True)
+      If Regex.IsMatch(CommandText, "^\s*(create|drop|alter)\s+(table|database)", RegexOptions.IgnoreCase) Then m_Connection.Tables(False)
       m_Command.Connection = m_Connection.OpenMariaDb()
-      m_Command.CommandText = Dialect.Translate(CommandText)
+      m_Command.CommandText = Dialect.Translate(CommandText, aTables)
       m_Command.CommandTimeout = CommandTimeout
       Return m_Command
     End Function
 
     Public Overrides Function ExecuteNonQuery() As Integer
+      If String.IsNullOrWhiteSpace(CommandText) Then Return 0
       Using c As MySqlConnection = Prepared().Connection
         Return m_Command.ExecuteNonQuery()
       End Using
