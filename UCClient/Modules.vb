@@ -100,10 +100,11 @@ Public Module Common
     Return sOut
   End Function
 
-  ''' <summary>Letters, digits and spaces only.</summary>
-  Public Function WordsOnly(s As String) As String
+  ''' <summary>The words (runs of letters and digits), joined by spaces, or by commas with bCommas.</summary>
+  Public Function WordsOnly(s As String, Optional bCommas As Boolean = False) As String
     If s Is Nothing Then Return ""
-    Return New String(s.Where(Function(c) Char.IsLetterOrDigit(c) OrElse c = " "c).ToArray())
+    Dim words = Text.RegularExpressions.Regex.Matches(s, "[\p{L}\p{N}]+").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Value)
+    Return String.Join(If(bCommas, ",", " "), words)
   End Function
 
   ''' <summary>How many times sFind stands in s.</summary>

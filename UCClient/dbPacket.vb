@@ -675,6 +675,10 @@ End Class
 
 ''' <summary>The Hosts of a HOST request: "Id[=HostId]" per entity hosted.</summary>
 Public Class dbHosts : Inherits dbPacket
+  Public Sub New()
+    MyBase.New("Hosts")
+  End Sub
+
   Public Sub New(sHosts As String)
     MyBase.New("Hosts")
     For Each sPair As String In Split(sHosts, ",")
