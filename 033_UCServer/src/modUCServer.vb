@@ -13,6 +13,7 @@ Module modUCServer
     Public gBaseTcp As Integer = 21050
     Public gCurrPath As String = ""
     Public gTenantName As String = ""
+    Public gDiagnostics As Boolean = False
     Public gTenants As Boolean = False
     Public gValidVersion As Boolean = False
     Public gDemoLicense As Boolean = False
@@ -115,6 +116,7 @@ dstart:
         Next
         If InStr(Command(), "-port=", CompareMethod.Text) = 0 Then gBaseTcp = Val(Common.GetSetting("Machine\Port", CStr(gBaseTcp)))
 
+        gDiagnostics = IsTrue(Common.GetSetting("Machine\Diagnostics", "0")) Or InStr(Command(), "-diagnostics", CompareMethod.Text) > 0
         gTenants = IsTrue(Common.GetSetting("Machine\Tenants", "0"))
         gLoginSecurity = IsTrue(Common.GetSetting("Machine\LoginSecurity", "1"))
         gUserAnonymousLocal = IsTrue(Common.GetSetting("Machine\UserAnonymousLocal", "0"))
@@ -349,11 +351,11 @@ dstart:
 #Region "Text and diagnostics"
     Friend Sub DealErrorSvr(ByVal sText As String)
         DealError(sText)
-        ServerDiagnostics("ERROR", sText)
     End Sub
 
+    ''' <summary>With the setting Machine\Diagnostics (or -diagnostics), each message, response and SQL statement goes to the log.</summary>
     Friend Sub ServerDiagnostics(ByVal sType As String, ByVal sText As String)
-        DiagnosticsOutput(sType & ": " & sText)
+        If gDiagnostics Then DiagnosticsOutput(sType & ": " & sText)
     End Sub
 
     ''' <summary>A phrase in the server's language, with &lt;1&gt; and &lt;2&gt; filled in.</summary>

@@ -1,4 +1,4 @@
--- The server's database: one table an entity, named as the entity. Each row keeps the values that have no
+-- The database of the server: one table an entity, named as the entity. Each row keeps the values that have no
 -- column of their own as XML in Settings. InitDb runs the statements one by one
 CREATE TABLE [Tenant] (
   [Id] uniqueidentifier NOT NULL DEFAULT (newid()) PRIMARY KEY,

@@ -182,26 +182,31 @@ Namespace SqlServerOnMariaDb
       Return m_Command.CreateParameter()
     End Function
 
+    ''' <summary>A MariaDB command of its own for each run, on a connection of its own, with this command's parameters.</summary>
     Private Function Prepared() As MySqlCommand
       If m_Connection Is Nothing Then Throw New InvalidOperationException("ExecuteReader: Connection property has not been initialized.")
       Dim aTables As List(Of String) = m_Connection.Tables(True)
       If Regex.IsMatch(CommandText, "^\s*(create|drop|alter)\s+(table|database)", RegexOptions.IgnoreCase) Then m_Connection.Tables(False)
-      m_Command.Connection = m_Connection.OpenMariaDb()
-      m_Command.CommandText = Dialect.Translate(CommandText, aTables)
-      m_Command.CommandTimeout = CommandTimeout
-      Return m_Command
+      Dim oCommand As New MySqlCommand(Dialect.Translate(CommandText, aTables)) With {.CommandTimeout = CommandTimeout}
+      For Each p As MySqlParameter In m_Command.Parameters
+        oCommand.Parameters.Add(p.Clone())
+      Next
+      oCommand.Connection = m_Connection.OpenMariaDb()
+      Return oCommand
     End Function
 
     Public Overrides Function ExecuteNonQuery() As Integer
       If String.IsNullOrWhiteSpace(CommandText) Then Return 0
-      Using c As MySqlConnection = Prepared().Connection
-        Return m_Command.ExecuteNonQuery()
+      Dim oCommand As MySqlCommand = Prepared()
+      Using c As MySqlConnection = oCommand.Connection
+        Return oCommand.ExecuteNonQuery()
       End Using
     End Function
 
     Public Overrides Function ExecuteScalar() As Object
-      Using c As MySqlConnection = Prepared().Connection
-        Return m_Command.ExecuteScalar()
+      Dim oCommand As MySqlCommand = Prepared()
+      Using c As MySqlConnection = oCommand.Connection
+        Return oCommand.ExecuteScalar()
       End Using
     End Function
 
