@@ -75,6 +75,13 @@ Public Class dbPacket
   ''' Read: a Boolean second argument gives the sub-packet (created when True); a node with child elements
   ''' gives its sub-packet; otherwise the text, or the default when the path is missing. Write: as Value.
   ''' </summary>
+  ''' <summary>The n-th child element, counting from 1 (Nothing past the last).</summary>
+  Default Public ReadOnly Property Item(iIndex As Integer) As dbPacket
+    Get
+      Return SubPacket(iIndex, False)
+    End Get
+  End Property
+
   Default Public Property Item(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
@@ -109,6 +116,8 @@ Public Class dbPacket
       End If
       Dim sValue As String = ToText(value)
       If Len(sValue) = 0 AndAlso TypeOf oDefault Is Boolean AndAlso Not CBool(oDefault) Then Exit Property
+      ' A blank for no name at all (an optional name left empty, as in GetEntity(sField, sValue, "", "")) writes nothing
+      If Len(sPath) = 0 AndAlso Len(sValue) = 0 Then Exit Property
       If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement("Packet")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, True)
       If x IsNot Nothing Then x.InnerText = sValue

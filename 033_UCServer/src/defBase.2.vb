@@ -149,7 +149,7 @@ dstart:
                     Msg.Packet.Value("NoPending") = "1"
                     ProcessCommandToHost("Set", Msg, oEnt, sChanges)
                 End If
-                If Name = "CONNECTION" AndAlso InStr(sChanges, "State,") > 0 Then DeviceStateChanged(oEnt("DeviceId", "") & "")
+                If Name = "CONNECTION" AndAlso InStr("," & sChanges & ",", ",State,", CompareMethod.Text) > 0 Then DeviceStateChanged(oEnt("DeviceId", "") & "")
             Next
         End If
 
@@ -189,7 +189,7 @@ dstart:
             End If
             sChanges &= sField & ","
         Next
-        Return sChanges
+        Return Left(sChanges, Math.Max(Len(sChanges) - 1, 0))
     End Function
 
     ''' <summary>Create: Values (Id optional) become a new entity, in the cache and, unless live, in the table.</summary>
