@@ -1,0 +1,45 @@
+Imports Xunit
+
+''' <summary>Get, Set, Create, Delete and Count on a cached entity (Device) and on a stored one (Contact, read by SQL).</summary>
+<Collection("Server")>
+Public Class EntityTests
+
+  Public Sub New(f As ServerFixture)
+  End Sub
+
+  <Fact> Public Sub CachedEntitiesTakeFilterFieldsSortAndMaxRows()
+    Using a As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sEq As String = Client.Value(a.Request("<Command>Create</Command><Entity>Equipment</Entity><Values><Name>E1</Name><ClassType>EP</ClassType></Values>"), "Id")
+      For Each sExt As String In {"301", "302", "303"}
+        a.Request("<Command>Create</Command><Entity>Device</Entity><Values><ShortName>" & sExt & "</ShortName><ClassType>DE</ClassType><EquipmentId>" & sEq & "</EquipmentId></Values>")
+      Next
+      Dim sGet As String = a.Request("<Command>Get</Command><Entity>Device</Entity><Filter><EquipmentId>" & sEq & "</EquipmentId></Filter>" &
+                                     "<Fields><ShortName/></Fields><Sort><ShortName Order=""Desc""/></Sort><MaxRows>2</MaxRows>")
+      Assert.Equal("2", Client.Value(sGet, "Count"))
+      Assert.True(sGet.IndexOf("<ShortName>303<") < sGet.IndexOf("<ShortName>302<"))
+      Assert.DoesNotContain("<EquipmentId>", sGet)
+
+      Dim s301 As String = Client.Value(a.Request("<Command>Get</Command><Entity>Device</Entity><Filter><ShortName>301</ShortName></Filter>"), "Id")
+      Assert.Contains("<Result>SUCCESS</Result>", a.Request("<Command>Set</Command><Entity>Device</Entity><Id>" & s301 & "</Id><Values><Name>Front desk</Name></Values>"))
+      Assert.Contains("<Name>Front desk</Name>", a.Request("<Command>Get</Command><Entity>Device</Entity><Id>" & s301 & "</Id>"))
+      Assert.Contains("<RowsAffected>1</RowsAffected>", a.Request("<Command>Delete</Command><Entity>Device</Entity><Id>" & s301 & "</Id>"))
+      Assert.Equal("2", Client.Value(a.Request("<Command>Count</Command><Entity>Device</Entity><Filter><EquipmentId>" & sEq & "</EquipmentId></Filter>"), "Count"))
+    End Using
+  End Sub
+
+  <Fact> Public Sub StoredEntitiesAreReadAndWrittenBySql()
+    Using a As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sId As String = Client.Value(a.Request("<Command>Create</Command><Entity>Contact</Entity><Values><Name>O'Brien</Name><Tel>5550100</Tel><Company>Acme</Company></Values>"), "Id")
+      Dim sGet As String = a.Request("<Command>Get</Command><Entity>Contact</Entity><Filter><Tel>5550100</Tel></Filter>")
+      Assert.Contains("<Name>O'Brien</Name>", sGet)
+      Assert.Contains("<Company>Acme</Company>", sGet)
+      a.Request("<Command>Set</Command><Entity>Contact</Entity><Id>" & sId & "</Id><Values><Name>Brien</Name></Values>")
+      Assert.Contains("<Name>Brien</Name>", a.Request("<Command>Get</Command><Entity>Contact</Entity><Id>" & sId & "</Id>"))
+      Assert.Equal("1", Client.Value(a.Request("<Command>Count</Command><Entity>Contact</Entity><Filter><Tel>5550100</Tel></Filter>"), "Count"))
+      a.Request("<Command>Delete</Command><Entity>Contact</Entity><Id>" & sId & "</Id>")
+      Assert.Equal("0", Client.Value(a.Request("<Command>Count</Command><Entity>Contact</Entity><Filter><Tel>5550100</Tel></Filter>"), "Count"))
+    End Using
+  End Sub
+End Class

@@ -1,0 +1,71 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports Xunit
+
+''' <summary>Log-in (user, service, the security gate), resources by policy and licence, and FindServer.</summary>
+<Collection("Server")>
+Public Class SessionTests
+
+  Public Sub New(f As ServerFixture)
+  End Sub
+
+  ''' <summary>A user of the given policy with the password the server's hash over "user:UnifiedCommunications:password" stores.</summary>
+  Friend Shared Sub CreateUser(sUser As String, sPassword As String, sPolicyId As String)
+    Using a As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      a.Request("<Command>Create</Command><Entity>User</Entity><Values><ShortName>" & UCase(sUser) & "</ShortName><Name>" & sUser &
+                "</Name><ClassType>UU</ClassType><PolicyId>" & sPolicyId & "</PolicyId><Password>" &
+                UCClient.Common.EncodeHash(LCase(sUser) & ":UnifiedCommunications:" & sPassword) & "</Password></Values>")
+    End Using
+  End Sub
+
+  <Fact> Public Sub UserLoginChecksThePasswordAndOpensTheGate()
+    CreateUser("carol", "pw1", "10000000-1000-1000-1000-100000000c01")
+    Using c As New Client
+      Assert.Contains("<ErrorCode>NOTLOGGEDIN</ErrorCode>", c.Request("<Command>Get</Command><Entity>Device</Entity>"))
+      Dim sWrong As String = c.Login("carol", "nope")
+      Assert.Contains("<ErrorCode>INVALIDUSER</ErrorCode>", sWrong)
+      Dim sRight As String = c.Login("carol", "pw1")
+      Assert.Contains("<Result>SUCCESS</Result>", sRight)
+      Assert.Equal("CAROL", Client.Value(sRight, "UserShortName"))
+      Assert.Contains("<Result>SUCCESS</Result>", c.Request("<Command>Get</Command><Entity>Device</Entity>"))
+    End Using
+  End Sub
+
+  <Fact> Public Sub ServiceLoginIsAHashOverTheSessionId()
+    Using c As New Client
+      Dim sId As String = Client.Value(c.Request("<Command>GetId</Command><Entity>Session</Entity>"), "SessionId")
+      Dim sOther As String = c.Request("<Command>LoginService</Command><Application>Tests</Application><Password>" &
+                                       UCClient.Common.EncodeHash(UCase("Tests:SVC:" & Guid.NewGuid.ToString)) & "</Password>")
+      Assert.Contains("<ErrorCode>INVALIDUSER</ErrorCode>", sOther)
+      Dim sRight As String = c.Request("<Command>LoginService</Command><Application>Tests</Application><Password>" &
+                                       UCClient.Common.EncodeHash(UCase("Tests:SVC:" & sId)) & "</Password>")
+      Assert.Contains("<Result>SUCCESS</Result>", sRight)
+      Assert.Equal(sId, Client.Value(sRight, "SessionId"))
+    End Using
+  End Sub
+
+  <Fact> Public Sub AdministratorGoesByPolicyAndLicensedResourcesAreRefusedWithoutLicence()
+    CreateUser("dave", "pw2", "10000000-1000-1000-1000-100000000c01")
+    Using a As New Client, u As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Assert.Contains("<Result>SUCCESS</Result>", a.Request("<Command>RequestResource</Command><Resource>ADMINISTRATOR</Resource>"))
+      u.Login("dave", "pw2")
+      Assert.Contains("<ErrorCode>NOPERMISSION</ErrorCode>", u.Request("<Command>RequestResource</Command><Resource>ADMINISTRATOR</Resource>"))
+      Dim sClient As String = u.Request("<Command>RequestResource</Command><Resource>CLIENT</Resource>")
+      Assert.Contains("<ErrorCode>NOPERMISSION</ErrorCode>", sClient)
+      Assert.Contains("is not licensed", sClient)
+    End Using
+  End Sub
+
+  <Fact> Public Sub FindServerBroadcastIsAnswered()
+    Using u As New UdpClient
+      Dim b() As Byte = Text.Encoding.Unicode.GetBytes("<packet><command>FindServer</command></packet>")
+      u.Client.ReceiveTimeout = 5000
+      u.Send(b, b.Length, "127.0.0.1", ServerFixture.Port + 9)
+      Dim oFrom As IPEndPoint = Nothing
+      Dim sAnswer As String = Text.Encoding.Unicode.GetString(u.Receive(oFrom))
+      Assert.Contains("<Port>" & ServerFixture.Port & "</Port>", sAnswer)
+    End Using
+  End Sub
+End Class
