@@ -450,7 +450,7 @@ dstart:
         If Len(sId) = 0 Then Return New Response("FAILURE", "MISSINGPARAMETER")
 
         oEnt = GetEntity(sId)
-        oSet = oEnt.Clone("Values")
+        oSet = CType(oEnt, dbPacket).Clone("Values")
         oSet.Value("Id") = ""
         oSet.Value("ShortName") = ""
         oSet.Value("ShortName") = ""
