@@ -158,9 +158,9 @@ Public Class Device
     If m_Properties.ContainsKey(sProperty) Then Return m_Properties(sProperty)
     Select Case UCase(sProperty)
       Case "CAPABILITIES"
-        Return If(If(m_Entity Is Nothing, Nothing, m_Entity.SubPacket("Capabilities")), New dbPacket("Capabilities"))
+        Return If(m_Entity Is Nothing, New dbPacket("Capabilities"), m_Entity.SubPacket("Capabilities", True))
       Case "LOCATION"
-        Return If(If(m_Entity Is Nothing, Nothing, m_Entity.SubPacket("Location")), New dbPacket("Location"))
+        Return If(m_Entity Is Nothing, New dbPacket("Location"), m_Entity.SubPacket("Location", True))
     End Select
     If m_Entity Is Nothing Then Return ""
     Return m_Entity.Value(sProperty, "")

@@ -145,12 +145,10 @@ Public Class dbPacket
     End Set
   End Property
 
-  ''' <summary>The sub-packet at a path, or the n-th child element (from 1); Nothing when missing.</summary>
+  ''' <summary>The sub-packet at a path, or the n-th child element (from 1); when missing, a packet that is not Valid.</summary>
   Public Property SubPacket(sPath As Object, Optional bCreate As Boolean = False) As dbPacket
     Get
-      Dim x As XmlElement = FindSub(sPath, bCreate)
-      If x Is Nothing Then Return Nothing
-      Return New dbPacket(x)
+      Return New dbPacket(CType(FindSub(sPath, bCreate), XmlNode))
     End Get
     Set(value As dbPacket)
       If value Is Nothing Then
@@ -558,7 +556,7 @@ Public Class dbResult : Inherits dbPacket
   Public ReadOnly Property FirstEntity As dbPacket
     Get
       Dim p As dbPacket = SubPacket("Entities\#1")
-      If p Is Nothing Then p = New dbPacket("Entity")
+      If Not p.Valid Then p = New dbPacket("Entity")
       Return p
     End Get
   End Property
