@@ -44,7 +44,7 @@ Partial Class CallPage
     Friend WithEvents Label14 As System.Windows.Forms.Label
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents pnlDial As System.Windows.Forms.Panel
-    Friend WithEvents pnlTransparent As UCClientUI.ctlTransparent
+    Friend WithEvents pnlTransparent As Global.UCClientUI.ctlTransparent
     Friend WithEvents pnlLocal As System.Windows.Forms.Panel
     Friend WithEvents VLine As System.Windows.Forms.Label
     Friend WithEvents HLine1 As System.Windows.Forms.Label

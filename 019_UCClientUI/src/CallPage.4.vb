@@ -69,7 +69,7 @@ PROC_ERR:
     End Sub
 
     Private Sub calActionsDigit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles calActionsDigit1.Click, calActionsDigit2.Click, calActionsDigit3.Click, calActionsDigit4.Click, calActionsDigit5.Click, _
-    calActionsDigit6.Click, calActionsDigit7.Click, calActionsDigit8.Click, elteMex.Click, calActionsDigit0.Click, calActionsDigitH.Click, calActionsDigitS.Click
+    calActionsDigit6.Click, calActionsDigit7.Click, calActionsDigit8.Click, calActionsDigit9.Click, calActionsDigit0.Click, calActionsDigitH.Click, calActionsDigitS.Click
         On Error GoTo PROC_ERR
 
         Dim tempChar As String

@@ -98,7 +98,7 @@ Partial Class CallPage
         Me.conSearch = New System.Windows.Forms.TextBox()
         Me.Label26 = New System.Windows.Forms.Label()
         Me.pnlMain = New System.Windows.Forms.Panel()
-        Me.pnlTransparent = New UCClientUI.ctlTransparent()
+        Me.pnlTransparent = New Global.UCClientUI.ctlTransparent()
         Me.pnlCall.SuspendLayout()
         Me.pnlLocal.SuspendLayout()
         CType(Me.calRecordPic, System.ComponentModel.ISupportInitialize).BeginInit()

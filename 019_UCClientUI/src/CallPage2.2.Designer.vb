@@ -40,7 +40,7 @@ Partial Class CallPage2
     Friend WithEvents calPicture As System.Windows.Forms.PictureBox
     Friend WithEvents calLocal As System.Windows.Forms.Label
     Friend WithEvents calLocalLabel As System.Windows.Forms.Label
-    Friend WithEvents pnlTransparent As UCClientUI.ctlTransparent
+    Friend WithEvents pnlTransparent As Global.UCClientUI.ctlTransparent
     Friend WithEvents pnlLocal As System.Windows.Forms.Panel
     Friend WithEvents VLine As System.Windows.Forms.Label
     Friend WithEvents HLine1 As System.Windows.Forms.Label

@@ -20,7 +20,7 @@ Partial Class CallPage2
     Friend WithEvents chF3 As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents chF4 As System.Windows.Forms.DataGridViewLinkColumn
     Friend WithEvents pnlMakeCall As System.Windows.Forms.Panel
-    Friend WithEvents makTabs As UCClientUI.ctlTabs
+    Friend WithEvents makTabs As Global.UCClientUI.ctlTabs
     Friend WithEvents makTabs1 As System.Windows.Forms.TabPage
     Friend WithEvents makDigitH As System.Windows.Forms.Label
     Friend WithEvents makDigit0 As System.Windows.Forms.Label
@@ -34,7 +34,7 @@ Partial Class CallPage2
     Friend WithEvents makDigit3 As System.Windows.Forms.Label
     Friend WithEvents makDigit2 As System.Windows.Forms.Label
     Friend WithEvents makDigit1 As System.Windows.Forms.Label
-    Friend WithEvents makDial As UCClientUI.ctlButton
+    Friend WithEvents makDial As Global.UCClientUI.ctlButton
     Friend WithEvents makTel As System.Windows.Forms.TextBox
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents Label3 As System.Windows.Forms.Label
@@ -51,13 +51,13 @@ Partial Class CallPage2
     Friend WithEvents makFEat3 As System.Windows.Forms.Label
     Friend WithEvents makFeat2 As System.Windows.Forms.Label
     Friend WithEvents makFeat1 As System.Windows.Forms.Label
-    Friend WithEvents makFeature As UCClientUI.ctlButton
+    Friend WithEvents makFeature As Global.UCClientUI.ctlButton
     Friend WithEvents makFeatTel As System.Windows.Forms.TextBox
     Friend WithEvents Label144 As System.Windows.Forms.Label
     Friend WithEvents Label145 As System.Windows.Forms.Label
     Friend WithEvents makTabs3 As System.Windows.Forms.TabPage
     Friend WithEvents makSearchLabel As System.Windows.Forms.Label
-    Friend WithEvents makSearch As UCClientUI.ctlButton
+    Friend WithEvents makSearch As Global.UCClientUI.ctlButton
     Friend WithEvents makText As System.Windows.Forms.TextBox
     Friend WithEvents Label16 As System.Windows.Forms.Label
     Friend WithEvents makTabs4 As System.Windows.Forms.TabPage

@@ -112,7 +112,7 @@ Proc_Err:
         Resume Next
     End Sub
 
-    Private Sub calActionsDigit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles calActionsDigitH.Click, calActionsDigit0.Click, calActionsDigitS.Click, elteMex.Click, calActionsDigit8.Click, calActionsDigit7.Click, calActionsDigit6.Click, calActionsDigit5.Click, calActionsDigit4.Click, calActionsDigit3.Click, calActionsDigit2.Click, calActionsDigit1.Click
+    Private Sub calActionsDigit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles calActionsDigitH.Click, calActionsDigit0.Click, calActionsDigitS.Click, calActionsDigit9.Click, calActionsDigit8.Click, calActionsDigit7.Click, calActionsDigit6.Click, calActionsDigit5.Click, calActionsDigit4.Click, calActionsDigit3.Click, calActionsDigit2.Click, calActionsDigit1.Click
         ' This sub/function is also used for the numeric digits
         On Error GoTo Proc_Err
         Dim Digits As String

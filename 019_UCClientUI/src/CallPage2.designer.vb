@@ -116,7 +116,7 @@ Partial Class CallPage2
         Me.DataGridViewLinkColumn5 = New System.Windows.Forms.DataGridViewLinkColumn()
         Me.DataGridViewTextBoxColumn5 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DataGridViewLinkColumn6 = New System.Windows.Forms.DataGridViewLinkColumn()
-        Me.makTabs = New UCClientUI.ctlTabs()
+        Me.makTabs = New Global.UCClientUI.ctlTabs()
         Me.makTabs1 = New System.Windows.Forms.TabPage()
         Me.makDigitH = New System.Windows.Forms.Label()
         Me.makDigit0 = New System.Windows.Forms.Label()
@@ -130,7 +130,7 @@ Partial Class CallPage2
         Me.makDigit3 = New System.Windows.Forms.Label()
         Me.makDigit2 = New System.Windows.Forms.Label()
         Me.makDigit1 = New System.Windows.Forms.Label()
-        Me.makDial = New UCClientUI.ctlButton()
+        Me.makDial = New Global.UCClientUI.ctlButton()
         Me.makTel = New System.Windows.Forms.TextBox()
         Me.Label2 = New System.Windows.Forms.Label()
         Me.Label3 = New System.Windows.Forms.Label()
@@ -147,26 +147,26 @@ Partial Class CallPage2
         Me.makFEat3 = New System.Windows.Forms.Label()
         Me.makFeat2 = New System.Windows.Forms.Label()
         Me.makFeat1 = New System.Windows.Forms.Label()
-        Me.makFeature = New UCClientUI.ctlButton()
+        Me.makFeature = New Global.UCClientUI.ctlButton()
         Me.makFeatTel = New System.Windows.Forms.TextBox()
         Me.Label144 = New System.Windows.Forms.Label()
         Me.Label145 = New System.Windows.Forms.Label()
         Me.makTabs3 = New System.Windows.Forms.TabPage()
         Me.makSearchLabel = New System.Windows.Forms.Label()
-        Me.makSearch = New UCClientUI.ctlButton()
+        Me.makSearch = New Global.UCClientUI.ctlButton()
         Me.makText = New System.Windows.Forms.TextBox()
         Me.Label16 = New System.Windows.Forms.Label()
-        Me.makSearchResults = New UCClientUI.ctlTable()
+        Me.makSearchResults = New Global.UCClientUI.ctlTable()
         Me.DataGridViewLinkColumn7 = New System.Windows.Forms.DataGridViewLinkColumn()
         Me.DataGridViewTextBoxColumn6 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.makTabs4 = New System.Windows.Forms.TabPage()
-        Me.makRecent = New UCClientUI.ctlTable()
+        Me.makRecent = New Global.UCClientUI.ctlTable()
         Me.DataGridViewImageColumn4 = New System.Windows.Forms.DataGridViewImageColumn()
         Me.DataGridViewLinkColumn8 = New System.Windows.Forms.DataGridViewLinkColumn()
         Me.DataGridViewTextBoxColumn7 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DataGridViewTextBoxColumn8 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.makTabs5 = New System.Windows.Forms.TabPage()
-        Me.makFavorite = New UCClientUI.ctlTable()
+        Me.makFavorite = New Global.UCClientUI.ctlTable()
         Me.DataGridViewImageColumn5 = New System.Windows.Forms.DataGridViewImageColumn()
         Me.DataGridViewLinkColumn9 = New System.Windows.Forms.DataGridViewLinkColumn()
         Me.DataGridViewTextBoxColumn9 = New System.Windows.Forms.DataGridViewTextBoxColumn()
@@ -183,7 +183,7 @@ Partial Class CallPage2
         Me.Label19 = New System.Windows.Forms.Label()
         Me.makFavTel = New System.Windows.Forms.TextBox()
         Me.Label15 = New System.Windows.Forms.Label()
-        Me.pnlTransparent = New UCClientUI.ctlTransparent()
+        Me.pnlTransparent = New Global.UCClientUI.ctlTransparent()
         Me.pnlCall.SuspendLayout()
         Me.pnlLocal.SuspendLayout()
         CType(Me.calRecordPic, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -1619,7 +1619,7 @@ Partial Class CallPage2
         Me.makDial.Margin = New System.Windows.Forms.Padding(0)
         Me.makDial.Name = "makDial"
         Me.makDial.Size = New System.Drawing.Size(102, 35)
-        Me.makDial.Style = UCClientUI.ctlButton.ButtonStyles.Flat
+        Me.makDial.Style = Global.UCClientUI.ctlButton.ButtonStyles.Flat
         Me.makDial.TabIndex = 3
         Me.makDial.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         Me.makDial.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
@@ -1790,7 +1790,7 @@ Partial Class CallPage2
         Me.makFeature.Location = New System.Drawing.Point(246, 117)
         Me.makFeature.Name = "makFeature"
         Me.makFeature.Size = New System.Drawing.Size(102, 35)
-        Me.makFeature.Style = UCClientUI.ctlButton.ButtonStyles.Flat
+        Me.makFeature.Style = Global.UCClientUI.ctlButton.ButtonStyles.Flat
         Me.makFeature.TabIndex = 39
         Me.makFeature.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         Me.makFeature.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
@@ -1859,7 +1859,7 @@ Partial Class CallPage2
         Me.makSearch.Location = New System.Drawing.Point(273, 30)
         Me.makSearch.Name = "makSearch"
         Me.makSearch.Size = New System.Drawing.Size(86, 57)
-        Me.makSearch.Style = UCClientUI.ctlButton.ButtonStyles.Flat
+        Me.makSearch.Style = Global.UCClientUI.ctlButton.ButtonStyles.Flat
         Me.makSearch.TabIndex = 7
         Me.makSearch.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         Me.makSearch.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText

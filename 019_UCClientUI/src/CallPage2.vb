@@ -34,11 +34,11 @@ Partial Public Class CallPage2
     Friend WithEvents DataGridViewLinkColumn5 As System.Windows.Forms.DataGridViewLinkColumn
     Friend WithEvents DataGridViewTextBoxColumn5 As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DataGridViewLinkColumn6 As System.Windows.Forms.DataGridViewLinkColumn
-    Friend WithEvents makSearchResults As UCClientUI.ctlTable
+    Friend WithEvents makSearchResults As Global.UCClientUI.ctlTable
     Friend WithEvents DataGridViewLinkColumn7 As System.Windows.Forms.DataGridViewLinkColumn
     Friend WithEvents DataGridViewTextBoxColumn6 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents makRecent As UCClientUI.ctlTable
-    Friend WithEvents makFavorite As UCClientUI.ctlTable
+    Friend WithEvents makRecent As Global.UCClientUI.ctlTable
+    Friend WithEvents makFavorite As Global.UCClientUI.ctlTable
     Friend WithEvents DataGridViewImageColumn5 As System.Windows.Forms.DataGridViewImageColumn
     Friend WithEvents DataGridViewLinkColumn9 As System.Windows.Forms.DataGridViewLinkColumn
     Friend WithEvents DataGridViewTextBoxColumn9 As System.Windows.Forms.DataGridViewTextBoxColumn

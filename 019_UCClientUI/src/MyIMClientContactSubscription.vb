@@ -19,13 +19,13 @@ Public Class MyIMClientContactSubscription
 
     'Actually does nothing but allow Office client to add users to the "buddy list" of the Office client.
 
-    Public Sub AddContact(ByVal _contact As Contact) Implements ContactSubscription.AddContact
+    Public Sub AddContact(ByVal _contact As Microsoft.Office.Uc.Contact) Implements ContactSubscription.AddContact
         ' Any existing copy is removed (case-insensitive) before appending. Adding the same URI
         ' twice leaves one entry, moved to the end.
         m_Subscribed = Replace(m_Subscribed, "," & _contact.Uri & ",", ",", , , CompareMethod.Text) & _contact.Uri & ","
     End Sub
 
-    Public Sub RemoveContact(ByVal _contact As Contact) Implements ContactSubscription.RemoveContact
+    Public Sub RemoveContact(ByVal _contact As Microsoft.Office.Uc.Contact) Implements ContactSubscription.RemoveContact
         ' The surrounding commas mean only whole entries match. Removing a URI that is absent
         ' leaves the string unchanged.
         m_Subscribed = Replace(m_Subscribed, "," & _contact.Uri & ",", ",", , , CompareMethod.Text)
@@ -45,12 +45,12 @@ Public Class MyIMClientContactSubscription
         Throw New NotImplementedException
     End Sub
 
-    Public Sub AddContacts(ByVal _contacts() As Contact) Implements ContactSubscription.AddContacts
+    Public Sub AddContacts(ByVal _contacts() As Microsoft.Office.Uc.Contact) Implements ContactSubscription.AddContacts
         Throw New NotImplementedException
     End Sub
 
 
-    Public ReadOnly Property Contacts() As Contact() Implements ContactSubscription.Contacts
+    Public ReadOnly Property Contacts() As Microsoft.Office.Uc.Contact() Implements ContactSubscription.Contacts
         Get
             Throw New NotImplementedException
         End Get

@@ -30,7 +30,7 @@ Public Class MyIMClientSelf
         Throw New NotImplementedException()
     End Function
 
-    Public ReadOnly Property Contact() As Contact Implements ISelf.Contact
+    Public ReadOnly Property Contact() As Microsoft.Office.Uc.Contact Implements ISelf.Contact
         Get
             ' Logged first, so the log records each time Office asks for the self contact.
             DiagUc("MyImSelf.Contact")

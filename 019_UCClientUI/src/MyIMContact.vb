@@ -8,7 +8,7 @@ Imports Microsoft.Office.Uc
 <ComVisible(True)> _
 <ComSourceInterfaces(GetType(_IContactEvents))> _
 Public Class MyIMContact
-    Implements Contact, IContact
+    Implements Microsoft.Office.Uc.Contact, IContact
 
     Public Uri As String = ""
     Private m_Data As UCClient.dbPacket

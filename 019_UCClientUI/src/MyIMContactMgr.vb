@@ -76,7 +76,7 @@ Public Class MyIMContactMgr
         Throw New NotImplementedException
     End Function
 
-    Public Function GetContactByTel(ByVal _telUri As String) As Contact Implements IContactManager.GetContactByTel
+    Public Function GetContactByTel(ByVal _telUri As String) As Microsoft.Office.Uc.Contact Implements IContactManager.GetContactByTel
         DiagUc("#IMContactMgr.GetContactByTel: " & _telUri)
         Throw New NotImplementedException
     End Function
@@ -85,7 +85,7 @@ Public Class MyIMContactMgr
     ''' Builds a new MyIMContact on every call. Two requests for the same URI therefore return
     ''' different objects.
     ''' </summary>
-    Public Function GetContactByUri(ByVal _contactUri As String) As Contact Implements IContactManager.GetContactByUri
+    Public Function GetContactByUri(ByVal _contactUri As String) As Microsoft.Office.Uc.Contact Implements IContactManager.GetContactByUri
         Dim NewContact As New MyIMContact(_contactUri)
         Return NewContact
     End Function
@@ -113,7 +113,7 @@ Public Class MyIMContactMgr
     ''' <summary>
     ''' Office cannot get the self contact from here.
     ''' </summary>
-    Public Function GetSelfContact() As Contact Implements IContactManager.GetSelfContact
+    Public Function GetSelfContact() As Microsoft.Office.Uc.Contact Implements IContactManager.GetSelfContact
         DiagUc("#IMContactMgr.GetSelfContact")
         Throw New NotImplementedException
     End Function
@@ -125,7 +125,7 @@ Public Class MyIMContactMgr
         End Get
     End Property
 
-    Public Function RemoveContactFromAllGroups(ByVal _contact As Contact, Optional ByVal _contactsAndGroupsCallback As Object = Nothing, Optional ByVal _state As Object = Nothing) As AsynchronousOperation Implements IContactManager.RemoveContactFromAllGroups
+    Public Function RemoveContactFromAllGroups(ByVal _contact As Microsoft.Office.Uc.Contact, Optional ByVal _contactsAndGroupsCallback As Object = Nothing, Optional ByVal _state As Object = Nothing) As AsynchronousOperation Implements IContactManager.RemoveContactFromAllGroups
         DiagUc("#IMContactMgr.RemoveContactFromAllGroups: " & _contact.Uri)
         Throw New NotImplementedException
     End Function

@@ -3,7 +3,6 @@ Imports UCClient
 Partial Class PresenceList
     Inherits System.Windows.Forms.UserControl
 
-    Private Property m_Device As Interfaces.IDevicePeers
 
     Public Sub AddPeer(sId As String)
         On Error GoTo ErrorHandler
@@ -61,11 +60,6 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Public ReadOnly Property View As String
-        Get
-            Return UCase(m_View)
-        End Get
-    End Property
 
     ' Flash the "Ringing" Person
     Private Sub RingTimer_Tick(Quarter As Integer)

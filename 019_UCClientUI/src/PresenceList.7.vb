@@ -10,7 +10,6 @@ Partial Public Class PresenceList
 #Region " TYPES "
 
     Public Delegate Sub DoActionEventHandler(ByVal sAction As String, ByVal xValues As dbPacket)
-    Public Delegate Sub Delegate_SetFocus(ByVal state As Object)
 
     Private Delegate Sub Delegate_PendingEvent(ByVal Result As dbResult)
     Private Delegate Sub Delegate_Devices_Added(ByVal sEntityId As String, ByVal EntityOrPeer As dbPacket)

@@ -74,7 +74,7 @@ Partial Class PresenceList
         Me.lblBorder = New System.Windows.Forms.Label()
         Me.btnDial = New System.Windows.Forms.Button()
         Me.mnuColumns = New System.Windows.Forms.ContextMenuStrip(Me.components)
-        Me.pnlTransparent = New UCClientUI.ctlTransparent()
+        Me.pnlTransparent = New Global.UCClientUI.ctlTransparent()
         Me.colGroup = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colPhoto = New System.Windows.Forms.DataGridViewImageColumn()
         Me.colPicture = New System.Windows.Forms.DataGridViewImageColumn()

@@ -20,7 +20,7 @@ hExit:
         BeginInvoke(New InitializeDev_Delegate(AddressOf Initialize), m_Device, m_EntityType, m_Filter, IIf(m_OperatorMode, "Operator", m_PictureType))
     End Sub
 
-    Public Sub Initialize(ByVal sEntityType As String, ByVal Filter As dbFilter, ByVal sPictureType As String)
+    Public Overloads Sub Initialize(ByVal sEntityType As String, ByVal Filter As dbFilter, ByVal sPictureType As String)
         '
         ' Initializes the Presence View.
         ' When the first User Control is loaded, gSession is not yet defined.

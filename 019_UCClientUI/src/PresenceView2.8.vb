@@ -14,7 +14,6 @@ Partial Public Class PresenceView2
 
     Public Delegate Sub ConfigurationChangedEventHandler(xConfig As dbPacket)
     Public Delegate Sub Delegate_AddPeer(sId As String)
-    Private Delegate Sub Delegate_RingTimer_Tick(Quarter As Integer)
     Public Delegate Sub Delegate_SearchCalled(ConnId As String, sCalled As String)
     Public Delegate Sub DoActionEventHandler(sAction As String, xValues As dbPacket)
     Public Delegate Sub InitializeDev_Delegate(_Device As IDevice, sEntityType As String, Filter As dbFilter, sPictureType As String)

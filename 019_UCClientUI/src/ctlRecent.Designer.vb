@@ -31,7 +31,7 @@ Partial Class ctlRecent
         Me.colTo = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.Column1 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.colDuration = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.PresenceView1 = New UCClientUI.PresenceView2()
+        Me.PresenceView1 = New Global.UCClientUI.PresenceView2()
         CType(Me.Grid, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '

@@ -14,9 +14,6 @@ Partial Public Class frmConfig
 
 
     Public Delegate Sub Delegate_RenderSettingsCrm(ByVal state As Object)
-    Public Delegate Sub Udp_Set_Delegate(ByVal sAddress As String)
-    Public Delegate Sub Delegate_VersionCheckComplete(ByVal xVersion As dbPacket) 'Called when get version check is complete
-    Public Delegate Sub Delegate_DownloadNewVersionComplete(ByVal sFile As String)
 
 
 

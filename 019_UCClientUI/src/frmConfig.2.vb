@@ -10,65 +10,8 @@ Imports UCClient.XMLConversions
 Partial Public Class frmConfig
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents pnlUserMode As System.Windows.Forms.Panel
-    Friend WithEvents pnlOperator As System.Windows.Forms.Panel
-    Friend WithEvents setPbxAvailability As System.Windows.Forms.CheckBox
-    Friend WithEvents Label120 As System.Windows.Forms.Label
-    Friend WithEvents Label121 As System.Windows.Forms.Label
-    Friend WithEvents pnlOfficePresence As System.Windows.Forms.Panel
-    Friend WithEvents Label122 As System.Windows.Forms.Label
-    Friend WithEvents setOfficePresence As System.Windows.Forms.CheckBox
-    Friend WithEvents Label123 As System.Windows.Forms.Label
-    Friend WithEvents Label124 As System.Windows.Forms.Label
-    Friend WithEvents lBusyLight As System.Windows.Forms.Label
-    Friend WithEvents pnlEventsMessage As System.Windows.Forms.Panel
-    Friend WithEvents HeaderSection As ctlSection
-    Friend WithEvents pnlInterface1 As System.Windows.Forms.Panel
-    Friend WithEvents setHomePageTasks As System.Windows.Forms.CheckBox
-    Friend WithEvents setHomePageAppointments As System.Windows.Forms.CheckBox
-    Friend WithEvents Label103 As System.Windows.Forms.Label
-    Friend WithEvents btnHomePagePhotos As System.Windows.Forms.Button
-    Friend WithEvents setHomePagePhotos As System.Windows.Forms.TextBox
-    Friend WithEvents Label110 As System.Windows.Forms.Label
-    Friend WithEvents Label17 As System.Windows.Forms.Label
-    Friend WithEvents btnDialHelper As System.Windows.Forms.Button
-    Friend WithEvents setNetwork As System.Windows.Forms.ComboBox
-    Friend WithEvents Label114 As System.Windows.Forms.Label
-    Friend WithEvents logSIP As System.Windows.Forms.Button
-    Friend WithEvents TableLayoutPanel3 As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents pnlCommPilot As System.Windows.Forms.Panel
-    Friend WithEvents Panel9 As System.Windows.Forms.Panel
-    Friend WithEvents Label97 As System.Windows.Forms.Label
-    Friend WithEvents setForenameWarn As System.Windows.Forms.Label
-    Friend WithEvents Label115 As System.Windows.Forms.Label
-    Friend WithEvents setForename As System.Windows.Forms.TextBox
-    Friend WithEvents setSurnameWarn As System.Windows.Forms.Label
-    Friend WithEvents Label125 As System.Windows.Forms.Label
-    Friend WithEvents setSurname As System.Windows.Forms.TextBox
-    Friend WithEvents PrivacyUrl As System.Windows.Forms.LinkLabel
-    Friend WithEvents setMeetingState As System.Windows.Forms.ComboBox
-    Friend WithEvents lsetMeetingState As System.Windows.Forms.Label
-    Friend WithEvents btnSupport As System.Windows.Forms.Button
-    Friend WithEvents btnNotice As System.Windows.Forms.Button
-    Friend WithEvents Label111 As System.Windows.Forms.Label
-    Friend WithEvents pnlLicense As System.Windows.Forms.Panel
-    Friend WithEvents setDeviceUser As System.Windows.Forms.TextBox
-    Friend WithEvents Label126 As System.Windows.Forms.Label
-    Friend WithEvents mobUser As System.Windows.Forms.TextBox
-    Friend WithEvents Label127 As System.Windows.Forms.Label
-    Friend WithEvents DataGridViewImageColumn7 As System.Windows.Forms.DataGridViewImageColumn
-    Friend WithEvents DataGridViewTextBoxColumn16 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn18 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DataGridViewTextBoxColumn17 As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents Column13 As System.Windows.Forms.DataGridViewTextBoxColumn
 
 #Region "Interface"
-    Private m_Result As UCClient.dbResult
-    Private m_Config As UCClient.dbPacket
-    Private m_DevType As String
-    Private m_Device As UCClient.Interfaces.IDevice
-    Private m_Caption As String
-    Private devTest As UCClient.Interfaces.IDeviceContacts
 
     ''' <summary>
     ''' Shows the operator, user-mode or device-only panel depending on branding, then either runs

@@ -1,4 +1,5 @@
 Imports UCClient.Interfaces
+Imports UCClient
 
 Imports System
 Imports System.IO

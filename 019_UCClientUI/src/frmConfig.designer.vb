@@ -8,7 +8,7 @@ Partial Class frmConfig
     Private Sub InitializeComponent()
         Me.SplitContainer1 = New System.Windows.Forms.SplitContainer()
         Me.NavPanel = New System.Windows.Forms.Panel()
-        Me.HeaderSection = New UCClientUI.ctlSection()
+        Me.HeaderSection = New Global.UCClientUI.ctlSection()
         Me.PagePanel = New System.Windows.Forms.Panel()
         Me.pnlInterface = New System.Windows.Forms.Panel()
         Me.pnlLicense = New System.Windows.Forms.Panel()

@@ -142,7 +142,7 @@ Partial Public Class frmConfig
     Friend WithEvents Label124 As System.Windows.Forms.Label
     Friend WithEvents lBusyLight As System.Windows.Forms.Label
     Friend WithEvents pnlEventsMessage As System.Windows.Forms.Panel
-    Friend WithEvents HeaderSection As UCClientUI.ctlSection
+    Friend WithEvents HeaderSection As Global.UCClientUI.ctlSection
     Friend WithEvents pnlInterface1 As System.Windows.Forms.Panel
     Friend WithEvents setHomePageTasks As System.Windows.Forms.CheckBox
     Friend WithEvents setHomePageAppointments As System.Windows.Forms.CheckBox

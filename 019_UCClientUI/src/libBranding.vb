@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports UCClient.Interfaces
-Module libBranding
+Public Module libBranding
 	Public Branding2 As IBranding = Nothing
 	Public Branding As IBranding = Nothing
 	Public BrandingLoaded As Boolean = False
@@ -84,7 +84,7 @@ ErrorHandler:
         Resume Next
 	End Function
 
-	Public Function GetBrandingInteger(ByVal sName As String, ByVal iDefault As Integer) As Integer
+	Public Function GetBrandingInteger(ByVal sName As String, Optional ByVal iDefault As Integer = 0) As Integer
         On Error GoTo ErrorHandler
         If Not (Branding Is Nothing) Then
             iDefault = Branding.GetInteger(sName, iDefault)
@@ -120,7 +120,7 @@ ErrorHandler:
         Resume Next
 	End Function
 
-	Public Function GetBrandingText(ByVal sName As String, ByVal sDefault As String) As String
+	Public Function GetBrandingText(ByVal sName As String, Optional ByVal sDefault As String = "") As String
         On Error GoTo ErrorHandler
         If Not (Branding Is Nothing) Then
             sDefault = Branding.GetText(sName, sDefault)

@@ -9,7 +9,7 @@ Public Module modLync
     Public lyncConns As Dictionary(Of String, Conversation)
 
     Private WithEvents m_LyncClient As LyncClient = Nothing
-    Private WithEvents m_LyncContact As Contact = Nothing
+    Private WithEvents m_LyncContact As Microsoft.Lync.Model.Contact = Nothing
     Private bLyncInactive As Boolean = False
 
     Private mrLyncSync As New Object
@@ -195,7 +195,7 @@ ErrHandler:
                     If InStr(p.Contact.Uri, "tel:" & sNum & ";", CompareMethod.Text) > 0 Then Exit Sub
                 Next
                 Dim client As LyncClient = GetLyncClient()
-                Dim oContact As Contact = client.ContactManager.GetContactByUri("tel:" & sNum)
+                Dim oContact As Microsoft.Lync.Model.Contact = client.ContactManager.GetContactByUri("tel:" & sNum)
                 oConv.AddParticipant(oContact)
 
             Case "CONNECTIONREMOVE"
@@ -375,7 +375,7 @@ ErrHandler:
         Dim oLyncClient As LyncClient = CType(GetLyncClient, LyncClient)
         If oLyncClient Is Nothing Then Exit Sub
         Dim cm As ContactManager = oLyncClient.ContactManager
-        Dim lyncContact As Contact = cm.GetContactByUri(sNum)
+        Dim lyncContact As Microsoft.Lync.Model.Contact = cm.GetContactByUri(sNum)
 
         Dim objGroup As Group = Nothing
 
