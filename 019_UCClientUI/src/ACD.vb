@@ -124,7 +124,7 @@ DoError:
         ' Falls back to the last active connection when nothing is selected.
         If Len(m_CurrConnId) = 0 Then m_CurrConnId = m_ActiveConnId
         If Len(m_CurrConnId) > 0 Then
-            m_CurrConn = m_Device.GetConnection(m_CurrConnId)
+            m_CurrConn = CType(m_Device, UCClient.Device).GetConnection(m_CurrConnId)
             If Not m_CurrConn Is Nothing AndAlso m_CurrConn.Valid Then
                 ShowConn(m_CurrConn.Clone(""))
                 Exit Sub
@@ -140,7 +140,7 @@ DoError:
         If Len(m_CurrConnId) = 0 Then m_CurrConnId = m_Device.GetConnectionId("*")
 
         If Len(m_CurrConnId) > 0 Then
-            m_CurrConn = m_Device.GetConnection(m_CurrConnId)
+            m_CurrConn = CType(m_Device, UCClient.Device).GetConnection(m_CurrConnId)
             If Not m_CurrConn Is Nothing AndAlso m_CurrConn.Valid Then
                 ShowConn(m_CurrConn.Clone(""))
                 Exit Sub
@@ -424,7 +424,7 @@ DoError:
         m_Page = "ACTIONS"
 
         ' The paging arrows appear only when more than one connection exists.
-        If m_Device.ConnectionsCount > 1 Then
+        If CType(m_Device, UCClient.Device).ConnectionsCount > 1 Then
             btnCallRight.Visible = True
             btnCallLeft.Visible = True
             btnCallRight.BringToFront()

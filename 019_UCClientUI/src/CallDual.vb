@@ -110,7 +110,7 @@ ErrorHandler:
             Exit Sub
         End If
 
-        Dim oConn As UCClient.dbPacket = m_Device.GetConnection(m_CurrConnId)
+        Dim oConn As UCClient.dbPacket = CType(m_Device, UCClient.Device).GetConnection(m_CurrConnId)
         If oConn Is Nothing Then
             'if we cant get the connection anymore, blank out variables for the call and dont show it 
             m_CurrConnId = ""

@@ -22,7 +22,7 @@ Partial Public Class CallPage
 
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
-        Translate(Me)
+        UCClientUi.Translate(Me)
 
         ' Slots 1 to 8 are filled; index 0 is left empty.
         calActions(1) = calAction1
@@ -382,8 +382,8 @@ oops:
         setCallLocation(QT("None", False, "", ""), 0, 0)
         conState.Text = ""
         calNotes.Text = ""
-        calPicture.Image = My.Resources.resBlank
-        calContactPic.Image = My.Resources.resBlank
+        calPicture.Image = Resources.resBlank
+        calContactPic.Image = Resources.resBlank
 
         calTime.Visible = False
         calTimeLabel.Visible = False

@@ -82,8 +82,8 @@ PROC_ERR:
         m_Device.SendDTMF(m_CurrConnId, tempChar)
         ' The digits sent so far are kept on the connection itself, so the display shows the full
         ' string for that call even after switching between calls.
-        tempChar = m_Device.GetConnectionValue(m_CurrConnId, "DtmfDigits") & tempChar
-        m_Device.SetConnectionValue(m_CurrConnId, "DtmfDigits", tempChar)
+        tempChar = CType(m_Device, UCClient.Device).GetConnectionValue(m_CurrConnId, "DtmfDigits") & tempChar
+        CType(m_Device, UCClient.Device).SetConnectionValue(m_CurrConnId, "DtmfDigits", tempChar)
         pnlTransparent.Init("Digits: " & tempChar)
 
 
@@ -110,8 +110,8 @@ PROC_ERR:
             ' The "+" is not sent as a tone. On other pages it only opens the dial panel.
             tempKey = Replace(tempKey, "+", "")
             m_Device.SendDTMF(m_CurrConnId, tempKey)
-            tempKey = m_Device.GetConnectionValue(m_CurrConnId, "DtmfDigits") & tempKey
-            m_Device.SetConnectionValue(m_CurrConnId, "DtmfDigits", tempKey)
+            tempKey = CType(m_Device, UCClient.Device).GetConnectionValue(m_CurrConnId, "DtmfDigits") & tempKey
+            CType(m_Device, UCClient.Device).SetConnectionValue(m_CurrConnId, "DtmfDigits", tempKey)
             pnlTransparent.Init("Digits: " & tempKey)
             e.Handled = True
             Exit Sub

@@ -17,7 +17,7 @@ Partial Public Class CallPage2
 
     Public Sub New()
         InitializeComponent()
-        Translate(Me)
+        UCClientUi.Translate(Me)
         ' The buttons are stored at indexes 1 to 8, and index 0 stays unused.
         calActions(1) = calAction1
         calActions(2) = calAction2
@@ -61,7 +61,7 @@ vbErr:
         ' valid. Otherwise the priority search below picks one.
         If Len(Me.m_CurrConnId) = 0 Then Me.m_CurrConnId = Me.m_ActiveConnId
         If Len(Me.m_CurrConnId) > 0 Then
-            Me.m_CurrConn = Me.m_Device.GetConnection(Me.m_CurrConnId)
+            Me.m_CurrConn = CType(Me.m_Device, UCClient.Device).GetConnection(Me.m_CurrConnId)
             If Not Me.m_CurrConn Is Nothing AndAlso Me.m_CurrConn.Valid Then
                 Call ShowConn(Me.m_CurrConn.Clone)
                 Exit Sub
@@ -76,7 +76,7 @@ vbErr:
         If Len(Me.m_CurrConnId) = 0 Then Me.m_CurrConnId = Me.m_Device.GetConnectionId("HELD")
         If Len(Me.m_CurrConnId) = 0 Then Me.m_CurrConnId = Me.m_Device.GetConnectionId("*")
         If Len(Me.m_CurrConnId) > 0 Then
-            Me.m_CurrConn = Me.m_Device.GetConnection(Me.m_CurrConnId)
+            Me.m_CurrConn = CType(Me.m_Device, UCClient.Device).GetConnection(Me.m_CurrConnId)
             If Not Me.m_CurrConn Is Nothing AndAlso Me.m_CurrConn.Valid Then
                 Call ShowConn(Me.m_CurrConn.Clone)
                 Exit Sub

@@ -113,6 +113,7 @@ SkipError:
     Private WithEvents m_HoldTimer As Timer = Nothing
     Private m_HoldId As String = ""
     '
+    Private Delegate Sub Delegate_DeviceEvent(ByVal Packet As dbPacket)
     Private Sub m_Device_DeviceEvent(Packet As dbPacket) Handles m_Device.DeviceEvent
         On Error GoTo HandleError
         GoTo SkipError
@@ -144,7 +145,7 @@ SkipError:
                         End If
                     End If
                 End If
-                Me.Connections.Replace(Packet)
+                Me.Connections.Replace(Packet, True)
             Case "CONNECTIONREMOVE"
 RemoveConnection:
                 Call RemoveCall(Packet.Id)

@@ -1045,7 +1045,7 @@ HandleEquation:
               ' CONTAINS: # YYYY MM DD
               If Left(sTrans, 1) = "#" Then sTrans = Mid(sTrans, 2)
               sTrans = DateSerial(Val(Mid(sTrans, 1, 4)), Val(Mid(sTrans, 6, 2)), Val(Mid(sTrans, 9, 2)))
-              sTrans = CStr(Day(sTrans)) & " {{" & Choose(Month(sTrans), "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec") & "}} " & Year(sTrans)
+              sTrans = CStr(DateAndTime.Day(sTrans)) & " {{" & Choose(Month(sTrans), "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec") & "}} " & Year(sTrans)
             Case "DATE2"
               If Len(sTrans) = 0 Then
                 Return ""
@@ -1060,7 +1060,7 @@ HandleEquation:
               ElseIf CDate(sTrans) <= DateAdd(DateInterval.Day, -2, Today) And CDate(sTrans) >= DateAdd(DateInterval.Day, -7, Today) Then
                 sTrans = Choose(Weekday(CDate(sTrans), FirstDayOfWeek.Sunday), "{{Sunday}}", "{{Monday}}", "{{Tuesday}}", "{{Wednesday}}", "{{Thursday}}", "{{Friday}}", "{{Saturday}}")
               Else
-                sTrans = CStr(Day(sTrans)) & " {{" & Choose(Month(sTrans), "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec") & "}} " & Year(sTrans)
+                sTrans = CStr(DateAndTime.Day(sTrans)) & " {{" & Choose(Month(sTrans), "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec") & "}} " & Year(sTrans)
               End If
             Case "DIRECTION"
               Select Case UCase(sTrans)

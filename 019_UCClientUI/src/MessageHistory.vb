@@ -170,6 +170,7 @@ L0: Call DealError(Err.Description & "  @  MessageHistory.InitializeGrid") : Res
 L0: Call DealError(Err.Description & "  @  MessageHistory.Redraw") : Resume Next
     End Sub
 
+    Private Delegate Sub Delegate_Event(ByVal sCategory As String, ByVal sEvent As String, ByVal xPacket As dbPacket)
     Private Sub Messages_Update(ByVal sCategory As String, ByVal sEvent As String, ByVal xPacket As dbPacket)
         On Error GoTo L0
 

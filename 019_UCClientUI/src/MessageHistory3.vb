@@ -151,6 +151,7 @@ L1:
         Next
     End Sub
 
+    Private Delegate Sub Delegate_Event(ByVal sCategory As String, ByVal sEvent As String, ByVal xPacket As dbPacket)
     Private Sub Messages_Update(ByVal sCategory As String, ByVal sEvent As String, ByVal xPacket As dbPacket)
         '------------------------------------------------------------------------------------------------
         'ROUTINE STARTS HERE!

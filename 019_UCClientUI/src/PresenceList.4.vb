@@ -224,11 +224,11 @@ ErrorHandler:
                     ' Codes other than O, I, N or empty leave the cell's previous text in place.
                     Select Case UCase(cPacket.Value("DirectionState"))
                         Case "O"
-                            Row.Cells(iColumn).Value = Translate("Out", False, "", "")
+                            Row.Cells(iColumn).Value = UCClientUi.Translate("Out", False, "", "")
                         Case "I"
-                            Row.Cells(iColumn).Value = Translate("In", False, "", "")
+                            Row.Cells(iColumn).Value = UCClientUi.Translate("In", False, "", "")
                         Case "N"
-                            Row.Cells(iColumn).Value = Translate("Internal", False, "", "")
+                            Row.Cells(iColumn).Value = UCClientUi.Translate("Internal", False, "", "")
                         Case ""
                             Row.Cells(iColumn).Value = ""
                     End Select
@@ -243,7 +243,7 @@ ErrorHandler:
                     End If
 
                 Case "STATE", "USERSTATE", "AGENTSTATE", "FORWARDSTATE", "DNDSTATE", "MESSAGESTATE"
-                    Row.Cells(iColumn).Value = Translate(Proper(cPacket.Value(iCol.DataPropertyName), False), False, "", "")
+                    Row.Cells(iColumn).Value = UCClientUi.Translate(Proper(cPacket.Value(iCol.DataPropertyName), False), False, "", "")
 
                 Case "MESSAGE"
                     Row.Cells(iColumn).Value = cPacket.Value(iCol.DataPropertyName, cPacket.Value("AbsenceText"))

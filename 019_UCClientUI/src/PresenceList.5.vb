@@ -573,7 +573,7 @@ PROC_ERR:
         If Len(tsSearch.Text) = 0 Then
             tsSearch.Font = New System.Drawing.Font(tsSearch.Font, FontStyle.Italic)
             tsSearch.ForeColor = System.Drawing.Color.LightGray
-            tsSearch.Text = Translate("(Enter search text or number to dial)", False, "", "")
+            tsSearch.Text = UCClientUi.Translate("(Enter search text or number to dial)", False, "", "")
             btnDial.Visible = False
         End If
 

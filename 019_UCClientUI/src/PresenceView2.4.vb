@@ -203,7 +203,7 @@ Done:
         If img2 Is Nothing Then img2 = EntityPicture(folder, sState, 32)
 
         ' A blank resource is the last fallback. The large image falls back to the small one.
-        If img Is Nothing Then img = My.Resources.resBlank
+        If img Is Nothing Then img = Resources.resBlank
         If img2 Is Nothing Then img2 = img
 
         m_ImageList1.Images.Add(key, img)

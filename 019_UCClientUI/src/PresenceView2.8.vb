@@ -434,7 +434,7 @@ Body:
             ' ignore it.
             tsSearch.Font = New Font(tsSearch.Font, FontStyle.Italic)
             tsSearch.ForeColor = Color.LightGray
-            tsSearch.Text = Translate("(Enter search text or number to dial)", False, "", "")
+            tsSearch.Text = UCClientUi.Translate("(Enter search text or number to dial)", False, "", "")
         End If
     End Sub
     Private Sub tsSearch_TextChanged(sender As Object, e As EventArgs) Handles tsSearch.TextChanged

@@ -71,7 +71,7 @@ Public Class TrayMenu
 	Public Event DoAction As DoActionEventHandler
 
 	Public Delegate Sub Delegate_RaiseAction(ByVal sCommand As String, ByVal xValues As dbPacket)
-	Public Sub RaiseAction(ByVal sCommand As String, ByVal xValues As dbPacket)
+	Public Sub RaiseAction(ByVal sCommand As String, Optional ByVal xValues As dbPacket = Nothing)
 
 		On Error GoTo L0 ' Handle error in sub-routine
 		GoTo L1 ' Because using the "resume next", so that this need to be call at this place to prevent from return function value
@@ -254,15 +254,12 @@ L1:
 					item = Me.mnuTray.Items(i)
 					item.Text = m_SearchText
 					g = Me.CreateGraphics()
-					Try
-						item.AutoSize = False
-						' Width fits the prompt text, measured with a 1000 px layout limit.
-						item.Width = CInt(g.MeasureString(item.Text, item.Font, 1000).Width)
-					Finally
-						If g IsNot Nothing Then
-							CType(g, System.IDisposable).Dispose()
-						End If
-					End Try
+					item.AutoSize = False
+					' Width fits the prompt text, measured with a 1000 px layout limit.
+					item.Width = CInt(g.MeasureString(item.Text, item.Font, 1000).Width)
+					If g IsNot Nothing Then
+						CType(g, System.IDisposable).Dispose()
+					End If
 
 					With CType(item, System.Windows.Forms.ToolStripTextBox)
 						AddHandler .Click, AddressOf mnuMakeCall_Click
@@ -790,6 +787,7 @@ L1:
 
 	End Sub
 
+	Private Delegate Sub Delegate_DeviceEvent(ByVal Packet As dbPacket)
 	Private Sub m_Device_DeviceEvent(ByVal Packet As dbPacket) Handles m_Device.DeviceEvent
 		On Error GoTo L0 ' Handle error in sub-routine
 		GoTo L1 ' Because using the "resume next", so that this need to be call at this place to prevent from return function value
@@ -1509,6 +1507,7 @@ L1:
 		RaiseAction("MouseMove", Nothing)
 	End Sub
 
+	Private Delegate Sub Delegate_PendingEvent(ByVal Result As dbResult)
 	Private Sub m_Device_PendingEvent(ByVal Result As dbResult) Handles m_Device.PendingEvent
 
 		On Error GoTo L0 ' Handle error in sub-routine

@@ -34,7 +34,7 @@ ResumeOps:
 
         ' setValues is late bound on Control, so a control without it fails here; the error is
         ' logged and the routine carries on.
-        ctl.setValues(xConfig)
+        CObj(ctl).setValues(xConfig)
         Exit Sub
 DealError:
         DealError(Err.Description & " @ ctlPanel.SetConfigControl")

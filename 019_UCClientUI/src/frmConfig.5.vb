@@ -340,7 +340,7 @@ PROC_ERR:
                     SetApp(setAppType.SelectedItem, pnlCRM.Tag)
                 Else
                     m_CurrPanel = ""
-                    ItemClick("CRM")
+                    ItemClick("CRM", Nothing)
                 End If
                 setAppEnable.Enabled = True
 

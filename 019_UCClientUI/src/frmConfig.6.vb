@@ -276,7 +276,7 @@ Partial Public Class frmConfig
         ' Grids are cleared before filling, so loading again does not duplicate rows.
         grdDialing.Rows.Clear()
         For Each e In m_Config.SubPacket("User\Dialing\ApplicationTextboxes").SubPackets
-            SetDialRow(grdDialing.Rows.Add(My.Resources.resBlank), e)
+            SetDialRow(grdDialing.Rows.Add(Resources.resBlank), e)
         Next
 
         setDialAdvanced.Tag = m_Config.SubPacket("User\Dialing\Rules", True)
@@ -292,7 +292,7 @@ Partial Public Class frmConfig
         setRecResumeDelay.Text = CStr(m_Config.Value("User\Recording\ResumeDelay"))
         grdRecording.Rows.Clear()
         For Each e1 In m_Config.SubPacket("User\Recording\Applications").SubPackets
-            SetRecRow(grdRecording.Rows.Add(My.Resources.resBlank), e1)
+            SetRecRow(grdRecording.Rows.Add(Resources.resBlank), e1)
         Next
 
         '********************************************************************************************************************
@@ -300,7 +300,7 @@ Partial Public Class frmConfig
         '--------------------------------------------------------------------------------------------------------------------
         grdEvents.Rows.Clear()
         For Each e2 In m_Config.SubPacket("User\Events\Applications").SubPackets
-            SetEventRow(grdEvents.Rows.Add(My.Resources.resBlank), e2)
+            SetEventRow(grdEvents.Rows.Add(Resources.resBlank), e2)
         Next
         ' Custom buttons are shown as extra event rows and are skipped when Type is "(NONE)" in
         ' any case. These lines write Id, Category, Text, Application and Parameters into the
@@ -322,7 +322,7 @@ Partial Public Class frmConfig
                     eButton.Value("Application") = "PhoneHelper.exe"
                     eButton.Value("Parameters") = Replace(CStr(eButton.Value("Action")), ")", "")
                 End If
-                SetEventRow(grdEvents.Rows.Add(My.Resources.resBlank), eButton)
+                SetEventRow(grdEvents.Rows.Add(Resources.resBlank), eButton)
             End If
         Next
 
@@ -331,8 +331,8 @@ Partial Public Class frmConfig
         '--------------------------------------------------------------------------------------------------------------------
         For Each eContacts In m_Config.SubPacket(m_DevMode & "\Devices").SubPackets
             ' Social connectors are device sub-packets whose name starts with SOCIAL, in any case.
-            If (UCase(Left(eContacts.Name, 6)) = "SOCIAL") Then
-                SetSocRow(grdSocial.Rows.Add(My.Resources.resBlank), eContacts)
+            If (UCase(Strings.Left(eContacts.Name, 6)) = "SOCIAL") Then
+                SetSocRow(grdSocial.Rows.Add(Resources.resBlank), eContacts)
             End If
         Next
 
@@ -369,16 +369,16 @@ Partial Public Class frmConfig
                 ' Device sub-packets are sorted by name prefix, compared without case. The list
                 ' key keeps the kind ("CRM:" or "LOCKED:") plus the upper-cased id, so the window
                 ' can tell them apart later.
-                If UCase(Left(eDevices.Name, 3)) = "CRM" Then
+                If UCase(Strings.Left(eDevices.Name, 3)) = "CRM" Then
                     m_secCrm.Add("CRM:" & UCase(eDevices.Id), CStr(eDevices.Value("Name", eDevices.Id)), False)
                     cfgCrm.Add(UCase(eDevices.Id), eDevices)
-                ElseIf UCase(Left(eDevices.Name, 7)) = "OUTLOOK" Then
+                ElseIf UCase(Strings.Left(eDevices.Name, 7)) = "OUTLOOK" Then
                     ' Outlook entries always display as "Outlook", and this name is written into
                     ' the stored packet as well.
                     eDevices.Value("Name") = "Outlook"
                     m_secCrm.Add("CRM:" & UCase(eDevices.Id), "Outlook", False)
                     cfgCrm.Add(UCase(eDevices.Id), eDevices)
-                ElseIf UCase(Left(eDevices.Name, 6)) = "LOCKED" Then
+                ElseIf UCase(Strings.Left(eDevices.Name, 6)) = "LOCKED" Then
                     m_secCrm.Add("LOCKED:" & UCase(eDevices.Id), CStr(eDevices.Value("Name", eDevices.Id)), False)
                     cfgCrm.Add(UCase(eDevices.Id), eDevices)
                 End If
@@ -394,7 +394,7 @@ Partial Public Class frmConfig
         '--------------------------------------------------------------------------------------------------------------------
         If Not m_secNet Is Nothing Then
             For Each e3 In m_Config.SubPacket(m_DevMode & "\Devices").SubPackets
-                If UCase(Left(e3.Name, 7)) = "NETWORK" Then
+                If UCase(Strings.Left(e3.Name, 7)) = "NETWORK" Then
                     m_secNet.Add("NETWORK:" & UCase(e3.Id), CStr(e3.Value("Name", e3.Id)), False)
                     cfgCrm.Add(UCase(e3.Id), e3)
                 End If

@@ -202,7 +202,7 @@ eventstart:
         If setRecMute.Checked Then CheckLicense(m_RecordingLicense, "Voice Recording Integration")
         If setSoftphone.Checked Then CheckLicense(m_SoftphoneLicense, "Softphone")
         If mobEnable.Checked Then CheckLicense(m_MobilityLicense, "Mobility")
-        If setDeviceMode2.Checked And cmbMode.Enabled Then CheckLicense(m_CitrixLicense)
+        If setDeviceMode2.Checked And cmbMode.Enabled Then CheckLicense(m_CitrixLicense, "")
 
         If cmbMode.Items.Count > 0 Then
             ' Defaults to the first mode so that Mode is always written when any modes exist.

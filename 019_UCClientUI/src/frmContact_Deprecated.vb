@@ -207,7 +207,7 @@ ehSaveClose:
         On Error GoTo ehSaveClose
 
         Dim res As UCClient.dbResult
-        Dim xVal As UCClient.dbValues = Me.Packet.XmlElement("")
+        Dim xVal As UCClient.dbValues = New UCClient.dbValues(Me.Packet.XmlElement(""))
         ' Id is blanked in the values written. The record to update is chosen by the filter on
         ' Me.Id instead.
         xVal.Value("Id") = ""

@@ -33,7 +33,7 @@ Friend Class frmSelectPeers
       rowPeer.Tag = pckPeer.Value("Id")
       If Len(pckPeer.Value("State")) > 0 Then bStates = True
       rowPeer.Cells(colPicture.Index).Value = EntityPicture(pckPeer.Value("Type"), pckPeer.Value("State"), 0)
-      rowPeer.Cells(colPhoto.Index).Value = My.Resources.resBlank
+      rowPeer.Cells(colPhoto.Index).Value = Resources.resBlank
       rowPeer.Cells(colCurrentTel.Index).Value = pckPeer.Value("CurrentTel")
       rowPeer.Cells(colShortName.Index).Value = pckPeer.Value("ShortName")
       If Not colState Is Nothing Then rowPeer.Cells(colState.Index).Value = Translate(Proper(pckPeer.Value("State"), False), False, "", "")

@@ -127,6 +127,7 @@ Namespace Microsoft.Office.Uc
   Public Interface DeviceManager
   End Interface
   Public Interface DistributionGroup
+    ReadOnly Property Name As String
   End Interface
   Public Interface Group
   End Interface
