@@ -1190,6 +1190,29 @@ Error_Handler:
 
     End Sub
 
+    ''' <summary>
+    ''' A call dragged over a contact row targets that row's number; a drop is allowed only there.
+    ''' </summary>
+    Private Sub Contacts_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+
+        On Error GoTo Error_Handler
+
+        m_DragTarget = ""
+        Dim pt As Point = grdResults.PointToClient(New Point(e.X, e.Y))
+        Dim hit As DataGridView.HitTestInfo = grdResults.HitTest(pt.X, pt.Y)
+        If hit.RowIndex >= 0 AndAlso Not grdResults.Rows(hit.RowIndex).Tag Is Nothing Then
+            m_DragTarget = CType(grdResults.Rows(hit.RowIndex).Tag, dbPacket).Value("DialTel", "")
+        End If
+        e.Effect = IIf(Len(m_DragTarget) > 0 And e.Data.GetDataPresent(GetType(dbPacket)), DragDropEffects.Move, DragDropEffects.None)
+
+        Exit Sub
+
+Error_Handler:
+        Common.DealError(Err.Description & " @ Contacts.DragOver")
+        Resume Next
+
+    End Sub
+
     Private Sub Contacts_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
 
         On Error GoTo Error_Handler

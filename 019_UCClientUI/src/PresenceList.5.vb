@@ -392,7 +392,7 @@ PROC_ERR:
     End Sub
 
 
-    Private Sub PresenceList_Disposed()
+    Private Sub PresenceList_Disposed() Handles Me.Disposed
         On Error GoTo PROC_ERR
 
         If Not m_Devices Is Nothing Then m_Devices.Dispose()

@@ -1411,6 +1411,25 @@ Failed:
         Resume Next
     End Sub
 
+    ''' <summary>
+    ''' A call dragged over a peer targets that peer (calls dial its ShortName); a drop is allowed
+    ''' only there.
+    ''' </summary>
+    Private Sub PresenceView_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+        On Error GoTo Failed
+
+        m_DragTarget = ""
+        Dim pt As Point = Me.PointToClient(New Point(e.X, e.Y))
+        Dim itm As ListViewItem = Me.GetItemAt(pt.X, pt.Y)
+        If Not itm Is Nothing AndAlso Not itm.Tag Is Nothing Then m_DragTarget = CType(itm.Tag, dbPacket).Value("ShortName", "")
+        e.Effect = IIf(Len(m_DragTarget) > 0 And e.Data.GetDataPresent(GetType(dbPacket)), DragDropEffects.Move, DragDropEffects.None)
+        Exit Sub
+
+Failed:
+        DealError(Err.Description & " @ PresenceView.DragOver")
+        Resume Next
+    End Sub
+
     Private Sub PresenceView_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
         On Error GoTo Failed
 
