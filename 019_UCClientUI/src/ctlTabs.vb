@@ -28,6 +28,17 @@ Public Class ctlTabs
     Private graypen As Pen
     Private shadowpen As Pen
 
+    ''' <summary>
+    ''' The background brush and the pens OnPaint draws the selected tab with: an orange accent,
+    ''' a gray border and a light shadow.
+    ''' </summary>
+    Public Sub New()
+        m_TabBack = New SolidBrush(SystemColors.Control)
+        orangepen = New Pen(Color.Orange)
+        graypen = New Pen(Color.Gray)
+        shadowpen = New Pen(Color.LightGray)
+    End Sub
+
     Public Sub Translate()
         On Error GoTo PROC_ERR
 
