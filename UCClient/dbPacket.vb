@@ -248,6 +248,12 @@ Public Class dbPacket
       If m_xNode IsNot Nothing Then m_xNode.InnerText = value
     End Set
   End Property
+  ''' <summary>The bytes the packet carries as base64 text (a downloaded file's Data, 019 DownloadPackages).</summary>
+  Public ReadOnly Property Data As Byte()
+    Get
+      Return Convert.FromBase64String(InnerText)
+    End Get
+  End Property
 
   Public Property InnerXml As String
     Get

@@ -86,13 +86,13 @@ Public Class CallHistory
                 m_MonitorId = "*"
                 ' Connections_Update receives later ADD events for this monitor. The first page is
                 ' still loaded through NavPage_TextChanged below.
-                Dim xRes As dbResult = gSession.dbMonitor("CONNECTIONHISTORY", m_MonitorId, m_Filter, , m_Fields, Nothing, Nothing, New Delegate_Event(AddressOf Me.Connections_Update))
+                Dim xRes As dbResult = gSession.dbMonitor("CONNECTIONHISTORY", m_MonitorId, m_Filter, , m_Fields, Nothing, Nothing, AddressOf Me.Connections_Update)
 
             Case Else
                 ' CONNECTIONHISTORY
                 m_Fields = New dbFields("Start,Direction,DurationTotal,ContactTel,CallHistoryId,CallerContact\Id,CallerContact\Name,CalledContact\Id,CalledContact\Name,CallHistory\CallerTel,CallHistory\CalledTel,CallHistory\Missed,CallHistory\Recorded")
                 m_MonitorId = "*"
-                Dim xRes As dbResult = gSession.dbMonitor("CONNECTIONHISTORY", m_MonitorId, m_Filter, , m_Fields, Nothing, Nothing, New Delegate_Event(AddressOf Me.Connections_Update))
+                Dim xRes As dbResult = gSession.dbMonitor("CONNECTIONHISTORY", m_MonitorId, m_Filter, , m_Fields, Nothing, Nothing, AddressOf Me.Connections_Update)
 
         End Select
         NavPage_TextChanged(Nothing, Nothing)
