@@ -443,6 +443,27 @@ EH:
         Resume Next
     End Sub
 
+    ''' <summary>
+    ''' Dragging the call (the left button held past the system drag size from where it was
+    ''' pressed) hands its connection to the drop targets, the presence and contact lists, which
+    ''' deflect or transfer it.
+    ''' </summary>
+    Private Sub calContact1_MouseMove(sender As Object, e As MouseEventArgs) Handles Call1.MouseMove, calContact1.MouseMove, calPicture1.MouseMove, _
+        calDuration1.MouseMove, calDirection1.MouseMove, calContactName1.MouseMove, calContactTel1.MouseMove, HLine1.MouseMove, conState1.MouseMove, CallDirLabel1.MouseMove, _
+        calLocalLabel1.MouseMove, calLocal1.MouseMove, calContactPic1.MouseMove, calRecordPic1.MouseMove, pnlPicture.MouseMove, Line1.MouseMove, pnlLocal1.MouseMove, labHighlight.MouseMove, _
+        calTrunk1.MouseMove
+        On Error GoTo EH
+
+        If e.Button <> MouseButtons.Left Or m_Connection Is Nothing Then Exit Sub
+        If Math.Abs(e.X - m_DragStart.X) < SystemInformation.DragSize.Width And Math.Abs(e.Y - m_DragStart.Y) < SystemInformation.DragSize.Height Then Exit Sub
+        DoDragDrop(m_Connection, DragDropEffects.Move)
+
+        Exit Sub
+EH:
+        DealError(Err.Description & " @ CallItem.calContact1_MouseMove")
+        Resume Next
+    End Sub
+
     Private Sub calContact1_DragLeave(sender As Object, e As System.EventArgs) Handles Call1.DragLeave, calContact1.DragLeave, calPicture1.DragLeave, _
         calDuration1.DragLeave, calDirection1.DragLeave, calContactName1.DragLeave, calContactTel1.DragLeave, HLine1.DragLeave, conState1.DragLeave, CallDirLabel1.DragLeave, _
         calLocalLabel1.DragLeave, calLocal1.DragLeave, calContactPic1.DragLeave, calRecordPic1.DragLeave, pnlPicture.DragLeave, Line1.DragLeave, pnlLocal1.DragLeave, labHighlight.DragLeave, _

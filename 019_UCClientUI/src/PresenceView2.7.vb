@@ -412,6 +412,26 @@ PROC_ERR:
         Resume Next
     End Sub
 
+    ''' <summary>
+    ''' A call dragged over a peer targets the peer's current number; a drop is allowed only
+    ''' there.
+    ''' </summary>
+    Private Sub PresenceView_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragOver
+        On Error GoTo PROC_ERR
+
+        m_DragTarget = ""
+        Dim oPoint As Point = ListView1.PointToClient(New Point(e.X, e.Y))
+        Dim oItem As ListViewItem = ListView1.GetItemAt(oPoint.X, oPoint.Y)
+        If Not oItem Is Nothing AndAlso Not oItem.Tag Is Nothing Then m_DragTarget = CType(oItem.Tag, dbPacket).Value("CurrentTel", "")
+        e.Effect = IIf(Len(m_DragTarget) > 0 And e.Data.GetDataPresent(GetType(dbPacket)), DragDropEffects.Move, DragDropEffects.None)
+
+PROC_EXIT:
+        Exit Sub
+PROC_ERR:
+        DealError(Err.Description & " @ PresenceView.DragOver")
+        Resume Next
+    End Sub
+
     Private Sub PresenceView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         Dim pDrag As dbPacket
         Dim oItem As ListViewItem

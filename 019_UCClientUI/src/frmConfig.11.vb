@@ -24,7 +24,16 @@ Partial Public Class frmConfig
     End Sub
 
     Private Sub SetEventRow(ByVal iRow As Integer, ByVal xEvent As dbPacket)
-        Dim sCondition As String = Trim(QT(xEvent.Value("Direction", "")) & " " & QT(xEvent.Value("External", "")))
+        ' The conditions as frmEvent offers them: direction I (In) or O (Out), External 0 or 1.
+        Dim sCondition As String = ""
+        Select Case UCase(xEvent.Value("Direction", ""))
+            Case "I" : sCondition = QT("In")
+            Case "O" : sCondition = QT("Out")
+        End Select
+        Select Case xEvent.Value("External", "")
+            Case "0" : sCondition = Trim(sCondition & " " & QT("Internal"))
+            Case "1" : sCondition = Trim(sCondition & " " & QT("External"))
+        End Select
         SetGridRow(grdEvents.Rows(iRow), xEvent, xEvent.Value("Text", QT(xEvent.Value("Id", ""))), sCondition, xEvent.Value("Application", ""), xEvent.Value("Parameters", ""))
     End Sub
 
