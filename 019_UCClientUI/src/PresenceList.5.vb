@@ -181,7 +181,7 @@ PROC_ERR:
         If m_Group = m_Sort Then m_Sort = "COLNAME"
 
         Dim GroupColumn As Boolean = Len(m_Group) > 0
-        If Grid.Columns(m_Group) Is Nothing Then GroupColumn = False
+        If ColumnIndex(Grid, m_Group) < 0 Then GroupColumn = False
 
         Dim i As Integer = 0
         Do While i <= Grid.RowCount - 1
@@ -199,7 +199,7 @@ PROC_ERR:
 
                 ElseIf GroupColumn Then          'If this column is a group then save values
 
-                    gGroup = Grid.Rows(i).Cells(m_Group).Value
+                    gGroup = Grid.Rows(i).Cells(ColumnIndex(Grid, m_Group)).Value
                     If Len(gGroup) = 0 Then gGroup = "ZZZZZZ"
                     ' Column 0 is the sort key. Members get "-A001" and their header "-A000", so
                     ' the header sorts first. Blank groups become "ZZZZZZ" so they sort last.

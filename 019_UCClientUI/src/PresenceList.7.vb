@@ -54,8 +54,8 @@ Partial Public Class PresenceList
             If Row1.Tag.attribute("Type") < Row2.Tag.attribute("Type") Then Return 1
 
             If Len(m_Sort) > 0 Then
-                If Row1.Cells(m_Sort).Value < Row2.Cells(m_Sort).Value Then Return -1
-                If Row1.Cells(m_Sort).Value > Row2.Cells(m_Sort).Value Then Return 1
+                If Row1.Cells(ColumnIndex(Row1.DataGridView, m_Sort)).Value < Row2.Cells(ColumnIndex(Row2.DataGridView, m_Sort)).Value Then Return -1
+                If Row1.Cells(ColumnIndex(Row1.DataGridView, m_Sort)).Value > Row2.Cells(ColumnIndex(Row2.DataGridView, m_Sort)).Value Then Return 1
             End If
 
             Return 0

@@ -107,4 +107,14 @@ ErrorHandler:
         DealError(Err.Description & " @ PresenceList.tsSearch_TextChanged")
         Resume Next
     End Sub
+    ''' <summary>
+    ''' The index of the column named so, whatever the case (m_Group and m_Sort hold the names in
+    ''' capitals; Mono's grid, unlike .NET's, matches column names with case); -1 when none is.
+    ''' </summary>
+    Private Shared Function ColumnIndex(ByVal grd As DataGridView, ByVal sName As String) As Integer
+        For Each col As DataGridViewColumn In grd.Columns
+            If String.Equals(col.Name, sName, StringComparison.OrdinalIgnoreCase) Then Return col.Index
+        Next
+        Return -1
+    End Function
 End Class
