@@ -366,19 +366,24 @@ Public Class dbPacket
   End Sub
 
   ''' <summary>
-  ''' Copies every value of p into this packet and returns the changed paths as a comma list
-  ''' ("State,Call\State,"). Blank values of p are not written when bAllowBlank is False.
+  ''' Copies the values of p into this packet and returns the changed paths as a comma list ("State,Call\State,").
+  ''' A blank value of p changes nothing; with bKeepExisting only the fields this packet lacks are added.
   ''' </summary>
-  Public Function Merge(p As dbPacket, Optional bAllowBlank As Boolean = True) As String
-    If p Is Nothing OrElse p.m_xNode Is Nothing Then Return ""
-    If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement(p.Name)
-    Return MergeNode(m_xNode, p.m_xNode, "", bAllowBlank)
+  Public Function Merge(p As dbPacket, Optional bKeepExisting As Boolean = False) As String
+    Return Merge(p, False, Not bKeepExisting)
   End Function
 
-  Private Shared Function MergeNode(xDest As XmlElement, xSrc As XmlElement, sPrefix As String, bAllowBlank As Boolean) As String
+  ''' <summary>Merge that may also write blanks (a monitor's update that clears a field).</summary>
+  Friend Function Merge(p As dbPacket, bAllowBlank As Boolean, bOverwrite As Boolean) As String
+    If p Is Nothing OrElse p.m_xNode Is Nothing Then Return ""
+    If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement(p.Name)
+    Return MergeNode(m_xNode, p.m_xNode, "", bAllowBlank, bOverwrite)
+  End Function
+
+  Private Shared Function MergeNode(xDest As XmlElement, xSrc As XmlElement, sPrefix As String, bAllowBlank As Boolean, bOverwrite As Boolean) As String
     Dim sChanges As String = ""
     For Each a As XmlAttribute In xSrc.Attributes
-      If xDest.GetAttribute(a.Name) <> a.Value Then xDest.SetAttribute(a.Name, a.Value)
+      If xDest.GetAttribute(a.Name) <> a.Value AndAlso (bOverwrite OrElse Not xDest.HasAttribute(a.Name)) Then xDest.SetAttribute(a.Name, a.Value)
     Next
     For Each n As XmlNode In xSrc.ChildNodes
       If n.NodeType <> XmlNodeType.Element Then Continue For
@@ -388,8 +393,9 @@ Public Class dbPacket
           xDest.AppendChild(XmlHelper.gxDoc.ImportNode(n, True))
           sChanges &= sPrefix & n.Name & ","
         Else
+          If Not bOverwrite AndAlso Not HasChildElements(xD) AndAlso Len(xD.InnerText) > 0 Then Continue For
           If Not HasChildElements(xD) AndAlso Len(xD.InnerText) > 0 Then xD.InnerText = ""
-          sChanges &= MergeNode(xD, CType(n, XmlElement), sPrefix & n.Name & "\", bAllowBlank)
+          sChanges &= MergeNode(xD, CType(n, XmlElement), sPrefix & n.Name & "\", bAllowBlank, bOverwrite)
         End If
       Else
         If Len(n.InnerText) = 0 AndAlso Not bAllowBlank Then Continue For
@@ -398,7 +404,7 @@ Public Class dbPacket
           xDest.AppendChild(xD)
           xD.InnerText = n.InnerText
           sChanges &= sPrefix & n.Name & ","
-        ElseIf xD.InnerText <> n.InnerText OrElse HasChildElements(xD) Then
+        ElseIf bOverwrite AndAlso (xD.InnerText <> n.InnerText OrElse HasChildElements(xD)) Then
           xD.InnerText = n.InnerText
           sChanges &= sPrefix & n.Name & ","
         End If

@@ -31,10 +31,13 @@ Public Class PacketTests
     Assert.Equal("Copy", c.Name)
     c.Value("State") = "CHANGED"
     Assert.Equal("ONHOOK", p.Value("State"))
-    Dim sChanges As String = p.Merge(New dbPacket("X", "State=RINGING,Call.State=ALERTING,Name="), False)
+    Dim sChanges As String = p.Merge(New dbPacket("X", "State=RINGING,Call.State=ALERTING,Name=,Id="))
     Assert.Equal("State,Call\State,", sChanges)
     Assert.False(p.HasValue("Name"))
+    Assert.Equal("1", p.Id)
     Assert.Equal("", p.Merge(New dbPacket("X", "State=RINGING")))
+    Assert.Equal("Text,", p.Merge(New dbPacket("X", "State=BUSY,Text=t"), True))
+    Assert.Equal("RINGING", p.Value("State"))
   End Sub
 
   <Fact> Public Sub ResultReadsReplyAndFallsBackToErrorText()
