@@ -345,7 +345,7 @@ ErrorLabel:
     ''' Starts reading the directory from the switch console over TCP and returns PENDING. Each part
     ''' found is posted later as a Directory event.
     ''' </summary>
-    Public Function GetDirectory() As UCClient.dbResult
+    Public Function GetDirectory() As UCClient.dbResult Implements Interfaces.IEquipment.GetDirectory
         On Error GoTo ErrorLabel
         Dim xResult As New dbPacket
         m_DirectoryPrompt = 20

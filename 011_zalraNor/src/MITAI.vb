@@ -2,7 +2,7 @@ Option Strict On
 Imports System.Runtime.InteropServices
 Imports System.Text
 
-Module Mitai
+Public Module Mitai
     ''' <summary>
     ''' The library calls this through mtSetCallback with the Cdecl convention. The instance handed
     ''' over must stay referenced from managed code while callbacks are active, because the

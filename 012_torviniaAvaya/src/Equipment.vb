@@ -1192,7 +1192,7 @@ N:      Common.DealError(Err.Description & " @ Disconnect")
         Resume Next
     End Function
     Dim m_DndOn As String, m_DndOff As String
-    Public Function FeatureCommand(ByVal Packet As dbPacket) As dbResult
+    Public Function FeatureCommand(ByVal Packet As dbPacket) As dbResult Implements Interfaces.IEquipment.FeatureCommand
         On Error GoTo N
         Dim ErrCode As Integer
         Select Case UCase(Packet.Value("Feature"))

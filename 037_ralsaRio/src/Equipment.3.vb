@@ -6,7 +6,7 @@ Partial Public Class Equipment
     ''' <summary>
     ''' Shows the settings form modally. The result carries ConfigTemp as the form leaves it.
     ''' </summary>
-    Public Function Configure(ByVal Config As dbPacket) As dbResult
+    Public Function Configure(ByVal Config As dbPacket) As dbResult Implements Interfaces.IEquipment.Configure
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Configure") : Resume Next
 L1:

@@ -8,7 +8,7 @@ Partial Public Class Equipment
     ''' gAppId is 0 when idle, -1 while connecting and above 0 once registered. A call while it is
     ''' not 0 returns NOTREADY.
     ''' </summary>
-    Public Function Connect() As dbResult
+    Public Function Connect() As dbResult Implements Interfaces.IEquipment.Connect
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Connect") : Resume Next
 L1:
@@ -79,7 +79,7 @@ L1:
         PostEquipmentState("DISCONNECTED")
     End Sub
 
-    Public Function Disconnect() As dbResult
+    Public Function Disconnect() As dbResult Implements Interfaces.IEquipment.Disconnect
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Disconnect") : Resume Next
 L1:

@@ -7,7 +7,7 @@ Partial Public Class Equipment
     ''' DND and FORWARD use the same queue-and-acquire path as call commands; every other feature is
     ''' refused.
     ''' </summary>
-    Public Function FeatureCommand(ByVal Packet As dbPacket) As dbResult
+    Public Function FeatureCommand(ByVal Packet As dbPacket) As dbResult Implements Interfaces.IEquipment.FeatureCommand
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ FeatureCommand") : Resume Next
 L1:

@@ -10,7 +10,7 @@ Partial Public Class Equipment
     ''' and replayed from MONITORDEVICEBEGINRESP through "#Next".
     ''' </summary>
     Public Function Monitor(ByVal sDevice As String, ByVal sClassType As String, ByVal sUserId As String) _
-                                                                                       As dbResult
+                                                                                       As dbResult Implements Interfaces.IEquipment.Monitor
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Monitor") : Resume Next
 L1:
@@ -43,7 +43,7 @@ L1:
         Monitor = CteResult(Rc)
     End Function
 
-    Public Function Snapshot(ByVal sDevice As String) As dbResult
+    Public Function Snapshot(ByVal sDevice As String) As dbResult Implements Interfaces.IEquipment.Snapshot
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Snapshot") : Resume Next
 L1:
@@ -54,7 +54,7 @@ L1:
     ''' Ends monitoring and any open session. The result reflects the last call made, or success
     ''' when there was nothing to end.
     ''' </summary>
-    Public Function Unmonitor(ByVal sDevice As String, ByVal sUserId As String) As dbResult
+    Public Function Unmonitor(ByVal sDevice As String, ByVal sUserId As String) As dbResult Implements Interfaces.IEquipment.Unmonitor
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Unmonitor") : Resume Next
 L1:
@@ -81,7 +81,7 @@ L1:
     ''' removed. For example, "A1234" becomes "1234". The outcome arrives as an agent response
     ''' event.
     ''' </summary>
-    Public Function AgentCommand(ByVal Packet As dbPacket) As dbResult
+    Public Function AgentCommand(ByVal Packet As dbPacket) As dbResult Implements Interfaces.IEquipment.AgentCommand
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ AgentCommand") : Resume Next
 L1:
@@ -115,7 +115,7 @@ L1:
     ''' requests a session. Commands that arrive while it is -1 only wait in the queue. ACQUIRERESP
     ''' or EVENTSESSIONSTARTED then runs the whole queue through DoCmd.
     ''' </summary>
-    Public Function ConnectionCommand(ByVal Packet As dbPacket) As dbResult
+    Public Function ConnectionCommand(ByVal Packet As dbPacket) As dbResult Implements Interfaces.IEquipment.ConnectionCommand
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ ConnectionCommand") : Resume Next
 L1:

@@ -528,7 +528,7 @@ L1:
         My.Computer.FileSystem.WriteAllText(sFile, Now.ToString & "  " & sText & vbCrLf, True)
     End Sub
 
-    Public Property DebugMode() As Integer
+    Public Property DebugMode() As Integer Implements IEquipment.DebugMode
         Get
             Return m_Debug
         End Get

@@ -636,7 +636,7 @@ HandleError:
         UpdateFile(My.Resources.MitaiDriver100, "MitaiDriver100.dll")
 
         UpdateFile(My.Resources.msvcp100, "MSVCP100.dll")
-        UpdateFile(My.Resources.msvcr100, "MSCVR100.dll")
+        UpdateFile(My.Resources.msvcr100, "MSVCR100.dll")
 
         Initialize = New dbResult("SUCCESS")
 
