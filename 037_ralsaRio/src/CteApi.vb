@@ -1878,14 +1878,14 @@ Module CteApi
 
     ''' <summary>
     ''' Each function returns a Short result code to compare with MS_OKAY and the ME_, MS_ and MW_
-    ''' constants. A Declare with no Ansi, Unicode or Auto modifier marshals its String arguments as
-    ''' ANSI.
+    ''' constants. String arguments are marked LPStr (ANSI), since the Declare's own string marshaling
+    ''' is not available under Mono; a ByRef string reaches the library as a pointer to its pointer.
     ''' </summary>
     Public Declare Function mbDeregisterApplication Lib "CteApi.dll" (ByVal applId As Integer) As Short
-    Public Declare Function mbGetDeviceListEx Lib "CteApi.dll" (ByRef pDeviceList As String, ByVal bitMap As Short, ByVal deviceListSize As Short) As Short
+    Public Declare Function mbGetDeviceListEx Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceList As String, ByVal bitMap As Short, ByVal deviceListSize As Short) As Short
     Public Declare Function mbGetHuntGroupList Lib "CteApi.dll" (ByRef pNumberOfHuntGroups As Short, ByRef pHuntGroupList As tHuntGroupList) As Short
-    Public Declare Function mbQueryServerVersion Lib "CteApi.dll" (ByRef pServerVersion As String, ByVal serverVersionSize As Short) As Short
-    Public Declare Function mbRegisterApplication Lib "CteApi.dll" (ByVal hApplWindow As Integer, ByRef pApplName As String, ByRef pApplId As Integer) As Short
+    Public Declare Function mbQueryServerVersion Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pServerVersion As String, ByVal serverVersionSize As Short) As Short
+    Public Declare Function mbRegisterApplication Lib "CteApi.dll" (ByVal hApplWindow As Integer, <MarshalAs(UnmanagedType.LPStr)> ByRef pApplName As String, ByRef pApplId As Integer) As Short
     Public Declare Function mbRegisterService Lib "CteApi.dll" (ByVal service As Short) As Short
     Public Declare Function mlSetIpcNetworkAddress Lib "CteApi.dll" (ByRef pBuffer As Byte) As Short
     ''' <summary>
@@ -1904,27 +1904,27 @@ Module CteApi
     ''' tCCAgentLoginResp and tVbEventInfo carry a transactionId field of the same Integer type.
     ''' priority is a single Byte; see the priority constants.
     ''' </summary>
-    Public Declare Function mtAcquire Lib "CteApi.dll" (ByRef pDeviceName As String, ByVal priority As Byte, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtAcquire Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByVal priority As Byte, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtAnswerCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtConnectCalls Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId1 As Short, ByVal callId2 As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtDisableCallForward Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pDestDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtDisableCallForward Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDestDeviceName As String, ByRef pTransactionId As Integer) As Short
     ''' <summary>
     ''' This mb form takes no transaction id, unlike mtDisconnectCall below, so it yields no id to
     ''' pair with a later response.
     ''' </summary>
     Public Declare Function mbDisconnectCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short) As Short
     Public Declare Function mtDisconnectCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtEnableCallForward Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pDestinationNumber As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtEnableCallForward Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDestinationNumber As String, ByRef pTransactionId As Integer) As Short
     ''' <summary>
     ''' holdType is a Byte. M_HOLD_NORMAL (19) and M_HOLD_EXCLUSIVE (20) fit in it, and they equal
     ''' CP_HOLD_OPEN and CP_HOLD_EXCLUSIVE from the hold reason set.
     ''' </summary>
     Public Declare Function mtHoldCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByVal holdType As Byte, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtJoinCalls Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId1 As Short, ByVal callId2 As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtMakeCall Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pDialDeviceName As String, ByRef pCallFacility As String, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtMonitorDeviceBegin Lib "CteApi.dll" (ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtMakeCall Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDialDeviceName As String, <MarshalAs(UnmanagedType.LPStr)> ByRef pCallFacility As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtMonitorDeviceBegin Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtMonitorDeviceEnd Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtPickupCall Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtPickupCall Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtPickupCallByCallId Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtQueryCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
     ''' <summary>
@@ -1932,21 +1932,21 @@ Module CteApi
     ''' Or M_DN_STRING Or M_DEVICE_STATUS = 1 + 2 + 8 = 11.
     ''' </summary>
     Public Declare Function mtQueryDevice Lib "CteApi.dll" (ByVal deviceId As Short, ByVal wantedInfoMask As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtRedirectCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtRedirectCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtRelease Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtSetDoNotDisturb Lib "CteApi.dll" (ByVal deviceId As Short, ByVal status As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtTransferCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtTransmitDigits Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pDigits As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtTransferCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtTransmitDigits Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDigits As String, ByRef pTransactionId As Integer) As Short
     ''' <summary>
     ''' Like mbDisconnectCall, this mb form returns no transaction id; mtUnholdCall below does.
     ''' </summary>
     Public Declare Function mbUnholdCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short) As Short
     Public Declare Function mtUnholdCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtWriteAndStopSession Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pTransientMsg As String, ByVal tone As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtCCAgentLogin Lib "CteApi.dll" (ByRef pAgent As String, ByRef pPassword As String, ByRef pSetDN As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtWriteAndStopSession Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pTransientMsg As String, ByVal tone As Short, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtCCAgentLogin Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pAgent As String, <MarshalAs(UnmanagedType.LPStr)> ByRef pPassword As String, <MarshalAs(UnmanagedType.LPStr)> ByRef pSetDN As String, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtCCAgentLogout Lib "CteApi.dll" (ByVal agentId As Integer, ByRef pTransactionId As Integer) As Short
     Public Declare Function mbCCGetAgentStatus Lib "CteApi.dll" (ByVal agentId As Integer, ByRef pStatus As Short) As Short
-    Public Declare Function mlGetEventText Lib "CteApi.dll" (ByRef pEvent As tVbEventMessage, ByRef pEventText As String, ByVal eventTextSize As Short) As Short
+    Public Declare Function mlGetEventText Lib "CteApi.dll" (ByRef pEvent As tVbEventMessage, <MarshalAs(UnmanagedType.LPStr)> ByRef pEventText As String, ByVal eventTextSize As Short) As Short
 
     ''' <summary>
     ''' This signature must match the native callback. EventMsg arrives ByRef, and appId and data

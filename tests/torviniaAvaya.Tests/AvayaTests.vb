@@ -30,7 +30,7 @@ Public Class AvayaTests
         p.Equipment.Monitor("202", "DE", "")
         p.Equipment.Monitor("299", "DE", "")
         p.WaitFor("DEVICE", "Update", "Device=201", "State=ONLINE")
-        p.WaitFor("DEVICE", "Update", "Device=202", "Name=Bob Baker")
+        p.WaitFor("DEVICE", "Update", "Device=202", "Name=Bob")
         p.WaitFor("DEVICE", "Update", "Device=202", "State=ONLINE")
         p.WaitFor("DEVICE", "Update", "Device=299", "State=MISSING")
         p.Equipment.Disconnect()

@@ -1,0 +1,102 @@
+Imports Xunit
+
+''' <summary>
+''' 037 against the stand-in CTE library (stubs/PbxApi): stations 201-203. One PBX per process, so the
+''' jobs run one after another in this class.
+''' </summary>
+Public Class NortelTests
+    Private Shared Function Connected(Optional sIp As String = "127.0.0.1") As EquipmentProbe
+        Dim p As New EquipmentProbe(New ralsaRio.Equipment, "Ip=" & sIp, "ClearDelay=10")
+        p.Equipment.Connect()
+        Return p
+    End Function
+
+    Private Shared Sub Monitored(p As EquipmentProbe, ParamArray aDevices() As String)
+        For Each s As String In aDevices
+            p.Equipment.Monitor(s, "DE", "")
+        Next
+        For Each s As String In aDevices
+            p.WaitFor("DEVICE", "UPDATE", "Device=" & s, "State=ONHOOK")
+        Next
+    End Sub
+
+    <Fact> Public Sub ConnectRegistersAtTheAddressAndMonitorsOneDeviceAtATime()
+        Dim p As EquipmentProbe = Connected("192.0.2.1")
+        p.WaitFor("EQUIPMENT", "Update", "Values\State=DISCONNECTED")
+        p.Equipment.Disconnect()
+        p = Connected()
+        p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
+        ' Each request waits for the answer to the one before it.
+        For Each s As String In {"201", "202", "299"}
+            Dim r As dbResult = p.Equipment.Monitor(s, "DE", "")
+            Assert.True(r.Success Or r.Pending)
+        Next
+        p.WaitFor("DEVICE", "UPDATE", "Device=201", "State=ONHOOK", "Name=Alice")
+        p.WaitFor("DEVICE", "UPDATE", "Device=202", "State=ONHOOK", "Name=Bob")
+        p.WaitFor("DEVICE", "UPDATE", "Device=299", "State=OFFLINE")
+        p.Equipment.Disconnect()
+    End Sub
+
+    <Fact> Public Sub CallIsMadeAnsweredHeldTransferredJoinedRedirectedAndCleared()
+        Dim p As EquipmentProbe = Connected()
+        p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
+        Monitored(p, "201", "202", "203")
+        p.Command("Command=MakeCall", "Device=201", "Destination=202")
+        Dim sCall As String = p.WaitFor("CONNECTION", "Update", "Device=202", "State=RINGING", "CallerTel=201").Value("Call")
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=RINGBACK", "Connection=201-" & sCall)
+        p.Command("Command=Answer", "Device=202", "Connection=202-" & sCall)
+        p.WaitFor("CONNECTION", "Update", "Device=202", "State=CONNECTED")
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=CONNECTED")
+        p.Command("Command=Hold", "Device=201", "Connection=201-" & sCall)
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=HELD")
+        p.Command("Command=Unhold", "Device=201", "Connection=201-" & sCall)
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=CONNECTED")
+
+        ' Consultation to 203, answered, then transferred: 202 moves onto the consultation call.
+        p.Command("Command=SetupTransfer", "Device=201", "Connection=201-" & sCall, "Destination=203")
+        Dim sConsult As String = p.WaitFor("CONNECTION", "Update", "Device=203", "State=RINGING").Value("Call")
+        p.Command("Command=Answer", "Device=203", "Connection=203-" & sConsult)
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=CONNECTED", "Connection=201-" & sConsult)
+        p.Command("Command=TransferComplete", "Device=201", "Connection=201-" & sCall, "Consultation=201-" & sConsult)
+        p.WaitFor("CONNECTION", "Remove", "Device=201", "Connection=201-" & sCall)
+        p.WaitFor("CONNECTION", "Remove", "Device=201", "Connection=201-" & sConsult)
+        p.WaitFor("CONNECTION", "Update", "Device=202", "Connection=202-" & sConsult, "PreviousConnection=202-" & sCall)
+
+        ' 202 consults 201 and joins the two calls.
+        p.Command("Command=SetupTransfer", "Device=202", "Connection=202-" & sConsult, "Destination=201")
+        Dim sThird As String = p.WaitFor("CONNECTION", "Update", "Device=201", "State=RINGING").Value("Call")
+        p.Command("Command=Answer", "Device=201", "Connection=201-" & sThird)
+        p.WaitFor("CONNECTION", "Update", "Device=202", "State=CONNECTED", "Connection=202-" & sThird)
+        p.Command("Command=ConferenceComplete", "Device=202", "Connection=202-" & sConsult, "Consultation=202-" & sThird)
+        For Each s As String In {"201", "202", "203"}
+            p.WaitFor("CONNECTION", "Update", "Device=" & s, "State=CONFERENCED", "Connection=" & s & "-" & sConsult)
+        Next
+        For Each s As String In {"201", "202", "203"}
+            p.Command("Command=Hangup", "Device=" & s, "Connection=" & s & "-" & sConsult)
+            p.WaitFor("CONNECTION", "Remove", "Device=" & s, "Connection=" & s & "-" & sConsult)
+        Next
+
+        ' A ringing call redirected to 203.
+        p.Command("Command=MakeCall", "Device=201", "Destination=202")
+        sCall = p.WaitFor("CONNECTION", "Update", "Device=202", "State=RINGING").Value("Call")
+        p.Command("Command=Deflect", "Device=202", "Connection=202-" & sCall, "Destination=203")
+        p.WaitFor("CONNECTION", "Remove", "Device=202", "Connection=202-" & sCall)
+        p.WaitFor("CONNECTION", "Update", "Device=203", "State=RINGING", "Connection=203-" & sCall, "CallerTel=201")
+        p.Command("Command=Hangup", "Device=201", "Connection=201-" & sCall)
+        p.WaitFor("CONNECTION", "Remove", "Device=203", "Connection=203-" & sCall)
+        p.Equipment.Disconnect()
+    End Sub
+
+    <Fact> Public Sub DoNotDisturbAndForwardAreSetAndCleared()
+        Dim p As EquipmentProbe = Connected()
+        p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
+        Monitored(p, "201")
+        For Each a As String() In {({"DND", "1", "DndState=ON"}), ({"DND", "0", "DndState=OFF"}), ({"Forward", "203", "ForwardState=203"}), ({"Forward", "", "ForwardState=OFF"})}
+            Dim f As New dbPacket("Packet")
+            f.Value("Command") = "Feature" : f.Value("Device") = "201" : f.Value("Feature") = a(0) : f.Value("State") = a(1)
+            Assert.True(p.Equipment.FeatureCommand(f).Pending)
+            p.WaitFor("DEVICE", "UPDATE", "Device=201", a(2))
+        Next
+        p.Equipment.Disconnect()
+    End Sub
+End Class
