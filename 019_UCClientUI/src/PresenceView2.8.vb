@@ -14,7 +14,6 @@ Partial Public Class PresenceView2
 
     Public Delegate Sub ConfigurationChangedEventHandler(xConfig As dbPacket)
     Public Delegate Sub Delegate_AddPeer(sId As String)
-    Private Delegate Sub Delegate_RingTimer_Tick(Quarter As Integer)
     Public Delegate Sub Delegate_SearchCalled(ConnId As String, sCalled As String)
     Public Delegate Sub DoActionEventHandler(sAction As String, xValues As dbPacket)
     Public Delegate Sub InitializeDev_Delegate(_Device As IDevice, sEntityType As String, Filter As dbFilter, sPictureType As String)
@@ -435,7 +434,7 @@ Body:
             ' ignore it.
             tsSearch.Font = New Font(tsSearch.Font, FontStyle.Italic)
             tsSearch.ForeColor = Color.LightGray
-            tsSearch.Text = Translate("(Enter search text or number to dial)", False, "", "")
+            tsSearch.Text = UCClientUi.Translate("(Enter search text or number to dial)", False, "", "")
         End If
     End Sub
     Private Sub tsSearch_TextChanged(sender As Object, e As EventArgs) Handles tsSearch.TextChanged
