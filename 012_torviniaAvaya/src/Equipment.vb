@@ -214,7 +214,7 @@ NotUseConnection:
         Vars.Value("DynamicId") = Connections(i).Value("DynamicId")
         ' Merging happens before the state is written. For an UPDATE or empty state, the packet
         ' then takes the slot's current state, so the client always receives a State value.
-        Connections(i).Merge(Vars, False)
+        Connections(i).Merge(Vars)
         If Len(sState) > 0 And UCase(sState) <> "UPDATE" Then
             Connections(i).Value("State") = sState
         Else

@@ -301,7 +301,7 @@ L2:             If UCase(sState) = "CLEARED" Then
         Vars.Value("Id") = ""
         Vars.Value("Device") = sDevice
         Vars.Value("DynamicId") = Connections(Index).Value("DynamicId")
-        Connections(Index).Merge(Vars, False)
+        Connections(Index).Merge(Vars)
 
         If (Len(sState) > 0) And (UCase(sState) <> "UPDATE") Then
             Connections(Index).Value("State") = sState
