@@ -286,6 +286,8 @@ Public Class dbPacket
       Return XmlHelper.GetElement(m_xNode, sPath, False)
     End Get
     Set(value As XmlElement)
+      ' Passing XmlElement ByRef (as XmlHelper.GetElement takes it) writes the same node back.
+      If value Is m_xNode Then Exit Property
       If Len(sPath) = 0 Then
         Dim xNew As XmlElement = CType(XmlHelper.gxDoc.ImportNode(value, True), XmlElement)
         If m_xNode IsNot Nothing AndAlso m_xNode.ParentNode IsNot Nothing Then m_xNode.ParentNode.ReplaceChild(xNew, m_xNode)

@@ -315,7 +315,7 @@ dstart:
     End Function
 
     ''' <summary>
-    ''' Monitor: MonitorId, Filter, Events (names, none for all), Fields, ChangesOnly; InitialValues sends an Add
+    ''' Monitor: MonitorId, Filter, Events (names; none or All for all), Fields, ChangesOnly; InitialValues sends an Add
     ''' event for each entity that matches now, SendValues puts them in the reply.
     ''' </summary>
     Public Overridable Function ProcessMonitor(ByRef Msg As QueueMessage) As Response
@@ -339,6 +339,7 @@ dstart:
                 oMon.Events &= oE.Name & ","
             Next
         End If
+        If InStr("," & oMon.Events, ",All,", CompareMethod.Text) > 0 Then oMon.Events = ""
         oMon.Events = IIf(Len(oMon.Events) = 0, "*", oMon.Events)
         oMon.Fields = FieldList(Msg.SubPacket("Fields", False))
         oMon.FieldPacket = Msg.SubPacket("Fields", False)
