@@ -80,7 +80,7 @@ Body:
 
         SyncLock Statistics.StatisticMonitors
             For Each tStatisticMonitor As Statistics.StatisticMonitor In Statistics.StatisticMonitors.Values
-                If tStatisticMonitor.EntityType = sEntity AndAlso Len(sDefaultFields) > 0 Then
+                If tStatisticMonitor.EntityType = sEntity Then
                     If Entity.TestFilter(tStatisticMonitor.Filter) Then
                         Dim sFields As String = IIf(Len(tStatisticMonitor.Fields) = 0, sDefaultFields, tStatisticMonitor.Fields)
                         tStatisticMonitor.ProcessEvent(sCommand, Entity, sFields)

@@ -290,7 +290,13 @@ L_ERR:
         tmpBuffer = System.Text.Encoding.UTF8.GetBytes(sData)
 
         If m_Socket.Connected Then
-            m_Socket.BeginSend(tmpBuffer, 0, tmpBuffer.Length, SocketFlags.None, Nothing, Nothing)
+            ' A text protocol closes right after its last line (EXIT, 402): under Mono a queued BeginSend is dropped by
+            ' that Close, so its lines leave at once.
+            If m_Type = ClientSessionType.Text Then
+                m_Socket.Send(tmpBuffer)
+            Else
+                m_Socket.BeginSend(tmpBuffer, 0, tmpBuffer.Length, SocketFlags.None, Nothing, Nothing)
+            End If
         End If
 
 L_EXIT:

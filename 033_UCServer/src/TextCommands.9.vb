@@ -9,8 +9,16 @@ Partial Module TextCommands
     Public Sub SendSMDREvent(ByVal Session As TcpSession, ByVal Packet As dbPacket)
         On Error GoTo ErrHand
         Dim smdr As String = ""
-        ' Replies only to monitor ids with this prefix.
-        If Left(Packet.Value("MonitorId", Nothing), 12) = "$#SMDRCONNS-" Then
+        Dim sExtension As String
+        ' Replies only to monitor ids with this prefix, one record for each connection that has ended (its history row
+        ' is added): start, seconds, extension, direction, other party, trunk and call.
+        If Left(Packet.Value("MonitorId", Nothing), 12) = "$#SMDRCONNS-" AndAlso UCase(Packet.Value("Event")) = "ADD" Then
+            sExtension = QuickValue("DEVICE", Packet.Value("Values\DeviceId"), "ShortName")
+            If gSmdrDevice = 1 Then sExtension = QuickValue("DEVICE", Packet.Value("Values\DeviceId"), "Department") & "\" & sExtension
+            If Len(sExtension) = 0 Then sExtension = "{[-]}"
+            smdr = Packet.Value("Values\Start", "{[-]}") & "{[9]}" & Val(Packet.Value("Values\DurationTotal", "0")) & "{[9]}" & sExtension & "{[9]}" &
+                Packet.Value("Values\Direction", "{[-]}") & "{[9]}" & Packet.Value("Values\ContactTel", "{[-]}") & "{[9]}" &
+                Packet.Value("Values\Trunk", "{[-]}") & "{[9]}" & Packet.Value("Values\CallHistoryId", "{[-]}")
             SendAPI(Session, smdr, "")
         End If
         Return

@@ -394,7 +394,8 @@ PROC_ERR:
 
         Dim sValue As String
 
-        If m_Conn Is Nothing Then
+        ' TEST needs no dictionary (under Mono, where OleDb is not implemented, its unopened connection cannot be made)
+        If m_Conn Is Nothing AndAlso m_Language <> "TEST" Then
             If Left$(sText, 9) = "Location:" Then
                 sText = Mid$(sText, 10)
             End If

@@ -144,6 +144,7 @@ dstart:
                 nCount += 1
                 If Storage <> "LIVE" Then WriteStored(oEnt, False)
                 Monitor.CheckMatch("UPDATE", Name, oEnt, sChanges, oOld)
+                ProcessCustom("SET", CustomMessage(oEnt, sChanges, Msg))
                 If oEnt.HostSession IsNot Nothing AndAlso Not Msg.HasValue("NoSendToHost") AndAlso Len(Msg("Event", "")) = 0 _
                    AndAlso InStr(",EQUIPMENT,SERVICE,DEVICE,CONNECTION,ADDRESSBOOK,SYSTEMPAGE,", "," & Name & ",") > 0 Then
                     Msg.Packet.Value("NoPending") = "1"
@@ -154,7 +155,6 @@ dstart:
         End If
 
         If nCount > 0 Then LastChanged = Now
-        ProcessCustom("SET", Msg)
         oOut.Value("RowsAffected", True) = nCount
         Return New Response("SUCCESS", oOut)
     End Function
@@ -221,7 +221,7 @@ dstart:
         Msg.Packet.Value("Id") = sId
         LastChanged = Now
         Monitor.CheckMatch("ADD", sTable, oEnt, "*", Nothing)
-        ProcessCustom("CREATE", Msg)
+        If Not Msg.HasValue("NoCustom") Then ProcessCustom("CREATE", CustomMessage(oEnt, "*", Msg))
 
         Dim oOut As dbPacket = oEnt.Clone()
         oOut.Rename("Packet")
@@ -310,8 +310,16 @@ dstart:
             If Len(sChanges) = 0 Then Continue For
             If WriteStored(oEnt, False, sTable) Then nCount += 1
             Monitor.CheckMatch("UPDATE", sTable, oEnt, sChanges, oOld)
+            ProcessCustom("SET", CustomMessage(oEnt, sChanges, Msg))
         Next
         Return nCount
+    End Function
+
+    ''' <summary>The CREATE and SET hooks take the entity's values, with the changed fields under Changes (NoCustom: no CREATE hook).</summary>
+    Private Shared Function CustomMessage(ByVal oEnt As dbEntity, ByVal sChanges As String, ByVal Msg As QueueMessage) As QueueMessage
+        Dim oCustom As New QueueMessage(CType(oEnt, dbPacket).Clone("Packet"), Msg.m_TcpSession)
+        oCustom.Packet.Value("Changes") = sChanges
+        Return oCustom
     End Function
 
     ''' <summary>

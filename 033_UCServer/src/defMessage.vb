@@ -193,7 +193,7 @@ ProcError:
         Msg.Packet.Value("Values\Unread") = 1
         Msg.Packet.Value("Values\Received") = Now.ToUniversalTime
         Dim Rsp As Response = ProcessCreate(Msg)
-        If gLegacyMessaging Then SendV2toV3Message(oUser, Msg)
+        If gLegacyMessaging AndAlso Not IsTrue(Item.Value("Legacy", "")) Then SendV2toV3Message(oUser, Msg)
         Return Rsp IsNot Nothing AndAlso Rsp.Result = "SUCCESS"
 ProcError:
         DealErrorSvr(Err.Description & "  @  defMessage.SendMessage")

@@ -5,6 +5,7 @@ Imports System.Threading
 ''' Delete, Monitor, Count or Host).
 ''' </summary>
 Partial Class defSession
+    Private Shared OnlineTimer As Timer
 
     Public Overrides Function ProcessOther(ByRef Msg As QueueMessage) As Response
         On Error GoTo ErrorHandler
@@ -37,6 +38,9 @@ Body:
                 Database.InitDb()
                 Database.InitDbVars()
                 InitEntities()
+                ReloadFederations()
+                ' The ONLINE system page is looked at now and then: its Active flag turns the relay on or off
+                OnlineTimer = New Timer(AddressOf OnlineCheck, Nothing, 0, 10000)
                 Return Nothing
             Case "JOINCALLS"
                 Return JoinCalls(Msg)
