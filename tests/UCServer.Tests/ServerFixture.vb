@@ -14,27 +14,33 @@ Public Class ServerFixture
   Private m_Server As Process
 
   Public Sub New()
+    m_Server = StartServer(AppDomain.CurrentDomain.BaseDirectory, Port, "uc_srv_test")
+  End Sub
+
+  ''' <summary>Starts the UCServer.exe of sFolder (its libraries are those of the build folder) on a new database; waits for the log-in.</summary>
+  Friend Shared Function StartServer(sFolder As String, iPort As Integer, sDatabase As String) As Process
     Try
-      Using oCommand As New SqlServerOnMariaDb.SqlCommand("Drop Database uc_srv_test", New SqlServerOnMariaDb.SqlConnection("Server=(local)\UCSERVER;Database=Master"))
+      Using oCommand As New SqlServerOnMariaDb.SqlCommand("Drop Database " & sDatabase, New SqlServerOnMariaDb.SqlConnection("Server=(local)\UCSERVER;Database=Master"))
         oCommand.ExecuteNonQuery()
       End Using
     Catch ex As Exception
     End Try
-    Dim sExe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCServer.exe")
-    Dim oStart As New ProcessStartInfo("mono", """" & sExe & """ -exe -port=" & Port & " -dbname=uc_srv_test") With {.UseShellExecute = False}
+    Dim sExe As String = IO.Path.Combine(sFolder, "UCServer.exe")
+    Dim oStart As New ProcessStartInfo("mono", """" & sExe & """ -exe -port=" & iPort & " -dbname=" & sDatabase) With {.UseShellExecute = False}
     oStart.EnvironmentVariables("MONO_IOMAP") = "all"
-    m_Server = Process.Start(oStart)
+    oStart.EnvironmentVariables("MONO_PATH") = AppDomain.CurrentDomain.BaseDirectory
+    Dim oServer As Process = Process.Start(oStart)
     For i As Integer = 1 To 60
       Threading.Thread.Sleep(1000)
       Try
-        Using c As New Client
-          If c.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER").Contains("<Result>SUCCESS") Then Exit Sub
+        Using c As New Client(iPort)
+          If c.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER").Contains("<Result>SUCCESS") Then Return oServer
         End Using
       Catch ex As SocketException
       End Try
     Next
     Throw New Exception("The server did not start")
-  End Sub
+  End Function
 
   Public Sub Dispose() Implements IDisposable.Dispose
     If Not m_Server.HasExited Then m_Server.Kill()
@@ -46,14 +52,49 @@ Public Class ServerCollection
   Implements ICollectionFixture(Of ServerFixture)
 End Class
 
+''' <summary>
+''' A second server (port 22150, database uc_srv2_test) with the text protocols open: a copy of the program in a folder
+''' of its own whose settings give telnet 22151, OAI 22152, API 22153, SMDR 22154 and WebSocket 22155.
+''' </summary>
+Public Class TextServerFixture
+  Implements IDisposable
+
+  Public Const Port As Integer = 22150
+  Private ReadOnly m_Server As Process
+
+  Public Sub New()
+    Dim sFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "uc_srv2_test")
+    IO.Directory.CreateDirectory(sFolder)
+    For Each sFile As String In {"UCServer.exe", "UCServer.exe.config"}
+      IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sFile), IO.Path.Combine(sFolder, sFile), True)
+    Next
+    IO.File.WriteAllText(IO.Path.Combine(sFolder, "UCServer.machine.xml"), "<Machine><TelnetPort>22151</TelnetPort><OaiPort>22152</OaiPort>" &
+                         "<ApiPort>22153</ApiPort><SmdrPort>22154</SmdrPort><WsPort>22155</WsPort></Machine>")
+    m_Server = ServerFixture.StartServer(sFolder, Port, "uc_srv2_test")
+  End Sub
+
+  Public Sub Dispose() Implements IDisposable.Dispose
+    If Not m_Server.HasExited Then m_Server.Kill()
+  End Sub
+End Class
+
+<CollectionDefinition("TextServer")>
+Public Class TextServerCollection
+  Implements ICollectionFixture(Of TextServerFixture)
+End Class
+
 ''' <summary>A connection speaking the server's protocol: XML packets back to back, answers matched by RequestId.</summary>
 Public Class Client
   Implements IDisposable
 
-  Private ReadOnly m_Tcp As New TcpClient("127.0.0.1", ServerFixture.Port)
+  Private ReadOnly m_Tcp As TcpClient
   Private m_Buffer As String = ""
   Private m_Id As Integer = 0
   Public ReadOnly Events As New List(Of String)
+
+  Public Sub New(Optional iPort As Integer = ServerFixture.Port)
+    m_Tcp = New TcpClient("127.0.0.1", iPort)
+  End Sub
 
   Public Function Request(sInner As String) As String
     m_Id += 1

@@ -1,0 +1,107 @@
+Imports System.Net.Sockets
+Imports System.Text
+Imports Xunit
+
+''' <summary>The text protocols of the server: telnet console, API and OAI links, SMDR output and the WebSocket gateway.</summary>
+<Collection("TextServer")>
+Public Class TextProtocolTests
+
+  Public Sub New(f As TextServerFixture)
+  End Sub
+
+  ''' <summary>What the connection sends until sMark has come (or 10 s have passed, or it is closed).</summary>
+  Private Shared Function ReadUntil(s As NetworkStream, sMark As String) As String
+    Dim sText As String = ""
+    Dim dEnd As Date = Now.AddSeconds(10)
+    Do While Not sText.Contains(sMark) AndAlso Now < dEnd
+      s.ReadTimeout = 10000
+      Dim b(65535) As Byte
+      Dim n As Integer
+      Try
+        n = s.Read(b, 0, b.Length)
+      Catch ex As IO.IOException
+        Exit Do
+      End Try
+      If n = 0 Then Exit Do
+      sText &= Encoding.UTF8.GetString(b, 0, n)
+    Loop
+    Return sText
+  End Function
+
+  Private Shared Function Say(s As NetworkStream, sLine As String, sMark As String) As String
+    Dim b() As Byte = Encoding.UTF8.GetBytes(sLine & vbCrLf)
+    s.Write(b, 0, b.Length)
+    Return ReadUntil(s, sMark)
+  End Function
+
+  <Fact> Public Sub TelnetTakesThePasswordOfSystemThenEntityCommands()
+    Using t As New TcpClient("127.0.0.1", 22151)
+      Dim s As NetworkStream = t.GetStream
+      ReadUntil(s, "Password: ")
+      Assert.Contains("Login failed", Say(s, "wrong", "Password: "))
+      Assert.Contains("Login success", Say(s, "SYSTEM_PASSWORD_PLACEHOLDER", "> "))
+      Say(s, "Device.Create Values.ShortName=601,Values.ClassType=DE", "> ")
+      Say(s, "Device.Create Values.ShortName=602,Values.ClassType=DE", "> ")
+      Dim sGet As String = Say(s, "Device.Get Filter.ShortName=601,Fields.ShortName", "> ")
+      Assert.Contains("ShortName: 601", sGet)
+      Assert.DoesNotContain("602", sGet)
+      Assert.Contains("Entity.Command [ValueName[=Value],]", Say(s, "HELP", "> "))
+      Assert.Contains("Bye", Say(s, "EXIT", "Bye"))
+      Assert.Equal("", ReadUntil(s, "> "))
+    End Using
+  End Sub
+
+  <Fact> Public Sub ApiAndOaiLinksAreRefusedWithoutLicence()
+    Using t As New TcpClient("127.0.0.1", 22153)
+      Dim s As NetworkStream = t.GetStream
+      Assert.Matches(" - 001" & vbTab & "REJE" & vbTab & "No license", ReadUntil(s, "No license"))
+      Assert.Contains(vbTab & "RESP" & vbTab & "7" & vbTab & "SUCCESS", Say(s, "7" & vbTab & "NOP", "SUCCESS"))
+    End Using
+    Using t As New TcpClient("127.0.0.1", 22152)
+      Dim s As NetworkStream = t.GetStream
+      Assert.Matches("^\d\d-\d\d-\d\d-[\d:.]+ - 001" & vbTab & "No license", ReadUntil(s, "No license"))
+      Assert.Equal("", ReadUntil(s, "RS,"))
+    End Using
+  End Sub
+
+  <Fact> Public Sub SmdrWritesARecordForEachEndedConnection()
+    Using t As New TcpClient("127.0.0.1", 22154), h As New Client(TextServerFixture.Port)
+      Dim s As NetworkStream = t.GetStream
+      ReadUntil(s, "SMDR output" & vbCrLf)
+      Dim sDev As String = ServiceTests.HostDevice(h, TextServerFixture.Port, "611")
+      h.Send("<Packet Type=""Event""><Event>Add</Event><Entity>Connection</Entity><HostId>HS1</HostId><Values><CallId>" & Guid.NewGuid.ToString &
+             "</CallId><DeviceId>" & sDev & "</DeviceId><State>CONNECTED</State><Direction>Outgoing</Direction><ContactTel>5550123</ContactTel></Values></Packet>")
+      h.Send("<Packet Type=""Event""><Event>Remove</Event><Entity>Connection</Entity><Id>HS1</Id></Packet>")
+      Assert.Matches(vbTab & "\d+" & vbTab & "611" & vbTab & "Outgoing" & vbTab & "5550123" & vbTab, ReadUntil(s, "5550123"))
+    End Using
+  End Sub
+
+  <Fact> Public Sub WebSocketUpgradesWithALoggedInSessionsCookieOnly()
+    Const sKey As String = "dGhlIHNhbXBsZSBub25jZQ=="
+    Dim sUpgrade As String = "GET / HTTP/1.1" & vbCrLf & "Upgrade: websocket" & vbCrLf & "Sec-WebSocket-Key: " & sKey & vbCrLf
+    Using t As New TcpClient("127.0.0.1", 22155)
+      Dim sRefused As String = Say(t.GetStream, sUpgrade, "101")
+      Assert.Contains("HTTP/1.1 402 Not Licensed", sRefused)
+      Assert.DoesNotContain("101", sRefused)
+    End Using
+    Using c As New Client(TextServerFixture.Port), t As New TcpClient("127.0.0.1", 22155)
+      Dim sSession As String = Client.Value(c.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER"), "SessionId")
+      Dim s As NetworkStream = t.GetStream
+      Dim sAnswer As String = Say(s, sUpgrade & "Cookie: SessionId=" & sSession & vbCrLf, vbCrLf & vbCrLf)
+      Assert.Contains("HTTP/1.1 101 Switching Protocols", sAnswer)
+      Assert.Contains("Sec-WebSocket-Accept: s3pPLMBiTxaQ9kYGzzhZRbK+xOo=", sAnswer)
+      ' A masked text frame carries a request; the answer comes in a text frame
+      Dim b() As Byte = Encoding.UTF8.GetBytes("<Packet><RequestId>W1</RequestId><Command>Get</Command><Entity>User</Entity><Filter><ShortName>SYSTEM</ShortName></Filter></Packet>")
+      Dim aMask() As Byte = {1, 2, 3, 4}
+      Dim aFrame As New List(Of Byte) From {&H81, &HFE, CByte(b.Length \ 256), CByte(b.Length Mod 256)}
+      aFrame.AddRange(aMask)
+      For i As Integer = 0 To b.Length - 1
+        aFrame.Add(b(i) Xor aMask(i Mod 4))
+      Next
+      s.Write(aFrame.ToArray, 0, aFrame.Count)
+      sAnswer = ReadUntil(s, "</Packet>")
+      Assert.DoesNotContain("<Packet", sAnswer.Substring(0, 1))
+      Assert.Contains("<RequestId>W1</RequestId><Result>SUCCESS</Result>", sAnswer)
+    End Using
+  End Sub
+End Class
