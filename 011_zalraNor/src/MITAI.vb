@@ -268,11 +268,11 @@ Public Function GetCallText(ByVal sName As String, ByVal iValue As Integer) As S
 ''' </summary>
 Public Declare Function mtActivateCallbacks Lib "libMitai.dll"  Alias "mtActivateCallbacks" (ByVal hPBX As Integer) As Integer
 
-Public Declare Function mtAlterDeviceFeature Lib "libMitai.dll"  Alias "mtAlterDeviceFeature" (ByVal hPBX As Integer, ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer) As Integer
+Public Declare Function mtAlterDeviceFeature Lib "libMitai.dll"  Alias "mtAlterDeviceFeature" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer) As Integer
 
-    Public Declare Function mtAlterDeviceFeatureInteger Lib "libMitai.dll" Alias "mtAlterDeviceFeatureInteger" (ByVal hPBX As Integer, ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer, ByVal iValue As Integer) As Integer
+    Public Declare Function mtAlterDeviceFeatureInteger Lib "libMitai.dll" Alias "mtAlterDeviceFeatureInteger" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer, ByVal iValue As Integer) As Integer
 
-    Public Declare Function mtAlterDeviceFeatureString Lib "libMitai.dll" Alias "mtAlterDeviceFeatureString" (ByVal hPBX As Integer, ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer, ByVal sString As String) As Integer
+    Public Declare Function mtAlterDeviceFeatureString Lib "libMitai.dll" Alias "mtAlterDeviceFeatureString" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sString As String) As Integer
 
 
 Public Declare Function mtAnswerCall Lib "libMitai.dll"  Alias "mtAnswerCall" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByRef iAsyncRef As Integer) As Integer
@@ -291,7 +291,7 @@ Public Declare Function mtConferenceCall Lib "libMitai.dll"  Alias "mtConference
 
 Public Declare Function mtConferenceMonitor Lib "libMitai.dll"  Alias "mtConferenceMonitor" (ByVal hMonitor As IntPtr) As Integer
 
-Public Declare Function mtConsultationCall Lib "libMitai.dll"  Alias "mtConsultationCall" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
+Public Declare Function mtConsultationCall Lib "libMitai.dll"  Alias "mtConsultationCall" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
 
 Public Declare Function mtDeactivateCallbacks Lib "libMitai.dll"  Alias "mtDeactivateCallbacks" (ByVal hPBX As Integer) As Integer
 
@@ -309,37 +309,37 @@ Public Declare Function mtHoldCall Lib "libMitai.dll"  Alias "mtHoldCall" (ByVal
 
 Public Declare Function mtICPCommunicationUp Lib "libMitai.dll"  Alias "mtICPCommunicationUp" (ByVal hPBX As Integer) As Integer
 
-Public Declare Function mtInit Lib "libMitai.dll"  Alias "mtInit" (ByVal szDir As String) As Integer
+Public Declare Function mtInit Lib "libMitai.dll"  Alias "mtInit" (<MarshalAs(UnmanagedType.LPStr)> ByVal szDir As String) As Integer
 
-Public Declare Function mtLineInformation Lib "libMitai.dll"  Alias "mtLineInformation" (ByVal hPBX As Integer, ByVal sDn As String, ByRef iLineType As Integer, ByRef iMembers As Integer, ByVal sName As String) As Integer
+Public Declare Function mtLineInformation Lib "libMitai.dll"  Alias "mtLineInformation" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String, ByRef iLineType As Integer, ByRef iMembers As Integer, <MarshalAs(UnmanagedType.LPStr)> ByRef sName As String) As Integer
 
-Public Declare Function mtMakeCall Lib "libMitai.dll"  Alias "mtMakeCall" (ByVal hPBX As Integer, ByVal sDevice As String, ByVal sDestination As String) As Integer
+Public Declare Function mtMakeCall Lib "libMitai.dll"  Alias "mtMakeCall" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDevice As String, <MarshalAs(UnmanagedType.LPStr)> ByVal sDestination As String) As Integer
 
-Public Declare Function mtMonitor Lib "libMitai.dll"  Alias "mtMonitor" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal sDn As String) As Integer
+Public Declare Function mtMonitor Lib "libMitai.dll"  Alias "mtMonitor" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String) As Integer
 
-Public Declare Function mtMonitorIntersect Lib "libMitai.dll"  Alias "mtMonitorIntersect" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal sDn As String, ByVal sDn2 As String) As Integer
+Public Declare Function mtMonitorIntersect Lib "libMitai.dll"  Alias "mtMonitorIntersect" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn2 As String) As Integer
 
-Public Declare Function mtMonitorMember Lib "libMitai.dll"  Alias "mtMonitorMember" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal sDn As String, ByVal iMember As Integer) As Integer
+Public Declare Function mtMonitorMember Lib "libMitai.dll"  Alias "mtMonitorMember" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String, ByVal iMember As Integer) As Integer
 
-Public Declare Function mtMonitorPeer Lib "libMitai.dll"  Alias "mtMonitorPeer" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal sDn As String) As Integer
+Public Declare Function mtMonitorPeer Lib "libMitai.dll"  Alias "mtMonitorPeer" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String) As Integer
 
 Public Declare Function mtMonitorTrunk Lib "libMitai.dll"  Alias "mtMonitorTrunk" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal iDn As Integer) As Integer
 
 Public Declare Function mtMonitorDeviceFeatures Lib "libMitai.dll"  Alias "mtMonitorDeviceFeatures" (ByVal hPBX As Integer, ByVal iMonitor As Integer) As Integer
 
-Public Declare Function mtOpenPBX Lib "libMitai.dll"  Alias "mtOpenPBX" (ByRef hPBX As Integer, ByVal sIP As String, ByVal pCommsErrorProc As CommsErrorProc_Delegate) As Integer
+Public Declare Function mtOpenPBX Lib "libMitai.dll"  Alias "mtOpenPBX" (ByRef hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sIP As String, ByVal pCommsErrorProc As CommsErrorProc_Delegate) As Integer
 
-Public Declare Function mtOutpulseDigits Lib "libMitai.dll"  Alias "mtOutpulseDigits" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sDigits As String, ByRef iAsyncRef As Integer) As Integer
+Public Declare Function mtOutpulseDigits Lib "libMitai.dll"  Alias "mtOutpulseDigits" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDigits As String, ByRef iAsyncRef As Integer) As Integer
 
-Public Declare Function mtPickupCall Lib "libMitai.dll"  Alias "mtPickupCall" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
+Public Declare Function mtPickupCall Lib "libMitai.dll"  Alias "mtPickupCall" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
 
-Public Declare Function mtRedirectCall Lib "libMitai.dll"  Alias "mtRedirectCall" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
+Public Declare Function mtRedirectCall Lib "libMitai.dll"  Alias "mtRedirectCall" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
 
-Public Declare Function mtQueryDeviceFeature Lib "libMitai.dll"  Alias "mtQueryDeviceFeature" (ByVal hPBX As Integer, ByVal sDevice As String, ByVal sAgent As String, ByRef iAgentMode As Integer, ByRef iDnd As Integer, ByRef iMessage As Integer, ByVal sForwardAll As String) As Integer
+Public Declare Function mtQueryDeviceFeature Lib "libMitai.dll"  Alias "mtQueryDeviceFeature" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDevice As String, <MarshalAs(UnmanagedType.LPStr)> ByRef sAgent As String, ByRef iAgentMode As Integer, ByRef iDnd As Integer, ByRef iMessage As Integer, <MarshalAs(UnmanagedType.LPStr)> ByRef sForwardAll As String) As Integer
 
 Public Declare Function mtRetrieveCall Lib "libMitai.dll"  Alias "mtRetrieveCall" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByRef iAsyncRef As Integer) As Integer
 
-Public Declare Function mtSetAccountCode Lib "libMitai.dll"  Alias "mtSetAccountCode" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sAccount As String, ByRef iAsyncRef As Integer) As Integer
+Public Declare Function mtSetAccountCode Lib "libMitai.dll"  Alias "mtSetAccountCode" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sAccount As String, ByRef iAsyncRef As Integer) As Integer
 
 Public Declare Function mtSetCallback Lib "libMitai.dll"  Alias "mtSetCallback" (ByVal hPBX As Integer, ByVal pEventProc As EventProc_Delegate) As Integer
 
@@ -349,7 +349,7 @@ Public Declare Function mtStopMonitor Lib "libMitai.dll"  Alias "mtStopMonitor" 
 
 Public Declare Function mtStopMonitorDeviceFeatures Lib "libMitai.dll"  Alias "mtStopMonitorDeviceFeatures" (ByVal hMonitor As Integer) As Integer
 
-Public Declare Function mtTranslateAll Lib "libMitai.dll"  Alias "mtTranslateAll" (ByVal hPBX As Integer, ByVal sDn As String, ByRef iNumLines As Integer, ByVal sLineInfo As String) As Integer
+Public Declare Function mtTranslateAll Lib "libMitai.dll"  Alias "mtTranslateAll" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String, ByRef iNumLines As Integer, <MarshalAs(UnmanagedType.LPStr)> ByRef sLineInfo As String) As Integer
 
 Public Declare Function mtTransferCall Lib "libMitai.dll"  Alias "mtTransferCall" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByRef iAsyncRef As Integer) As Integer
 

@@ -555,11 +555,11 @@ Public Module Mitai
 	''' </summary>
 	Public Declare Function mtActivateCallbacks Lib "libMitai2.dll" (ByVal hPBX As Integer) As Integer
 
-	Public Declare Function mtAlterDeviceFeature Lib "libMitai2.dll" (ByVal hPBX As Integer, ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer) As Integer
+	Public Declare Function mtAlterDeviceFeature Lib "libMitai2.dll" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer) As Integer
 
-	Public Declare Function mtAlterDeviceFeatureInteger Lib "libMitai2.dll" (ByVal hPBX As Integer, ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer, ByVal iValue As Integer) As Integer
+	Public Declare Function mtAlterDeviceFeatureInteger Lib "libMitai2.dll" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer, ByVal iValue As Integer) As Integer
 
-	Public Declare Function mtAlterDeviceFeatureString Lib "libMitai2.dll" (ByVal hPBX As Integer, ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer, ByVal sString As String) As Integer
+	Public Declare Function mtAlterDeviceFeatureString Lib "libMitai2.dll" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDest As String, ByVal iFeature As Integer, ByVal iMode As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sString As String) As Integer
 
 	Public Declare Function mtAnswerCall Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByRef iAsyncRef As Integer) As Integer
 
@@ -581,7 +581,7 @@ Public Module Mitai
 	''' </summary>
 	Public Declare Function mtConferenceMonitor Lib "libMitai2.dll" (ByVal hMonitor As IntPtr) As Integer
 
-	Public Declare Function mtConsultationCall Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
+	Public Declare Function mtConsultationCall Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
 
 	Public Declare Function mtDeactivateCallbacks Lib "libMitai2.dll" (ByVal hPBX As Integer) As Integer
 
@@ -602,19 +602,19 @@ Public Module Mitai
 
 	Public Declare Function mtICPCommunicationUp Lib "libMitai2.dll" (ByVal hPBX As Integer) As Integer
 
-	Public Declare Function mtInit Lib "libMitai2.dll" (ByVal szDir As String) As Integer
+	Public Declare Function mtInit Lib "libMitai2.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal szDir As String) As Integer
 
-	Public Declare Function mtLineInformation Lib "libMitai2.dll" (ByVal hPBX As Integer, ByVal sDn As String, ByRef iLineType As Integer, ByRef iMembers As Integer, ByVal sName As String) As Integer
+	Public Declare Function mtLineInformation Lib "libMitai2.dll" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String, ByRef iLineType As Integer, ByRef iMembers As Integer, <MarshalAs(UnmanagedType.LPStr)> ByRef sName As String) As Integer
 
-	Public Declare Function mtMakeCall Lib "libMitai2.dll" (ByVal hPBX As Integer, ByVal sDevice As String, ByVal sDestination As String) As Integer
+	Public Declare Function mtMakeCall Lib "libMitai2.dll" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDevice As String, <MarshalAs(UnmanagedType.LPStr)> ByVal sDestination As String) As Integer
 
-	Public Declare Function mtMonitor Lib "libMitai2.dll" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal sDn As String) As Integer
+	Public Declare Function mtMonitor Lib "libMitai2.dll" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String) As Integer
 
-	Public Declare Function mtMonitorIntersect Lib "libMitai2.dll" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal sDn As String, ByVal sDn2 As String) As Integer
+	Public Declare Function mtMonitorIntersect Lib "libMitai2.dll" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn2 As String) As Integer
 
-	Public Declare Function mtMonitorMember Lib "libMitai2.dll" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal sDn As String, ByVal iMember As Integer) As Integer
+	Public Declare Function mtMonitorMember Lib "libMitai2.dll" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String, ByVal iMember As Integer) As Integer
 
-	Public Declare Function mtMonitorPeer Lib "libMitai2.dll" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal sDn As String) As Integer
+	Public Declare Function mtMonitorPeer Lib "libMitai2.dll" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String) As Integer
 
 	Public Declare Function mtMonitorTrunk Lib "libMitai2.dll" (ByVal hPBX As Integer, ByRef hMonitor As IntPtr, ByVal iDn As Integer) As Integer
 
@@ -623,19 +623,19 @@ Public Module Mitai
 	''' <summary>
 	''' hPBX is filled in by the call. The same delegate lifetime rule applies to pCommsErrorProc.
 	''' </summary>
-	Public Declare Function mtOpenPBX Lib "libMitai2.dll" (ByRef hPBX As Integer, ByVal sIP As String, ByVal pCommsErrorProc As CommsErrorProc_Delegate) As Integer
+	Public Declare Function mtOpenPBX Lib "libMitai2.dll" (ByRef hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sIP As String, ByVal pCommsErrorProc As CommsErrorProc_Delegate) As Integer
 
-	Public Declare Function mtOutpulseDigits Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sDigits As String, ByRef iAsyncRef As Integer) As Integer
+	Public Declare Function mtOutpulseDigits Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDigits As String, ByRef iAsyncRef As Integer) As Integer
 
-	Public Declare Function mtPickupCall Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
+	Public Declare Function mtPickupCall Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
 
-	Public Declare Function mtRedirectCall Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
+	Public Declare Function mtRedirectCall Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDestination As String, ByRef iAsyncRef As Integer) As Integer
 
-	Public Declare Function mtQueryDeviceFeature Lib "libMitai2.dll" (ByVal hPBX As Integer, ByVal sDevice As String, ByVal sAgent As String, ByRef iAgentMode As Integer, ByRef iDnd As Integer, ByRef iMessage As Integer, ByVal sForwardAll As String) As Integer
+	Public Declare Function mtQueryDeviceFeature Lib "libMitai2.dll" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDevice As String, <MarshalAs(UnmanagedType.LPStr)> ByRef sAgent As String, ByRef iAgentMode As Integer, ByRef iDnd As Integer, ByRef iMessage As Integer, <MarshalAs(UnmanagedType.LPStr)> ByRef sForwardAll As String) As Integer
 
 	Public Declare Function mtRetrieveCall Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByRef iAsyncRef As Integer) As Integer
 
-	Public Declare Function mtSetAccountCode Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByVal sAccount As String, ByRef iAsyncRef As Integer) As Integer
+	Public Declare Function mtSetAccountCode Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sAccount As String, ByRef iAsyncRef As Integer) As Integer
 
 	''' <summary>
 	''' The same delegate lifetime rule applies here. Pass the same instance to mtClearCallback as
@@ -649,7 +649,7 @@ Public Module Mitai
 
 	Public Declare Function mtStopMonitorDeviceFeatures Lib "libMitai2.dll" (ByVal hMonitor As Integer) As Integer
 
-	Public Declare Function mtTranslateAll Lib "libMitai2.dll" (ByVal hPBX As Integer, ByVal sDn As String, ByRef iNumLines As Integer, ByVal sLineInfo As String) As Integer
+	Public Declare Function mtTranslateAll Lib "libMitai2.dll" (ByVal hPBX As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal sDn As String, ByRef iNumLines As Integer, <MarshalAs(UnmanagedType.LPStr)> ByRef sLineInfo As String) As Integer
 
 	Public Declare Function mtTransferCall Lib "libMitai2.dll" (ByVal iMonitor As Integer, ByVal iConn As Integer, ByRef iAsyncRef As Integer) As Integer
 

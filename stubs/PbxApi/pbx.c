@@ -76,6 +76,7 @@ pbx_party *pbx_party_add(pbx_call *c, const char *dn, int state)
     pbx_party *p = &c->p[c->n++];
     snprintf(p->dn, sizeof p->dn, "%s", dn);
     p->state = state;
+    p->conn = 0;
     p->external = pbx_device_find(dn) == NULL;
     return p;
 }

@@ -14,7 +14,7 @@
 enum { P_NULL = 0, P_INITIATED = 1, P_ALERTING = 2, P_CONNECTED = 3, P_HELD = 4 };
 
 typedef struct { char dn[32]; char name[32]; int group; int dnd; char fwd[32]; } pbx_device;
-typedef struct { char dn[32]; int state; int external; } pbx_party;
+typedef struct { char dn[32]; int state; int external; int conn; } pbx_party; /* conn: the API's own id of this leg (mitai.c) */
 typedef struct { int id; int n; pbx_party p[PBX_MAXPARTY]; } pbx_call;
 
 extern pbx_device pbx_devices[PBX_MAXDEV];
