@@ -1,0 +1,96 @@
+Imports Xunit
+
+''' <summary>
+''' 044 against the stand-in MiTAI library, second version (stubs/PbxApi): stations 201-203,
+''' group 500, login ctiuser/secret. One switch per process, so the jobs run one after another in
+''' this class.
+''' </summary>
+Public Class ElteMexTests
+    Private Shared Function Probe(Optional sIp As String = "127.0.0.1") As EquipmentProbe
+        Return New EquipmentProbe(New elteMex.Equipment, "Ip=" & sIp)
+    End Function
+
+    ''' <summary>Connected, with the devices monitored as the host asks for them.</summary>
+    Private Shared Function Monitored(ParamArray aDevices() As String) As EquipmentProbe
+        Dim p As EquipmentProbe = Probe()
+        Assert.True(p.Equipment.Connect().Pending)
+        p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
+        For Each s As String In aDevices
+            p.Equipment.Monitor(s, "DE", "")
+            p.WaitFor("DEVICE", "Update", "Device=" & s, "State=ONHOOK", "Name=" & {"Alice", "Bob", "Carol"}(Val(s) - 201))
+        Next
+        Return p
+    End Function
+
+    <Fact> Public Sub ConnectOpensThePbxWithItsMonitorsAndReportsARefusal()
+        Dim p As EquipmentProbe = Probe("192.0.2.1")
+        p.Equipment.Connect()
+        p.WaitFor("EQUIPMENT", "Information", "Values\Text=Open 1: SXERR_SERVER_UNAVAILABLE")
+        p.WaitFor("EQUIPMENT", "Update", "Values\State=DISCONNECTED")
+        p.WaitFor("EQUIPMENT", "Update", "Values\State=RESTARTING")
+        p = Probe()
+        p.Equipment.Connect()
+        p.WaitFor("EQUIPMENT", "Information", "Values\Text=Monitor ACD 1: SX_OK")
+        p.WaitFor("EQUIPMENT", "Information", "Values\Text=Monitor Trunks 1: SX_OK")
+        p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
+        Assert.True(p.Equipment.Disconnect().Success)
+    End Sub
+
+    <Fact> Public Sub CallIsMadeAnsweredHeldRetrievedTransferredAndCleared()
+        Dim p As EquipmentProbe = Monitored("201", "202", "203")
+        Assert.True(p.Command("Command=MakeCall", "Device=201", "Destination=202").Pending)
+        Dim sCaller As String = p.WaitFor("CONNECTION", "Update", "Device=201", "State=DIALTONE").Value("Connection")
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=RINGBACK", "Connection=" & sCaller, "CalledTel=202", "CalledName=Bob")
+        Dim sCalled As String = p.WaitFor("CONNECTION", "Update", "Device=202", "State=RINGING", "CallerTel=201", "CallerName=Alice").Value("Connection")
+        p.Command("Command=Answer", "Device=202", "Connection=" & sCalled)
+        p.WaitFor("CONNECTION", "Update", "Device=202", "State=CONNECTED", "Connection=" & sCalled)
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=CONNECTED", "Connection=" & sCaller, "Reason=Answered", "ReasonDevice=202")
+
+        Dim sHeld As String = Left(sCaller, InStr(sCaller, "-")) & "H201"
+        p.Command("Command=Hold", "Device=201", "Connection=" & sCaller)
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=HELD", "Connection=" & sHeld)
+        p.Command("Command=Unhold", "Device=201", "Connection=" & sHeld)
+        p.WaitFor("CONNECTION", "Remove", "Device=201", "Connection=" & sCaller)
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=CONNECTED", "Connection=" & sCaller, "PreviousConnection=" & sHeld)
+
+        Assert.True(p.Command("Command=SetupTransfer", "Device=201", "Connection=" & sCaller, "Destination=203").Pending)
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=HeldXfer", "Connection=" & sHeld)
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=RINGBACK", "Connection=" & sCaller, "CalledTel=203")
+        Dim sConsulted As String = p.WaitFor("CONNECTION", "Update", "Device=203", "State=RINGING", "CallerTel=201").Value("Connection")
+        p.Command("Command=Answer", "Device=203", "Connection=" & sConsulted)
+        p.WaitFor("CONNECTION", "Update", "Device=201", "State=CONNECTED", "Connection=" & sCaller)
+        p.Command("Command=TransferComplete", "Device=201", "Connection=" & sCaller)
+        p.WaitFor("CONNECTION", "Remove", "Device=201", "Connection=" & sCaller)
+        p.WaitFor("CONNECTION", "Remove", "Device=201", "Connection=" & sHeld)
+        p.WaitFor("CONNECTION", "Update", "Device=202", "State=CONNECTED", "Connection=" & sCalled, "RemoteTel=203")
+        p.WaitFor("CONNECTION", "Update", "Device=203", "State=CONNECTED", "Connection=" & sConsulted, "RemoteTel=202")
+
+        p.Command("Command=Hangup", "Device=203", "Connection=" & sConsulted)
+        p.WaitFor("CONNECTION", "Remove", "Device=203", "Connection=" & sConsulted)
+        p.WaitFor("CONNECTION", "Remove", "Device=202", "Connection=" & sCalled)
+        p.Equipment.Disconnect()
+    End Sub
+
+    ''' <summary>An agent command as the host sends it.</summary>
+    Private Shared Function Agent(p As EquipmentProbe, ParamArray a() As String) As dbResult
+        Dim x As New dbPacket("Packet")
+        For Each s As String In a
+            x.Value(Left(s, InStr(s, "=") - 1)) = Mid(s, InStr(s, "=") + 1)
+        Next
+        Return p.Equipment.AgentCommand(x)
+    End Function
+
+    <Fact> Public Sub AgentLogsInTurnsBusyAndLogsOut()
+        Dim p As EquipmentProbe = Monitored("201")
+        Assert.Equal("NOENTITY", Agent(p, "Command=AgentLogin", "Device=203", "Agent=3001").ErrorCode)
+        Assert.True(Agent(p, "Command=AgentLogin", "Device=201", "Agent=3001").Success)
+        p.WaitFor("DEVICE", "AgentLogin", "Device=201", "Agent=3001")
+        Assert.True(Agent(p, "Command=AgentState", "Device=201", "AgentState=Busy").Success)
+        p.WaitFor("DEVICE", "Update", "Device=3001", "AgentState=BUSY")
+        Assert.True(Agent(p, "Command=AgentLogout", "Device=201").Success)
+        p.WaitFor("DEVICE", "AgentLogout", "Device=201", "Agent=3001")
+        Dim Refused As dbResult = Agent(p, "Command=AgentLogout", "Device=201")
+        Assert.Equal("UNDERLYING", Refused.ErrorCode)
+        p.Equipment.Disconnect()
+    End Sub
+End Class
