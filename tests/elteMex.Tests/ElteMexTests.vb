@@ -36,6 +36,24 @@ Public Class ElteMexTests
         Assert.True(p.Equipment.Disconnect().Success)
     End Sub
 
+    <Fact> Public Sub DirectoryIsExportedFromTheWebInterface()
+        Dim psi As New ProcessStartInfo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "mitel-console"), "22031 22032 22030") With {.UseShellExecute = False}
+        psi.EnvironmentVariables("PBX_STANDIN_CONF") = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "stubs", "PbxApi", "pbx-standin.conf")
+        Dim Console As Process = Process.Start(psi)
+        Try
+            Threading.Thread.Sleep(500)
+            Dim p As New EquipmentProbe(New elteMex.Equipment, "Ip=127.0.0.1:22030", "User=ctiuser", "Password=secret")
+            Assert.True(p.Equipment.GetDirectory().Pending)
+            Dim Dir As dbPacket = p.WaitFor("EQUIPMENT", "Directory")
+            Dim Listed = Function(sGroup As String) String.Join(",", Dir.SubPacket(sGroup).SubPackets.Cast(Of dbPacket).Select(Function(x) x.Value("ShortName") & "=" & x.Value("Name")))
+            Assert.Equal("201=Alice,202=Bob,203=Carol", Listed("Extensions"))
+            Assert.Equal("3001=Dana,3002=Eli", Listed("Agents"))
+            Assert.Equal("500=Sales", Listed("Groups"))
+        Finally
+            Console.Kill()
+        End Try
+    End Sub
+
     <Fact> Public Sub CallIsMadeAnsweredHeldRetrievedTransferredAndCleared()
         Dim p As EquipmentProbe = Monitored("201", "202", "203")
         Assert.True(p.Command("Command=MakeCall", "Device=201", "Destination=202").Pending)
