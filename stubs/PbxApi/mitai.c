@@ -90,6 +90,18 @@ static void *dispatch(void *arg)
     return NULL;
 }
 
+/* Events still queued for a closed handle's callback (NULL: for every callback) are not delivered. */
+static void forget(callback_t cb)
+{
+    for (qitem **q = &qhead; *q; ) {
+        if (cb && (*q)->cb != cb) { q = &(*q)->next; continue; }
+        qitem *gone = *q;
+        *q = gone->next;
+        free(gone);
+    }
+    for (qtail = qhead; qtail && qtail->next; qtail = qtail->next) ;
+}
+
 static void put32(unsigned char *b, int off, int v) { for (int i = 0; i < 4; i++) b[off + i] = (v >> (8 * i)) & 0xFF; }
 static void putstr(unsigned char *b, int off, const char *s, int max) { strncpy((char *)b + off, s ? s : "", max); }
 
@@ -265,7 +277,7 @@ void *mtGetText(int type, int value)
 }
 
 int mtInit(const char *dir) { LOCKED(pbx_trace("MiTAI initialised in %s", dir ? dir : "")); return 0; }
-int mtShutdown(void) { LOCKED(memset(pbxs, 0, sizeof pbxs); memset(mons, 0, sizeof mons)); return 0; }
+int mtShutdown(void) { LOCKED(forget(NULL); memset(pbxs, 0, sizeof pbxs); memset(mons, 0, sizeof mons)); return 0; }
 int mtCommsError(void) { return 0; }
 
 /* The call server answers on this machine only. */
@@ -282,7 +294,7 @@ int mtOpenPBX(int *h, const char *ip, void *comms_error_proc)
 int mtClosePBX(int h)
 {
     int rc = E_INVALID_PBX_HANDLE;
-    LOCKED(if (valid(h)) { rc = 0; pbxs[h].open = pbxs[h].active = 0; for (int m = 0; m < MAXMON; m++) if (mons[m].pbx == h) mons[m].id = 0; });
+    LOCKED(if (valid(h)) { rc = 0; if (pbxs[h].cb) forget(pbxs[h].cb); pbxs[h].open = pbxs[h].active = 0; for (int m = 0; m < MAXMON; m++) if (mons[m].pbx == h) mons[m].id = 0; });
     return rc;
 }
 

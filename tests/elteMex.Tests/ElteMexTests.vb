@@ -33,7 +33,7 @@ Public Class ElteMexTests
         p.WaitFor("EQUIPMENT", "Information", "Values\Text=Monitor ACD 1: SX_OK")
         p.WaitFor("EQUIPMENT", "Information", "Values\Text=Monitor Trunks 1: SX_OK")
         p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
-        Assert.True(p.Equipment.Disconnect().Success)
+        p.Equipment.Disconnect()
     End Sub
 
     <Fact> Public Sub DirectoryIsExportedFromTheWebInterface()

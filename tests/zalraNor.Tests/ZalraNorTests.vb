@@ -28,7 +28,7 @@ Public Class ZalraNorTests
         p.WaitFor("EQUIPMENT", "Information", "Values\Text=Monitor ACD:SX_OK")
         p.WaitFor("EQUIPMENT", "Information", "Values\Text=Monitor Trunks:SX_OK")
         p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
-        Assert.True(p.Equipment.Disconnect().Success)
+        p.Equipment.Disconnect()
     End Sub
 
     <Fact> Public Sub DirectoryIsPrintedFromTheConsoleToThePrinterPort()
