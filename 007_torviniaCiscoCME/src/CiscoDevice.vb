@@ -23,7 +23,7 @@ Partial Public Class CiscoDevice
 	''' Held in a field for the same reason as m_LineEvent: TSPI_providerInit hands this callback to
 	''' unmanaged code.
 	''' </summary>
-	Private m_AsyncCompletion As New AsyncCompletion_Delegate(AddressOf CiscoCommon.AsyncCompletion)
+	Private m_AsyncCompletion As New AsyncCompletion_Delegate(AddressOf TapiCommon.AsyncCompletion)
 
 	Private TSPI_Module As IntPtr
 	Private TSPI_lineNegotiateTSPIVersion As TSPI_lineNegotiateTSPIVersion_Delegate
@@ -68,14 +68,14 @@ Partial Public Class CiscoDevice
 									<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> lpszDestAddress As String, dwCountryCode As Integer) As Integer
 	Public Delegate Function TSPI_lineDrop_Delegate(dwRequestID As Integer, hdCall As UInteger, lpsUserUserInfo As String, dwSize As Integer) As Integer
 	Public Delegate Function TSPI_lineForward_Delegate(dwRequestID As Integer, hdLine As Integer,
-										bAllAddresses As Integer, dwAddressID As Integer, ByRef lpForwardList As CiscoCommon.LINEFORWARDLIST,
+										bAllAddresses As Integer, dwAddressID As Integer, ByRef lpForwardList As TapiCommon.LINEFORWARDLIST,
 										dwNumRingsNoAnswer As Integer, htConsultCall As Integer,
-										ByRef lphdConsultCall As Integer, ByRef lpCallParams As CiscoCommon.LINECALLPARAMS) As Integer
+										ByRef lphdConsultCall As Integer, ByRef lpCallParams As TapiCommon.LINECALLPARAMS) As Integer
 	Public Delegate Function TSPI_lineGenerateDigits_Delegate(hdCall As UInteger, dwEndToEndID As Integer, dwDigitMode As Integer,
 									<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> lpszDestAddress As String, dwDuration As Integer) As Integer
-	Public Delegate Function TSPI_lineGetAddressStatus_Delegate(hdLine As Integer, dwAddressID As Integer, ByRef lpAddressStatus As CiscoCommon.LINEADDRESSSTATUS) As Integer
-	Public Delegate Function TSPI_lineGetCallInfo_Delegate(hdCall As UInteger, ByRef lpCallInfo As CiscoCommon.LINECALLINFO) As Integer
-	Public Delegate Function TSPI_lineGetCallStatus_Delegate(hdCall As UInteger, ByRef lpCallStatus As CiscoCommon.LINECALLSTATUS) As Integer
+	Public Delegate Function TSPI_lineGetAddressStatus_Delegate(hdLine As Integer, dwAddressID As Integer, ByRef lpAddressStatus As TapiCommon.LINEADDRESSSTATUS) As Integer
+	Public Delegate Function TSPI_lineGetCallInfo_Delegate(hdCall As UInteger, ByRef lpCallInfo As TapiCommon.LINECALLINFO) As Integer
+	Public Delegate Function TSPI_lineGetCallStatus_Delegate(hdCall As UInteger, ByRef lpCallStatus As TapiCommon.LINECALLSTATUS) As Integer
 	Public Delegate Function TSPI_lineHold_Delegate(dwRequestID As Integer, hdCall As UInteger) As Integer
 	Public Delegate Function TSPI_lineMakeCall_Delegate(dwRequestID As Integer, hdLine As Integer, htCall As Integer, ByRef lphdCall As UInteger,
 					<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> lpszDestAddress As String, dwCountryCode As Integer, lpCallParams As Integer) As Integer
@@ -85,8 +85,8 @@ Partial Public Class CiscoDevice
 					<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> lpszDirAddress As String,
 					<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> lpNonDirAddress As String) As Integer
 	Public Delegate Function TSPI_lineRedirect_Delegate(dwRequestID As Integer, hdCall As UInteger, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpszDestAddress As String, dwCountryCode As Integer) As Integer
-	Public Delegate Function TSPI_lineSetupConference_Delegate(dwRequestID As Integer, hdCall As UInteger, hdLine As Integer, htConfCall As Integer, ByRef lphdConfCall As Integer, htConsultCall As Integer, ByRef lphdConsultCall As Integer, dwNumParties As Integer, ByRef lpCallParams As CiscoCommon.LINECALLPARAMS) As Integer
-	Public Delegate Function TSPI_lineSetupTransfer_Delegate(dwRequestID As Integer, hdCall As UInteger, htConsultCall As Integer, ByRef lphdConsultCall As Integer, ByRef lpCallParams As CiscoCommon.LINECALLPARAMS) As Integer
+	Public Delegate Function TSPI_lineSetupConference_Delegate(dwRequestID As Integer, hdCall As UInteger, hdLine As Integer, htConfCall As Integer, ByRef lphdConfCall As Integer, htConsultCall As Integer, ByRef lphdConsultCall As Integer, dwNumParties As Integer, ByRef lpCallParams As TapiCommon.LINECALLPARAMS) As Integer
+	Public Delegate Function TSPI_lineSetupTransfer_Delegate(dwRequestID As Integer, hdCall As UInteger, htConsultCall As Integer, ByRef lphdConsultCall As Integer, ByRef lpCallParams As TapiCommon.LINECALLPARAMS) As Integer
 	Public Delegate Function TSPI_lineUnhold_Delegate(dwRequestID As Integer, hdCall As UInteger) As Integer
 	Public Delegate Function TSPI_lineUnpark_Delegate(dwRequestID As Integer, hdLine As Integer, dwAddressID As Integer, htCall As Integer, ByRef lphdCall As UInteger, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpszDestAddress As String) As Integer
 	Public Delegate Function TSPI_providerInit_Delegate(dwTSPIVersion As Integer, dwPermanentProviderID As Integer, dwLineDeviceIDBase As Integer, dwPhoneDeviceIDBase As Integer, ByRef dwNumLines As Integer, ByRef dwNumPhones As Integer, lpfnCompletionProc As AsyncCompletion_Delegate, ByRef lpdwTSPIOptions As Integer) As Integer
@@ -237,7 +237,7 @@ L0:		DealError(Err.Description & " @ CiscoDevice.Snapshot")
 		Resume Next
 L1:
 		Dim lResult As Integer
-		Dim las As New CiscoCommon.LINEADDRESSSTATUS
+		Dim las As New TapiCommon.LINEADDRESSSTATUS
 		Dim Snap As New dbPacket("Snapshot")
 
 		If TSPI_lineGetAddressStatus Is Nothing Then
@@ -305,7 +305,7 @@ L1:
 		Dim iConsult As Integer
 		Dim dest As String = DigitsOnly(Packet.Value("Destination"))
 		Dim iCid As Integer
-		Dim params As New CiscoCommon.LINECALLPARAMS
+		Dim params As New TapiCommon.LINECALLPARAMS
 		Dim sConnection As String
 		Dim Conn As Connection
 		Dim js As Integer
@@ -462,8 +462,8 @@ L0:		DealError(Err.Description & " @ CiscoDevice.GetCallInfo")
 		Resume Next
 L1:
 		Dim Res As Long
-		Dim Info As New CiscoCommon.LINECALLINFO
-		Dim status As New CiscoCommon.LINECALLSTATUS
+		Dim Info As New TapiCommon.LINECALLINFO
+		Dim status As New TapiCommon.LINECALLSTATUS
 		Dim lOffset As Integer
 		Dim sCall As String
 		Dim [Call] As New dbPacket("Call")
@@ -482,21 +482,21 @@ L1:
 		lOffset = &H133
 
 		' Conference calls produce no packet, and callers receive Nothing.
-		If Info.dwOrigin = CiscoCommon.LineCallOrigin.LINECALLORIGIN_CONFERENCE Then
+		If Info.dwOrigin = TapiCommon.LineCallOrigin.LINECALLORIGIN_CONFERENCE Then
 			Return Nothing
 		End If
 
 		Select Case Info.dwReason
-			Case CiscoCommon.LineCallReason.LINECALLREASON_DIRECT
-			Case CiscoCommon.LineCallReason.LINECALLREASON_PICKUP : [Call].Value("Cause") = "PICKUP"
-			Case CiscoCommon.LineCallReason.LINECALLREASON_UNPARK : [Call].Value("Cause") = "UNPARK"
-			Case CiscoCommon.LineCallReason.LINECALLREASON_REDIRECT : [Call].Value("Cause") = "REDIRECT"
-			Case CiscoCommon.LineCallReason.LINECALLREASON_REMINDER : [Call].Value("Cause") = "RECALL"
-			Case CiscoCommon.LineCallReason.LINECALLREASON_TRANSFER : [Call].Value("Cause") = "TRANSFER"
+			Case TapiCommon.LineCallReason.LINECALLREASON_DIRECT
+			Case TapiCommon.LineCallReason.LINECALLREASON_PICKUP : [Call].Value("Cause") = "PICKUP"
+			Case TapiCommon.LineCallReason.LINECALLREASON_UNPARK : [Call].Value("Cause") = "UNPARK"
+			Case TapiCommon.LineCallReason.LINECALLREASON_REDIRECT : [Call].Value("Cause") = "REDIRECT"
+			Case TapiCommon.LineCallReason.LINECALLREASON_REMINDER : [Call].Value("Cause") = "RECALL"
+			Case TapiCommon.LineCallReason.LINECALLREASON_TRANSFER : [Call].Value("Cause") = "TRANSFER"
 		End Select
 
 		' Origin is a bit field, so outbound is tested by bit rather than by equality.
-		If (Info.dwOrigin And CiscoCommon.LineCallOrigin.LINECALLORIGIN_OUTBOUND) > 0 Then
+		If (Info.dwOrigin And TapiCommon.LineCallOrigin.LINECALLORIGIN_OUTBOUND) > 0 Then
 			[Call].Value("Direction") = "OUT"
 		Else
 			[Call].Value("Direction") = "IN"
@@ -510,9 +510,9 @@ L1:
 		End If
 
 		Select Case status.dwCallState
-			Case CiscoCommon.LineCallState.LINECALLSTATE_OFFERING : [Call].Value("QuickState") = "RINGING"
-			Case CiscoCommon.LineCallState.LINECALLSTATE_DIALTONE, CiscoCommon.LineCallState.LINECALLSTATE_DIALING : [Call].Value("QuickState") = "DIALTONE"
-			Case CiscoCommon.LineCallState.LINECALLSTATE_ONHOLD : [Call].Value("QuickState") = "HELD"
+			Case TapiCommon.LineCallState.LINECALLSTATE_OFFERING : [Call].Value("QuickState") = "RINGING"
+			Case TapiCommon.LineCallState.LINECALLSTATE_DIALTONE, TapiCommon.LineCallState.LINECALLSTATE_DIALING : [Call].Value("QuickState") = "DIALTONE"
+			Case TapiCommon.LineCallState.LINECALLSTATE_ONHOLD : [Call].Value("QuickState") = "HELD"
 			' Every other state, including idle and disconnected, is reported as CONNECTED.
 			Case Else : [Call].Value("QuickState") = "CONNECTED"
 		End Select
@@ -522,7 +522,7 @@ L1:
 
 			' The configured trunk prefix is removed from the caller number only when the prefix
 			' is non-empty. For example, prefix "9" turns "9555123" into "555123".
-			If Len(CiscoGlobal.m_Trunk) > 0 And Left(sCall, Len(CiscoGlobal.m_Trunk)) = CiscoGlobal.m_Trunk Then sCall = Mid(sCall, Len(CiscoGlobal.m_Trunk) + 1)
+			If Len(TapiCommon.m_Trunk) > 0 And Left(sCall, Len(TapiCommon.m_Trunk)) = TapiCommon.m_Trunk Then sCall = Mid(sCall, Len(TapiCommon.m_Trunk) + 1)
 			[Call].Value("CallerTel") = sCall
 
 			If Info.dwCallerIDNameOffset > 0 Then

@@ -59,7 +59,7 @@ Block1:
         SyncLock mrSync
             Select Case dwMsg
                 Case 0
-                Case Phones.TAPIDEFS.LINE_DEVSPECIFICFEATURE
+                Case TapiDef.LINE_DEVSPECIFICFEATURE
                     If gEquipment.m_Debug > 0 Then
                         DiagnosticsOutput(String.Format("DevSpecificFeature: htLine={0}, htCall={1}, dwMsg={2}, dwParam1={3}, dwParam2={4}, dwParam3={5}", htLine, htCall, Hex(dwMsg), Hex(dwParam1), Hex(dwParam2), Hex(dwParam3)))
                     End If
@@ -97,7 +97,7 @@ Block1:
                         ThreadPool.QueueUserWorkItem(AddressOf RestartDevice_Worker, sDevice)
                     ElseIf dwParam1 = 29 And dwParam2 = 0 Then
                     End If
-                Case Phones.TAPIDEFS.LINE_DEVSTATE
+                Case TapiDef.LINE_LINEDEVSTATE
                     If gEquipment.m_Debug > 2 Then
                         DiagnosticsOutput(String.Format("DevState: htLine={0}, htCall={1}, dwMsg={2}, dwParam1={3}, dwParam2={4}, dwParam3={5}", htLine, htCall, Hex(dwMsg), Hex(dwParam1), Hex(dwParam2), Hex(dwParam3)))
                     End If
@@ -119,7 +119,7 @@ Block1:
                     sState = "UPDATE"
                     dwParam1 = -1
                     GoTo CallState
-                Case Phones.TAPIDEFS.LINE_CALLSTATE
+                Case TapiDef.LINE_CALLSTATE
 CallState:
                     Dim xDevice As CiscoDevice = GetDevice(sDevice)
 
@@ -132,39 +132,39 @@ CallState:
                     End If
 
                     Select Case dwParam1
-                        Case Phones.TAPIDEFS.LINECALLSTATE_DISCONNECTED
+                        Case TapiDef.LINECALLSTATE_DISCONNECTED
                             sState = "DISCONNECTED"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_IDLE
+                        Case TapiDef.LINECALLSTATE_IDLE
                             sState = "CLEARED"
                             ' The device's call is closed before CLEARED is reported.
                             xDevice.CloseCall(htCall)
-                        Case Phones.TAPIDEFS.LINECALLSTATE_OFFERING
+                        Case TapiDef.LINECALLSTATE_OFFERING
                             sState = "RINGING"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_DIALTONE
+                        Case TapiDef.LINECALLSTATE_DIALTONE
                             sState = "DIALTONE"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_DIALING
+                        Case TapiDef.LINECALLSTATE_DIALING
                             sState = "DIALING"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_RINGBACK
+                        Case TapiDef.LINECALLSTATE_RINGBACK
                             sState = "RINGBACK"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_BUSY
+                        Case TapiDef.LINECALLSTATE_BUSY
                             sState = "BUSY"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_CONNECTED
+                        Case TapiDef.LINECALLSTATE_CONNECTED
                             sState = "CONNECTED"
                             ' A CONNECTED message with dwParam2 = 2 is reported as CLEARED.
                             If dwParam2 = 2 Then sState = "CLEARED"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_PROCEEDING
+                        Case TapiDef.LINECALLSTATE_PROCEEDING
                             sState = "NETWORK"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_ONHOLD
+                        Case TapiDef.LINECALLSTATE_ONHOLD
                             sState = "HELD"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_CONFERENCED
+                        Case TapiDef.LINECALLSTATE_CONFERENCED
                             sState = "CONFERENCED"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_ONHOLDPENDCONF
+                        Case TapiDef.LINECALLSTATE_ONHOLDPENDCONF
                             sState = "HELDXFER"
                             xValues.Value("Cause") = "Conference"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_ONHOLDPENDTRANSFER
+                        Case TapiDef.LINECALLSTATE_ONHOLDPENDTRANSFER
                             sState = "HELDXFER"
                             xValues.Value("Cause") = "Consultation"
-                        Case Phones.TAPIDEFS.LINECALLSTATE_UNKNOWN
+                        Case TapiDef.LINECALLSTATE_UNKNOWN
                             sState = "Unknown"
                         Case -1
                         ' Unlisted call states end processing without an event.

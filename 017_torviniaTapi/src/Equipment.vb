@@ -564,7 +564,7 @@ L1:
         My.Computer.FileSystem.WriteAllText(FileName, Now.ToString & "  " & sText & vbCrLf, True)
     End Sub
 
-    Public Property DebugMode() As Integer
+    Public Property DebugMode() As Integer Implements Interfaces.IEquipment.DebugMode
         Get
             'Debug mode represents WHICH MESSAGES ARE OUTPUT
             '0     None
@@ -584,7 +584,7 @@ L1:
     End Property
 
     'Configure protocol
-    Public Function Configure(ByVal Config As dbPacket) As dbResult
+    Public Function Configure(ByVal Config As dbPacket) As dbResult Implements Interfaces.IEquipment.Configure
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Configure") : Resume Next
 L1:
@@ -609,7 +609,7 @@ L1:
     End Function
 
     'Connect to the equipment
-    Public Function Connect() As dbResult
+    Public Function Connect() As dbResult Implements Interfaces.IEquipment.Connect
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Connect") : Resume Next
 L1:
@@ -887,7 +887,7 @@ L1:
 
 
     'Disconnect from the equipment
-    Public Function Disconnect() As dbResult
+    Public Function Disconnect() As dbResult Implements Interfaces.IEquipment.Disconnect
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Disconnect") : Resume Next
 L1:
@@ -902,7 +902,7 @@ L1:
     End Function
 
     'Carry out a feature or user control command
-    Public Function FeatureCommand(ByVal Packet As dbPacket) As dbResult
+    Public Function FeatureCommand(ByVal Packet As dbPacket) As dbResult Implements Interfaces.IEquipment.FeatureCommand
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ FeatureCommand") : Resume Next
 L1:
@@ -959,7 +959,7 @@ L1:
 
 
     'Return required property
-    Public Function GetProperty(ByVal sProperty As String) As Object
+    Public Function GetProperty(ByVal sProperty As String) As Object Implements Interfaces.IEquipment.GetProperty
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ GetProperty") : Resume Next
 L1:
@@ -975,14 +975,14 @@ L1:
     End Function
 
 
-    Public Sub SetProperty(ByVal sProperty As String, ByVal oValue As Object)
+    Public Sub SetProperty(ByVal sProperty As String, ByVal oValue As Object) Implements Interfaces.IEquipment.SetProperty
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ SetProperty") : Resume Next
 L1:
         Exit Sub
     End Sub
 
-    Public Function Initialize(ByVal Config As dbPacket) As dbResult
+    Public Function Initialize(ByVal Config As dbPacket) As dbResult Implements Interfaces.IEquipment.Initialize
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Initialize") : Resume Next
 L1:
@@ -990,7 +990,7 @@ L1:
         Return New dbResult("SUCCESS")
     End Function
 
-    Public Function GetDirectory() As dbResult
+    Public Function GetDirectory() As dbResult Implements Interfaces.IEquipment.GetDirectory
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ GetDirectory") : Resume Next
 L1:
@@ -1002,7 +1002,7 @@ L1:
     End Function
 
     'Monitor a line
-    Public Function Monitor(ByVal sDevice As String, ByVal sClassType As String, ByVal sUserId As String) As dbResult
+    Public Function Monitor(ByVal sDevice As String, ByVal sClassType As String, ByVal sUserId As String) As dbResult Implements Interfaces.IEquipment.Monitor
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Monitor") : Resume Next
 L1:
@@ -1059,7 +1059,7 @@ TestMitel:
 
 
     'Get status snapshot on a line
-    Public Function Snapshot(ByVal sDevice As String) As dbResult
+    Public Function Snapshot(ByVal sDevice As String) As dbResult Implements Interfaces.IEquipment.Snapshot
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Snapshot") : Resume Next
 L1:
@@ -1068,7 +1068,7 @@ L1:
 
         Dim orig As LINEADDRESSSTATUS = New LINEADDRESSSTATUS
         Dim devState As New LINEDEVSTATUS
-        ReDim devState.Text(1400)
+        ReDim devState.mem(1400)
         Dim stat As Integer
         Dim fwAddress As String = ""
         Dim rtState As dbValues
@@ -1139,62 +1139,8 @@ L1:
         Return New dbResult("SUCCESS")
     End Function
 
-    Public Function getCallText(ByVal sText As String, ByVal iStart As Integer, ByVal iLength As Integer) As String
-        On Error GoTo L0 : GoTo L1
-L0:     DealError(Err.Description & " @ TapiDevice.getCallText") : Resume Next
-L1:
-        Dim I As Integer
-        getCallText = ""
-        If iStart <= 0 Then Exit Function
-        Dim skip As Boolean
-        Dim sCh As String
-        getCallText = ""
-        ' A null as the second character means the text is two bytes per character, so every other
-        ' character is read. The text stops at the first null.
-        skip = Mid(sText, iStart + 1, 1) = vbNullChar
-
-        For I = 1 To iLength
-            sCh = Mid(sText, iStart, 1)
-            If sCh = vbNullChar Then Exit For
-            getCallText = getCallText & sCh
-            iStart = iStart + 1
-            If skip Then iStart = iStart + 1
-        Next
-        Return Trim(getCallText)
-    End Function
-
-    ''' <summary>
-    ''' Writes sText into mem at iOffset with a null terminator and returns the start offset, and
-    ''' iOffset moves past the end. For example, "123" at 0 fills mem(0) to mem(3) and leaves
-    ''' iOffset at 4, or at 8 when wide.
-    ''' </summary>
-    Public Function AddNextData(ByVal bWide As Boolean, ByRef mem() As Char, ByRef iOffset As Integer, ByVal sText As String) As Integer
-        On Error GoTo L0 : GoTo L1
-L0:     DealError(Err.Description & " @ TapiDevice.AddNextData") : Resume Next
-L1:
-
-        Dim I As Integer
-        Dim result As Integer = iOffset
-
-        For I = 1 To Len(sText)
-            mem(iOffset) = Mid(sText, I, 1)
-            iOffset = iOffset + 1
-            If bWide Then
-                mem(iOffset) = vbNullChar
-                iOffset = iOffset + 1
-            End If
-        Next
-        mem(iOffset) = vbNullChar
-        iOffset = iOffset + 1
-        If bWide Then
-            mem(iOffset) = vbNullChar
-            iOffset = iOffset + 1
-        End If
-        Return result
-    End Function
-
     'Stop monitoring a line
-    Public Function Unmonitor(ByVal sDevice As String, ByVal sUserId As String) As dbResult
+    Public Function Unmonitor(ByVal sDevice As String, ByVal sUserId As String) As dbResult Implements Interfaces.IEquipment.Unmonitor
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ Unmonitor") : Resume Next
 L1:
@@ -1213,7 +1159,7 @@ L1:
     End Function
 
     'Carry out an agent command
-    Public Function AgentCommand(ByVal Packet As dbPacket) As dbResult
+    Public Function AgentCommand(ByVal Packet As dbPacket) As dbResult Implements Interfaces.IEquipment.AgentCommand
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ AgentCommand") : Resume Next
 L1:
@@ -1221,7 +1167,7 @@ L1:
     End Function
 
     'Carry out a connection command
-    Public Function ConnectionCommand(ByVal Packet As dbPacket) As dbResult
+    Public Function ConnectionCommand(ByVal Packet As dbPacket) As dbResult Implements Interfaces.IEquipment.ConnectionCommand
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ ConnectionCommand") : Resume Next
 L1:

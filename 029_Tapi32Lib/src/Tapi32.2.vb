@@ -285,7 +285,7 @@ ErrHandler:
         Dim lst As New TapiDef.LINEFORWARDLIST2
         lst.mem = Space(400) ' can contain at least one forward entry
 
-        lst = CType(Marshal.PtrToStructure(lpForwardList, lst.GetType), LINEFORWARDLIST2)
+        lst = CType(Marshal.PtrToStructure(New IntPtr(lpForwardList), lst.GetType), LINEFORWARDLIST2)
 
         Dim rc As New dbPacket
 

@@ -604,7 +604,7 @@ Err_Handler:
 
         Dim PIExParams As LINEINITIALIZEEXPARAMS
 
-        PIExParams = Marshal.PtrToStructure(lpPhoneInitializeExParams, GetType(LINEINITIALIZEEXPARAMS))
+        PIExParams = Marshal.PtrToStructure(New IntPtr(lpPhoneInitializeExParams), GetType(LINEINITIALIZEEXPARAMS))
         DebugOutput(1, "PhoneInitializeExParams: {0}", _
          PIExParams.dwTotalSize & "," & PIExParams.dwOptions & "," & _
          PIExParams.hEvent & "," & PIExParams.dwCompletionKey)
@@ -615,7 +615,7 @@ Err_Handler:
 
         'This will put the Tapi events onto this specific event
         PIExParams.hEvent = m_Event.SafeWaitHandle.DangerousGetHandle
-        Marshal.StructureToPtr(PIExParams, lpPhoneInitializeExParams, False)
+        Marshal.StructureToPtr(PIExParams, New IntPtr(lpPhoneInitializeExParams), False)
         Return phoneInitialize(lphPhoneApp, hInstance, lpfnCallback, lpszAppName, lpdwNumDevs)
 
 Err_Handler:

@@ -743,7 +743,7 @@ Err_Handler:
         Resume Next
     End Function
 
-    Public Sub SetProperty(ByVal sProperty As String, ByVal oValue As Object)
+    Public Sub SetProperty(ByVal sProperty As String, ByVal oValue As Object) Implements UCClient.Interfaces.IEquipment.SetProperty
         On Error GoTo Err_Handler
 
         Select Case UCase(sProperty)

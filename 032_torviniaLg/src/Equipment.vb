@@ -508,7 +508,7 @@ alles_fout:
     ''' Returns SUCCESS with whatever ConfigTemp holds after the dialog closes; the dialog result is
     ''' not examined.
     ''' </summary>
-    Public Function Configure(ByVal Config As UCClient.dbPacket) As UCClient.dbResult
+    Public Function Configure(ByVal Config As UCClient.dbPacket) As UCClient.dbResult Implements UCClient.Interfaces.IEquipment.Configure
         On Error GoTo alles_fout
         Dim t As New frmConfig
         ConfigTemp = Config
@@ -657,7 +657,7 @@ alles_fout:
     End Function
 
 
-    Public Function FeatureCommand(ByVal Packet As UCClient.dbPacket) As UCClient.dbResult
+    Public Function FeatureCommand(ByVal Packet As UCClient.dbPacket) As UCClient.dbResult Implements UCClient.Interfaces.IEquipment.FeatureCommand
         On Error GoTo alles_fout
 
         Dim T As TapiDevice = GetDevice(Packet.Value("Device"))
@@ -692,7 +692,7 @@ alles_fout:
     End Function
 
 
-    Public Sub SetProperty(ByVal sProperty As String, ByVal oValue As Object)
+    Public Sub SetProperty(ByVal sProperty As String, ByVal oValue As Object) Implements UCClient.Interfaces.IEquipment.SetProperty
         On Error GoTo alles_fout
         Select Case UCase(sProperty)
             Case "DEVICES" : m_EntDevices = oValue
@@ -2203,7 +2203,7 @@ alles_fout:
         Resume Next
     End Sub
 
-    Public Property DebugMode() As Integer
+    Public Property DebugMode() As Integer Implements UCClient.Interfaces.IEquipment.DebugMode
         Get
             Return m_Debug
         End Get
