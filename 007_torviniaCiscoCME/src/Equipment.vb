@@ -936,8 +936,7 @@ Block1:
 
         If xDevice Is Nothing Then
             PostEquipmentInformation("Could not monitor " & sDevice)
-            xDevice.State = "OFFLINE"
-            PostDeviceEvent("Update", xDevice.Address, New UCClient.dbValues("State=OFFLINE"))
+            PostDeviceEvent("Update", sDevice, New UCClient.dbValues("State=OFFLINE"))
             Return New UCClient.dbResult("FAILURE", "UNKNOWN")
         ElseIf Len(gEquipment.m_Exts.Value("Ext" + sDevice + "\User")) = 0 Then
             PostEquipmentInformation("Could not locate " & sDevice)

@@ -254,7 +254,7 @@ Block1:
         Next
 
         If xExts.Count > 0 Then
-            PostEquipmentEvent("Directory", xExts)
+            PostEquipmentEvent("Directory", xDir)
         End If
 
     End Sub

@@ -449,7 +449,7 @@ static char *narrow(const uint16_t *w, char *buf, int n) {
 
 /* ---- kernel32: the provider loader, and the wait on TAPI's event ---- */
 
-typedef struct { char path[512]; time_t loaded; int line; } MODULE;
+typedef struct { char path[512]; struct timespec loaded; int line; } MODULE;
 static MODULE modules[32];
 static int nModules;
 static int current = -1;                      /* the module whose entry points were last bound */
@@ -463,7 +463,7 @@ void *LoadLibrary(const char *path) {
         modules[i].line = -1;
         nModules++;
     }
-    modules[i].loaded = time(NULL);
+    clock_gettime(CLOCK_REALTIME, &modules[i].loaded);
     current = i;
     pthread_mutex_unlock(&mx);
     return (void *)(intptr_t)(i + 1);
@@ -497,7 +497,9 @@ static int setupLine(void) {
     snprintf(path, sizeof path, "%s/LocalMachine/software/cisco systems/ccmetsp/setupinfo/line1/configuration/values.xml",
              root && *root ? root : "/etc/mono/registry");
     struct stat st;
-    for (int w = 0; w < 50 && (stat(path, &st) || st.st_mtime < modules[current].loaded); w++) {
+    struct timespec t = modules[current].loaded;
+    for (int w = 0; w < 50 && (stat(path, &st) || st.st_mtim.tv_sec < t.tv_sec ||
+                               (st.st_mtim.tv_sec == t.tv_sec && st.st_mtim.tv_nsec < t.tv_nsec)); w++) {
         pthread_mutex_unlock(&mx); usleep(100000); pthread_mutex_lock(&mx);
     }
     FILE *f = fopen(path, "r");
