@@ -500,6 +500,97 @@ Module CteApi
 #End Region
 #End Region
 
+#Region "Event Type Groups and Names"
+    ''' <summary>
+    ''' The names EventMsgHandler dispatches on. A group is compared with eventType And
+    ''' EVENT_TYPE_MASK, so each group is one of the class bases above; each name is the
+    ''' constant of that event, or a free index in its group where no constant is defined.
+    ''' </summary>
+    Public Enum tEventTypes As Short
+        CPSPHEVENTS = CP_EVENT
+        NETWORKEVENTS = RESPONSE_EVENT
+        EVENTMGREVENTS = SESSION_EVENT
+        SVCMGREVENTS = SYSTEM_EVENT
+        SUPERVDEVICEEVENTS = DEVICE_EVENT
+        APPLICATIONEVENTS = APPLICATION_EVENT
+        VVEVENTS = VOICE_EVENT
+        PBEVENTS = FAX_EVENT
+        ACUEVENTS = SPM_EVENT
+        SUPERVPHEVENTS = AGENT_EVENT
+        CRMEVENTS = &H1100S
+
+        CONSTCONFERENCEEVT = CP_CONFERENCE
+        CONSTSPLITCONFERENCECALLEVT = CP_SPLIT_CONFERENCE_CALL
+        CONSTCONNECTEDEVT = CP_CONNECTED
+        CONSTDIGITEVT = CP_DIGIT
+        CONSTDISCONNECTEDEVT = CP_DISCONNECT
+        CONSTHELDEVT = CP_HOLD
+        CONSTNOTIFYEVT = CP_NOTIFY
+        CONSTOFFEREDEVT = CP_OFFERED
+        CONSTCALLINFOEVT = CP_CALL_INFO
+        CONSTORIGINATEDEVT = CP_ORIGINATED
+        CONSTTRANSFERREDEVT = CP_TRANSFER
+        CONSTTRANSFERIMMEDEVT = CP_TRANSFER_IMMED
+        CONSTUNHOLDEVT = CP_UNHOLD
+        CONSTREJECTEVT = CP_REJECT
+        CONSTINITIATEDEVT = CP_INITIATED
+        CONSTDISPLAYEVT = CP_EVENT + 32
+        CONSTDISTRIBUTEEVT = CP_EVENT + 33
+        CONSTINTERCEPTEVT = CP_EVENT + 34
+        CONSTMONITORSTARTEVT = CP_EVENT + 35
+        CONSTMONITORSTOPEVT = CP_EVENT + 36
+        CONSTNETWORKREACHEDEVT = CP_EVENT + 37
+        CONSTQUEUEDEVT = CP_EVENT + 38
+        CONSTUNCONFERENCEEVT = CP_EVENT + 39
+
+        ACQUIRERESP = ACQUIRE_RESP
+        RELEASEDEVICERESP = RELEASE_RESP
+        SERVICEDEREGISTERED = DEREGISTER_SERVICE_RESP
+        MONITORDEVICEBEGINRESP = MONITOR_DEVICE_BEGIN_RESP
+        QUERYCALLRESP = QUERY_CALL_RESP
+        QUERYDEVICERESP = QUERY_DEVICE_RESP
+        QUERYDEVICEEVT = RESPONSE_EVENT + 110
+        CONSTPROTOCOLSTATE = RESPONSE_EVENT + 111
+        CONSTNODE = RESPONSE_EVENT + 112
+        CONSTDEVICE = RESPONSE_EVENT + 113
+        FAILURE = RESPONSE_EVENT + 114
+
+        EVENTSESSIONSTARTED = SESSION_STARTED
+        EVENTSESSIONSTOPPED = SESSION_STOPPED
+        EVENTSESSIONREFUSED = SESSION_REJECTED
+        EVENTSESSIONREFRESHED = SESSION_EVENT + 16
+        EVENTSESSIONBACKUP = SESSION_EVENT + 17
+        EVENTSESSIONRECOVERED = SESSION_EVENT + 18
+        EVENTSESSIONSUPERVISED = SESSION_EVENT + 19
+        EVENTSESSIONNOTSUPERVISED = SESSION_EVENT + 20
+
+        SERVICERESET = ATTACHED_DEVICES
+        SERVICESTOP = CTE_SHUTDOWN
+        SERVICEONLINE = INFO_DEVICE_ACTIVE
+        SERVICEOFFLINE = INFO_DEVICE_OUT_OF_SERVICE
+        MEDIARECEIVERPORTIDENT = SYSTEM_EVENT + 32
+        MEDIARECEIVERPORTSTARTED = SYSTEM_EVENT + 33
+        MEDIARECEIVERPORTSTOPPED = SYSTEM_EVENT + 34
+
+        CCAGENTLOGINRESP = AGENT_EVENT + 0
+        CCAGENTLOGOUTRESP = AGENT_EVENT + 1
+        CCAGENTAVAILRESP = AGENT_EVENT + 2
+        CCAGENTNOTREADYRESP = AGENT_EVENT + 3
+        CCAGENTWORKNOTREADYRESP = AGENT_EVENT + 4
+        CCAGENTLOGGEDOUTEVT = AGENT_EVENT + 5
+        CCAGENTDEVICEINFOEVT = AGENT_EVENT + 6
+        CCAGENTEVTSEQUENCEEVT = AGENT_EVENT + 7
+        CCAGENTSTATEEVT = AGENT_EVENT + 8
+    End Enum
+
+    ''' <summary>
+    ''' The eventClass byte that, within the call-processing group, marks an agent event.
+    ''' </summary>
+    Public Enum tEventClasses As Byte
+        EVENTCLASSCP = 1
+    End Enum
+#End Region
+
 #Region "Event Data Structures"
 
     Public Const MAX_CALLDATA_SIZE As Short = 42
@@ -1787,14 +1878,14 @@ Module CteApi
 
     ''' <summary>
     ''' Each function returns a Short result code to compare with MS_OKAY and the ME_, MS_ and MW_
-    ''' constants. A Declare with no Ansi, Unicode or Auto modifier marshals its String arguments as
-    ''' ANSI.
+    ''' constants. String arguments are marked LPStr (ANSI), since the Declare's own string marshaling
+    ''' is not available under Mono; a ByRef string reaches the library as a pointer to its pointer.
     ''' </summary>
     Public Declare Function mbDeregisterApplication Lib "CteApi.dll" (ByVal applId As Integer) As Short
-    Public Declare Function mbGetDeviceListEx Lib "CteApi.dll" (ByRef pDeviceList As String, ByVal bitMap As Short, ByVal deviceListSize As Short) As Short
+    Public Declare Function mbGetDeviceListEx Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceList As String, ByVal bitMap As Short, ByVal deviceListSize As Short) As Short
     Public Declare Function mbGetHuntGroupList Lib "CteApi.dll" (ByRef pNumberOfHuntGroups As Short, ByRef pHuntGroupList As tHuntGroupList) As Short
-    Public Declare Function mbQueryServerVersion Lib "CteApi.dll" (ByRef pServerVersion As String, ByVal serverVersionSize As Short) As Short
-    Public Declare Function mbRegisterApplication Lib "CteApi.dll" (ByVal hApplWindow As Integer, ByRef pApplName As String, ByRef pApplId As Integer) As Short
+    Public Declare Function mbQueryServerVersion Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pServerVersion As String, ByVal serverVersionSize As Short) As Short
+    Public Declare Function mbRegisterApplication Lib "CteApi.dll" (ByVal hApplWindow As Integer, <MarshalAs(UnmanagedType.LPStr)> ByRef pApplName As String, ByRef pApplId As Integer) As Short
     Public Declare Function mbRegisterService Lib "CteApi.dll" (ByVal service As Short) As Short
     Public Declare Function mlSetIpcNetworkAddress Lib "CteApi.dll" (ByRef pBuffer As Byte) As Short
     ''' <summary>
@@ -1813,27 +1904,27 @@ Module CteApi
     ''' tCCAgentLoginResp and tVbEventInfo carry a transactionId field of the same Integer type.
     ''' priority is a single Byte; see the priority constants.
     ''' </summary>
-    Public Declare Function mtAcquire Lib "CteApi.dll" (ByRef pDeviceName As String, ByVal priority As Byte, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtAcquire Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByVal priority As Byte, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtAnswerCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtConnectCalls Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId1 As Short, ByVal callId2 As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtDisableCallForward Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pDestDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtDisableCallForward Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDestDeviceName As String, ByRef pTransactionId As Integer) As Short
     ''' <summary>
     ''' This mb form takes no transaction id, unlike mtDisconnectCall below, so it yields no id to
     ''' pair with a later response.
     ''' </summary>
     Public Declare Function mbDisconnectCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short) As Short
     Public Declare Function mtDisconnectCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtEnableCallForward Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pDestinationNumber As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtEnableCallForward Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDestinationNumber As String, ByRef pTransactionId As Integer) As Short
     ''' <summary>
     ''' holdType is a Byte. M_HOLD_NORMAL (19) and M_HOLD_EXCLUSIVE (20) fit in it, and they equal
     ''' CP_HOLD_OPEN and CP_HOLD_EXCLUSIVE from the hold reason set.
     ''' </summary>
     Public Declare Function mtHoldCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByVal holdType As Byte, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtJoinCalls Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId1 As Short, ByVal callId2 As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtMakeCall Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pDialDeviceName As String, ByRef pCallFacility As String, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtMonitorDeviceBegin Lib "CteApi.dll" (ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtMakeCall Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDialDeviceName As String, <MarshalAs(UnmanagedType.LPStr)> ByRef pCallFacility As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtMonitorDeviceBegin Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtMonitorDeviceEnd Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtPickupCall Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtPickupCall Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtPickupCallByCallId Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtQueryCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
     ''' <summary>
@@ -1841,21 +1932,21 @@ Module CteApi
     ''' Or M_DN_STRING Or M_DEVICE_STATUS = 1 + 2 + 8 = 11.
     ''' </summary>
     Public Declare Function mtQueryDevice Lib "CteApi.dll" (ByVal deviceId As Short, ByVal wantedInfoMask As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtRedirectCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtRedirectCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtRelease Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtSetDoNotDisturb Lib "CteApi.dll" (ByVal deviceId As Short, ByVal status As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtTransferCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtTransmitDigits Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pDigits As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtTransferCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDeviceName As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtTransmitDigits Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pDigits As String, ByRef pTransactionId As Integer) As Short
     ''' <summary>
     ''' Like mbDisconnectCall, this mb form returns no transaction id; mtUnholdCall below does.
     ''' </summary>
     Public Declare Function mbUnholdCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short) As Short
     Public Declare Function mtUnholdCall Lib "CteApi.dll" (ByVal deviceId As Short, ByVal callId As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtWriteAndStopSession Lib "CteApi.dll" (ByVal deviceId As Short, ByRef pTransientMsg As String, ByVal tone As Short, ByRef pTransactionId As Integer) As Short
-    Public Declare Function mtCCAgentLogin Lib "CteApi.dll" (ByRef pAgent As String, ByRef pPassword As String, ByRef pSetDN As String, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtWriteAndStopSession Lib "CteApi.dll" (ByVal deviceId As Short, <MarshalAs(UnmanagedType.LPStr)> ByRef pTransientMsg As String, ByVal tone As Short, ByRef pTransactionId As Integer) As Short
+    Public Declare Function mtCCAgentLogin Lib "CteApi.dll" (<MarshalAs(UnmanagedType.LPStr)> ByRef pAgent As String, <MarshalAs(UnmanagedType.LPStr)> ByRef pPassword As String, <MarshalAs(UnmanagedType.LPStr)> ByRef pSetDN As String, ByRef pTransactionId As Integer) As Short
     Public Declare Function mtCCAgentLogout Lib "CteApi.dll" (ByVal agentId As Integer, ByRef pTransactionId As Integer) As Short
     Public Declare Function mbCCGetAgentStatus Lib "CteApi.dll" (ByVal agentId As Integer, ByRef pStatus As Short) As Short
-    Public Declare Function mlGetEventText Lib "CteApi.dll" (ByRef pEvent As tVbEventMessage, ByRef pEventText As String, ByVal eventTextSize As Short) As Short
+    Public Declare Function mlGetEventText Lib "CteApi.dll" (ByRef pEvent As tVbEventMessage, <MarshalAs(UnmanagedType.LPStr)> ByRef pEventText As String, ByVal eventTextSize As Short) As Short
 
     ''' <summary>
     ''' This signature must match the native callback. EventMsg arrives ByRef, and appId and data
