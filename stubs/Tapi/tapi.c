@@ -494,7 +494,7 @@ static int setupLine(void) {
     if (modules[current].line >= 0) return modules[current].line;
     const char *root = getenv("MONO_REGISTRY_PATH");
     char path[768];
-    snprintf(path, sizeof path, "%s/LocalMachine/software/cisco systems/ccmetsp/setupinfo/line1/configuration/values.xml",
+    snprintf(path, sizeof path, "%s/LocalMachine/software/cisco systems/cccmetsp/setupinfo/line1/configuration/values.xml",
              root && *root ? root : "/etc/mono/registry");
     struct stat st;
     struct timespec t = modules[current].loaded;
