@@ -7,7 +7,7 @@ Public Class LgTests
     Private Shared ReadOnly Probe As TapiProbe = Connected()
 
     Private Shared Function Connected() As TapiProbe
-        Dim p As New TapiProbe("LG", "201=Anna Berg,202=Ben Cole,203=Cleo Dunn", "Ip=127.0.0.1", "PbxFullType=LG IPECS")
+        Dim p As New TapiProbe("Lg", "201=Anna Berg,202=Ben Cole,203=Cleo Dunn", "Ip=127.0.0.1", "PbxFullType=LG IPECS")
         Assert.True(p.Equipment.Connect().Pending)
         p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
         Return p

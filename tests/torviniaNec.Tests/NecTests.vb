@@ -10,7 +10,7 @@ Public Class NecTests
     Private Shared Function Connected() As TapiProbe
         Environment.SetEnvironmentVariable("TAPI_STANDIN_LINES", "201=Anna Berg,202=Ben Cole,203=Cleo Dunn")
         Dim Web As New NecWeb.NecWeb(21531)
-        Dim p As New TapiProbe("NEC", "201=Anna Berg,202=Ben Cole,203=Cleo Dunn", "IP=127.0.0.1", "HttpPort=21531", "PbxFullType=NEC XN120")
+        Dim p As New TapiProbe("Nec", "201=Anna Berg,202=Ben Cole,203=Cleo Dunn", "IP=127.0.0.1", "HttpPort=21531", "PbxFullType=NEC XN120")
         Assert.True(p.Equipment.Connect().Pending)
         p.WaitFor("EQUIPMENT", "Information", "Values\Text=Devices found: 201, 202, 203")
         p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
