@@ -1,0 +1,42 @@
+Imports System.Runtime.InteropServices
+Imports Xunit
+
+''' <summary>
+''' 029 as a TAPI application calls it: buffers in native memory, sizes in their first DWORD.
+''' The server named in the Telephony registry key is one that does not answer (port 21559).
+''' </summary>
+Public Class Tapi32Tests
+    Private Shared Function Buffer(iSize As Integer) As IntPtr
+        Dim p As IntPtr = Marshal.AllocHGlobal(iSize)
+        For i As Integer = 0 To iSize - 1 : Marshal.WriteByte(p, i, 0) : Next
+        Marshal.WriteInt32(p, iSize)
+        Return p
+    End Function
+
+    <Fact> Public Sub ProviderListIsWrittenAtTheOffsetsTheCallerReads()
+        Dim p As IntPtr = Buffer(200)
+        Assert.Equal(0, New Tapi32Lib.Tapi32().lineGetProviderList(True, &H20000, p.ToInt64))
+        Assert.Equal(1, Marshal.ReadInt32(p, 12))                   ' dwNumProviders
+        Assert.Equal(24, Marshal.ReadInt32(p, 20))                  ' dwProviderListOffset
+        Assert.Equal(24 + 50, Marshal.ReadInt32(p, 8))              ' dwUsedSize
+        Assert.Equal("UCFull.tsp", Marshal.PtrToStringUni(p + Marshal.ReadInt32(p, 32)))
+    End Sub
+
+    <Fact> Public Sub WithoutTheServerTheOneLineNamesTheFailure()
+        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony", "Server", "127.0.0.1:21559")
+        Dim Tapi As New Tapi32Lib.Tapi32
+        Dim hApp As IntPtr = Buffer(4), iDevs As IntPtr = Buffer(4), iVersion As IntPtr = Buffer(4), Params As IntPtr = Buffer(24)
+        Marshal.WriteInt32(iVersion, &H20000)
+        Marshal.WriteInt32(Params, 12, 2)                           ' LINEINITIALIZEEXOPTION_USEEVENT
+        Assert.Equal(0, Tapi.lineInitializeEx(False, hApp.ToInt64, 0, 0, "Example", iDevs.ToInt64, iVersion.ToInt64, Params.ToInt64))
+        Assert.Equal(1, Marshal.ReadInt32(iDevs))
+        Dim Caps As IntPtr = Buffer(600)
+        Assert.Equal(0, Tapi.lineGetDevCaps(False, Marshal.ReadInt32(hApp), 0, &H20000, 0, Caps.ToInt64))
+        Dim iOffset As Integer = Marshal.ReadInt32(Caps, 36), iSize As Integer = Marshal.ReadInt32(Caps, 32)
+        Assert.Equal(252, iOffset)                                  ' the name follows the 252-byte fixed part
+        Assert.Equal(252 + iSize, Marshal.ReadInt32(Caps, 16))      ' the provider name follows it
+        Assert.Equal(252 + iSize + Marshal.ReadInt32(Caps, 12) + Marshal.ReadInt32(Caps, 20), Marshal.ReadInt32(Caps, 8))
+        Assert.NotEqual("", Marshal.PtrToStringAnsi(Caps + iOffset))
+        Tapi.lineShutdown(Marshal.ReadInt32(hApp))
+    End Sub
+End Class
