@@ -60,4 +60,9 @@ Public Class TapiTests
         Probe.Equipment.Snapshot("204")
         Probe.WaitFor("DEVICE", "Update", "Device=204", "ForwardState=OFF")
     End Sub
+
+    <Fact> Public Sub CallTextIsReadNarrowOrWideUpToItsNul()
+        Assert.Equal("201", torviniaTapi.TapiCommon.getCallText("x201" & vbNullChar & "Anna", 2, 8))
+        Assert.Equal("Anna", torviniaTapi.TapiCommon.getCallText("A" & vbNullChar & "n" & vbNullChar & "n" & vbNullChar & "a" & vbNullChar & vbNullChar & vbNullChar, 1, 10))
+    End Sub
 End Class
