@@ -65,7 +65,7 @@ ErrorHandler:
         Dim sErr As String = ""
         On Error GoTo ErrorHandler
 
-        m_Port = Val(m_Config.Value("Port"))
+        m_Port = Val(m_Config.Value("Port", m_Port))
         m_Trunk = m_Config.Value("TrunkAccess")
         m_Password = m_Config.Value("Password")
 
@@ -344,6 +344,8 @@ ErrorHandler:
         Select Case UCase(sProperty)
             Case "DEVICES"
                 m_EntDevices = CType(oValue, dbPacketList)
+            Case "BRANDING"
+                m_IsDalmetro = UCase(oValue.GetText("PartnerId", "")) = "DALMETRO"
         End Select
 
         Exit Sub

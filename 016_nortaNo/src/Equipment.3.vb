@@ -9,7 +9,7 @@ Partial Public Class Equipment
     Implements IEquipment
 
 #Region "Csta Protocol"
-    Public Sub ProcessCsta(ByVal ep As IPEndPoint, ByVal xHeader As UCClient.dbPacket, ByVal xPacket As UCClient.dbPacket) Implements IEquipment.ProcessCsta
+    Public Sub ProcessCsta(ByVal ep As IPEndPoint, ByVal xHeader As UCClient.dbPacket, ByVal xPacket As UCClient.dbPacket)
         On Error GoTo vbError
 
         Select Case UCase(xHeader.Value("Command"))

@@ -5,7 +5,6 @@ Partial Public Class Equipment : Implements UCClient.Interfaces.IEquipment
 
 	Partial Public Class uaCstaDevice
 
-		Public Brand As String
 
 		Public Sub Register(ByVal xHeader As UCClient.dbPacket, ByVal xPacket As UCClient.dbPacket, ByVal bCreate As Boolean)
 			On Error GoTo DealError

@@ -26,6 +26,7 @@ Implements UCClient.Interfaces.IEquipment
     Private m_AutoCreate As Boolean = False
     Private m_TrunkLength As Integer = 2
     Private m_IsNfon As Boolean
+    Private m_IsDalmetro As Boolean
     Private m_Mirage As Integer = 0
     Private m_IncludeTenantInId As Boolean = False
     Private m_aTcpListen As TcpListener

@@ -113,7 +113,7 @@ ErrorHandler:
 	Public Function Disconnect() As dbResult Implements IEquipment.Disconnect
 		On Error GoTo ErrorHandler
 		PostEquipmentInformation("Disconnecting")
-		m_Quit = False
+		m_Quit = True
 		m_Session.Close()
 		Return New dbResult("SUCCESS")
 		Exit Function

@@ -9,7 +9,6 @@ Partial Public Class Equipment
     '' REMOTE DEBUGGER
     '' REMOTE DEBUGGER
 
-    Public Event EquipmentEvent As UCClient.Interfaces.IEquipment.EquipmentEventEventHandler Implements UCClient.Interfaces.IEquipment.EquipmentEvent
 
     ''' <summary>
     ''' Applies one state change to the call record for sDevice/ConnId, creating or reusing a slot
@@ -459,11 +458,5 @@ DealError:
         Resume Next
     End Sub
     '' REMOTE DEBUGGER
-
-    Public ReadOnly Property DebugMode As Integer
-        Get
-            Return m_Debug
-        End Get
-    End Property
 
 End Class

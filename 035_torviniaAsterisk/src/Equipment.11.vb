@@ -2,7 +2,10 @@ Imports UCClient.modLanguage
 Partial Public Class Equipment
     Implements UCClient.Interfaces.IEquipment
 
-    Public WriteOnly Property DebugMode() As Integer
+    Public Property DebugMode() As Integer Implements UCClient.Interfaces.IEquipment.DebugMode
+        Get
+            Return m_Debug
+        End Get
         Set(ByVal value As Integer)
             m_Debug = value
             m_DebugDir = My.Application.Info.DirectoryPath & "\Log\"

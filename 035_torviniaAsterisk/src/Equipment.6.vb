@@ -56,7 +56,7 @@ Partial Public Class Equipment
 
                             ' The discovery probes carry ActionIds Discover1 to Discover3. Their
                             ' replies, handled below, set m_UseNotify and m_Version.
-                            SendCommand("Status")
+                            SendCommand("Status", "")
 
                             SendCommand("SipNotifyChan", "Discover1")
 
@@ -221,7 +221,7 @@ Partial Public Class Equipment
                     End If
 
                     Dim State As String
-                    Dest = GetDevice(Packet.Value("Peer") & "-")
+                    Dest = GetDevice(Packet.Value("Peer") & "-", "", False)
                     Select Case UCase(Packet.Value("PeerStatus"))
                         Case "REGISTERED", "REACHABLE"
                             State = "ONHOOK"

@@ -6,7 +6,6 @@ Imports System.Collections.Generic
 Partial Public Class Equipment
     Implements UCClient.Interfaces.IEquipment
 
-    Public Event EquipmentEvent As UCClient.Interfaces.IEquipment.EquipmentEventEventHandler Implements UCClient.Interfaces.IEquipment.EquipmentEvent
 
     Private Sub m_Session_AsyncEvent(ByVal sEventCategory As String, ByVal sEvent As String, ByVal xPacket As dbPacket) Handles m_Session.AsyncEvent
         ' Every method uses this pattern: GoTo skips the handler, and any runtime error is passed
