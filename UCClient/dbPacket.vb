@@ -313,6 +313,7 @@ Public Class dbPacket
 
   Public Overrides Function ToString() As String
     If Len(ToStringName) > 0 Then Return CStr(Value(ToStringName, ""))
+    If m_xNode IsNot Nothing AndAlso Not HasChildElements(m_xNode) Then Return m_xNode.InnerText
     Return OuterXml
   End Function
 

@@ -1,7 +1,7 @@
 Imports System.Threading
 Imports System.Text
 
-Module pgmsamsung
+Public Module pgmsamsung
     Public conn As New pgmConnection
     Public pack As New pgmPackets
     Friend xConfig As New UCClient.dbPacket
@@ -175,7 +175,7 @@ ErrHandler:
         ' 18 header bytes plus the 22-byte block, 40 bytes in all.
         ReDim retPacket(18 + Items.Count - 1)
         System.Array.Copy(retHeader, 0, retPacket, 0, 18)
-        System.Array.Copy(Items.ToArray, 0, retPacket, 18, Items.Count - 1)
+        System.Array.Copy(Items.ToArray, 0, retPacket, 18, Items.Count)
         Return retPacket
 ErrHandler:
         Common.DealError(Err.Description & " @ dorvaRo.UpdateName")

@@ -146,6 +146,10 @@ ErrorHandler:
 					SendRequest("S", -1, EncodeDevice(Packet.Value("Device")), EncodeHex("00"), "F", Chr(17), EncodeDevice(sState), EncodeHex("00 ff"))
 				End If
 
+			Case "CHANGENAME"
+				dorvaRo.ProgramChangeInit(m_Config)
+				dorvaRo.ProgramChangeName(Packet.Value("Device"), Packet.Value("Name"))
+
 			Case Else
 				Return New dbResult("FAILURE", "COMMANDNOTSUPPORTED")
 		End Select
@@ -200,9 +204,9 @@ ErrorHandler:
 		On Error GoTo ErrorHandler
 		Dim Ext As dbPacket
 		Dim Devs As New dbPacket("Directory")
-		Dim Exts As dbPacket = Devs.SubPacket("Extensions")
-		Dim Trs As dbPacket = Devs.SubPacket("Trunks")
-		Dim Grps As dbPacket = Devs.SubPacket("Groups")
+		Dim Exts As dbPacket = Devs.SubPacket("Extensions", True)
+		Dim Trs As dbPacket = Devs.SubPacket("Trunks", True)
+		Dim Grps As dbPacket = Devs.SubPacket("Groups", True)
 
 
 		SyncLock Devices

@@ -6,7 +6,7 @@ using System.Threading;
 
 namespace AmiStandIn
 {
-    static class Program
+    public static class Program
     {
         static void Main(string[] args)
         {
