@@ -1,0 +1,48 @@
+''' <summary>
+''' The events a driver raises, with a wait for the next one that fits. Drivers raise some events on pool threads, so
+''' they may come in out of order: connection events are taken in the order of their EventNo, the others as they come.
+''' </summary>
+Public Class EventLog
+  Private ReadOnly m_Events As New List(Of dbPacket)
+  Private ReadOnly m_Taken As New HashSet(Of dbPacket)
+  Private m_LastNo As Integer = 0
+
+  Public Sub Add(p As dbPacket)
+    SyncLock m_Events
+      m_Events.Add(p)
+      Threading.Monitor.PulseAll(m_Events)
+    End SyncLock
+  End Sub
+
+  ''' <summary>The first event not taken yet that fits (after the last one taken, when bOrdered); Nothing after the time-out.</summary>
+  Public Function WaitFor(fits As Func(Of dbPacket, Boolean), Optional iMs As Integer = 5000, Optional bOrdered As Boolean = False) As dbPacket
+    Dim dEnd As Date = Now.AddMilliseconds(iMs)
+    SyncLock m_Events
+      Do
+        Dim p As dbPacket = m_Events.Where(Function(x) Not m_Taken.Contains(x) AndAlso (Not bOrdered OrElse CInt(x.Value("EventNo", 0)) > m_LastNo) AndAlso fits(x)).
+                                     OrderBy(Function(x) CInt(x.Value("EventNo", 0))).FirstOrDefault()
+        If p IsNot Nothing Then
+          m_Taken.Add(p)
+          If bOrdered Then m_LastNo = CInt(p.Value("EventNo", 0))
+          Return p
+        End If
+        Dim iLeft As Integer = CInt((dEnd - Now).TotalMilliseconds)
+        If iLeft <= 0 Then Return Nothing
+        Threading.Monitor.Wait(m_Events, iLeft)
+      Loop
+    End SyncLock
+  End Function
+
+  Public Function Connection(sDevice As String, sState As String, Optional iMs As Integer = 5000) As dbPacket
+    Return WaitFor(Function(p) p.Value("Entity") = "CONNECTION" AndAlso p.Value("Device") = sDevice AndAlso
+                     If(sState = "CLEARED", p.Value("Event") = "Remove", p.Value("State") = sState AndAlso p.Value("Event") = "Update"), iMs, True)
+  End Function
+
+  Public Function Device(sDevice As String, sField As String, Optional iMs As Integer = 5000) As dbPacket
+    Return WaitFor(Function(p) p.Value("Entity") = "DEVICE" AndAlso p.Value("Device") = sDevice AndAlso p.HasValue(sField), iMs)
+  End Function
+
+  Public Function Equipment(sState As String, Optional iMs As Integer = 5000) As dbPacket
+    Return WaitFor(Function(p) p.Value("Entity") = "EQUIPMENT" AndAlso p.Value("Values\State") = sState, iMs)
+  End Function
+End Class
