@@ -120,7 +120,7 @@ Public Class AsteriskTests
   <Fact> Public Sub MessagesAreCutAtTheBlankLineAcrossReads()
     m_Eq.Initialize(New dbPacket("Config"))
     m_Eq.m_Session_AsyncText("Event: UserEvent" & vbCrLf & "UserEvent: SetDND" & vbCrLf & "Exten: 2")
-    Assert.Null(m_Log.Device("201", "DndState", 300))
+    Assert.Null(m_Log.Device("201", "DndState", iMs:=300))
     m_Eq.m_Session_AsyncText("01" & vbCrLf & "DNDStatus: 1" & vbCrLf & vbCrLf & "Event: UserEvent" & vbCrLf & "UserEvent: SetCF" & vbCrLf &
                              "Exten: 202" & vbCrLf & "CFStatus: 204" & vbCrLf & vbCrLf & "Event: UserEvent" & vbCrLf & "UserEv")
     Assert.Equal("ON", m_Log.Device("201", "DndState").Value("DndState"))
