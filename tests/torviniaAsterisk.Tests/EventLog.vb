@@ -40,8 +40,10 @@ Public Class EventLog
     Return i
   End Function
 
-  Public Function Connection(sDevice As String, sState As String, Optional iMs As Integer = 5000) As dbPacket
+  ''' <summary>The device's next connection event in the state (CLEARED: removed), on the connection given if any.</summary>
+  Public Function Connection(sDevice As String, sState As String, Optional sConnection As String = "", Optional iMs As Integer = 5000) As dbPacket
     Return WaitFor(Function(p) p.Value("Entity") = "CONNECTION" AndAlso p.Value("Device") = sDevice AndAlso
+                     (sConnection = "" OrElse p.Value("Connection") = sConnection) AndAlso
                      If(sState = "CLEARED", p.Value("Event") = "Remove", p.Value("State") = sState AndAlso p.Value("Event") = "Update"), iMs, True)
   End Function
 
