@@ -75,6 +75,13 @@ Public Class dbPacket
   ''' Read: a Boolean second argument gives the sub-packet (created when True); a node with child elements
   ''' gives its sub-packet; otherwise the text, or the default when the path is missing. Write: as Value.
   ''' </summary>
+  ''' <summary>The n-th child element, counting from 1 (Nothing past the last).</summary>
+  Default Public ReadOnly Property Item(iIndex As Integer) As dbPacket
+    Get
+      Return SubPacket(iIndex, False)
+    End Get
+  End Property
+
   Default Public Property Item(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
@@ -109,6 +116,8 @@ Public Class dbPacket
       End If
       Dim sValue As String = ToText(value)
       If Len(sValue) = 0 AndAlso TypeOf oDefault Is Boolean AndAlso Not CBool(oDefault) Then Exit Property
+      ' A blank for no name at all (an optional name left empty, as in GetEntity(sField, sValue, "", "")) writes nothing
+      If Len(sPath) = 0 AndAlso Len(sValue) = 0 Then Exit Property
       If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement("Packet")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, True)
       If x IsNot Nothing Then x.InnerText = sValue
@@ -277,6 +286,8 @@ Public Class dbPacket
       Return XmlHelper.GetElement(m_xNode, sPath, False)
     End Get
     Set(value As XmlElement)
+      ' Passing XmlElement ByRef (as XmlHelper.GetElement takes it) writes the same node back.
+      If value Is m_xNode Then Exit Property
       If Len(sPath) = 0 Then
         Dim xNew As XmlElement = CType(XmlHelper.gxDoc.ImportNode(value, True), XmlElement)
         If m_xNode IsNot Nothing AndAlso m_xNode.ParentNode IsNot Nothing Then m_xNode.ParentNode.ReplaceChild(xNew, m_xNode)
@@ -630,10 +641,11 @@ Public Class dbFilter : Inherits dbPacket
     If UCase(sOperator) <> "EQ" Then CType(m_xNode.LastChild, XmlElement).SetAttribute("Operator", sOperator)
   End Sub
 
-  ''' <summary>Adds a field beside any of the same name.</summary>
-  Public Sub Add(sField As String, oValue As Object)
+  ''' <summary>Adds a field beside any of the same name (with an operator other than EQ: as its Operator attribute).</summary>
+  Public Sub Add(sField As String, oValue As Object, Optional sOperator As String = "EQ")
     Dim x As XmlElement = XmlHelper.CreateElement(sField)
     x.InnerText = ToText(oValue)
+    If UCase(sOperator) <> "EQ" Then x.SetAttribute("Operator", sOperator)
     m_xNode.AppendChild(x)
   End Sub
 End Class
