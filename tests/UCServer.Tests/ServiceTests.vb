@@ -111,7 +111,9 @@ Public Class ServiceTests
       Assert.Contains("<RequestId>O1</RequestId><Result>SUCCESS</Result>", sAnswer)
       Assert.Contains("<SessionId>" & Client.Value(a.Request("<Command>Get</Command><Entity>Session</Entity><Filter><Host>t1</Host></Filter>"), "Id") & "</SessionId>", sAnswer)
       oReply.Close()
-      Microsoft.ServiceBus.NamespaceManager.CreateFromConnectionString(sEndpoint).DeleteQueue(sKey & ".t1")
+      Dim oQueues As Microsoft.ServiceBus.NamespaceManager = Microsoft.ServiceBus.NamespaceManager.CreateFromConnectionString(sEndpoint)
+      oQueues.DeleteQueue(sKey & ".t1")
+      oQueues.DeleteQueue(sKey)
     End Using
   End Sub
 End Class
