@@ -58,9 +58,9 @@ Public Module Common
     Return False
   End Function
 
-  ''' <summary>"0", "FALSE" or "NO", in any case.</summary>
+  ''' <summary>Empty, "0", "FALSE" or "NO", in any case.</summary>
   Public Function IsFalse(o As Object) As Boolean
-    If o Is Nothing OrElse IsDBNull(o) Then Return False
+    If o Is Nothing OrElse IsDBNull(o) OrElse Len(o) = 0 Then Return True
     Select Case UCase(CStr(o))
       Case "0", "FALSE", "NO" : Return True
     End Select

@@ -127,7 +127,7 @@ dstart:
                 End SyncLock
             End If
 
-            If aMatches.Count = 0 AndAlso Msg.HasValue("CanCreate") AndAlso Not IsFalse(Msg("CanCreate")) Then
+            If aMatches.Count = 0 AndAlso Msg.HasValue("CanCreate") AndAlso (Len(Msg("CanCreate")) = 0 OrElse IsTrue(Msg("CanCreate"))) Then
                 If Len(oValues.Value("Id", "")) = 0 Then oValues.Value("Id") = Msg("Id", sId)
                 If Len(oValues.Value("HostId", "")) = 0 Then oValues.Value("HostId", False) = Msg("HostId", "")
                 Dim oRes As Response = ProcessCreate(Msg)
@@ -351,7 +351,7 @@ dstart:
         oMon.Events = IIf(Len(oMon.Events) = 0, "*", oMon.Events)
         oMon.Fields = FieldList(Msg.SubPacket("Fields", False))
         oMon.FieldPacket = Msg.SubPacket("Fields", False)
-        oMon.ChangesOnly = Msg.HasValue("ChangesOnly") AndAlso Not IsFalse(Msg("ChangesOnly"))
+        oMon.ChangesOnly = Msg.HasValue("ChangesOnly") AndAlso (Len(Msg("ChangesOnly")) = 0 OrElse IsTrue(Msg("ChangesOnly")))
 
         SyncLock Monitors
             For i As Integer = Monitors.Count - 1 To 0 Step -1
