@@ -516,6 +516,11 @@ Public Class dbResult : Inherits dbPacket
     If p IsNot Nothing AndAlso p.Valid Then m_xNode = CType(p.Clone().ToObject, XmlElement)
   End Sub
 
+  ''' <summary>The result text: SUCCESS, FAILURE or PENDING.</summary>
+  Public Overrides Function ToString() As String
+    Return CStr(Value("Result", ""))
+  End Function
+
   Public ReadOnly Property Success As Boolean
     Get
       Return UCase(Value("Result", "")) = "SUCCESS"

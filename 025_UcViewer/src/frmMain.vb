@@ -121,7 +121,7 @@ L1:
         Dim frmT As frmTable
         ' MdiChildren returns an array, so closing windows inside this loop does not disturb the
         ' enumeration.
-        For Each frmT In MdiChildren
+        For Each frmT In MdiChildren.OfType(Of frmTable)
             frmT.Close()
         Next
 
@@ -191,9 +191,8 @@ L1:
 
         Dim frmT As frmTable
         Dim subDB As dbPacket
-        For Each frmT In MdiChildren
+        For Each frmT In MdiChildren.OfType(Of frmTable)
             subDB = New dbPacket("Form")
-            db.Append(subDB)
             subDB.Value("Top") = frmT.Top
             subDB.Value("Left") = frmT.Left
             subDB.Value("Height") = frmT.Height

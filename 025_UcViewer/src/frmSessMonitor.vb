@@ -108,7 +108,7 @@ ErrorHandler:
       ' Only the first ADD event is taken; then the SESSION monitor is ended and a Debug
       ' subscription for that session is sent with the same MonitorId.
       If WaitNew Then
-         If UCase(xPacket.Value("Event")) <> "ADD" Then Exit Sub
+         If sEvent <> "ADD" Then Exit Sub
          WaitNew = False
          SessionId = xPacket.Id
 
@@ -121,7 +121,7 @@ ErrorHandler:
          Exit Sub
       End If
 
-      If UCase(xPacket.Value("Event")) = "UPDATE" Then
+      If sEvent = "UPDATE" Then
          Me.lblApplication.Text = xPacket.Value("Values\Application")
          Me.lblId.Text = xPacket.Value("Values\Id")
          Me.lblStart.Text = xPacket.Value("Values\Start")

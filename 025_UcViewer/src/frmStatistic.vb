@@ -110,10 +110,10 @@ PROC_EXIT:
                 GridUpdateRow(iRow, ValuesPacket, IIf(sEvent = "ADD", Color.FromArgb(0, 255, 0), Color.White))
                 ' This starts the highlight countdown for the new row.
                 Grid.Rows(iRow).HeaderCell.Tag = DelayColor
-            Case "UPDATE", "DELETE"
+            Case "UPDATE", "REMOVE"
                 For iRow = 0 To Grid.Rows.Count - 1
                     If Grid.Rows(iRow).Tag = Rowid Then
-                        If sEvent = "DELETE" Then
+                        If sEvent = "REMOVE" Then
                             '	Show Red until old enough that user notices
                             For iColumn = 0 To Grid.ColumnCount - 1
                                 Grid.Rows(iRow).Cells(iColumn).Style.BackColor = Color.Red
