@@ -73,9 +73,10 @@ L1:
                 SendText("Monitor start: " & sDevice)
 
             Case "MONITORSTOP"
-                sDevice = GetTel(xMessage, "monitorCrossRefID", True)
+                sDevice = Replace(GetTel(xMessage, "monitorCrossRefID", True), "OCG-", "")
                 ocsSess.Devices = Replace(ocsSess.Devices, "," & sDevice & ",", "")
-                SendText("Monitor stop: " & Replace(sDevice, "OCG-", ""))
+                SendText("Monitor stop: " & sDevice)
+                sCommand = sipMonitorStop("OCG-" & sDevice)
 
             Case "SETFORWARDING"
                 sCommand = "<SetForwardingResponse xmlns='http://www.ecma-international.org/standards/ecma-323/csta/ed3' />"
