@@ -313,7 +313,7 @@ Public Class dbPacket
 
   Public Overrides Function ToString() As String
     If Len(ToStringName) > 0 Then Return CStr(Value(ToStringName, ""))
-    Return OuterXml
+    Return InnerText
   End Function
 
   ' ---------------------------------------------------------------------------------------------------------------

@@ -134,7 +134,7 @@ ErrorHandler:
 
       Dim xSubPacket As dbPacket
       xSubPacket = xPacket.SubPacket("Values\Debug", True).Clone("Packet")
-      sEntity = UCase(xSubPacket.Value("Entity", xSubPacket.Value("EntityName", xSubPacket.SubPacket("Entities\Entity", False).Attribute("Type"))))
+      sEntity = UCase(xSubPacket.Value("Entity", xSubPacket.Value("EntityName", If(xSubPacket.SubPacket("Entities\Entity", False), New dbPacket).Attribute("Type"))))
       sDetails = xSubPacket.OuterXml
 
       With Me.Grid
