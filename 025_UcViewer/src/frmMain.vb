@@ -147,9 +147,6 @@ L1:
                 frmT.Fields = subDB.Value("Fields", "")
                 frmT.SnapshotSecs = subDB.Value("SnapshotSecs", 3)
 
-                ' Init runs only after every saved property has been assigned.
-                frmT.Init()
-
                 frmT.MdiParent = Me
                 frmT.Show()
             End If

@@ -425,7 +425,7 @@ ProcError:
 			sMatch &= Me.Grid.Columns(iColumn).HeaderText & ","
 			' Values are looked up by column header text, so the headers must match the packet's
 			' field names.
-			xValue = xPacket.SubPacket(Me.Grid.Columns(iColumn).HeaderText, False)
+			xValue = If(xPacket.SubPacket(Me.Grid.Columns(iColumn).HeaderText, False), New UCClient.dbPacket)
 			' A value with children is shown as its DebugOutput text, otherwise as its plain
 			' string.
 			sValue = CStr(IIf(xValue.Count > 0, xValue.DebugOutput(""), xValue.ToString))

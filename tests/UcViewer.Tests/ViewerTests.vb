@@ -81,11 +81,12 @@ Public Class ViewerTests
     End Sub
 
     <Fact> Public Sub MonitorWindowColoursRowsAsTheyAreAddedUpdatedAndRemoved()
-        Dim f As frmTable = Open(New frmTable With {.Table = "Device", .Fields = "Id,ShortName"})
+        Dim f As frmTable = Open(New frmTable With {.Table = "Device", .Fields = "Id,ShortName,State"})
         Dim sMon As String = MonitorOf("Device")
         Assert.Equal(f.MonitorId, sMon)
         Push(sMon, "ADD", "d1", "<ShortName>201</ShortName>")
         Assert.True(FakeUcServer.WaitUntil(Function() Cell(f.Grid, 0, 1)?.Value = "201"))
+        Assert.Equal("", Cell(f.Grid, 0, 2).Value)
         Assert.Equal(Color.FromArgb(0, 255, 0).ToArgb, Cell(f.Grid, 0, 1).Style.BackColor.ToArgb)
         Push(sMon, "UPDATE", "d1", "<ShortName>202</ShortName>")
         Assert.True(FakeUcServer.WaitUntil(Function() Cell(f.Grid, 0, 1).Value = "202"))
@@ -145,7 +146,25 @@ Public Class ViewerTests
         fx.Run(Sub() f.Close())
     End Sub
 
-    <Fact> Public Sub LayoutSavesOneFormPerTableWindow()
+    ''' <summary>Answers the file dialog that the window thread shows next: types the path and presses its Open/Save button.</summary>
+    Private Sub AnswerFileDialog(sPath As String)
+        Dim dlg As Form = Nothing
+        Assert.True(FakeUcServer.WaitUntil(Function()
+                                               dlg = fx.Ui(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal))
+                                               Return dlg IsNot Nothing
+                                           End Function))
+        fx.Run(Sub()
+                   Dim all As New List(Of Control) From {dlg}
+                   For i As Integer = 0 To Integer.MaxValue
+                       If i >= all.Count Then Exit For
+                       all.AddRange(all(i).Controls.Cast(Of Control))
+                   Next
+                   all.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = sPath
+                   all.OfType(Of Button).First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
+               End Sub)
+    End Sub
+
+    <Fact> Public Sub LayoutSavesTheTableWindowsAndOpensThemAgain()
         Dim t As frmTable = Open(New frmTable With {.Table = "Device", .Fields = "Id,ShortName"})
         srv.Reply = Function(p) If(UCase(p.Value("Command")) = "GETSCHEMA", UCDatabase.StringToPacket("<Packet><Result>SUCCESS</Result><Schema><Field>Id</Field></Schema></Packet>"), Nothing)
         Dim s As frmStatistic = Open(New frmStatistic With {.Table = "Call"})
@@ -154,14 +173,23 @@ Public Class ViewerTests
         fx.Run(Sub()
                    fx.Main.SaveToolStripMenuItem.Enabled = True
                    fx.Main.SaveToolStripMenuItem.PerformClick()
+                   t.Close()
                End Sub)
         Dim layout As dbPacket = UCDatabase.StringToPacket(IO.File.ReadAllText(sFile))
         Assert.Equal(1, layout.SubPackets.Count - 4)
         Assert.Equal("Device", layout.Value("Form\Table"))
-        Assert.Equal("Id,ShortName", layout.Value("Form\Fields"))
+        fx.Main.BeginInvoke(New Action(Sub() fx.Main.OpenLayoutToolStripMenuItem.PerformClick()))
+        AnswerFileDialog(sFile)
+        Dim tables As frmTable() = Nothing
+        Assert.True(FakeUcServer.WaitUntil(Function()
+                                               tables = fx.Ui(Function() fx.Main.MdiChildren.OfType(Of frmTable).ToArray)
+                                               Return tables.Length = 1 AndAlso Len(tables(0).MonitorId) > 0
+                                           End Function))
+        Assert.Equal("Id,ShortName", tables(0).Fields)
+        Assert.Equal(2, fx.Ui(Function() tables(0).Grid.ColumnCount))
         srv.Reply = Nothing
         fx.Run(Sub()
-                   t.Close()
+                   tables(0).Close()
                    s.Close()
                End Sub)
         IO.File.Delete(sFile)
