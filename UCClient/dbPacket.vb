@@ -79,7 +79,7 @@ Public Class dbPacket
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing Then Return If(oDefault, "")
       If Len(sPath) > 0 AndAlso HasChildElements(x) Then Return New dbPacket(x)
       Return x.InnerText
     End Get
@@ -89,14 +89,14 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing. Write: creates the path; a blank value is
+  ''' Read: the text at the path, or the default when it is missing ("" without one: callers read .ToString of it). Write: creates the path; a blank value is
   ''' not written when the second argument is False ("allow blank"); a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
-      If m_xNode Is Nothing Then Return oDefault
+      If m_xNode Is Nothing Then Return If(oDefault, "")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing Then Return If(oDefault, "")
       Return x.InnerText
     End Get
     Set(value As Object)

@@ -9,7 +9,7 @@ Public Class PacketTests
     p.Append(New dbPacket("Item", "Id=x2,Name=Second"))
     Assert.Equal("Second", p.Value("#3\Name"))
     Assert.Equal("First", p.Value("!X1\Name"))
-    Assert.Null(p.Value("Missing"))
+    Assert.Equal("", p.Value("Missing"))
     Assert.Equal("dflt", p.Value("Missing", "dflt"))
     Assert.IsType(Of dbPacket)(p("A"))
     Assert.Equal("1", p("A\B"))
