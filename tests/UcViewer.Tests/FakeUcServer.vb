@@ -5,8 +5,8 @@ Imports UCClient
 
 ''' <summary>
 ''' Test helper: plays the UC server on 127.0.0.1 (a free port) for the program under test. It answers each
-''' request that has a RequestId (but IGNORE) with Reply's packet or SUCCESS (GetId with a SessionId), keeps
-''' every packet it received, and sends what a test pushes to the last client.
+''' request that has a RequestId (but IGNORE) with Reply's packet or SUCCESS (GetId with a SessionId; no licensed
+''' resource is granted), keeps every packet it received, and sends what a test pushes to the last client.
 ''' </summary>
 Public Class FakeUcServer
     Implements IDisposable
@@ -73,6 +73,8 @@ Public Class FakeUcServer
         If Len(sRequestId) = 0 OrElse sRequestId = "IGNORE" Then Exit Sub
         Dim r As dbPacket = If(Reply Is Nothing, Nothing, Reply(p))
         If r Is Nothing Then r = New dbResult("SUCCESS")
+        ' Like a server without licences, it grants no resource.
+        If UCase(p.Value("Command")) = "REQUESTRESOURCE" Then r = New dbResult("FAILURE", "NOPERMISSION")
         If UCase(p.Value("Command", "")) = "GETID" Then r.Value("SessionId") = "S-TEST"
         r.Value("RequestId") = sRequestId
         Send(r.OuterXml)
@@ -90,14 +92,26 @@ Public Class FakeUcServer
 
     ''' <summary>The first packet received that has this Command (and Entity), waiting up to 10 s.</summary>
     Public Function WaitFor(sCommand As String, Optional sEntity As String = "") As dbPacket
+        Return WaitFor(Function(p) String.Equals(CStr(p.Value("Command")), sCommand, StringComparison.OrdinalIgnoreCase) AndAlso (Len(sEntity) = 0 OrElse String.Equals(CStr(p.Value("Entity")), sEntity, StringComparison.OrdinalIgnoreCase)))
+    End Function
+
+    ''' <summary>The first packet received that fits, waiting up to 10 s (Nothing if none came).</summary>
+    Public Function WaitFor(bFits As Func(Of dbPacket, Boolean)) As dbPacket
         Dim found As dbPacket = Nothing
         WaitUntil(Function()
                       SyncLock Received
-                          found = Received.FirstOrDefault(Function(p) String.Equals(CStr(p.Value("Command", "")), sCommand, StringComparison.OrdinalIgnoreCase) AndAlso (Len(sEntity) = 0 OrElse String.Equals(CStr(p.Value("Entity", "")), sEntity, StringComparison.OrdinalIgnoreCase)))
+                          found = Received.FirstOrDefault(bFits)
                       End SyncLock
                       Return found IsNot Nothing
                   End Function)
         Return found
+    End Function
+
+    ''' <summary>Starts a program of bin/ under Mono with these arguments (MONO_IOMAP=all); the test ends it.</summary>
+    Public Shared Function StartProgram(sExe As String, sArgs As String) As Process
+        Dim si As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sExe) & """ " & sArgs) With {.UseShellExecute = False}
+        si.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(si)
     End Function
 
     ''' <summary>Waits until the condition holds or 10 s have passed; gives the condition.</summary>
