@@ -75,6 +75,13 @@ Public Class dbPacket
   ''' Read: a Boolean second argument gives the sub-packet (created when True); a node with child elements
   ''' gives its sub-packet; otherwise the text, or the default when the path is missing. Write: as Value.
   ''' </summary>
+  ''' <summary>The n-th child element, counting from 1 (Nothing past the last).</summary>
+  Default Public ReadOnly Property Item(iIndex As Integer) As dbPacket
+    Get
+      Return SubPacket(iIndex, False)
+    End Get
+  End Property
+
   Default Public Property Item(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
@@ -89,8 +96,9 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing ("" without one: callers read .ToString of it). Write: creates the path; a blank value is
-  ''' not written when the second argument is False ("allow blank"); a packet value replaces the node's content.
+  ''' Read: the text at the path, or the default when it is missing ("" without one, as callers read .ToString of
+  ''' it). Write: creates the path; a blank value is not written when the second argument is False ("allow
+  ''' blank"); a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
@@ -109,6 +117,8 @@ Public Class dbPacket
       End If
       Dim sValue As String = ToText(value)
       If Len(sValue) = 0 AndAlso TypeOf oDefault Is Boolean AndAlso Not CBool(oDefault) Then Exit Property
+      ' A blank for no name at all (an optional name left empty, as in GetEntity(sField, sValue, "", "")) writes nothing
+      If Len(sPath) = 0 AndAlso Len(sValue) = 0 Then Exit Property
       If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement("Packet")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, True)
       If x IsNot Nothing Then x.InnerText = sValue
@@ -145,12 +155,10 @@ Public Class dbPacket
     End Set
   End Property
 
-  ''' <summary>The sub-packet at a path, or the n-th child element (from 1); Nothing when missing.</summary>
+  ''' <summary>The sub-packet at a path, or the n-th child element (from 1); when missing, a packet that is not Valid.</summary>
   Public Property SubPacket(sPath As Object, Optional bCreate As Boolean = False) As dbPacket
     Get
-      Dim x As XmlElement = FindSub(sPath, bCreate)
-      If x Is Nothing Then Return Nothing
-      Return New dbPacket(x)
+      Return New dbPacket(CType(FindSub(sPath, bCreate), XmlNode))
     End Get
     Set(value As dbPacket)
       If value Is Nothing Then
@@ -248,6 +256,12 @@ Public Class dbPacket
       If m_xNode IsNot Nothing Then m_xNode.InnerText = value
     End Set
   End Property
+  ''' <summary>The bytes the packet carries as base64 text (a downloaded file's Data, 019 DownloadPackages).</summary>
+  Public ReadOnly Property Data As Byte()
+    Get
+      Return Convert.FromBase64String(InnerText)
+    End Get
+  End Property
 
   Public Property InnerXml As String
     Get
@@ -273,6 +287,8 @@ Public Class dbPacket
       Return XmlHelper.GetElement(m_xNode, sPath, False)
     End Get
     Set(value As XmlElement)
+      ' Passing XmlElement ByRef (as XmlHelper.GetElement takes it) writes the same node back.
+      If value Is m_xNode Then Exit Property
       If Len(sPath) = 0 Then
         Dim xNew As XmlElement = CType(XmlHelper.gxDoc.ImportNode(value, True), XmlElement)
         If m_xNode IsNot Nothing AndAlso m_xNode.ParentNode IsNot Nothing Then m_xNode.ParentNode.ReplaceChild(xNew, m_xNode)
@@ -313,7 +329,8 @@ Public Class dbPacket
 
   Public Overrides Function ToString() As String
     If Len(ToStringName) > 0 Then Return CStr(Value(ToStringName, ""))
-    Return InnerText
+    If m_xNode IsNot Nothing AndAlso Not HasChildElements(m_xNode) Then Return m_xNode.InnerText
+    Return OuterXml
   End Function
 
   ' ---------------------------------------------------------------------------------------------------------------
@@ -362,19 +379,24 @@ Public Class dbPacket
   End Sub
 
   ''' <summary>
-  ''' Copies every value of p into this packet and returns the changed paths as a comma list
-  ''' ("State,Call\State,"). Blank values of p are not written when bAllowBlank is False.
+  ''' Copies the values of p into this packet and returns the changed paths as a comma list ("State,Call\State,").
+  ''' A blank value of p changes nothing; with bKeepExisting only the fields this packet lacks are added.
   ''' </summary>
-  Public Function Merge(p As dbPacket, Optional bAllowBlank As Boolean = True) As String
-    If p Is Nothing OrElse p.m_xNode Is Nothing Then Return ""
-    If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement(p.Name)
-    Return MergeNode(m_xNode, p.m_xNode, "", bAllowBlank)
+  Public Function Merge(p As dbPacket, Optional bKeepExisting As Boolean = False) As String
+    Return Merge(p, False, Not bKeepExisting)
   End Function
 
-  Private Shared Function MergeNode(xDest As XmlElement, xSrc As XmlElement, sPrefix As String, bAllowBlank As Boolean) As String
+  ''' <summary>Merge that may also write blanks (a monitor's update that clears a field).</summary>
+  Friend Function Merge(p As dbPacket, bAllowBlank As Boolean, bOverwrite As Boolean) As String
+    If p Is Nothing OrElse p.m_xNode Is Nothing Then Return ""
+    If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement(p.Name)
+    Return MergeNode(m_xNode, p.m_xNode, "", bAllowBlank, bOverwrite)
+  End Function
+
+  Private Shared Function MergeNode(xDest As XmlElement, xSrc As XmlElement, sPrefix As String, bAllowBlank As Boolean, bOverwrite As Boolean) As String
     Dim sChanges As String = ""
     For Each a As XmlAttribute In xSrc.Attributes
-      If xDest.GetAttribute(a.Name) <> a.Value Then xDest.SetAttribute(a.Name, a.Value)
+      If xDest.GetAttribute(a.Name) <> a.Value AndAlso (bOverwrite OrElse Not xDest.HasAttribute(a.Name)) Then xDest.SetAttribute(a.Name, a.Value)
     Next
     For Each n As XmlNode In xSrc.ChildNodes
       If n.NodeType <> XmlNodeType.Element Then Continue For
@@ -384,8 +406,9 @@ Public Class dbPacket
           xDest.AppendChild(XmlHelper.gxDoc.ImportNode(n, True))
           sChanges &= sPrefix & n.Name & ","
         Else
+          If Not bOverwrite AndAlso Not HasChildElements(xD) AndAlso Len(xD.InnerText) > 0 Then Continue For
           If Not HasChildElements(xD) AndAlso Len(xD.InnerText) > 0 Then xD.InnerText = ""
-          sChanges &= MergeNode(xD, CType(n, XmlElement), sPrefix & n.Name & "\", bAllowBlank)
+          sChanges &= MergeNode(xD, CType(n, XmlElement), sPrefix & n.Name & "\", bAllowBlank, bOverwrite)
         End If
       Else
         If Len(n.InnerText) = 0 AndAlso Not bAllowBlank Then Continue For
@@ -394,7 +417,7 @@ Public Class dbPacket
           xDest.AppendChild(xD)
           xD.InnerText = n.InnerText
           sChanges &= sPrefix & n.Name & ","
-        ElseIf xD.InnerText <> n.InnerText OrElse HasChildElements(xD) Then
+        ElseIf bOverwrite AndAlso (xD.InnerText <> n.InnerText OrElse HasChildElements(xD)) Then
           xD.InnerText = n.InnerText
           sChanges &= sPrefix & n.Name & ","
         End If
@@ -563,7 +586,7 @@ Public Class dbResult : Inherits dbPacket
   Public ReadOnly Property FirstEntity As dbPacket
     Get
       Dim p As dbPacket = SubPacket("Entities\#1")
-      If p Is Nothing Then p = New dbPacket("Entity")
+      If Not p.Valid Then p = New dbPacket("Entity")
       Return p
     End Get
   End Property
@@ -624,10 +647,11 @@ Public Class dbFilter : Inherits dbPacket
     If UCase(sOperator) <> "EQ" Then CType(m_xNode.LastChild, XmlElement).SetAttribute("Operator", sOperator)
   End Sub
 
-  ''' <summary>Adds a field beside any of the same name.</summary>
-  Public Sub Add(sField As String, oValue As Object)
+  ''' <summary>Adds a field beside any of the same name (with an operator other than EQ: as its Operator attribute).</summary>
+  Public Sub Add(sField As String, oValue As Object, Optional sOperator As String = "EQ")
     Dim x As XmlElement = XmlHelper.CreateElement(sField)
     x.InnerText = ToText(oValue)
+    If UCase(sOperator) <> "EQ" Then x.SetAttribute("Operator", sOperator)
     m_xNode.AppendChild(x)
   End Sub
 End Class

@@ -430,6 +430,7 @@ PROC_ERR:
     ''' Device_DeviceEvent, and it marshals itself to the UI thread. Only ADD events on page 1 are
     ''' shown.
     ''' </summary>
+    Private Delegate Sub Delegate_Event(ByVal sCategory As String, ByVal sEvent As String, ByVal xPacket As dbPacket)
     Private Sub Connections_Update(ByVal sCategory As String, sEvent As String, xPacket As dbPacket)
         On Error GoTo PROC_ERR
         If Not Val(NavPage.Text) = 1 Then Exit Sub
