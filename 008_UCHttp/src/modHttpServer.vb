@@ -29,6 +29,8 @@ over:
         If My.Application.CommandLineArgs.Count > 0 Then
             If My.Application.CommandLineArgs.Item(0) = "-debug" Then
                 pathHTML = "c:\source\suite.25\html.UCserver"
+                If My.Application.CommandLineArgs.Count > 1 Then pathHTML = My.Application.CommandLineArgs.Item(1)
+                If Right(pathHTML, 1) <> "\" And Right(pathHTML, 1) <> "/" Then pathHTML &= "\"
                 InitVars()
                 mQuit.WaitOne()
                 Quit()
@@ -62,6 +64,9 @@ over:
         CurrPath = Path.GetDirectoryName(CurrPath) & "\"
 
         libBranding.LoadBranding()
+        Help.DbSessionHost = AddressOf GetDbSession
+        UCClientUi.HtmlFileHost = AddressOf GetHtmlFile
+        UCClientUi.HtmlExistHost = AddressOf HtmlExist
 
         InitDb()
         gNotInstalled = IsNotInstalled()
@@ -71,8 +76,8 @@ over:
 
         lHttp = New Net.HttpListener
 
-        lHttp.Prefixes.Add("http://+:21080/")
-        lHttp.Prefixes.Add("https://+:21083/")
+        lHttp.Prefixes.Add("http://+:" & Val(GetSetting("Machine\HttpPort", "21080")) & "/")
+        lHttp.Prefixes.Add("https://+:" & Val(GetSetting("Machine\HttpsPort", "21083")) & "/")
 
         lHttp.AuthenticationSchemes = Net.AuthenticationSchemes.Anonymous
 
@@ -94,7 +99,7 @@ over:
         Dim xEntity As Entity
         Dim xResult As dbResult
         Dim scSession As New Session
-        xResult = scSession.AutoConnectService("", "UCHttp", "SVC", "")
+        xResult = scSession.AutoConnectService(UCServer, "UCHttp", "SVC", "")
         xEntity = scSession.dbGetEntity("USER", New dbFilter("ShortName", "SYSTEM", "NE"))
         scSession.Close()
         Return xEntity Is Nothing
@@ -162,7 +167,7 @@ over:
         sFilename = Request.Url.LocalPath
 
         If InStr(Command, "-anonymous") Then
-            scSession = GetDbSession("", "ANONYMOUS", "NOPASSWORD", sHomePage)
+            scSession = GetDbSession("", "$ANON", "NOPASSWORD", sHomePage)
         End If
 
 
@@ -206,6 +211,7 @@ over:
         If Len(sFilename) = 0 Then sFilename = "$NoDatabase.htm"
         If UCase(Right(sFilename, 3)) = "/DB" Then
             html = New HtmlFile(scSession, "DB.XML", Request.Url.Query, xResult)     ' pretending this is Text/XML
+            html.GetParams()
             html.Process(Response)
             buffer = html.GetBytes
             Response.ContentType = "application/xml"
@@ -590,7 +596,7 @@ eh:     DealError(Err.Description & "  @  HtmlExist")
 over:
         Dim cmd As OleDbCommand
         If Len(pathHTML) > 0 Then
-            Return Exist(pathHTML & sFilename)
+            Return Len(LocalFile(pathHTML & sFilename)) > 0
         Else
             If UCase(Left(sFilename, 12)) = "REPORTFILES\" Then
                 HtmlExist = Exist(CurrPath & sFilename)
@@ -603,6 +609,34 @@ over:
         cmd = New OleDbCommand("select 1 from Files where Filename = ?", dbConn)
         cmd.Parameters.AddWithValue("@Filename", sFilename)
         HtmlExist = CBool(cmd.ExecuteScalar())
+    End Function
+
+    Public Function GetHtmlFile(ByVal sFilename As String) As String
+        On Error GoTo eh
+        GoTo over
+eh:     DealError(Err.Description & "  @  GetHtmlFile")
+        Return ""
+over:
+        If Len(pathHTML) = 0 Then Return ""
+        Dim sFile As String = LocalFile(pathHTML & sFilename)
+        If Len(sFile) = 0 Then Return ""
+        Return File.ReadAllText(sFile, encIso)
+    End Function
+
+    ' The file that a path with backslashes names, each part matched whatever its case (pages are asked for upper case).
+    Public Function LocalFile(ByVal sPath As String) As String
+        If File.Exists(sPath) Then Return sPath
+        Dim sFound As String = IIf(Left(sPath, 1) = "/", "/", ".")
+        For Each sPart As String In sPath.Split("\"c, "/"c)
+            If Len(sPart) = 0 Then Continue For
+            Dim sNext As String = Path.Combine(sFound, sPart)
+            If Not Exist(sNext) AndAlso Directory.Exists(sFound) Then
+                sNext = Array.Find(Directory.GetFileSystemEntries(sFound), Function(s) String.Equals(Path.GetFileName(s), sPart, StringComparison.OrdinalIgnoreCase))
+            End If
+            If sNext Is Nothing Then Return ""
+            sFound = sNext
+        Next
+        Return IIf(File.Exists(sFound), sFound, "")
     End Function
 
 End Module

@@ -367,8 +367,8 @@ namespace Galnotec
 			else
 				settings.location = Path.GetDirectoryName(Assembly.GetEntryAssembly().Location);
 
-			if (!settings.location.EndsWith(@"\"))
-				settings.location += @"\";
+			if (!settings.location.EndsWith(Path.DirectorySeparatorChar.ToString()))
+				settings.location += Path.DirectorySeparatorChar;
 
 			if (!Directory.Exists(settings.location))
 				Directory.CreateDirectory(settings.location);

@@ -162,7 +162,12 @@ LocalError:
 		Resume Next
 	End Function
 
-	Public Function GetDbSession(sP1 As String, sP2 As String, sP3 As String, sP4 As String) As UCClient.Session
+	''' <summary>A host's pool of server sessions (the web console's GetDbSession); HtmlFile's [[$Login]] logs in through it.</summary>
+	Public Delegate Function DbSessionSource(sSourceIp As String, sUser As String, sPassword As String, ByRef sErrPage As String) As UCClient.Session
+	Public DbSessionHost As DbSessionSource
+
+	Public Function GetDbSession(sP1 As String, sP2 As String, sP3 As String, ByRef sP4 As String) As UCClient.Session
+		If DbSessionHost IsNot Nothing Then Return DbSessionHost(sP1, sP2, sP3, sP4)
 		Return Nothing
 	End Function
 

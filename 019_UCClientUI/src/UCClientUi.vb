@@ -435,8 +435,13 @@ HandleError:
         DealError(Err.Description & "  @  UCClientUI.GetDisplayName")
         Resume Next
     End Function
+    ''' <summary>A host's own page files (the web console's folder); without them HtmlFile reads the resources.</summary>
+    Public HtmlFileHost As Func(Of String, String)
+    Public HtmlExistHost As Func(Of String, Boolean)
+
     Friend Function HtmlExist(sFilename As String) As Boolean
         On Error GoTo HandleError
+        If HtmlExistHost IsNot Nothing Then Return HtmlExistHost(sFilename)
 
         Return True
 
@@ -451,6 +456,7 @@ HandleError:
 
 
         Dim ores As Object
+        If HtmlFileHost IsNot Nothing Then Return HtmlFileHost(sFilename)
 
         ores = My.Resources.ResourceManager.GetObject(UCase(sFilename))
         If ores Is Nothing Then Return ""
