@@ -47,7 +47,7 @@ namespace TenantManager
 		    _machinename = Machinename;
 			try
 			{
-				_serviceRootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Machinename).OpenSubKey(_servicesRegKeyPath);
+				_serviceRootKey = Advapi32.RemoteRegistry.OpenRemoteBaseKey(RegistryHive.LocalMachine, Machinename).OpenSubKey(_servicesRegKeyPath);
 			}
 			catch (IOException x)
 			{

@@ -72,7 +72,7 @@ namespace BrandingLib
 				}
 				else
 				{
-					input = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + "\\" + resfile;
+					input = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), resfile);
 				}
 			}
 			catch (Exception ex)

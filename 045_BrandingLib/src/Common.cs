@@ -43,6 +43,11 @@ namespace BrandingLib
 
 		private static object mrDebug = RuntimeHelpers.GetObjectValue(new object());
 
+		public static void DealError(string sError)
+		{
+			UCClient.Common.DealError(sError);
+		}
+
 		[MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
 		public static bool IsV3()
 		{
