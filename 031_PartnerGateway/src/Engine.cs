@@ -9,7 +9,7 @@ using System.Diagnostics;
 
 namespace PartnerGateway
 {
-	internal static class Engine
+	internal static partial class Engine
 	{
 		private static readonly TraceSource tracer = new TraceSource("PartnerGateway");
 
