@@ -498,9 +498,6 @@ namespace UCRecorder
                             case "SENSE":
                                 recorder = new RetellDriver();
                                 break;
-                            case "EYESDN":
-                                recorder = new InnoventifDriver();
-                                break;
                             case "HYPER":
                                 recorder = new SumihiroDriver();
                                 break;
@@ -712,7 +709,7 @@ namespace UCRecorder
                         c.CallerTel = e.Connection.CallerTel;
                     if (!e.Connection.DeviceId.Equals(Guid.Empty))
                         c.DeviceId = e.Connection.DeviceId;
-                    if (e.Connection.Direction != CallDirection.Unknown)
+                    if (e.Connection.Direction != ConnectionDirection.Unknown)
                         c.Direction = e.Connection.Direction;
                     if (e.Connection.State != ConnectionState.Unknown)
                         c.State = e.Connection.State;
