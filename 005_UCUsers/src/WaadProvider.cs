@@ -139,7 +139,7 @@ namespace UCUsers
             var authenticationContext = new AuthenticationContext(authority);
             var credential = new ClientCredential(clientId, clientSecret);
             OnLog(string.Format("Acquiring WAAD Graph access token for tenant {0}", tenant), 1);
-            AuthenticationResult result = authenticationContext.AcquireToken(aadInstance, credential);
+            AuthenticationResult result = authenticationContext.AcquireTokenAsync(aadInstance, credential).Result;
 
             return result.AccessToken;
         }
