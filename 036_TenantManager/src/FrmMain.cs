@@ -188,7 +188,7 @@ namespace TenantManager
                 new DgvColumnSetting("State", "State", false, 10, 40, 12, DataGridViewAutoSizeColumnMode.None, 10),
                  new DgvColumnSetting("Server","Server",false,10,40,13,DataGridViewAutoSizeColumnMode.None,10),
                 new DgvColumnSetting("connectstring","connectstring",false,10,40,14,DataGridViewAutoSizeColumnMode.None,10),
-                new DgvColumnSetting("imagebase","imagebase",false,10,40,15,DataGridViewAutoSizeColumnMode.None,10),
+                new DgvColumnSetting("Imagebase","imagebase",false,10,40,15,DataGridViewAutoSizeColumnMode.None,10),
             };
 
 

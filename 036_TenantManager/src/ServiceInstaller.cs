@@ -13,7 +13,7 @@ namespace TenantManager
 
         public static ServiceState GetServiceStatus(string serviceName)
         {
-            return GetServiceStatus(null, serviceName);
+            return GetServiceStatus(".", serviceName);
         }
 
         public static ServiceState GetServiceStatus(string machineName, string serviceName)

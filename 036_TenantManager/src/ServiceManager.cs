@@ -66,7 +66,7 @@ namespace TenantManager
         private void Initialise()
         {
             string installationPath = new Uri(Assembly.GetExecutingAssembly().CodeBase).LocalPath;
-            InstallationDirectory = installationPath.Substring(0, installationPath.LastIndexOf("\\", StringComparison.Ordinal) + 1);
+            InstallationDirectory = installationPath.Substring(0, installationPath.LastIndexOf(Path.DirectorySeparatorChar) + 1);
             LocalServices.Clear();
             foreach (var service in GetUpdatedLocalServicesList())
             {

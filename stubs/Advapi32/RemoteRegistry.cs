@@ -1,6 +1,7 @@
 // Stand-in for the remote registry service: Mono has no remote registry access (RegistryKey.OpenRemoteBaseKey throws
-// NotImplementedException), so this machine's own registry answers for this machine, and any other machine is
-// reported unreachable, as Windows does when the remote registry can't be reached.
+// NotImplementedException), so this machine's own registry answers for this machine (with the service control
+// manager's key, as on any machine), and any other machine is reported unreachable, as Windows does when the remote
+// registry can't be reached.
 using System;
 using System.IO;
 using System.Net;
@@ -18,7 +19,13 @@ namespace Advapi32
             }
             catch (NotImplementedException)
             {
-                if (IsThisMachine(machineName)) return RegistryKey.OpenBaseKey(hKey, RegistryView.Default);
+                if (IsThisMachine(machineName))
+                {
+                    RegistryKey baseKey = RegistryKey.OpenBaseKey(hKey, RegistryView.Default);
+                    // The service control manager's database is always there on a machine.
+                    if (hKey == RegistryHive.LocalMachine) baseKey.CreateSubKey(ServiceControlManager.ServicesKey).Close();
+                    return baseKey;
+                }
                 throw new IOException("The network path was not found: " + machineName);
             }
         }

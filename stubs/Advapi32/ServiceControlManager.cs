@@ -12,30 +12,43 @@ namespace Advapi32
     public class ServiceControlManager
     {
         public const string ServicesKey = @"SYSTEM\CurrentControlSet\services";
-        private readonly RegistryKey _services;
+        private readonly string _machineName;
 
         public ServiceControlManager(string machineName)
         {
-            _services = RemoteRegistry.OpenRemoteBaseKey(RegistryHive.LocalMachine, machineName).CreateSubKey(ServicesKey);
-            if (_services == null) throw new IOException("The service control manager is not reachable.");
+            _machineName = machineName;
+            Services().Close();
+        }
+
+        // Opened anew for each use: Mono's registry doesn't show one handle's changes through another older one.
+        internal RegistryKey Services()
+        {
+            RegistryKey services = RemoteRegistry.OpenRemoteBaseKey(RegistryHive.LocalMachine, _machineName).CreateSubKey(ServicesKey);
+            if (services == null) throw new IOException("The service control manager is not reachable.");
+            return services;
         }
 
         public ServiceHandle OpenService(string serviceName)
         {
-            RegistryKey key = _services.OpenSubKey(serviceName, true);
-            return key == null || key.GetValue("ImagePath") == null ? null : new ServiceHandle(_services, serviceName, key);
+            using (RegistryKey services = Services())
+            using (RegistryKey key = services.OpenSubKey(serviceName))
+            {
+                return key == null || key.GetValue("ImagePath") == null ? null : new ServiceHandle(this, serviceName);
+            }
         }
 
         public ServiceHandle CreateService(string serviceName, string displayName, int serviceType, int startType, int errorControl, string binaryPathName)
         {
             if (OpenService(serviceName) != null) throw new InvalidOperationException("The specified service already exists.");
-            RegistryKey key = _services.CreateSubKey(serviceName);
-            key.SetValue("DisplayName", displayName);
-            key.SetValue("ImagePath", binaryPathName, RegistryValueKind.ExpandString);
-            key.SetValue("Type", serviceType, RegistryValueKind.DWord);
-            key.SetValue("Start", startType, RegistryValueKind.DWord);
-            key.SetValue("ErrorControl", errorControl, RegistryValueKind.DWord);
-            key.Flush();
+            using (RegistryKey services = Services())
+            using (RegistryKey key = services.CreateSubKey(serviceName))
+            {
+                key.SetValue("DisplayName", displayName);
+                key.SetValue("ImagePath", binaryPathName, RegistryValueKind.ExpandString);
+                key.SetValue("Type", serviceType, RegistryValueKind.DWord);
+                key.SetValue("Start", startType, RegistryValueKind.DWord);
+                key.SetValue("ErrorControl", errorControl, RegistryValueKind.DWord);
+            }
             return OpenService(serviceName);
         }
     }
@@ -43,19 +56,25 @@ namespace Advapi32
     public class ServiceHandle
     {
         public const int Stopped = 1, Running = 4;
-        private readonly RegistryKey _services, _key;
+        private readonly ServiceControlManager _scm;
         private readonly string _name;
 
-        internal ServiceHandle(RegistryKey services, string name, RegistryKey key)
+        internal ServiceHandle(ServiceControlManager scm, string name)
         {
-            _services = services;
+            _scm = scm;
             _name = name;
-            _key = key;
+        }
+
+        private RegistryKey Key()
+        {
+            using (RegistryKey services = _scm.Services())
+                return services.OpenSubKey(_name, true) ?? throw new InvalidOperationException("The specified service does not exist as an installed service.");
         }
 
         private Process RunningProcess()
         {
-            object pid = _key.GetValue("ProcessId");
+            object pid;
+            using (RegistryKey key = Key()) pid = key.GetValue("ProcessId");
             if (pid == null) return null;
             try
             {
@@ -76,7 +95,8 @@ namespace Advapi32
         public void Start()
         {
             if (RunningProcess() != null) throw new InvalidOperationException("An instance of the service is already running.");
-            string imagePath = ((string)_key.GetValue("ImagePath")).Trim();
+            string imagePath;
+            using (RegistryKey key = Key()) imagePath = ((string)key.GetValue("ImagePath")).Trim();
             string exe, args;
             int end = imagePath.StartsWith("\"") ? imagePath.IndexOf('"', 1) + 1 : imagePath.IndexOf(".exe", StringComparison.OrdinalIgnoreCase) + 4;
             if (end < 4) end = imagePath.Length;
@@ -95,8 +115,7 @@ namespace Advapi32
                 info.Arguments = args;
             }
             Process p = Process.Start(info);
-            _key.SetValue("ProcessId", p.Id, RegistryValueKind.DWord);
-            _key.Flush();
+            using (RegistryKey key = Key()) key.SetValue("ProcessId", p.Id, RegistryValueKind.DWord);
             Trace.WriteLine($"service {_name} started as process {p.Id}");
         }
 
@@ -106,22 +125,22 @@ namespace Advapi32
             if (p == null) throw new InvalidOperationException("The service has not been started.");
             p.Kill();
             p.WaitForExit(10000);
-            _key.DeleteValue("ProcessId", false);
-            _key.Flush();
+            using (RegistryKey key = Key()) key.DeleteValue("ProcessId", false);
         }
 
         public void ChangeConfig(string binaryPathName, string displayName)
         {
-            if (binaryPathName != null) _key.SetValue("ImagePath", binaryPathName, RegistryValueKind.ExpandString);
-            if (displayName != null) _key.SetValue("DisplayName", displayName);
-            _key.Flush();
+            using (RegistryKey key = Key())
+            {
+                if (binaryPathName != null) key.SetValue("ImagePath", binaryPathName, RegistryValueKind.ExpandString);
+                if (displayName != null) key.SetValue("DisplayName", displayName);
+            }
         }
 
         public void Delete()
         {
             if (RunningProcess() != null) Stop();
-            _services.DeleteSubKeyTree(_name);
-            _services.Flush();
+            using (RegistryKey services = _scm.Services()) services.DeleteSubKeyTree(_name);
         }
     }
 }
