@@ -268,7 +268,7 @@ namespace TenantManager
 
         private void MFormClosing(object sender, FormClosingEventArgs e)
         {
-            if (e.CloseReason == CloseReason.UserClosing)
+            if (e.CloseReason == CloseReason.UserClosing && this.DialogResult == DialogResult.None)
             {
                 e.Cancel = true;
                 this.DialogResult = DialogResult.Cancel;
