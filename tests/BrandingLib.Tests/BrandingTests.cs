@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using System.IO;
-using System.Reflection;
 using System.Resources;
 using UCClient.Interfaces;
 using Xunit;
@@ -38,7 +37,7 @@ namespace BrandingLib.Tests
         /// <summary>Loads the plug-in the way 019/041 do: the class BrandingLib.Branding from the DLL's path.</summary>
         private static IBranding Load()
         {
-            return (IBranding)Assembly.LoadFrom(typeof(Branding).Assembly.Location).CreateInstance("BrandingLib.Branding");
+            return (IBranding)UCClient.Common.CreateNetObjectFrom(typeof(Branding).Assembly.Location, "BrandingLib.Branding");
         }
 
         [Fact]
