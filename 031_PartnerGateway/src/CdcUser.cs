@@ -256,11 +256,11 @@ namespace PartnerGateway
             int newLength = 0;
             lock (((ICollection)this.actionQueue).SyncRoot)
             {
-                for (int a = this.actionQueue.Keys.Count - 1; a > 0; a--)
+                for (int a = this.actionQueue.Keys.Count - 1; a >= 0; a--)
                 {
                     List<UserAction> actions = this.actionQueue[this.actionQueue.Keys[a]];
 
-                    for (int b = actions.Count - 1; b > 0; b--)
+                    for (int b = actions.Count - 1; b >= 0; b--)
                     {
                         if (action.Contains(actions[b].Name))
                         {

@@ -1,0 +1,135 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
+using System.Threading;
+using Newtonsoft.Json.Linq;
+using PartnerGateway.CdcEnums;
+using UCClient;
+using Xunit;
+using CdcObject = PartnerGateway.CdcObjects.Object;
+using Action = PartnerGateway.CdcEnums.Action;
+
+namespace PartnerGateway.Tests
+{
+    public class PartnerGatewayTests
+    {
+        private static readonly Type engine = typeof(CdcUser).Assembly.GetType("PartnerGateway.Engine");
+
+        static PartnerGatewayTests()
+        {
+            engine.GetField("CdcUsers", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, new List<CdcUser>());
+        }
+
+        private static dbPacket Connection(string id, string state, string direction = "I", string external = "1")
+        {
+            var packet = new dbPacket("Packet");
+            packet.set_Value("Id", null, id);
+            dbPacket values = packet.get_SubPacket("Values", true);
+            values.set_Value("State", null, state);
+            values.set_Value("Direction", null, direction);
+            values.set_Value("External", null, external);
+            values.set_Value("CallerTel", null, "0201");
+            values.set_Value("CalledTel", null, "301");
+            values.set_Value("CallId", null, "call-" + id);
+            return packet;
+        }
+
+        [Fact]
+        public void ConnectionStatesMapToCrmActions()
+        {
+            var cti = new CdcObject("DEMO");
+            int changes = 0;
+            cti.ActionsChanged += (s, e) => changes++;
+
+            cti.UpdateAction(Connection("c1", "RINGING"));
+            var action = cti.Actions.Single();
+            Assert.Equal(Action.ACTION_DIALINGCALL, action.Perform);
+            Assert.Equal(CallType.CALLTYPE_INCOMING, action.Call.CallDirection);
+            Assert.Equal("0201", action.Call.CallerNumber.Number);
+            Assert.Equal("1", action.Call.CallId);
+
+            cti.UpdateAction(Connection("c1", "CONNECTED"));
+            Assert.Equal(Action.ACTION_ANSWERCALL, action.Perform);
+            cti.UpdateAction(Connection("c1", "HELD"));
+            Assert.Equal(Action.ACTION_HOLDCALL, action.Perform);
+            cti.UpdateAction(Connection("c1", "DISCONNECTED"));
+            Assert.Equal(Action.ACTION_HANGUPCALL, action.Perform);
+            Assert.NotEqual("", action.Call.HangupTime);
+            Assert.Equal(4, changes);
+
+            // A state the CRM takes no action on creates nothing, and an unknown disconnected call is ignored.
+            cti.UpdateAction(Connection("c2", "DIALTONE", "?", "0"));
+            Assert.Equal(Action.ACTION_IGNORE, cti.Actions.Last().Perform);
+            cti.UpdateAction(Connection("c3", "DISCONNECTED"));
+            cti.UpdateAction(Connection("c4", "COMPLETED"));
+            Assert.Equal(2, cti.Actions.Count);
+
+            // An outgoing internal call.
+            cti.UpdateAction(Connection("c5", "RINGBACK", "O", "0"));
+            Assert.Equal(CallType.CALLTYPE_INTERNAL, cti.Actions.Last().Call.CallDirection);
+        }
+
+        [Fact]
+        public void RemovingQueuedActionsRemovesEveryOneOfThoseNames()
+        {
+            var user = new CdcUser("u", "p", "", "dev-1", "1.0", "DEMO", 0, new Session());
+            try
+            {
+                DateTimeOffset later = DateTimeOffset.UtcNow.AddHours(1);
+                user.EnqueueAction(later, CdcUser.UserActionName.ReadCommands);
+                user.EnqueueAction(later.AddSeconds(1), CdcUser.UserActionName.UpdateStatus);
+                user.EnqueueAction(later.AddSeconds(2), CdcUser.UserActionName.ReadCommands);
+                Thread.Sleep(500);
+                Assert.Equal(2, user.RemoveQueuedActions(CdcUser.UserActionName.ReadCommands));
+                Assert.Equal(1, user.RemoveQueuedActions(CdcUser.UserActionName.UpdateStatus));
+                Assert.Equal(0, user.RemoveQueuedActions(CdcUser.UserActionName.ReadCommands, CdcUser.UserActionName.UpdateStatus));
+            }
+            finally
+            {
+                user.Dispose();
+            }
+        }
+
+        [Fact]
+        public void CrmCommandIsReadAndItsResultReportedToTheCrm()
+        {
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            var crm = new CdcWebService.Service(port);
+            crm.Start();
+            engine.GetField("switchWebServiceUrl", BindingFlags.NonPublic | BindingFlags.Static)
+                .SetValue(null, $"http://127.0.0.1:{port}/Switch/Switch.asmx");
+            var user = new CdcUser("alice@acme", "pw", "", "dev-2", "1.0", "DEMO", 0, new Session());
+            try
+            {
+                // The user finds its web service, reads its settings and reports its (empty) status.
+                Assert.True(SpinWait.SpinUntil(() => Status(port, "alice@acme") != null, 15000));
+                Assert.Empty(Status(port, "alice@acme")["Actions"]);
+
+                // The CRM hangs up a call that UC doesn't know: the user reports it hung up.
+                new WebClient().DownloadString($"http://127.0.0.1:{port}/Crm/Command?participantId=alice%40acme&Perform={(int)Command.COMMAND_HANGUP}&CallId=77");
+                Assert.True(SpinWait.SpinUntil(() => Status(port, "alice@acme")["Actions"].Any(), 15000));
+                JToken action = Status(port, "alice@acme")["Actions"].Single();
+                Assert.Equal((int)Action.ACTION_HANGUPCALL, (int)action["Perform"]);
+                Assert.Equal("77", (string)action["Call"]["CallId"]);
+                Assert.Contains(1, user.ProcessedCommands);
+            }
+            finally
+            {
+                user.Dispose();
+                crm.Stop();
+            }
+        }
+
+        private static JObject Status(int port, string participant)
+        {
+            string s = new WebClient().DownloadString($"http://127.0.0.1:{port}/Crm/Status?participantId={Uri.EscapeDataString(participant)}");
+            return s == "null" ? null : JObject.Parse(s);
+        }
+    }
+}
