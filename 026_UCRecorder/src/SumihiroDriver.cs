@@ -411,6 +411,7 @@ namespace UCRecorder
             {
                 if (NextRetry > DateTime.Now)
                 {
+                    Thread.Sleep(100);
                     continue;
                 }
 
