@@ -129,7 +129,7 @@ Public Class dbPacket
     If value Is Nothing OrElse IsDBNull(value) Then Return ""
     If TypeOf value Is Date Then Return CDate(value).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
     If TypeOf value Is Boolean Then Return If(CBool(value), "1", "0")
-    Return CStr(value)
+    Return If(TypeOf value Is IConvertible, CStr(value), value.ToString())
   End Function
 
   Private Shared Function HasChildElements(x As XmlNode) As Boolean

@@ -709,9 +709,9 @@ namespace UCRecorder
                         c.CallerTel = e.Connection.CallerTel;
                     if (!e.Connection.DeviceId.Equals(Guid.Empty))
                         c.DeviceId = e.Connection.DeviceId;
-                    if (e.Connection.Direction != ConnectionDirection.Unknown)
+                    if (e.Connection.Direction != ConnectionDirection.Empty)
                         c.Direction = e.Connection.Direction;
-                    if (e.Connection.State != ConnectionState.Unknown)
+                    if (e.Connection.State != ConnectionState.Empty)
                         c.State = e.Connection.State;
                     if (!string.IsNullOrEmpty(e.Connection.Filename))
                         c.Filename = e.Connection.Filename;
