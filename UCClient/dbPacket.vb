@@ -96,14 +96,14 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing. Write: creates the path; a blank value is
+  ''' Read: the text at the path, or the default when it is missing ("" without one: C# callers call ToString() on it). Write: creates the path; a blank value is
   ''' not written when the second argument is False ("allow blank"); a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
-      If m_xNode Is Nothing Then Return oDefault
+      If m_xNode Is Nothing Then Return If(oDefault, "")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing Then Return If(oDefault, "")
       Return x.InnerText
     End Get
     Set(value As Object)
