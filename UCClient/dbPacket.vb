@@ -86,7 +86,7 @@ Public Class dbPacket
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing Then Return If(oDefault, "")
       If Len(sPath) > 0 AndAlso HasChildElements(x) Then Return New dbPacket(x)
       Return x.InnerText
     End Get
@@ -96,8 +96,9 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing ("" without one: C# callers call ToString() on it). Write: creates the path; a blank value is
-  ''' not written when the second argument is False ("allow blank"); a packet value replaces the node's content.
+  ''' Read: the text at the path, or the default when it is missing ("" without one, as callers read .ToString of
+  ''' it). Write: creates the path; a blank value is not written when the second argument is False ("allow
+  ''' blank"); a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
@@ -537,6 +538,11 @@ Public Class dbResult : Inherits dbPacket
     MyBase.New("Packet")
     If p IsNot Nothing AndAlso p.Valid Then m_xNode = CType(p.Clone().ToObject, XmlElement)
   End Sub
+
+  ''' <summary>The result text: SUCCESS, FAILURE or PENDING.</summary>
+  Public Overrides Function ToString() As String
+    Return CStr(Value("Result", ""))
+  End Function
 
   Public ReadOnly Property Success As Boolean
     Get
