@@ -47,7 +47,7 @@ namespace TenantManager
 		    _machinename = Machinename;
 			try
 			{
-				_serviceRootKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Machinename).OpenSubKey(_servicesRegKeyPath);
+				_serviceRootKey = Advapi32.RemoteRegistry.OpenRemoteBaseKey(RegistryHive.LocalMachine, Machinename).OpenSubKey(_servicesRegKeyPath);
 			}
 			catch (IOException x)
 			{
@@ -66,7 +66,7 @@ namespace TenantManager
         private void Initialise()
         {
             string installationPath = new Uri(Assembly.GetExecutingAssembly().CodeBase).LocalPath;
-            InstallationDirectory = installationPath.Substring(0, installationPath.LastIndexOf("\\", StringComparison.Ordinal) + 1);
+            InstallationDirectory = installationPath.Substring(0, installationPath.LastIndexOf(Path.DirectorySeparatorChar) + 1);
             LocalServices.Clear();
             foreach (var service in GetUpdatedLocalServicesList())
             {
