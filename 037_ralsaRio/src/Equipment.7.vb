@@ -29,10 +29,10 @@ L1:
 
         Dim MonitorId As Integer, Rc As Short
         PostEquipmentInformation("Monitoring: " & sDevice)
-        Rc = CteApi.mtMonitorDeviceBegin(sDevice, MonitorId)
-        If Rc <> 0 Then PostEquipmentInformation("Error: " & CteApi.cteGetText("Failure", Rc))
         ' Set before the response arrives, so calls made in the meantime are queued.
         MonitorWait = True
+        Rc = CteApi.mtMonitorDeviceBegin(sDevice, MonitorId)
+        If Rc <> 0 Then PostEquipmentInformation("Error: " & CteApi.cteGetText("Failure", Rc))
         If Rc = 0 Then
             ' ONLINE means the request was accepted. MonitorId is filled in by
             ' MONITORDEVICEBEGINRESP.

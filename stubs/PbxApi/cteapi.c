@@ -164,10 +164,14 @@ short mtQueryCall(short dev, short call, int *trans)
     return 0;
 }
 
+/* Handles are handed out in turn, as a switch issues fresh ones: a late release of an ended session
+   (the driver releases 250 ms after its last command) then frees no newer session. */
 short mtAcquire(char **dn, unsigned char prio, int *trans)
 {
+    static int next;
     LOCKED(
-        if (pbx_device_find(*dn)) for (int i = 0; i < PBX_MAXDEV; i++) if (!acqs[i][0]) {
+        if (pbx_device_find(*dn)) for (int k = 0, i; k < PBX_MAXDEV; k++) if (!acqs[i = (next + k) % PBX_MAXDEV][0]) {
+            next = i + 1;
             snprintf(acqs[i], 32, "%s", *dn);
             unsigned char *r = msg(ACQUIRE_RESP, 1);
             put16(r, 0, 101 + i); putstr(r, 2, *dn, 25);

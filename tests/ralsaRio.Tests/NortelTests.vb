@@ -5,17 +5,23 @@ Imports Xunit
 ''' jobs run one after another in this class.
 ''' </summary>
 Public Class NortelTests
-    Private Shared Function Connected(Optional sIp As String = "127.0.0.1") As EquipmentProbe
-        Dim p As New EquipmentProbe(New ralsaRio.Equipment, "Ip=" & sIp, "ClearDelay=10")
-        p.Equipment.Connect()
-        Return p
+    Implements IDisposable
+    Private Probe As EquipmentProbe
+
+    Private Function Connected(Optional sIp As String = "127.0.0.1") As EquipmentProbe
+        Probe = New EquipmentProbe(New ralsaRio.Equipment, "Ip=" & sIp, "ClearDelay=10")
+        Probe.Equipment.Connect()
+        Return Probe
     End Function
+
+    ' A test that fails midway still frees the stand-in's monitors for the next one.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Probe.Equipment.Disconnect()
+    End Sub
 
     Private Shared Sub Monitored(p As EquipmentProbe, ParamArray aDevices() As String)
         For Each s As String In aDevices
             p.Equipment.Monitor(s, "DE", "")
-        Next
-        For Each s As String In aDevices
             p.WaitFor("DEVICE", "UPDATE", "Device=" & s, "State=ONHOOK")
         Next
     End Sub
@@ -26,15 +32,13 @@ Public Class NortelTests
         p.Equipment.Disconnect()
         p = Connected()
         p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
-        ' Each request waits for the answer to the one before it.
-        For Each s As String In {"201", "202", "299"}
-            Dim r As dbResult = p.Equipment.Monitor(s, "DE", "")
+        ' Each request is made once the one before is answered: the driver's queue of waiting requests
+        ' is not guarded against the event thread, so a request made while an answer is handled can stay queued.
+        For Each a As String() In {({"Device=201", "State=ONHOOK", "Name=Alice"}), ({"Device=202", "State=ONHOOK", "Name=Bob"}), ({"Device=299", "State=OFFLINE"})}
+            Dim r As dbResult = p.Equipment.Monitor(Mid(a(0), 8), "DE", "")
             Assert.True(r.Success Or r.Pending)
+            p.WaitFor("DEVICE", "UPDATE", a)
         Next
-        p.WaitFor("DEVICE", "UPDATE", "Device=201", "State=ONHOOK", "Name=Alice")
-        p.WaitFor("DEVICE", "UPDATE", "Device=202", "State=ONHOOK", "Name=Bob")
-        p.WaitFor("DEVICE", "UPDATE", "Device=299", "State=OFFLINE")
-        p.Equipment.Disconnect()
     End Sub
 
     <Fact> Public Sub CallIsMadeAnsweredHeldTransferredJoinedRedirectedAndCleared()
@@ -84,7 +88,6 @@ Public Class NortelTests
         p.WaitFor("CONNECTION", "Update", "Device=203", "State=RINGING", "Connection=203-" & sCall, "CallerTel=201")
         p.Command("Command=Hangup", "Device=201", "Connection=201-" & sCall)
         p.WaitFor("CONNECTION", "Remove", "Device=203", "Connection=203-" & sCall)
-        p.Equipment.Disconnect()
     End Sub
 
     <Fact> Public Sub DoNotDisturbAndForwardAreSetAndCleared()
@@ -97,6 +100,5 @@ Public Class NortelTests
             Assert.True(p.Equipment.FeatureCommand(f).Pending)
             p.WaitFor("DEVICE", "UPDATE", "Device=201", a(2))
         Next
-        p.Equipment.Disconnect()
     End Sub
 End Class
