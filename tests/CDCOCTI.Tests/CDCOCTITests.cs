@@ -25,6 +25,7 @@ namespace CDCOCTI.Tests
             string regPath = @"Software\Fabrikam Software\CTI Data Connector for Salesforce 5\OCTI";
             try
             {
+                using (ConnectorLock.Take())
                 using (Process octi = Process.Start(info))
                 {
                     string banner = octi.StandardOutput.ReadLine();

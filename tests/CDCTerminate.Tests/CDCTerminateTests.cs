@@ -78,6 +78,7 @@ namespace CDCTerminate.Tests
             Registry.CurrentUser.DeleteSubKeyTree(basePath + @"\OCTI", false);
             string logs = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "CTI Data Connector for Salesforce 5");
             bool hadLogs = Directory.Exists(logs);
+            IDisposable theConnector = ConnectorLock.Take();
             Run("/restartocti", false);
             Process connector = null;
             try
@@ -90,6 +91,7 @@ namespace CDCTerminate.Tests
             {
                 connector?.Kill();
                 connector?.WaitForExit(5000);
+                theConnector.Dispose();
                 if (!hadLogs && Directory.Exists(logs)) Directory.Delete(logs, true);
             }
         }
