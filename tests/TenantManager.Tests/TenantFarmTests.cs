@@ -60,7 +60,8 @@ namespace TenantManager.Tests
             sm.LocalServices.Clear();
             Assert.Equal(22050, sm.GetNextFreePort(22050, 10));
 
-            // The block after the highest tenant port, moved on past a port that is in use.
+            // The block after the highest tenant port, moved on past a port that is in use. The ports after it are
+            // the machine's own (other programs' connections may hold them), so the block may move on further.
             var listener = new TcpListener(IPAddress.Loopback, 0);
             listener.Start();
             try
@@ -71,7 +72,7 @@ namespace TenantManager.Tests
                     client.Connect(IPAddress.Loopback, busy);
                     sm.LocalServices.Add(new Service { Port = (busy - 15).ToString() });
                     int port = sm.GetNextFreePort(22050, 10);
-                    Assert.Equal(busy + 1, port);
+                    Assert.True(port > busy, port + " is not past " + busy);
                 }
             }
             finally
