@@ -55,6 +55,10 @@ namespace SipPhoneStandIn
         /// <summary>Registered: the driver took the REGISTER; Refused: it turned the digest down.</summary>
         public bool Registered, Refused;
         public readonly ManualResetEvent RegisterDone = new ManualResetEvent(false);
+        // The INFOs waiting for the answer to the one sent before: a handset sends its next event once the last is taken,
+        // so the driver, which reads datagrams on several threads, gets them in order.
+        readonly Queue<string> infos = new Queue<string>();
+        bool infoOut;
 
         public SipPhone(PhoneSet set, string ext, string name, int driverPort, string password)
         {
@@ -127,7 +131,12 @@ namespace SipPhoneStandIn
             string start = lines[0];
             if (start.StartsWith("SIP/2.0"))
             {
-                // Answers to this phone's own requests: only the REGISTER's matter.
+                // Answers to this phone's own requests: an INFO's lets the next one go, and the REGISTER's.
+                if (H("CSeq").EndsWith("INFO"))
+                {
+                    if (infos.Count > 0) Send(infos.Dequeue()); else infoOut = false;
+                    return;
+                }
                 if (!H("CSeq").EndsWith("REGISTER")) return;
                 if (start.Contains(" 200 ")) { Registered = true; RegisterDone.Set(); }
                 else if (start.Contains(" 401 "))
@@ -308,7 +317,8 @@ namespace SipPhoneStandIn
             sb.Append($"Call-ID: {regCallId}\r\nCSeq: {cseq++} INFO\r\nContact: <sip:{Extension}@127.0.0.1:{Port}>\r\n");
             sb.Append("Content-Type: application/csta+xml\r\nContent-Disposition: signal;handling=required\r\n");
             sb.Append("Content-Length: " + Encoding.UTF8.GetByteCount(xml) + "\r\n\r\n" + xml);
-            Send(sb.ToString());
+            if (infoOut) infos.Enqueue(sb.ToString());
+            else { infoOut = true; Send(sb.ToString()); }
         }
 
         void Event(string name, string inner) => Info($"<{name}{Ns}><monitorCrossRefID>{MonitorId}</monitorCrossRefID>{inner}</{name}>");

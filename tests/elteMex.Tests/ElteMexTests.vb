@@ -37,11 +37,12 @@ Public Class ElteMexTests
     End Sub
 
     <Fact> Public Sub DirectoryIsExportedFromTheWebInterface()
-        Dim psi As New ProcessStartInfo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "mitel-console"), "22031 22032 22030") With {.UseShellExecute = False}
+        Dim psi As New ProcessStartInfo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "mitel-console"), "22031 22032 22030") With {.UseShellExecute = False, .RedirectStandardError = True}
         psi.EnvironmentVariables("PBX_STANDIN_CONF") = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "stubs", "PbxApi", "pbx-standin.conf")
         Dim Console As Process = Process.Start(psi)
         Try
-            Threading.Thread.Sleep(500)
+            ' The console is up once it names its ports.
+            Assert.StartsWith("mitel-console: console on", Console.StandardError.ReadLine())
             Dim p As New EquipmentProbe(New elteMex.Equipment, "Ip=127.0.0.1:22030", "User=ctiuser", "Password=secret")
             Assert.True(p.Equipment.GetDirectory().Pending)
             Dim Dir As dbPacket = p.WaitFor("EQUIPMENT", "Directory")

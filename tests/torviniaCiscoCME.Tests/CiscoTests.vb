@@ -14,12 +14,13 @@ Public Class CiscoTests
         IO.File.WriteAllLines(EphoneFile, {"1 MAC=0011.2233.4401 IP=127.0.0.1 Model=7960 Number=201 Username=anna Password=pw1",
                                            "2 MAC=0011.2233.4402 IP=127.0.0.1 Model=7945 Number=202 Username=ben Password=pw2",
                                            "3 MAC=0011.2233.4403 IP=127.0.0.1 Model=7945 Number=209 Username=old Password=pw3 Deceased=1"})
-        ' A wrong password: the console refuses it, so the driver finds no ephones.
-        Dim p As New TapiProbe("CiscoCME", "201,202", "Ip=127.0.0.1:21541", "User=cisco", "Password=wrong")
-        Assert.True(p.Equipment.Connect().Pending)
-        p.WaitFor("EQUIPMENT", "Information", "Values\Text=Devices found: (none)")
-        p.Equipment.Disconnect()
-        p.Equipment.Initialize(TapiProbe.Values("Config", {"Ip=127.0.0.1:21541", "User=cisco", "Password=cme", "AutoCreate=1"}))
+        ' A wrong password: the console refuses it, so the driver finds no ephones. (A driver of its own: the
+        ' fetch still ends its console session after reporting, and would end a new one made at once.)
+        Dim Refused As New TapiProbe("CiscoCME", "201,202", "Ip=127.0.0.1:21541", "User=cisco", "Password=wrong")
+        Assert.True(Refused.Equipment.Connect().Pending)
+        Refused.WaitFor("EQUIPMENT", "Information", "Values\Text=Devices found: (none)")
+        Refused.Equipment.Disconnect()
+        Dim p As New TapiProbe("CiscoCME", "201,202", "Ip=127.0.0.1:21541", "User=cisco", "Password=cme", "AutoCreate=1")
         Assert.True(p.Equipment.Connect().Pending)
         p.WaitFor("EQUIPMENT", "Information", "Values\Text=Devices found: 201, 202, 209")
         p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")

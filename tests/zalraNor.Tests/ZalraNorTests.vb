@@ -32,11 +32,12 @@ Public Class ZalraNorTests
     End Sub
 
     <Fact> Public Sub DirectoryIsPrintedFromTheConsoleToThePrinterPort()
-        Dim psi As New ProcessStartInfo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "mitel-console"), "22010 22011") With {.UseShellExecute = False}
+        Dim psi As New ProcessStartInfo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "mitel-console"), "22010 22011 22012") With {.UseShellExecute = False, .RedirectStandardError = True}
         psi.EnvironmentVariables("PBX_STANDIN_CONF") = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "stubs", "PbxApi", "pbx-standin.conf")
         Dim Console As Process = Process.Start(psi)
         Try
-            Threading.Thread.Sleep(300)
+            ' The console is up once it names its ports.
+            Assert.StartsWith("mitel-console: console on", Console.StandardError.ReadLine())
             Dim p As EquipmentProbe = Probe()
             Assert.True(p.Equipment.GetDirectory().Pending)
             Dim Found As New Dictionary(Of String, String)
