@@ -96,7 +96,7 @@ namespace CDCTerminate.Tests
             }
         }
 
-        /// <summary>The connector process that CDCTerminate started (Mono names it after the runtime, not the program).</summary>
+        /// <summary>The connector process that CDCTerminate started from this folder (Mono names it after the runtime, not the program).</summary>
         private static Process Connector()
         {
             foreach (string dir in Directory.GetDirectories("/proc"))
@@ -104,7 +104,7 @@ namespace CDCTerminate.Tests
                 if (!int.TryParse(Path.GetFileName(dir), out int pid)) continue;
                 try
                 {
-                    if (File.ReadAllText(Path.Combine(dir, "cmdline")).Replace('\\', '/').Contains("OCTI/CDCOCTI.exe")) return Process.GetProcessById(pid);
+                    if (File.ReadAllText(Path.Combine(dir, "cmdline")).Replace('\\', '/').Contains(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "OCTI/CDCOCTI.exe"))) return Process.GetProcessById(pid);
                 }
                 catch (Exception)
                 {
