@@ -76,16 +76,26 @@ namespace PartnerGateway.Tests
         public void RemovingQueuedActionsRemovesEveryOneOfThoseNames()
         {
             var user = new CdcUser("u", "p", "", "dev-1", "1.0", "DEMO", 0, new Session());
+            // Each removal bumps the queue, whose worker drops its wait and makes a new one; the user is touched again only
+            // once the worker waits (the bump and the worker's renewal are not guarded against each other).
+            FieldInfo wait = typeof(CdcUser).GetField("bumpQueue", BindingFlags.NonPublic | BindingFlags.Instance);
+            object waiting = null;
+            Func<CdcUser.UserActionName[], int> removed = names =>
+            {
+                Assert.True(SpinWait.SpinUntil(() => (wait.GetValue(user) ?? waiting) != waiting, 5000));
+                waiting = wait.GetValue(user);
+                return user.RemoveQueuedActions(names);
+            };
             try
             {
                 DateTimeOffset later = DateTimeOffset.UtcNow.AddHours(1);
                 user.EnqueueAction(later, CdcUser.UserActionName.ReadCommands);
                 user.EnqueueAction(later.AddSeconds(1), CdcUser.UserActionName.UpdateStatus);
                 user.EnqueueAction(later.AddSeconds(2), CdcUser.UserActionName.ReadCommands);
-                Thread.Sleep(500);
-                Assert.Equal(2, user.RemoveQueuedActions(CdcUser.UserActionName.ReadCommands));
-                Assert.Equal(1, user.RemoveQueuedActions(CdcUser.UserActionName.UpdateStatus));
-                Assert.Equal(0, user.RemoveQueuedActions(CdcUser.UserActionName.ReadCommands, CdcUser.UserActionName.UpdateStatus));
+                Assert.Equal(2, removed(new[] { CdcUser.UserActionName.ReadCommands }));
+                Assert.Equal(1, removed(new[] { CdcUser.UserActionName.UpdateStatus }));
+                Assert.Equal(0, removed(new[] { CdcUser.UserActionName.ReadCommands, CdcUser.UserActionName.UpdateStatus }));
+                Assert.True(SpinWait.SpinUntil(() => (wait.GetValue(user) ?? waiting) != waiting, 5000));
             }
             finally
             {
