@@ -61,6 +61,7 @@ namespace UCRecorder.Tests
             var online = new List<DevicesOnlineEventArgs>();
             var updates = new List<ConnectionUpdateEventArgs>();
             driver.DevicesOnline += (s, e) => { lock (online) online.Add(e); };
+            // The driver adds from its own threads, so the lists are looked at under the same locks.
             driver.ConnectionUpdate += (s, e) => { lock (updates) updates.Add(e); };
             var settings = new dbPacket("DriverSettings");
             settings["HyperPort"] = recorder.Port;
@@ -69,7 +70,7 @@ namespace UCRecorder.Tests
             driver.Start();
             try
             {
-                Assert.True(SpinWait.SpinUntil(() => online.Count == 1, 10000));
+                Assert.True(SpinWait.SpinUntil(() => { lock (online) return online.Count == 1; }, 10000));
                 Assert.Equal("0", online[0].Group);
                 Assert.Equal(2, online[0].ChannelCount);
 
@@ -77,7 +78,7 @@ namespace UCRecorder.Tests
                 Guid device = Guid.NewGuid();
                 driver.DeviceIds.Add(channel, device);
                 recorder.StartCall(0, 1, false, "0201", "301");
-                Assert.True(SpinWait.SpinUntil(() => updates.Count == 1, 5000));
+                Assert.True(SpinWait.SpinUntil(() => { lock (updates) return updates.Count == 1; }, 5000));
                 Connection started = updates[0].Connection;
                 Assert.Equal(ConnectionState.Ringing, started.State);
                 Assert.Equal(ConnectionDirection.Inbound, started.Direction);
@@ -86,17 +87,17 @@ namespace UCRecorder.Tests
                 Assert.Equal("0.1", updates[0].CallId);
 
                 recorder.Command("answer 0 1");
-                Assert.True(SpinWait.SpinUntil(() => updates.Count == 2, 5000));
+                Assert.True(SpinWait.SpinUntil(() => { lock (updates) return updates.Count == 2; }, 5000));
                 Assert.Equal(ConnectionState.Connected, updates[1].Connection.State);
 
                 // Muting needs the call's UC connection; the recorder answers and the connection reports it muted.
                 driver.ConnectionIds.Add("0.1", Guid.NewGuid());
                 driver.PauseRecording(channel, true);
-                Assert.True(SpinWait.SpinUntil(() => updates.Count == 3, 5000));
+                Assert.True(SpinWait.SpinUntil(() => { lock (updates) return updates.Count == 3; }, 5000));
                 Assert.Equal("1", updates[2].Connection.Muted);
                 Assert.Equal("Silence", recorder.Call(0, 1).Recording);
                 driver.ContinueRecording(channel);
-                Assert.True(SpinWait.SpinUntil(() => updates.Count == 4, 5000));
+                Assert.True(SpinWait.SpinUntil(() => { lock (updates) return updates.Count == 4; }, 5000));
                 Assert.Equal("0", updates[3].Connection.Muted);
                 Assert.Equal("Normal", recorder.Call(0, 1).Recording);
 
@@ -107,7 +108,7 @@ namespace UCRecorder.Tests
                 Assert.Equal("order-42", recorder.Call(0, 1).Injected["2"]);
 
                 recorder.Command("hangup 0 1");
-                Assert.True(SpinWait.SpinUntil(() => updates.Any(u => u.Connection.State == ConnectionState.Idle), 5000));
+                Assert.True(SpinWait.SpinUntil(() => { lock (updates) return updates.Any(u => u.Connection.State == ConnectionState.Idle); }, 5000));
             }
             finally
             {
