@@ -42,7 +42,7 @@ namespace EwsPushListener
                 XElement body;
                 using (XmlDictionaryReader reader = request.GetReaderAtBodyContents())
                 {
-                    body = XElement.Load(reader);
+                    body = (XElement)XNode.ReadFrom(reader);
                 }
                 foreach (XElement notification in body.Descendants(m + "Notification"))
                 {

@@ -482,6 +482,7 @@ namespace UCUsers
                         break;
 
                     case "GENERAL":
+                    case "SYSTEMPAGE": // the session names a command to the host by its entity
                         what = "processing general";
                         ProcessUCGeneral(evt);
                         break;
@@ -810,7 +811,7 @@ namespace UCUsers
             {
                 OnLog("ProcessUCGetUsersResponse");
                 var packet = evt.get_SubPacket("Packet",false).get_SubPacket("Entities",false);
-                var entities = packet.get_SubPackets("Entity");
+                var entities = packet.get_SubPackets("User"); // the server names each entity by its type
 
                 foreach (var entity in entities)
                 {
@@ -1724,7 +1725,10 @@ namespace UCUsers
                     evt(this, args);
                     if (args.Result != null)
                     {
-                        SendToUCServer(args.Result.Packet);
+                        // the server hands the answer on to the requester by the command's HostRequestId
+                        var answer = args.Result.Packet.Clone("Packet");
+                        answer.set_Value("RequestId", null, cmd.get_Value("HostRequestId", ""));
+                        SendToUCServer(answer);
                     }
                 }
             }
