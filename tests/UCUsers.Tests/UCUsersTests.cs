@@ -1,26 +1,104 @@
 using System;
-using System.Collections;
 using System.Collections.Generic;
-using System.Linq;
+using System.IO;
+using System.Net;
+using System.Threading;
 using Microsoft.Exchange.WebServices.Data;
 using Xunit;
-using GraphUser = Microsoft.Azure.ActiveDirectory.GraphClient.User;
 
 namespace UCUsers.Tests
 {
+    [Collection("Service")]
     public class UCUsersTests
     {
-        private class Directory : IDirectoryProvider
+        private readonly ServiceFixture service;
+
+        public UCUsersTests(ServiceFixture service)
         {
-            public List<GraphUser> Users = new List<GraphUser>();
-            public event EventHandler<LogEventArgs> Log;
-            public IEnumerable FindAll() { return Users.Select(u => new DirectoryUser(u)).ToList(); }
-            public void UpdateUserInDirectory(DirectoryUser directoryUser) { }
+            this.service = service;
         }
 
-        private static GraphUser User(string name, bool enabled = true)
+        [Fact]
+        public void StartHostsTheSystemPages()
         {
-            return new GraphUser { ObjectId = Guid.NewGuid().ToString(), DisplayName = name, UserPrincipalName = name + "@acme.test", AccountEnabled = enabled, TelephoneNumber = "201" };
+            Assert.True(service.Online);
+        }
+
+        [Fact]
+        public void UsersAreLoadedAndFollowTheServer()
+        {
+            Assert.NotNull(service.Users["ANN"]);
+            using (var admin = new Client(true))
+            {
+                admin.Request("<Entity>User</Entity><Command>Create</Command><Values><ShortName>BOB</ShortName><Name>Bob</Name></Values>");
+                Assert.True(SpinWait.SpinUntil(() => service.Users["BOB"] != null, 10000));
+                admin.Request("<Entity>User</Entity><Command>Set</Command><Filter><ShortName>BOB</ShortName></Filter><Values><Department>Sales</Department></Values>");
+                Assert.True(SpinWait.SpinUntil(() => service.Users["BOB"].get_Value("Department", "").ToString() == "Sales", 10000));
+            }
+        }
+
+        [Fact]
+        public void DirectorySyncStopsWithoutTheDirectoryLicence()
+        {
+            using (var admin = new Client(true))
+            {
+                string users = Client.Value(admin.Request("<Entity>User</Entity><Command>Count</Command>"), "Count");
+                admin.Request("<Entity>SystemPage</Entity><Command>Set</Command><Filter><Id>USERSYNC</Id></Filter><Values><EnableADSync>1</EnableADSync>" +
+                              "<ADDomain>127.0.0.1:22589</ADDomain><ADContainer>ou=people,dc=acme,dc=test</ADContainer><ADUsername>admin</ADUsername></Values>");
+                Assert.Equal("NOLICENSE", service.State(admin, "USERSYNC", "NOLICENSE"));
+                Assert.Contains("<Result>SUCCESS</Result>", admin.Request("<Entity>SystemPage</Entity><Command>RefreshUsers</Command><Id>USERSYNC</Id>"));
+                Thread.Sleep(1000);
+                Assert.Equal(users, Client.Value(admin.Request("<Entity>User</Entity><Command>Count</Command>"), "Count"));
+            }
+        }
+
+        [Fact]
+        public void AvailabilityStopsWithoutTheCalendarLicence()
+        {
+            // ANN's mailbox holds an appointment that is on now
+            var url = new Uri("http://127.0.0.1:22551/ews/exchange.asmx");
+            Directory.CreateDirectory(MailboxStore.Folder(url));
+            File.WriteAllText(Path.Combine(MailboxStore.Folder(url), "ann@acme.test.xml"), string.Format("<Mailbox><Appointment Id=\"a1\" Subject=\"Review\" Start=\"{0:s}Z\" End=\"{1:s}Z\" Status=\"Busy\"/></Mailbox>",
+                DateTime.UtcNow.AddMinutes(-5), DateTime.UtcNow.AddHours(1)));
+            using (var admin = new Client(true))
+            {
+                admin.Request("<Entity>SystemPage</Entity><Command>Set</Command><Filter><Id>CALENDAR</Id></Filter><Values><EnableAvailability>1</EnableAvailability>" +
+                              "<EWSURL>" + url + "</EWSURL><EWSUsername>svc</EWSUsername><EWSClientAddress>127.0.0.1</EWSClientAddress></Values>");
+                Assert.Equal("NOLICENSE", service.State(admin, "CALENDAR", "NOLICENSE"));
+                Thread.Sleep(1000);
+                Assert.Equal("", Client.Value(admin.Request("<Entity>User</Entity><Command>Get</Command><Filter><ShortName>ANN</ShortName></Filter><Fields><Availability/></Fields>"), "Availability"));
+
+                // the push listener still runs: Exchange is told to drop a subscription that the service doesn't hold
+                var push = WebRequest.Create("http://127.0.0.1:21020/Notification");
+                push.Method = "POST";
+                push.ContentType = "text/xml; charset=utf-8";
+                push.Headers.Add("SOAPAction", "\"" + EwsPushListener.ListenService.Messages + "/SendNotification\"");
+                using (var writer = new StreamWriter(push.GetRequestStream()))
+                {
+                    writer.Write("<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body><m:SendNotification xmlns:m=\"{0}\" xmlns:t=\"{1}\"><m:ResponseMessages>" +
+                                 "<m:SendNotificationResponseMessage ResponseClass=\"Success\"><m:Notification><t:SubscriptionId>s0</t:SubscriptionId><t:StatusEvent/></m:Notification>" +
+                                 "</m:SendNotificationResponseMessage></m:ResponseMessages></m:SendNotification></s:Body></s:Envelope>",
+                                 EwsPushListener.ListenService.Messages, EwsPushListener.ListenService.Types);
+                }
+                using (var reader = new StreamReader(push.GetResponse().GetResponseStream()))
+                {
+                    Assert.Contains(">Unsubscribe</", reader.ReadToEnd());
+                }
+            }
+        }
+
+        [Fact]
+        public void CommandsFromTheServerAreAnswered()
+        {
+            using (var admin = new Client(true))
+            {
+                Assert.Contains("<Result>SUCCESS</Result>", admin.Request("<Entity>SystemPage</Entity><Command>RefreshUsers</Command><Id>USERSYNC</Id>"));
+                foreach (string command in new[] { "RefreshAvailability", "GetAppointments" })
+                {
+                    string answer = admin.Request("<Entity>SystemPage</Entity><Command>" + command + "</Command><Id>CALENDAR</Id><User>ann@acme.test</User>");
+                    Assert.Contains("<ErrorCode>NOTAVAILABLE</ErrorCode>", answer);
+                }
+            }
         }
 
         [Fact]
@@ -38,44 +116,6 @@ namespace UCUsers.Tests
             Assert.True(events[0].IsStart);
             Assert.Equal(appt.Start, events[0].When);
             Assert.Equal(appt.End, events[1].When);
-        }
-
-        [Fact]
-        public void SyncFindsCreatedUpdatedAndDeletedUsers()
-        {
-            var directory = new Directory();
-            GraphUser ann = User("ann"), bob = User("bob"), cid = User("cid", false);
-            directory.Users.AddRange(new[] { ann, bob, cid });
-            var sync = new DirectorySync { LicenseCount = 999 };
-            var created = new List<string>();
-            var updated = new List<string>();
-            var deleted = new List<Guid?>();
-            sync.UserCreate += (s, e) => created.Add(e.User.DisplayName);
-            sync.UserUpdate += (s, e) => updated.Add(e.User.DisplayName);
-            sync.UserDelete += (s, e) => deleted.Add(e.Id);
-            sync.Start(directory);
-            sync.Stop();
-            sync.DoSync();
-            Assert.Equal(new[] { "ann", "bob" }, created.OrderBy(n => n));
-            Assert.Empty(updated);
-            Assert.Same(sync["BOB"], sync["bob"]);
-
-            bob.TelephoneNumber = "202";
-            directory.Users.Remove(ann);
-            created.Clear();
-            sync.DoSync();
-            Assert.Empty(created);
-            Assert.Equal(new[] { "bob" }, updated);
-            Assert.Equal(new Guid?[] { new Guid(ann.ObjectId) }, deleted);
-            Assert.Null(sync["ann"]);
-
-            // Without licences nothing is downloaded.
-            var unlicensed = new DirectorySync();
-            unlicensed.Start(directory);
-            unlicensed.Stop();
-            unlicensed.UserCreate += (s, e) => created.Add(e.User.DisplayName);
-            unlicensed.DoSync();
-            Assert.Empty(created);
         }
     }
 }
