@@ -482,7 +482,6 @@ namespace UCUsers
                         break;
 
                     case "GENERAL":
-                    case "SYSTEMPAGE": // the session names a command to the host by its entity
                         what = "processing general";
                         ProcessUCGeneral(evt);
                         break;
