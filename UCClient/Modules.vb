@@ -44,7 +44,7 @@ Public Module Common
   Public Function DigitsOnly(s As String, Optional bAllowSpace As Boolean = False) As String
     Return s
   End Function
-  Public Function WordsOnly(s As String) As String
+  Public Function WordsOnly(s As String, Optional bCommas As Boolean = False) As String
     Return s
   End Function
   Public Function GetHex(s As Object, Optional iOffset As Integer = 0, Optional iLen As Integer = -1) As String

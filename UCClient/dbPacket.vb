@@ -240,6 +240,8 @@ Public Class dbEvents : Inherits dbPacket
   End Sub
 End Class
 Public Class dbHosts : Inherits dbPacket
+  Public Sub New()
+  End Sub
   Public Sub New(sHosts As String)
   End Sub
   Public Sub Add(o As Object, s As String)
@@ -264,7 +266,20 @@ End Class
 Public Class Connection : Inherits dbPacket
   Public Created As DateTime
   Public Property Direction As String
+  Public Sub New()
+  End Sub
+  ''' <summary>A connection that starts with the values of p (038 keeps the driver's report so).</summary>
+  Public Sub New(p As dbPacket)
+    Merge(p)
+  End Sub
   Public Property State As String
+    Get
+      Return Value("State", "")
+    End Get
+    Set(value As String)
+      Me.Value("State") = value
+    End Set
+  End Property
 End Class
 Public Class Entity : Inherits dbPacket
   Public Sub New(p As dbPacket, o As Object)

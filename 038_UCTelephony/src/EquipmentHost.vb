@@ -36,6 +36,14 @@ Public Class EquipmentHost
   ''' </summary>
   Private DeviceSnapshot As New Queue(Of String)
   Private DisconnectedRetry As Integer = 0
+  ''' <summary>
+  ''' The PbxTypes whose driver is not named torvinia + PbxType, keyed without regard to case. The
+  ''' value is the driver's root name, which is both its assembly's name and its namespace.
+  ''' </summary>
+  Public Shared ReadOnly Drivers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+    {"Samsung", "dorvaRo"}, {"Mitel", "zalraNor"}, {"UACSTA", "nortaNo"}, {"CSTA2", "torvaDex"}, {"Samsung2", "dorvaRo2"},
+    {"Nortel", "ralsaRio"}, {"SamsungSCME", "dorvaRoSCME"}, {"MITEL3", "elteMex"}, {"NEC", "torviniaNec"}, {"LG", "torviniaLg"},
+    {"ELG", "torviniaLg"}, {"Elmeg", "torviniaTapi"}, {"Evlador", "torviniaTapi"}, {"ShoreTel", "torviniaTapi"}, {"Innovaphone", "torviniaTapi"}}
 
   ''' <summary>
   ''' Can be called again: the current driver is disconnected before being replaced. As throughout
@@ -81,11 +89,14 @@ Public Class EquipmentHost
     sPbxType = Left(sPbxType, InStr(sPbxType & " ", " ") - 1)
     If UCase(sPbxType) = "DEMO" Then TrunkAccess = "" ' Don't forwared any outgoing calls to a trunk if we are in demo move
 
-    ' For PbxType X, the driver must be class torviniaX.Equipment in torviniaX.dll under CurrPath.
-    Dim sNetObjectType As String = "torvinia" & sPbxType & ".Equipment"
+    ' For PbxType X, the driver is class torviniaX.Equipment in torviniaX.dll under CurrPath, or
+    ' the root name that Drivers gives for X: "CSTA2" loads torvaDex.Equipment from torvaDex.dll.
+    Dim sDriver As String = Nothing
+    If Not Drivers.TryGetValue(sPbxType, sDriver) Then sDriver = "torvinia" & sPbxType
+    Dim sNetObjectType As String = sDriver & ".Equipment"
 
     Dim sDllFile As String
-    sDllFile = CurrPath & "torvinia" & sPbxType & ".dll"
+    sDllFile = CurrPath & sDriver & ".dll"
 
     Equipment = CreateNetObjectFrom(sDllFile, sNetObjectType)
     ' Without a driver Equipment stays Nothing, and Connect, GetDirectory and Disconnect return

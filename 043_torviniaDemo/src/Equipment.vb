@@ -415,7 +415,7 @@ MyError:
 		If Len(Digits) = 0 Then Exit Sub
 		wait = New Threading.ManualResetEvent(False)
 		wait.WaitOne(3000, False)
-		If UCase(Conn.value("Values\State")) = "CONNECTED" Then Exit Sub
+		If UCase(Conn.value("State")) = "CONNECTED" Then Exit Sub
 		If Len(Digits) <> Len(Conn.value("DialedDigits")) Then Exit Sub
 		PostConnectionEvent(Conn.value("Device"), Conn.Id, Conn.value("State"), New dbValues("CalledTel=" & Digits))
 
@@ -567,7 +567,7 @@ MyError:
 		Resume Next
 	End Sub
 
-	Public Property DebugMode() As Integer
+	Public Property DebugMode() As Integer Implements Interfaces.IEquipment.DebugMode
 		Get
 			Return m_Debug
 		End Get
