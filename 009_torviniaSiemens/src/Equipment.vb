@@ -46,7 +46,7 @@ Public Class Equipment : Implements UCClient.Interfaces.IEquipment
 	''' Post information regarding the equipment, such as a successful login
 	''' </summary>
 	''' <param name="sText"></param>
-	Public Sub PostEquipmentInformation(ByVal sText As String) Implements UCClient.Interfaces.IEquipment.PostEquipmentInformation
+	Public Sub PostEquipmentInformation(ByVal sText As String)
 		On Error GoTo ErrorHandler
 
 		Dim xPacket As New UCClient.dbPacket
@@ -70,7 +70,7 @@ ErrorHandler:
 	''' </summary>
 	''' <param name="sText"></param>
 	''' <remarks></remarks>
-	Public Sub PostEquipmentError(ByVal sText As String) Implements UCClient.Interfaces.IEquipment.PostEquipmentError
+	Public Sub PostEquipmentError(ByVal sText As String)
 		On Error GoTo ErrorHandler
 
 		Dim xPacket As New UCClient.dbPacket
@@ -93,7 +93,7 @@ ErrorHandler:
 	''' Post change in state of equipment
 	''' </summary>
 	''' <param name="sState"></param>
-	Public Sub PostEquipmentState(ByVal sState As String) Implements UCClient.Interfaces.IEquipment.PostEquipmentState
+	Public Sub PostEquipmentState(ByVal sState As String)
 		On Error GoTo ErrorHandler
 
 		Dim xPacket As New UCClient.dbPacket
@@ -114,7 +114,7 @@ ErrorHandler:
 	''' </summary>
 	''' <param name="sEvent"></param>
 	''' <param name="Vars"></param>
-	Public Sub PostEquipmentEvent(ByVal sEvent As String, Optional ByVal Vars As UCClient.dbPacket = Nothing) Implements UCClient.Interfaces.IEquipment.PostEquipmentEvent
+	Public Sub PostEquipmentEvent(ByVal sEvent As String, Optional ByVal Vars As UCClient.dbPacket = Nothing)
 		On Error GoTo ErrorHandler
 
 		If Vars Is Nothing Then
@@ -144,7 +144,7 @@ ErrorHandler:
 	''' <param name="sEvent"></param>
 	''' <param name="sDevice"></param>
 	''' <param name="Vars"></param>
-	Public Sub PostDeviceEvent(ByVal sEvent As String, ByVal sDevice As String, Optional ByVal Vars As UCClient.dbPacket = Nothing) Implements UCClient.Interfaces.IEquipment.PostDeviceEvent
+	Public Sub PostDeviceEvent(ByVal sEvent As String, ByVal sDevice As String, Optional ByVal Vars As UCClient.dbPacket = Nothing)
 		On Error GoTo ErrorHandler
 
 		If Vars Is Nothing Then Vars = New UCClient.dbPacket
@@ -173,7 +173,7 @@ ErrorHandler:
 	''' <param name="ConnId"></param>
 	''' <param name="sState"></param>
 	''' <param name="Vars"></param>
-	Public Sub PostConnectionEvent(ByVal sDevice As String, ByVal ConnId As String, ByVal sState As String, Optional ByVal Vars As UCClient.dbPacket = Nothing) Implements UCClient.Interfaces.IEquipment.PostConnectionEvent
+	Public Sub PostConnectionEvent(ByVal sDevice As String, ByVal ConnId As String, ByVal sState As String, Optional ByVal Vars As UCClient.dbPacket = Nothing)
 		On Error GoTo ErrorHandler
 
 		If Len(sDevice) = 0 Or Len(ConnId) = 0 Then Exit Sub
@@ -1049,7 +1049,7 @@ ErrorHandler:
     ''' <param name="sDevice"></param>
     ''' <param name="sUserId"></param>
     ''' <returns></returns>
-    Public Function Unmonitor(ByVal sDevice As String, ByVal sUserId As String) As UCClient.dbResult
+    Public Function Unmonitor(ByVal sDevice As String, ByVal sUserId As String) As UCClient.dbResult Implements UCClient.Interfaces.IEquipment.Unmonitor
         On Error GoTo ErrorHandler
 
         Dim iMon As Integer = -1, S2, S5 As String

@@ -696,7 +696,7 @@ RETRIEVE:
                 sData = sData + Csta.csPack(2, CstaRequest.SendDtmfToneCmd)
 
                 'Csta Function Data
-                sTransferred = Csta.csPack(130, Val(iTransferredCall), 2) & _
+                sTransferred = Csta.csPack(130, iTransferredCall, 2) & _
                                Csta.csPack(128, sTransferredConn)
                 sPacket = Csta.csPack(107, sTransferred) & _
                           Csta.csPack(128, Packet.Value("DTMF"))
@@ -1951,7 +1951,7 @@ vbErrorHandler:
     ''' Writes nothing below debug level 3. File errors are ignored once the level check passes.
     ''' </summary>
     Public Sub DebugOutput(ByVal sDevice As String, _
-                           ByVal sText As String) Implements IEquipment.DebugOutput
+                           ByVal sText As String)
         On Error GoTo vbErrorHandler
         Dim sFile As String
 

@@ -572,11 +572,11 @@ DealError:
     ''' Packs the integer high byte first in the fewest bytes, or in exactly minsize bytes when
     ''' given; csPack(t, 300, 4) gives 00 00 01 2C, and csPack(t, 300, 1) keeps only 2C.
     ''' </summary>
-    Public Function csPack(ByVal iType As Integer, ByVal iValue As Integer, Optional ByVal minsize As Int32 = 0) As String
+    Public Function csPack(ByVal iType As Integer, ByVal iValue As Long, Optional ByVal minsize As Int32 = 0) As String
         On Error GoTo DealError
         'Pack simple data into CSTA format
         'This function makes is easier if packet(atom) format changes
-        Dim sValue As String, i As Integer, iLen As Integer, j As Integer
+        Dim sValue As String, i As Long, iLen As Integer, j As Long
         sValue = ""
         j = iValue
         ' -1 never equals a length, so without minsize the loop ends only on the checks below,

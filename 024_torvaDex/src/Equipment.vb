@@ -1,7 +1,5 @@
-Imports System.String
 Imports System.Text
 Imports System.Threading
-Imports mshtml
 Imports UCClient
 Imports UCClient.Interfaces
 Imports UCClient.TcpSession
@@ -60,7 +58,7 @@ Public Class Equipment
 
     Dim mrBuffer As New Object
 
-    Public Sub PostEquipmentInformation(sText As String) Implements IEquipment.PostEquipmentInformation
+    Public Sub PostEquipmentInformation(sText As String)
         On Error GoTo DealError
         Dim xPacket As New dbPacket
 
@@ -74,7 +72,7 @@ DealError:
         Resume Next
     End Sub
 
-    Public Sub PostEquipmentError(sText As String) Implements IEquipment.PostEquipmentError
+    Public Sub PostEquipmentError(sText As String)
         On Error GoTo DealError
         Dim xPacket As New dbPacket
 
@@ -88,7 +86,7 @@ DealError:
         Resume Next
     End Sub
 
-    Public Sub PostEquipmentState(sState As String) Implements IEquipment.PostEquipmentState
+    Public Sub PostEquipmentState(sState As String)
         On Error GoTo DealError
         Dim xPacket As New dbPacket
 
@@ -101,7 +99,7 @@ DealError:
         Resume Next
     End Sub
 
-    Public Sub PostEquipmentEvent(sEvent As String, Optional Vars As dbPacket = Nothing) Implements IEquipment.PostEquipmentEvent
+    Public Sub PostEquipmentEvent(sEvent As String, Optional Vars As dbPacket = Nothing)
         On Error GoTo DealError
 
         If (Vars Is Nothing) Then
@@ -123,7 +121,7 @@ DealError:
         Resume Next
     End Sub
 
-    Public Sub PostDeviceEvent(sEvent As String, sDevice As String, Optional Vars As dbPacket = Nothing) Implements IEquipment.PostDeviceEvent
+    Public Sub PostDeviceEvent(sEvent As String, sDevice As String, Optional Vars As dbPacket = Nothing)
         On Error GoTo DealError
 
         If (Vars Is Nothing) Then Vars = New dbPacket
@@ -143,7 +141,7 @@ DealError:
         Resume Next
     End Sub
 
-    Public Sub PostConnectionEvent(sDevice As String, ConnId As String, sState As String, Optional Vars As dbPacket = Nothing) Implements IEquipment.PostConnectionEvent
+    Public Sub PostConnectionEvent(sDevice As String, ConnId As String, sState As String, Optional Vars As dbPacket = Nothing)
         On Error GoTo DealError
 
         If Len(sDevice) = 0 Or Len(ConnId) = 0 Then Exit Sub
@@ -485,7 +483,7 @@ DealError:
         Resume Next
     End Sub
 
-    Public Property DebugMode As Integer
+    Public Property DebugMode As Integer Implements IEquipment.DebugMode
         Get
             Return m_Debug
         End Get
@@ -749,9 +747,8 @@ DealError:
         sResponse = getWebRequest("http://" & m_Config.Value("Ip") & "/goform/home_login_set", "login=" & sKey & "&un=" & sUser & "&pw=&=OK")
         sResponse = getWebRequest("http://" & m_Config.Value("Ip") & "/cfr/sysinfo-pbx-tln.asp?state=0", "")
 
-        Dim doc As IHTMLDocument2 = New HTMLDocumentClass
-        doc.write(sResponse)
-        doc.close()
+        Dim doc As New HtmlAgilityPack.HtmlDocument
+        doc.LoadHtml(sResponse)
 
         Dim sNames As String = ""
         Dim xDirectory As New dbPacket("Directory")
@@ -759,22 +756,22 @@ DealError:
         Dim xHunts As dbPacket = xDirectory.SubPacket("Groups", True)
         Dim sShortName As String, sName As String
         Dim xPacket As dbPacket
-        Dim elem As IHTMLElement
-        Dim row As HTMLTableRow
-        For Each elem In doc.all
-            If UCase(elem.tagName) <> "TR" Then Continue For
-            row = CType(elem, mshtml.HTMLTableRow)
-            If row.cells.length <> 6 Then Continue For
+        Dim elem As HtmlAgilityPack.HtmlNode
+        Dim row As List(Of HtmlAgilityPack.HtmlNode)
+        For Each elem In doc.DocumentNode.Descendants
+            If UCase(elem.Name) <> "TR" Then Continue For
+            row = elem.Elements("td").ToList
+            If row.Count <> 6 Then Continue For
             sShortName = ""
-            sShortName = row.cells.item(0).innerHTML
+            sShortName = row(0).InnerHtml
             sName = ""
-            sName = row.cells.item(5).innerHTML
+            sName = row(5).InnerHtml
             If Len(sShortName) = 0 Or DigitsOnly(sShortName) <> sShortName Then Continue For
             xPacket = New dbPacket("Device")
             xPacket.Value("ShortName") = sShortName
             xPacket.Value("Name") = sName
             xPacket.Value("Tentative") = "1"
-            Select Case UCase(Left(row.cells.item(2).innerHTML, 3))
+            Select Case UCase(Left(row(2).InnerHtml, 3))
                 Case "UPN", "A/B" : xExts.Append(xPacket)
                 Case "VIR", "CST", "AUT", "FOR" : xExts.Append(xPacket)
                 Case "HUN"
