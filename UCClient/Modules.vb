@@ -49,11 +49,11 @@ Public Module Common
 #End Region
 
 #Region "Text"
-  ''' <summary>"1", "-1", "TRUE" or "YES", in any case.</summary>
+  ''' <summary>"1", "-1", "TRUE", "YES" or "ON", in any case.</summary>
   Public Function IsTrue(o As Object) As Boolean
     If o Is Nothing OrElse IsDBNull(o) Then Return False
     Select Case UCase(CStr(o))
-      Case "1", "-1", "TRUE", "YES" : Return True
+      Case "1", "-1", "TRUE", "YES", "ON" : Return True
     End Select
     Return False
   End Function
