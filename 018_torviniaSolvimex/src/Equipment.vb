@@ -616,7 +616,7 @@ vbErrorHandler:
 
             Case "SETUPTRANSFER"
                 'Csta Header
-                sData = Csta.csPack(2, NextInvokeId("CONSULT:" & sTransferredConn & "-" & iTransferredCall))
+                sData = Csta.csPack(2, NextInvokeId("CONSULT:" & sTransferredConn & ":" & sTransferredConn & "-" & iTransferredCall))
                 sData = sData & Csta.csPack(2, CstaRequest.ConsultationCallCmd)
 
                 'Csta Function Data

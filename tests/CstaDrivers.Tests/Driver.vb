@@ -10,6 +10,7 @@ Friend Class Driver
     Public ReadOnly Pbx As CstaPbx.Pbx
     Public ReadOnly Snmp As CstaPbx.SnmpAgent
     Private ReadOnly m_Events As New BlockingCollection(Of dbPacket)
+    ''' <summary>Events received and not yet taken by WaitFor.</summary>
     Public ReadOnly Seen As New List(Of dbPacket)
     Public ReadOnly Port As Integer
 
@@ -27,14 +28,16 @@ Friend Class Driver
     ''' <summary>A loopback address of the tests' own, so that the SNMP agent can take port 161.</summary>
     Public Const Ip As String = "127.0.0.13"
 
-    ''' <summary>The first event from now on that matches, within 10 seconds, else Nothing.</summary>
+    ''' <summary>The first event not yet taken that matches, waiting up to 10 seconds, else Nothing.</summary>
     Public Function WaitFor(ByVal sEntity As String, ByVal sEvent As String, ByVal f As Func(Of dbPacket, Boolean)) As dbPacket
-        Dim p As dbPacket = Nothing, t As Date = Now.AddSeconds(10)
-        Do While m_Events.TryTake(p, CInt(Math.Max(0, (t - Now).TotalMilliseconds)))
+        Dim m As Func(Of dbPacket, Boolean) = Function(x) UCase(x.Value("Entity")) = sEntity AndAlso UCase(x.Value("Event")) = UCase(sEvent) AndAlso f(x)
+        Dim p As dbPacket = Seen.FirstOrDefault(m), t As Date = Now.AddSeconds(10)
+        Do While p Is Nothing AndAlso m_Events.TryTake(p, CInt(Math.Max(0, (t - Now).TotalMilliseconds)))
             Seen.Add(p)
-            If UCase(p.Value("Entity")) = sEntity AndAlso UCase(p.Value("Event")) = UCase(sEvent) AndAlso f(p) Then Return p
+            If Not m(p) Then p = Nothing
         Loop
-        Return Nothing
+        Seen.Remove(p)
+        Return p
     End Function
 
     Public Function State(ByVal sState As String) As dbPacket

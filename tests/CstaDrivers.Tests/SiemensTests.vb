@@ -46,6 +46,7 @@ Public Class SiemensTests
             Assert.True(b IsNot Nothing, d.Dump())
             d.Command("Command=Answer,Device=202,Connection=" & b)
             Assert.True(d.Leg("202", "CONNECTED") = b, d.Dump())
+            Assert.True(d.Leg("201", "CONNECTED") = a, d.Dump())
             d.Command("Command=Hold,Device=201,Connection=" & a)
             Assert.True(d.Leg("201", "HELD") = a, d.Dump())
             d.Command("Command=Unhold,Device=201,Connection=" & a)
