@@ -69,7 +69,7 @@ PROC_ERR:
     End Sub
 
     Private Sub calActionsDigit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles calActionsDigit1.Click, calActionsDigit2.Click, calActionsDigit3.Click, calActionsDigit4.Click, calActionsDigit5.Click, _
-    calActionsDigit6.Click, calActionsDigit7.Click, calActionsDigit8.Click, elteMex.Click, calActionsDigit0.Click, calActionsDigitH.Click, calActionsDigitS.Click
+    calActionsDigit6.Click, calActionsDigit7.Click, calActionsDigit8.Click, calActionsDigit9.Click, calActionsDigit0.Click, calActionsDigitH.Click, calActionsDigitS.Click
         On Error GoTo PROC_ERR
 
         Dim tempChar As String
@@ -82,8 +82,8 @@ PROC_ERR:
         m_Device.SendDTMF(m_CurrConnId, tempChar)
         ' The digits sent so far are kept on the connection itself, so the display shows the full
         ' string for that call even after switching between calls.
-        tempChar = m_Device.GetConnectionValue(m_CurrConnId, "DtmfDigits") & tempChar
-        m_Device.SetConnectionValue(m_CurrConnId, "DtmfDigits", tempChar)
+        tempChar = CType(m_Device, UCClient.Device).GetConnectionValue(m_CurrConnId, "DtmfDigits") & tempChar
+        CType(m_Device, UCClient.Device).SetConnectionValue(m_CurrConnId, "DtmfDigits", tempChar)
         pnlTransparent.Init("Digits: " & tempChar)
 
 
@@ -110,8 +110,8 @@ PROC_ERR:
             ' The "+" is not sent as a tone. On other pages it only opens the dial panel.
             tempKey = Replace(tempKey, "+", "")
             m_Device.SendDTMF(m_CurrConnId, tempKey)
-            tempKey = m_Device.GetConnectionValue(m_CurrConnId, "DtmfDigits") & tempKey
-            m_Device.SetConnectionValue(m_CurrConnId, "DtmfDigits", tempKey)
+            tempKey = CType(m_Device, UCClient.Device).GetConnectionValue(m_CurrConnId, "DtmfDigits") & tempKey
+            CType(m_Device, UCClient.Device).SetConnectionValue(m_CurrConnId, "DtmfDigits", tempKey)
             pnlTransparent.Init("Digits: " & tempKey)
             e.Handled = True
             Exit Sub
