@@ -301,7 +301,7 @@ L2:             If UCase(sState) = "CLEARED" Then
         Vars.Value("Id") = ""
         Vars.Value("Device") = sDevice
         Vars.Value("DynamicId") = Connections(Index).Value("DynamicId")
-        Connections(Index).Merge(Vars)
+        Connections(Index).Merge(Vars, False)
 
         If (Len(sState) > 0) And (UCase(sState) <> "UPDATE") Then
             Connections(Index).Value("State") = sState
@@ -528,7 +528,7 @@ L1:
         My.Computer.FileSystem.WriteAllText(sFile, Now.ToString & "  " & sText & vbCrLf, True)
     End Sub
 
-    Public Property DebugMode() As Integer
+    Public Property DebugMode() As Integer Implements IEquipment.DebugMode
         Get
             Return m_Debug
         End Get
