@@ -73,13 +73,13 @@ Public Class dbPacket
 
   ''' <summary>
   ''' Read: a Boolean second argument gives the sub-packet (created when True); a node with child elements
-  ''' gives its sub-packet; otherwise the text, or the default when the path is missing. Write: as Value.
+  ''' gives its sub-packet; otherwise the text, or the default when the path is missing or blank. Write: as Value.
   ''' </summary>
   Default Public Property Item(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing OrElse IsBlank(x, oDefault) Then Return oDefault
       If Len(sPath) > 0 AndAlso HasChildElements(x) Then Return New dbPacket(x)
       Return x.InnerText
     End Get
@@ -89,14 +89,14 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing. Write: creates the path; a blank value is
+  ''' Read: the text at the path, or the default when it is missing or blank. Write: creates the path; a blank value is
   ''' not written when the second argument is False ("allow blank"); a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
       If m_xNode Is Nothing Then Return oDefault
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing OrElse IsBlank(x, oDefault) Then Return oDefault
       Return x.InnerText
     End Get
     Set(value As Object)
@@ -114,6 +114,11 @@ Public Class dbPacket
       If x IsNot Nothing Then x.InnerText = sValue
     End Set
   End Property
+
+  ''' <summary>A blank value reads as the default given (038 blanks _LastSnapshot to mean "never").</summary>
+  Private Shared Function IsBlank(x As XmlElement, oDefault As Object) As Boolean
+    Return oDefault IsNot Nothing AndAlso Len(x.InnerText) = 0 AndAlso Not HasChildElements(x)
+  End Function
 
   ''' <summary>Dates are written so that both CDate and SQL read them back.</summary>
   Friend Shared Function ToText(value As Object) As String
