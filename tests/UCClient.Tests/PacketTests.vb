@@ -22,7 +22,7 @@ Public Class PacketTests
     p.Value("Ddi") = ""
     Assert.False(p.HasValue("Name"))
     Assert.True(p.HasValue("Email"))
-    Assert.True(p.HasValue("Ddi"))
+    Assert.False(p.HasValue("Ddi"))
   End Sub
 
   <Fact> Public Sub CloneRenamesAndMergeReportsChanges()
