@@ -89,9 +89,8 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing or blank. Write: creates the path; a blank value
-  ''' is written only when the second argument is True ("allow blank"), else it takes the value away; a packet value
-  ''' replaces the node's content.
+  ''' Read: the text at the path, or the default when it is missing or blank. Write: creates the path; a blank value is
+  ''' not written when the second argument is False ("allow blank"); a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
@@ -109,12 +108,7 @@ Public Class dbPacket
         Exit Property
       End If
       Dim sValue As String = ToText(value)
-      If Len(sValue) = 0 AndAlso Not (TypeOf oDefault Is Boolean AndAlso CBool(oDefault)) Then
-        ' A blank is written only where allowed (True); otherwise the value is taken away, so that a packet
-        ' sent on carries no blank over a stored value (038 blanks State, DndState... so).
-        If Len(sPath) > 0 Then Remove(sPath)
-        Exit Property
-      End If
+      If Len(sValue) = 0 AndAlso TypeOf oDefault Is Boolean AndAlso Not CBool(oDefault) Then Exit Property
       If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement("Packet")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, True)
       If x IsNot Nothing Then x.InnerText = sValue

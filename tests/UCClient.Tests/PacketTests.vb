@@ -22,7 +22,7 @@ Public Class PacketTests
     p.Value("Ddi") = ""
     Assert.False(p.HasValue("Name"))
     Assert.True(p.HasValue("Email"))
-    Assert.False(p.HasValue("Ddi"))
+    Assert.True(p.HasValue("Ddi"))
   End Sub
 
   <Fact> Public Sub CloneRenamesAndMergeReportsChanges()
