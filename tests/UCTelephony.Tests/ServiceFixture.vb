@@ -10,7 +10,7 @@ Public Class ServiceFixture
     Implements IDisposable
 
     Public Const Port As Integer = 21370
-    Public ReadOnly Client As New Session
+    Public ReadOnly Client As Session
     Public ReadOnly EquipmentId As String
     Public ReadOnly Service As Process
     Private ReadOnly m_Server As Process
@@ -24,8 +24,10 @@ Public Class ServiceFixture
         Dim r As dbResult = Nothing
         For i As Integer = 1 To 60
             Threading.Thread.Sleep(1000)
+            Client = New Session
             r = Client.AutoConnect("127.0.0.1:" & Port, "Tests", "system", "SYSTEM_PASSWORD_PLACEHOLDER", "")
             If r.Success Then Exit For
+            Client.Close()
         Next
         If Not r.Success Then Throw New Exception("The server did not start: " & r.OuterXml)
         AddHandler Client.AsyncMonitor, Sub(sId, sEvent, p) If sId = "EQ" Then EquipmentEvents.Enqueue(p)
