@@ -3,7 +3,7 @@ Imports UCClient
 
 ''' <summary>
 ''' The telephony service as its users start it: the server (UCServer.exe -exe) on port 21370 with a database of
-''' its own, made anew, an Equipment of PbxType Demo with devices 201 and 202, then UCTelephony.exe -exe pointed
+''' its own (emptied of equipment and devices), an Equipment of PbxType Demo with devices 201 and 202, then UCTelephony.exe -exe pointed
 ''' at that server. A client session logged in as system watches and drives it.
 ''' </summary>
 Public Class ServiceFixture
@@ -20,7 +20,7 @@ Public Class ServiceFixture
     Private m_Request As Integer = 0
 
     Public Sub New()
-        m_Server = Start("UCServer.exe", "-exe -port=" & Port & " -dbname=uc_tel_test -DeleteDatabase")
+        m_Server = Start("UCServer.exe", "-exe -port=" & Port & " -dbname=uc_tel_test")
         Dim r As dbResult = Nothing
         For i As Integer = 1 To 60
             Threading.Thread.Sleep(1000)
@@ -30,6 +30,10 @@ Public Class ServiceFixture
             Client.Close()
         Next
         If Not r.Success Then Throw New Exception("The server did not start: " & r.OuterXml)
+        ' What an earlier run left goes first.
+        For Each sEntity As String In {"DEVICE", "EQUIPMENT"}
+            Client.dbDelete(sEntity, New dbFilter("All"))
+        Next
         AddHandler Client.AsyncMonitor, Sub(sId, sEvent, p) If sId = "EQ" Then EquipmentEvents.Enqueue(p)
         AddHandler Client.AsyncResponse, Sub(sId, res) If res.Value("Result") <> "PENDING" Then m_Responses(sId) = res
         Client.dbMonitor("EQUIPMENT", "EQ", New dbFilter("All"), New dbEvents("All"), New dbFields("All"), New dbOptions("SendValues"))
