@@ -10,8 +10,8 @@ Public Class JobTests
     End Sub
 
     <Fact> Public Sub ServiceLoadsTheDemoDriverAndTheEquipmentConnects()
-        Assert.True(f.WaitUntil(Function() f.EquipmentEvents.Any(Function(p) p.Value("Values\State", p.Value("State")) = "CONNECTED")))
-        Assert.True(f.WaitUntil(Function() f.Get("EQUIPMENT").First(Function(e) e.Id = f.EquipmentId).HasValue("Capabilities\BlindTransfer")))
+        ' The host sets the equipment's Capabilities when its driver reports CONNECTED.
+        Assert.True(f.WaitUntil(Function() f.Get("EQUIPMENT").First(Function(e) e.Id = f.EquipmentId).Value("Capabilities\BlindTransfer") = "Yes"))
     End Sub
 
     <Fact> Public Sub DirectoryCommandSyncsTheDriversDevices()

@@ -14,8 +14,6 @@ Public Class ServiceFixture
     Public ReadOnly EquipmentId As String
     Public ReadOnly Service As Process
     Private ReadOnly m_Server As Process
-    ''' <summary>The EQUIPMENT monitor's events, from before the service started.</summary>
-    Public ReadOnly EquipmentEvents As New ConcurrentQueue(Of dbPacket)
     Private ReadOnly m_Responses As New ConcurrentDictionary(Of String, dbResult)
     Private m_Request As Integer = 0
 
@@ -34,9 +32,7 @@ Public Class ServiceFixture
         For Each sEntity As String In {"DEVICE", "EQUIPMENT"}
             Client.dbDelete(sEntity, New dbFilter("All"))
         Next
-        AddHandler Client.AsyncMonitor, Sub(sId, sEvent, p) If sId = "EQ" Then EquipmentEvents.Enqueue(p)
         AddHandler Client.AsyncResponse, Sub(sId, res) If res.Value("Result") <> "PENDING" Then m_Responses(sId) = res
-        Client.dbMonitor("EQUIPMENT", "EQ", New dbFilter("All"), New dbEvents("All"), New dbFields("All"), New dbOptions("SendValues"))
         EquipmentId = Client.dbCreate("EQUIPMENT", New dbValues("ClassType=EP,Name=Demo PBX,PbxType=Demo,AutoCreate=1")).Value("Id")
         For Each s As String In {"201", "202"}
             Client.dbCreate("DEVICE", New dbValues("ClassType=DE,EquipmentId=" & EquipmentId & ",ShortName=" & s & ",Name=Ext " & s))
