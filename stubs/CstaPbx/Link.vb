@@ -211,10 +211,11 @@ Public Class Link
             Case 317 ' Set forward: device, on or off, target
                 Dim bOn As Boolean = plain.Any(Function(e) e.Tag = 1 AndAlso ToLong(e.Value) <> 0)
                 sError = Sw.SetForward(sDevice, If(bOn, sTo, ""))
-            Case 15 ' SetFeature: device, enumerated 0 = on / 1 = off, and the target
+            Case 15 ' SetFeature: device and a DND flag (&H81), or enumerated 0 = on / 1 = off and the forward target
+                Dim eDnd As Element = plain.FirstOrDefault(Function(e) e.Tag = &H81)
                 Dim sTarget As String = plain.Where(Function(e) e.Tag = &H16).Select(Function(e) e.Value).FirstOrDefault()
                 Dim bOff As Boolean = plain.Any(Function(e) e.Tag = &HA AndAlso ToLong(e.Value) = 1)
-                sError = Sw.SetForward(sDevice, If(bOff, "", sTarget))
+                sError = If(eDnd IsNot Nothing, Sw.SetDnd(sDevice, ToLong(eDnd.Value) <> 0), Sw.SetForward(sDevice, If(bOff, "", sTarget)))
             Case 12 ' QueryDevice: device, feature 1 DND / 2 forward
                 Dim d As PbxDevice = Sw.Device(sDevice)
                 If d Is Nothing Then
@@ -279,7 +280,8 @@ Public Class Link
                 Return Tlv(&HA1, Tlv(&HA2, Num(1, If(ev.State = "On", 1, 0))))
             Case "Forward"
                 If bSiemens Then Return Tlv(&HA1, Tlv(&HAC, Dev(&H63, ev.Device) & Num(1, If(ev.State = "On", 255, 0)) & If(ev.State = "On", Tlv(&H80, ev.Target), "")))
-                Return Tlv(&HA1, Tlv(&HA3, Num(&HA, If(ev.State = "On", 0, 1)) & If(ev.State = "On", Tlv(&H16, ev.Target), "")))
+                If Dialect = "solvimex" Then Return Tlv(&HA1, Tlv(&HA3, Num(&HA, If(ev.State = "On", 0, 1)) & If(ev.State = "On", Tlv(&H16, ev.Target), "")))
+                Return Tlv(&HA1, Tlv(&HA3, If(ev.State = "On", Tlv(&H16, ev.Target), "")))
             Case "Transferred"
                 Dim iOwn As Integer = If(sMonitored = ev.Target, ev.OtherCallId, ev.CallId)
                 Dim iOther As Integer = If(iOwn = ev.CallId, ev.OtherCallId, ev.CallId)
@@ -287,8 +289,14 @@ Public Class Link
                     Return Tlv(&HA0, Tlv(&HB1, Conn(iOwn, ev.Subject) & Tlv(&HA0, Mid(Conn(iOther, ev.Subject), 3)) & Dev(&H63, ev.Subject) & Dev(&H63, ev.Target) _
                         & Tlv(&HA1, Tlv(&H30, Tlv(&HA0, Conn(ev.CallId, ev.Far)) & Tlv(&HA1, Conn(ev.CallId, ev.Far)) & Tlv(&HA2, Tlv(&H80, ev.Far)))) & Num(&H4E, iState)))
                 End If
+                If Dialect = "solvimex" Then
+                    Return Tlv(&HA0, Tlv(&HAD, Conn(iOwn, ev.Subject) & Conn(iOther, ev.Subject) & Dev(&H63, ev.Subject) & Dev(&H63, ev.Target) _
+                        & Tlv(&H30, Tlv(&H30, Conn(ev.CallId, ev.Far) & Conn(ev.CallId, ev.Far))) & Num(&H4E, iState)))
+                End If
+                ' csta2 and scme: the connection the target now holds, under &H6C (024) and in the
+                ' calls list &HA6 with the far end and the target (040).
                 Return Tlv(&HA0, Tlv(&HAD, Conn(iOwn, ev.Subject) & Conn(iOther, ev.Subject) & Dev(&H63, ev.Subject) & Dev(&H63, ev.Target) _
-                    & Tlv(&H30, Tlv(&H30, Conn(ev.CallId, ev.Far) & Conn(ev.CallId, ev.Far))) & Num(&H4E, iState)))
+                    & Tlv(&H6C, Conn(ev.CallId, ev.Target)) & Tlv(&HA6, Conn(ev.CallId, ev.Target) & Tlv(&H80, ev.Far) & Tlv(&H80, ev.Target)) & Num(&H4E, iState)))
         End Select
 
         Dim iTag As Integer

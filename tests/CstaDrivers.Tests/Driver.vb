@@ -25,7 +25,8 @@ Friend Class Driver
         eq.Initialize(New dbPacket("Equipment", "Ip=" & Ip & "," & sConfig))
     End Sub
 
-    ''' <summary>A loopback address of the tests' own, so that the SNMP agent can take port 161.</summary>
+    ''' <summary>A loopback address of the tests' own, so that the SNMP agent can take port 161 (one test at a
+    ''' time: the test classes share the collection "Switch").</summary>
     Public Const Ip As String = "127.0.0.13"
 
     ''' <summary>The first event not yet taken that matches, waiting up to 10 seconds, else Nothing.</summary>
@@ -46,6 +47,11 @@ Friend Class Driver
 
     Public Function Device(ByVal sDevice As String, ByVal sField As String, ByVal sValue As String) As dbPacket
         Return WaitFor("DEVICE", "Update", Function(p) p.Value("Device") = sDevice AndAlso p.Value(sField) = sValue)
+    End Function
+
+    ''' <summary>The device's report that its monitor started: ONLINE, or ONHOOK at once (024's Intelbras).</summary>
+    Public Function Monitored(ByVal sDevice As String) As dbPacket
+        Return WaitFor("DEVICE", "Update", Function(p) p.Value("Device") = sDevice AndAlso (p.Value("State") = "ONLINE" OrElse p.Value("State") = "ONHOOK"))
     End Function
 
     ''' <summary>The next CONNECTION event of the device in that state ("CLEARED" for a Remove); its Connection.</summary>

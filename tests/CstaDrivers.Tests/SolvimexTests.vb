@@ -1,4 +1,5 @@
 ''' <summary>018_torviniaSolvimex against the stand-in switch (solvimex dialect), job by job.</summary>
+<Collection("Switch")>
 Public Class SolvimexTests
     Private Function Start(ByVal iPort As Integer) As Driver
         Dim d As New Driver(New torviniaSolvimex.Equipment, "solvimex", iPort, "Port=" & iPort & ",Password=public,ClearDelay=0")
@@ -33,48 +34,14 @@ Public Class SolvimexTests
     <Fact> Public Sub CallIsMadeAnsweredHeldTransferredAndCleared()
         Using d As Driver = Start(21322)
             Assert.True(d.State("CONNECTED") IsNot Nothing, d.Dump())
-            For Each s As String In {"201", "202", "203"}
-                d.Eq.Monitor(s, "DE", "")
-                Assert.True(d.Device(s, "State", "ONLINE") IsNot Nothing, d.Dump())
-            Next
-            d.Eq.Snapshot("201")
-            Assert.True(d.Device("201", "State", "ONHOOK") IsNot Nothing, d.Dump())
-
-            d.Command("Command=MakeCall,Device=201,Destination=202")
-            Dim a As String = d.Leg("201", "RINGBACK"), b As String = d.Leg("202", "RINGING")
-            Assert.True(a IsNot Nothing And b IsNot Nothing, d.Dump())
-            d.Command("Command=Answer,Device=202,Connection=" & b)
-            Assert.True(d.Leg("202", "CONNECTED") = b, d.Dump())
-            Assert.True(d.Leg("201", "CONNECTED") = a, d.Dump())
-            d.Command("Command=Hold,Device=201,Connection=" & a)
-            Assert.True(d.Leg("201", "HELD") = a, d.Dump())
-            d.Command("Command=Unhold,Device=201,Connection=" & a)
-            Assert.True(d.Leg("201", "CONNECTED") = a, d.Dump())
-
-            d.Command("Command=SetupTransfer,Device=201,Connection=" & a & ",Destination=203")
-            Assert.True(d.Leg("201", "HELDXFER") = a, d.Dump())
-            Dim c As String = d.Leg("203", "RINGING")
-            d.Command("Command=Answer,Device=203,Connection=" & c)
-            Dim a2 As String = d.Leg("201", "CONNECTED")
-            Assert.True(d.Leg("203", "CONNECTED") = c, d.Dump())
-            d.Command("Command=TransferComplete,Device=201,Connection=" & a & ",Consultation=" & a2)
-            Dim c2 As String = d.Leg("203", "CONNECTED")
-            Assert.True(c2 IsNot Nothing, d.Dump())
-            d.Command("Command=Hangup,Device=203,Connection=" & c2)
-            Assert.True(d.Leg("203", "CLEARED") IsNot Nothing, d.Dump())
-            Assert.True(d.Leg("202", "CLEARED") IsNot Nothing, d.Dump())
+            MakeAnswerHoldTransferClear(d)
         End Using
     End Sub
 
     <Fact> Public Sub DndAndForwardShowOnTheDevice()
         Using d As Driver = Start(21323)
             Assert.True(d.State("CONNECTED") IsNot Nothing, d.Dump())
-            d.Eq.Monitor("202", "DE", "")
-            Assert.True(d.Device("202", "State", "ONLINE") IsNot Nothing, d.Dump())
-            d.Eq.FeatureCommand(New dbPacket("Packet", "Feature=DND,Device=202,State=ON"))
-            Assert.True(d.Device("202", "DndState", "ON") IsNot Nothing, d.Dump())
-            d.Eq.FeatureCommand(New dbPacket("Packet", "Feature=Forward,Device=202,State=203"))
-            Assert.True(d.Device("202", "ForwardState", "203") IsNot Nothing, d.Dump())
+            DndAndForward(d)
         End Using
     End Sub
 End Class

@@ -1,0 +1,44 @@
+''' <summary>The call every CSTA driver carries against the stand-in switch, and its feature commands.</summary>
+Friend Module CallFlow
+    ''' <summary>201 calls 202, which answers; 201 holds and retrieves, then consults 203 and transfers; 203 clears.</summary>
+    Public Sub MakeAnswerHoldTransferClear(ByVal d As Driver)
+        For Each s As String In {"201", "202", "203"}
+            d.Eq.Monitor(s, "DE", "")
+            Assert.True(d.Monitored(s) IsNot Nothing, d.Dump())
+        Next
+        ' A driver that has no snapshot says so (024's Intelbras variant).
+        If d.Eq.Snapshot("201").ErrorCode <> "COMMANDNOTSUPPORTED" Then Assert.True(d.Device("201", "State", "ONHOOK") IsNot Nothing, d.Dump())
+
+        d.Command("Command=MakeCall,Device=201,Destination=202")
+        Dim a As String = d.Leg("201", "RINGBACK"), b As String = d.Leg("202", "RINGING")
+        Assert.True(a IsNot Nothing And b IsNot Nothing, d.Dump())
+        d.Command("Command=Answer,Device=202,Connection=" & b)
+        Assert.True(d.Leg("202", "CONNECTED") = b, d.Dump())
+        Assert.True(d.Leg("201", "CONNECTED") = a, d.Dump())
+        d.Command("Command=Hold,Device=201,Connection=" & a)
+        Assert.True(d.Leg("201", "HELD") = a, d.Dump())
+        d.Command("Command=Unhold,Device=201,Connection=" & a)
+        Assert.True(d.Leg("201", "CONNECTED") = a, d.Dump())
+
+        d.Command("Command=SetupTransfer,Device=201,Connection=" & a & ",Destination=203")
+        Dim c As String = d.Leg("203", "RINGING")
+        d.Command("Command=Answer,Device=203,Connection=" & c)
+        Dim a2 As String = d.Leg("201", "CONNECTED")
+        Assert.True(d.Leg("203", "CONNECTED") = c, d.Dump())
+        d.Command("Command=TransferComplete,Device=201,Connection=" & a & ",Consultation=" & a2)
+        Dim c2 As String = d.Leg("203", "CONNECTED")
+        Assert.True(c2 IsNot Nothing, d.Dump())
+        d.Command("Command=Hangup,Device=203,Connection=" & c2)
+        Assert.True(d.Leg("203", "CLEARED") IsNot Nothing, d.Dump())
+        Assert.True(d.Leg("202", "CLEARED") IsNot Nothing, d.Dump())
+    End Sub
+
+    Public Sub DndAndForward(ByVal d As Driver)
+        d.Eq.Monitor("202", "DE", "")
+        Assert.True(d.Monitored("202") IsNot Nothing, d.Dump())
+        d.Eq.FeatureCommand(New dbPacket("Packet", "Feature=DND,Device=202,State=ON"))
+        Assert.True(d.Device("202", "DndState", "ON") IsNot Nothing, d.Dump())
+        d.Eq.FeatureCommand(New dbPacket("Packet", "Feature=Forward,Device=202,State=203"))
+        Assert.True(d.Device("202", "ForwardState", "203") IsNot Nothing, d.Dump())
+    End Sub
+End Module
