@@ -2,8 +2,11 @@
 Friend Module CallFlow
     ''' <summary>201 calls 202, which answers; 201 holds and retrieves, then consults 203 and transfers; 203 clears.</summary>
     Public Sub MakeAnswerHoldTransferClear(ByVal d As Driver)
+        ' As the host does: every device asked for at once, the answers awaited after.
         For Each s As String In {"201", "202", "203"}
             d.Eq.Monitor(s, "DE", "")
+        Next
+        For Each s As String In {"201", "202", "203"}
             Assert.True(d.Monitored(s) IsNot Nothing, d.Dump())
         Next
         ' A driver that has no snapshot says so (024's Intelbras variant).
