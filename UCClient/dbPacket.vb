@@ -75,11 +75,18 @@ Public Class dbPacket
   ''' Read: a Boolean second argument gives the sub-packet (created when True); a node with child elements
   ''' gives its sub-packet; otherwise the text, or the default when the path is missing or blank. Write: as Value.
   ''' </summary>
+  ''' <summary>The n-th child element, counting from 1 (Nothing past the last).</summary>
+  Default Public ReadOnly Property Item(iIndex As Integer) As dbPacket
+    Get
+      Return SubPacket(iIndex, False)
+    End Get
+  End Property
+
   Default Public Property Item(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing OrElse IsBlank(x, oDefault) Then Return oDefault
+      If x Is Nothing OrElse IsBlank(x, oDefault) Then Return If(oDefault, "")
       If Len(sPath) > 0 AndAlso HasChildElements(x) Then Return New dbPacket(x)
       Return x.InnerText
     End Get
@@ -89,14 +96,15 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing or blank. Write: creates the path; a blank value is
-  ''' not written when the second argument is False ("allow blank"); a packet value replaces the node's content.
+  ''' Read: the text at the path, or the default when it is missing or blank ("" without one, as callers read
+  ''' .ToString of it). Write: creates the path; a blank value is not written when the second argument is False
+  ''' ("allow blank"); a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
-      If m_xNode Is Nothing Then Return oDefault
+      If m_xNode Is Nothing Then Return If(oDefault, "")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing OrElse IsBlank(x, oDefault) Then Return oDefault
+      If x Is Nothing OrElse IsBlank(x, oDefault) Then Return If(oDefault, "")
       Return x.InnerText
     End Get
     Set(value As Object)
@@ -109,6 +117,8 @@ Public Class dbPacket
       End If
       Dim sValue As String = ToText(value)
       If Len(sValue) = 0 AndAlso TypeOf oDefault Is Boolean AndAlso Not CBool(oDefault) Then Exit Property
+      ' A blank for no name at all (an optional name left empty, as in GetEntity(sField, sValue, "", "")) writes nothing
+      If Len(sPath) = 0 AndAlso Len(sValue) = 0 Then Exit Property
       If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement("Packet")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, True)
       If x IsNot Nothing Then x.InnerText = sValue
@@ -125,7 +135,7 @@ Public Class dbPacket
     If value Is Nothing OrElse IsDBNull(value) Then Return ""
     If TypeOf value Is Date Then Return CDate(value).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
     If TypeOf value Is Boolean Then Return If(CBool(value), "1", "0")
-    Return CStr(value)
+    Return If(TypeOf value Is IConvertible, CStr(value), value.ToString())
   End Function
 
   Private Shared Function HasChildElements(x As XmlNode) As Boolean
@@ -282,6 +292,8 @@ Public Class dbPacket
       Return XmlHelper.GetElement(m_xNode, sPath, False)
     End Get
     Set(value As XmlElement)
+      ' Passing XmlElement ByRef (as XmlHelper.GetElement takes it) writes the same node back.
+      If value Is m_xNode Then Exit Property
       If Len(sPath) = 0 Then
         Dim xNew As XmlElement = CType(XmlHelper.gxDoc.ImportNode(value, True), XmlElement)
         If m_xNode IsNot Nothing AndAlso m_xNode.ParentNode IsNot Nothing Then m_xNode.ParentNode.ReplaceChild(xNew, m_xNode)
@@ -322,6 +334,7 @@ Public Class dbPacket
 
   Public Overrides Function ToString() As String
     If Len(ToStringName) > 0 Then Return CStr(Value(ToStringName, ""))
+    If m_xNode IsNot Nothing AndAlso Not HasChildElements(m_xNode) Then Return m_xNode.InnerText
     Return OuterXml
   End Function
 
@@ -531,6 +544,11 @@ Public Class dbResult : Inherits dbPacket
     If p IsNot Nothing AndAlso p.Valid Then m_xNode = CType(p.Clone().ToObject, XmlElement)
   End Sub
 
+  ''' <summary>The result text: SUCCESS, FAILURE or PENDING.</summary>
+  Public Overrides Function ToString() As String
+    Return CStr(Value("Result", ""))
+  End Function
+
   Public ReadOnly Property Success As Boolean
     Get
       Return UCase(Value("Result", "")) = "SUCCESS"
@@ -634,10 +652,11 @@ Public Class dbFilter : Inherits dbPacket
     If UCase(sOperator) <> "EQ" Then CType(m_xNode.LastChild, XmlElement).SetAttribute("Operator", sOperator)
   End Sub
 
-  ''' <summary>Adds a field beside any of the same name.</summary>
-  Public Sub Add(sField As String, oValue As Object)
+  ''' <summary>Adds a field beside any of the same name (with an operator other than EQ: as its Operator attribute).</summary>
+  Public Sub Add(sField As String, oValue As Object, Optional sOperator As String = "EQ")
     Dim x As XmlElement = XmlHelper.CreateElement(sField)
     x.InnerText = ToText(oValue)
+    If UCase(sOperator) <> "EQ" Then x.SetAttribute("Operator", sOperator)
     m_xNode.AppendChild(x)
   End Sub
 End Class
