@@ -55,6 +55,7 @@ Module UCTelephony
     <MTAThread()> _
     Sub Main()
         On Error GoTo ErrorHandler
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf CurrentDomain_AssemblyResolve
         If InStr(Command, "-debug", CompareMethod.Text) > 0 Then
             ShowDebug()
             qMaster.EnqueueCommand("Initialize", "")
