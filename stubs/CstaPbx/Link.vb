@@ -73,6 +73,16 @@ Public Class Link
                 If Len(m_Buffer) < 3 Then Return Nothing
                 n = (AscW(m_Buffer(1)) And 15) * 256 + AscW(m_Buffer(2))
                 h = 3
+            Case "opencom"
+                ' A &H20 marker, the command (0 log-on, 3 data) and a BER length; the command comes back first.
+                Dim p As Integer = m_Buffer.IndexOf(ChrW(&H20))
+                If p < 0 Then m_Buffer = "" : Return Nothing
+                m_Buffer = m_Buffer.Substring(p)
+                n = FrameLength(m_Buffer.Substring(1))
+                If n = 0 Then Return Nothing
+                Dim sCmd As String = m_Buffer.Substring(1, n)
+                m_Buffer = m_Buffer.Substring(n + 1)
+                Return sCmd.Substring(0, 1) & Parse(sCmd)(0).Value
             Case "csta2", "scme"
                 ' A two-byte big-endian length before each APDU.
                 If Len(m_Buffer) < 2 Then Return Nothing
@@ -97,6 +107,8 @@ Public Class Link
                 sPayload = ChrW(&H26) & ChrW(&H80 Or (n >> 8)) & ChrW(n And 255) & sPayload
             Case "csta2", "scme"
                 sPayload = ChrW(n >> 8) & ChrW(n And 255) & sPayload
+            Case "opencom"
+                sPayload = ChrW(&H20) & Tlv(3, sPayload)
         End Select
         Dim b(Len(sPayload) - 1) As Byte
         For i As Integer = 0 To b.Length - 1
@@ -111,6 +123,16 @@ Public Class Link
 
 #Region "Requests"
     Private Sub Handle(ByVal sPayload As String)
+        If Dialect = "opencom" Then
+            ' Command 0 is the log-on, answered with command 1 (and an empty sequence: 024 reads frames of
+            ' more than three bytes); the others carry an APDU.
+            If AscW(sPayload(0)) = 0 Then
+                Dim b() As Byte = {&H20, 1, 2, &H30, 0}
+                m_Stream.Write(b, 0, b.Length)
+                Exit Sub
+            End If
+            sPayload = sPayload.Substring(1)
+        End If
         Dim l As List(Of Element) = Parse(sPayload)
         If l.Count = 0 Then Exit Sub
         Select Case l(0).Tag

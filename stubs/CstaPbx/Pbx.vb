@@ -7,7 +7,7 @@ Imports System.Threading
 
 Public Class Pbx
     Public ReadOnly Switch As Switch
-    ''' <summary>siemens (009), solvimex (018), csta2 (024), scme (040).</summary>
+    ''' <summary>siemens (009), solvimex (018), csta2 (024 Intelbras), opencom (024 OpenCom), scme (040).</summary>
     Public Dialect As String
     ''' <summary>When set, an ACSE log-on must carry it.</summary>
     Public Password As String = ""
@@ -56,7 +56,7 @@ End Class
 Module Program
     ''' <summary>
     ''' CstaPbx -dialect=siemens|solvimex|csta2|scme -ip=127.0.0.1 -port=7001 -devices=201:Name,202:Name
-    ''' [-community=public] [-snmp=1] [-password=x]. Runs until its input ends.
+    ''' [-community=public] [-snmp=1] [-password=x] [-http=80]. Runs until its input ends.
     ''' </summary>
     Sub Main(ByVal args() As String)
         Dim o As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
@@ -72,6 +72,7 @@ Module Program
             Dim a As New SnmpAgent(pbx.Switch, Get_("community", "public"))
             a.Start(Get_("ip", "127.0.0.1"), CInt(Get_("snmpport", "161")))
         End If
+        If o.ContainsKey("http") Then Call New WebPages(pbx.Switch).Start(Get_("ip", "127.0.0.1"), CInt(o("http")))
         Console.WriteLine("CstaPbx " & pbx.Dialect & " on " & Get_("ip", "127.0.0.1") & ":" & Get_("port", "7001"))
         Do While Console.ReadLine() IsNot Nothing
         Loop

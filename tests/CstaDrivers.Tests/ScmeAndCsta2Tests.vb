@@ -50,4 +50,21 @@ Public Class ScmeAndCsta2Tests
             MakeAnswerHoldTransferClear(d)
         End Using
     End Sub
+    <Fact> Public Sub Csta2OpenComReadsItsDirectoryFromTheWebPages()
+        Using d As New Driver(New torvaDex.Equipment, "opencom", 21336, "CstaPort=21336,PbxFullType=Aastra OpenCom,User=cti,Password=secret")
+            Dim w As New CstaPbx.WebPages(d.Pbx.Switch)
+            w.Start(Driver.Ip, 80)
+            Try
+                d.Eq.Connect()
+                Assert.True(d.State("CONNECTED") IsNot Nothing, d.Dump())
+                d.Eq.GetDirectory()
+                Dim p As dbPacket = d.WaitFor("EQUIPMENT", "Directory", Function(x) True)
+                Assert.True(p IsNot Nothing, d.Dump())
+                Dim exts = p.SubPacket("Extensions").SubPackets.Cast(Of dbPacket).Select(Function(x) x.Value("ShortName") & "=" & x.Value("Name")).ToArray()
+                Assert.Equal({"201=Alan Carter", "202=Beth Morgan", "203=Colin Hayes"}, exts)
+            Finally
+                w.Stop()
+            End Try
+        End Using
+    End Sub
 End Class
