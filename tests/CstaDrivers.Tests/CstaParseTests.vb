@@ -1,0 +1,23 @@
+Imports CstaPbx.Ber
+
+''' <summary>The drivers' own BER readers: an element longer than 127 bytes has a long-form length.</summary>
+Public Class CstaParseTests
+    Private Shared ReadOnly LongName As New String("x"c, 200)
+
+    <Fact> Public Sub SiemensAndSolvimexReadLongLengths()
+        ' A Delivered event report for monitor 7 whose calling device is 200 characters long (&H81 &HC8).
+        Dim s9 As String = Tlv(&HA1, Num(2, 1) & Num(2, 21) & Tlv(&H30, Num(&H55, 7, 2) & Tlv(&HA0, Tlv(&HA4, Tlv(&H63, Tlv(&H80, "202")) & Tlv(&H61, Tlv(&H80, LongName))))))
+        Dim p As dbPacket = torviniaSiemens.Csta.ParseCsta(&HA1, s9)
+        Assert.Equal("RINGING", p.Value("Event"))
+        Assert.Equal("7", p.Value("Monitor"))
+        Assert.Equal(LongName, p.Value("CallerTel"))
+        Assert.Equal("202", p.Value("SubjectTel"))
+
+        Dim s18 As String = Tlv(&HA1, Num(2, 1) & Num(2, 21) & Tlv(&H30, Num(&H55, 7, 2) & Tlv(&HA0, Tlv(&HA3, Tlv(&H63, Tlv(&H80, "202")) & Tlv(&H61, Tlv(&H80, LongName))))))
+        p = torviniaSolvimex.Csta.ParseCsta(s18)
+        Assert.Equal("RINGING", p.Value("Event"))
+        Assert.Equal("7", p.Value("Monitor"))
+        Assert.Equal(LongName, p.Value("CallerTel"))
+        Assert.Equal("202", p.Value("SubjectDevice"))
+    End Sub
+End Class
