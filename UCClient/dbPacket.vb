@@ -73,7 +73,7 @@ Public Class dbPacket
 
   ''' <summary>
   ''' Read: a Boolean second argument gives the sub-packet (created when True); a node with child elements
-  ''' gives its sub-packet; otherwise the text, or the default when the path is missing or blank. Write: as Value.
+  ''' gives its sub-packet; otherwise the text, or the default when the path is missing. Write: as Value.
   ''' </summary>
   ''' <summary>The n-th child element, counting from 1 (Nothing past the last).</summary>
   Default Public ReadOnly Property Item(iIndex As Integer) As dbPacket
@@ -86,7 +86,7 @@ Public Class dbPacket
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing OrElse IsBlank(x, oDefault) Then Return If(oDefault, "")
+      If x Is Nothing Then Return If(oDefault, "")
       If Len(sPath) > 0 AndAlso HasChildElements(x) Then Return New dbPacket(x)
       Return x.InnerText
     End Get
@@ -96,15 +96,15 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing or blank ("" without one, as callers read
-  ''' .ToString of it). Write: creates the path; a blank value is not written when the second argument is False
-  ''' ("allow blank"); a packet value replaces the node's content.
+  ''' Read: the text at the path, or the default when it is missing ("" without one, as callers read .ToString
+  ''' of it). Write: creates the path; a blank value is written only when the second argument is True (force),
+  ''' else it takes the field away; a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
       If m_xNode Is Nothing Then Return If(oDefault, "")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing OrElse IsBlank(x, oDefault) Then Return If(oDefault, "")
+      If x Is Nothing Then Return If(oDefault, "")
       Return x.InnerText
     End Get
     Set(value As Object)
@@ -116,19 +116,16 @@ Public Class dbPacket
         Exit Property
       End If
       Dim sValue As String = ToText(value)
-      If Len(sValue) = 0 AndAlso TypeOf oDefault Is Boolean AndAlso Not CBool(oDefault) Then Exit Property
-      ' A blank for no name at all (an optional name left empty, as in GetEntity(sField, sValue, "", "")) writes nothing
-      If Len(sPath) = 0 AndAlso Len(sValue) = 0 Then Exit Property
+      ' A blank is written only when forced (Value(path, True)); otherwise it takes the field away.
+      If Len(sValue) = 0 AndAlso Not (TypeOf oDefault Is Boolean AndAlso CBool(oDefault)) Then
+        If Len(sPath) > 0 Then Remove(sPath)
+        Exit Property
+      End If
       If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement("Packet")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, True)
       If x IsNot Nothing Then x.InnerText = sValue
     End Set
   End Property
-
-  ''' <summary>A blank value reads as the default given (038 blanks _LastSnapshot to mean "never").</summary>
-  Private Shared Function IsBlank(x As XmlElement, oDefault As Object) As Boolean
-    Return oDefault IsNot Nothing AndAlso Len(x.InnerText) = 0 AndAlso Not HasChildElements(x)
-  End Function
 
   ''' <summary>Dates are written so that both CDate and SQL read them back.</summary>
   Friend Shared Function ToText(value As Object) As String

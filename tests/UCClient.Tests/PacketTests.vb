@@ -15,14 +15,14 @@ Public Class PacketTests
     Assert.Equal("1", p("A\B"))
   End Sub
 
-  <Fact> Public Sub BlankIsNotWrittenWhenNotAllowed()
-    Dim p As New dbValues
+  <Fact> Public Sub BlankIsWrittenOnlyWhenForced()
+    Dim p As New dbValues("Name=n,Ddi=d")
     p.Value("Name", False) = ""
     p.Value("Email", True) = ""
     p.Value("Ddi") = ""
     Assert.False(p.HasValue("Name"))
     Assert.True(p.HasValue("Email"))
-    Assert.True(p.HasValue("Ddi"))
+    Assert.False(p.HasValue("Ddi"))
   End Sub
 
   <Fact> Public Sub CloneRenamesAndMergeReportsChanges()

@@ -51,7 +51,8 @@ namespace UCUsers.Tests
 
             UCUsers.Properties.Settings.Default["UCServer"] = "127.0.0.1:" + Port;
             Engine.Start(null);
-            Online = Monitor.Receive("<Id>USERSYNC</Id><State>ONLINE</State>", 30000) != "" && Monitor.Receive("<Id>CALENDAR</Id><State>ONLINE</State>", 30000) != "";
+            string online = Monitor.Receive("<State>ONLINE</State>", 30000) + Monitor.Receive("<State>ONLINE</State>", 30000);
+            Online = online.Contains("<Id>USERSYNC</Id>") && online.Contains("<Id>CALENDAR</Id>");
             SpinWait.SpinUntil(() => Users != null && Users["ANN"] != null, 10000);
             Thread.Sleep(1000); // the pages' settings come after
         }
