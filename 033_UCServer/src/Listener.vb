@@ -180,12 +180,11 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' Diagnostics for testing: with Debug set on the session, each request and response it carries is written to
-    ''' the diagnostics output.
+    ''' With Debug set on the session (Session Debug), each request and response it carries goes to the Debug monitors.
     ''' </summary>
     Friend Sub DebugCheck(ByVal sKind As String, ByVal Packet As dbPacket)
         If m_Session Is Nothing OrElse Not IsTrue(m_Session("Debug", "")) Then Exit Sub
-        ServerDiagnostics(UCase(sKind), m_Session.Id & " " & Packet.OuterXml)
+        Monitor.SendDebug(m_Session, sKind, Packet)
     End Sub
 
     Friend Overrides Sub OnClose()

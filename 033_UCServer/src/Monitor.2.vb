@@ -4,6 +4,28 @@
 ''' </summary>
 Partial Friend Class Monitor
     Public FieldPacket As dbPacket = Nothing
+    ''' <summary>Made by Session Debug: it also gets the requests and responses of the sessions it takes.</summary>
+    Public Debug As Boolean = False
+
+    ''' <summary>
+    ''' A request or response of a session marked Debug goes to each Debug monitor that takes the session: Event DEBUG,
+    ''' Direction Request or Response, and the packet's own elements under Values\Debug.
+    ''' </summary>
+    Public Shared Sub SendDebug(ByVal Session As dbEntity, ByVal sDirection As String, ByVal Packet As dbPacket)
+        Dim oPacket As New dbPacket("Packet")
+        oPacket.Value("Event") = "DEBUG"
+        oPacket.Value("Direction") = sDirection
+        oPacket.SubPacket("Values\Debug") = Packet
+        Dim lTo As New List(Of Monitor)
+        SyncLock Monitors
+            lTo.AddRange(Monitors.Where(Function(m) m.Debug AndAlso Session.TestFilter(m.Filter)))
+        End SyncLock
+        For Each oMon As Monitor In lTo
+            If oMon.HostSession Is Nothing OrElse Not oMon.HostSession.Valid Then Continue For
+            oPacket.Value("MonitorId") = oMon.Id
+            oMon.HostSession.Send(oPacket.OuterXml)
+        Next
+    End Sub
 
     ''' <summary>The values an event carries: the changed fields with ChangesOnly, else the monitor's Fields (all when none), and the related entities the Fields name.</summary>
     Friend Function EventValues(ByVal Entity As dbEntity, ByVal sChanges As String) As dbPacket

@@ -323,8 +323,8 @@ dstart:
     End Function
 
     ''' <summary>
-    ''' Monitor: MonitorId, Filter, Events (names; none or All for all), Fields, ChangesOnly; InitialValues sends an Add
-    ''' event for each entity that matches now, SendValues puts them in the reply.
+    ''' Monitor: MonitorId, Filter, Events (names; none or All for all), Fields, ChangesOnly; InitialValues sends an
+    ''' INITIAL event for each entity that matches now, SendValues puts them in the reply.
     ''' </summary>
     Public Overridable Function ProcessMonitor(ByRef Msg As QueueMessage) As Response
         On Error GoTo derror
@@ -377,10 +377,34 @@ dstart:
             End If
             If Msg.HasValue("InitialValues") Then
                 For Each oEnt As dbEntity In oNow
-                    oMon.SendUpdate("ADD", oEnt, "*", "*")
+                    oMon.SendUpdate(EventName.Initial, oEnt, "*", "*")
                 Next
             End If
         End If
+        Return New Response("SUCCESS", oOut)
+    End Function
+
+    ''' <summary>GetSchema: the entity's columns, one Field each under Schema; a live entity has those of its history table.</summary>
+    Public Function ProcessGetSchema(ByRef Msg As QueueMessage) As Response
+        On Error GoTo derror
+        GoTo dstart
+derror:
+        DealErrorSvr(Err.Description & "  @  ProcessGetSchema")
+        Return New Response("FAILURE", "DATAERROR", Err.Description)
+dstart:
+        Dim sTable As String = UCase(IIf(Name = "GENERAL", Msg("Entity", "Session", False), Name)) & IIf(Storage = "LIVE", "HISTORY", "")
+        Database.DbCheck()
+        Dim dbComm As System.Data.Common.DbCommand = Database.NewSqlCommand("select * from [" & sTable & "] where 1=0", Database.dbConn)
+        Dim dataReader As System.Data.Common.DbDataReader = dbComm.ExecuteReader()
+        Dim oOut As New dbPacket("Packet")
+        Dim oSchema As dbPacket = oOut("Schema", True)
+        For i As Integer = 0 To dataReader.FieldCount - 1
+            Dim oField As New dbPacket("Field")
+            oField.InnerText = dataReader.GetName(i)
+            oSchema.Append(oField)
+        Next
+        dataReader.Close()
+        dbComm.Dispose()
         Return New Response("SUCCESS", oOut)
     End Function
 

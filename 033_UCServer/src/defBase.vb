@@ -148,6 +148,8 @@ dstart:
                 Return New Response("SUCCESS")
             Case "HOST"
                 Return ProcessHost(Msg)
+            Case "GETSCHEMA"
+                Return ProcessGetSchema(Msg)
             Case "ADD", "UPDATE"
                 EventUpdate(Msg)
             Case "REMOVE"

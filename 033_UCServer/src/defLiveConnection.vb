@@ -41,6 +41,58 @@ SkipError:
 
 	End Sub
 
+	''' <summary>
+	''' A connection's Add or Update from its host. A connection without a CallId joins the Call that has its host
+	''' call id (HostCallId, or else its parties) for that host session, or a new Call (Id NewCallId when given) that
+	''' takes its equipment and direction; such a Call then takes each state its connections report, and the first
+	''' parties they name.
+	''' </summary>
+	Public Overrides Sub EventUpdate(ByRef Msg As UCServer.QueueMessage)
+		On Error GoTo DoError
+
+		GoTo SkipError
+DoError:
+		DealErrorSvr(Err.Description & "  @  EventUpdate")
+		Resume Next
+SkipError:
+		Dim entConn As dbEntity = Cache.GetItem(Msg("Id", "@@@"))
+		Dim sCallId As String = Msg("Values\CallId", "")
+		If Len(sCallId) = 0 AndAlso entConn IsNot Nothing Then sCallId = entConn("CallId", "")
+		Dim sHostCall As String = "_HostCall" & Replace(Replace(Replace(Msg.SessionId, "{", ""), "}", ""), "-", "")
+		If Len(sCallId) = 0 AndAlso Msg.HasValue("Values\DeviceId") Then
+			Dim sHostCallId As String = Msg("Values\HostCallId", "")
+			If Len(sHostCallId) = 0 Then sHostCallId = Msg("Values\Caller\Tel", "") & ">" & Msg("Values\Called\Tel", "")
+			Dim entCall As dbEntity = gDefCall.Cache.GetItem(New dbFilter(sHostCall, sHostCallId))
+			If entCall Is Nothing Then
+				Dim sDirection As String = Left(Msg("Values\ForceDirection", ""), 1)
+				If Len(sDirection) = 0 Then sDirection = IIf(UCase(Msg("Values\State", "")) = "RINGING", "I", "O")
+				Dim xCall As New QueueMessage(New dbPacket("Packet"), Msg.m_TcpSession)
+				xCall.Packet.Value("Values\Id") = Msg("NewCallId", "")
+				xCall.Packet.Value("Values\" & sHostCall) = sHostCallId
+				xCall.Packet.Value("Values\EquipmentId") = QuickValue("DEVICE", Msg("Values\DeviceId", ""), "EquipmentId")
+				xCall.Packet.Value("Values\Direction") = sDirection
+				sCallId = gDefCall.ProcessCreate(xCall).Packet.Value("Id")
+			Else
+				sCallId = entCall.Id
+			End If
+			Msg.Packet.Value("Values\CallId") = sCallId
+		End If
+
+		MyBase.EventUpdate(Msg)
+
+		If Len(QuickValue("CALL", sCallId, sHostCall)) > 0 Then
+			Dim xSet As New QueueMessage(New dbPacket("Packet"), Msg.m_TcpSession)
+			xSet.Packet.Value("Id") = sCallId
+			If Len(Msg("Values\State", "")) > 0 Then xSet.Packet.Value("Values\State") = Msg("Values\State", "")
+			For Each sParty As String In {"Caller", "Called"}
+				If Len(Msg("Values\" & sParty & "\Tel", "")) > 0 AndAlso Len(QuickValue("CALL", sCallId, sParty & "Contact\Tel")) = 0 Then
+					xSet.Packet.Value("Values\" & sParty & "Contact\Tel") = Msg("Values\" & sParty & "\Tel", "")
+				End If
+			Next
+			gDefCall.ProcessSet(xSet)
+		End If
+	End Sub
+
 	Public Overrides Sub EventRemove(ByRef Msg As UCServer.QueueMessage)
 		On Error GoTo DoError
 

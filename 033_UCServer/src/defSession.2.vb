@@ -27,6 +27,8 @@ Body:
                 Return RequestResource(Msg)
             Case "RELEASERESOURCE"
                 Return ReleaseResource(Msg.SessionId, UCase(Msg("Computer")), UCase(Msg("Resource")))
+            Case "DEBUG"
+                Return Debug(Msg)
             Case "MONITOREND"
                 MonitorEnd(Msg)
                 Return New Response("SUCCESS")
@@ -55,6 +57,24 @@ Body:
                 Return New Response("SUCCESS", oPacket)
         End Select
         Return MyBase.ProcessOther(Msg)
+    End Function
+
+    ''' <summary>
+    ''' Debug: a Session monitor (MonitorId, Filter) that also gets each request and response of the sessions it takes
+    ''' (ServerTcpSession.DebugCheck); those sessions are marked Debug, which the monitor gets as their Update.
+    ''' </summary>
+    Private Function Debug(ByVal Msg As QueueMessage) As Response
+        Dim oResponse As Response = ProcessMonitor(Msg)
+        SyncLock Monitors
+            For Each oMon As Monitor In Monitors
+                If oMon.Id = oResponse.Packet.Value("MonitorId") AndAlso oMon.HostSession Is Msg.m_TcpSession Then oMon.Debug = True
+            Next
+        End SyncLock
+        Dim oSet As New QueueMessage(New dbPacket("Packet"), Msg.m_TcpSession)
+        oSet.SubPacket("Filter") = Msg.SubPacket("Filter", True)
+        oSet.Packet.Value("Values\Debug") = "1"
+        ProcessSet(oSet)
+        Return oResponse
     End Function
 
 End Class

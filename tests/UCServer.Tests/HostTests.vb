@@ -23,7 +23,7 @@ Public Class HostTests
 
       c.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
       c.Request("<Command>Monitor</Command><Entity>Device</Entity><MonitorId>D401</MonitorId><Filter><ShortName>401</ShortName></Filter><InitialValues/>")
-      Assert.Contains("<Event>ADD</Event>", c.Receive("<MonitorId>D401</MonitorId>"))
+      Assert.Contains("<Event>INITIAL</Event>", c.Receive("<MonitorId>D401</MonitorId>"))
       c.Request("<Command>Monitor</Command><Entity>Connection</Entity><MonitorId>C401</MonitorId><Filter><DeviceId>" & sDev & "</DeviceId></Filter><Fields><All/><Call><All/></Call></Fields>")
 
       ' MakeCall goes to the host with a HostRequestId; its answer comes back to the caller
