@@ -78,8 +78,6 @@ SkipError:
 			Msg.Packet.Value("Values\CallId") = sCallId
 		End If
 
-		MyBase.EventUpdate(Msg)
-
 		If Len(QuickValue("CALL", sCallId, sHostCall)) > 0 Then
 			Dim xSet As New QueueMessage(New dbPacket("Packet"), Msg.m_TcpSession)
 			xSet.Packet.Value("Id") = sCallId
@@ -91,6 +89,8 @@ SkipError:
 			Next
 			gDefCall.ProcessSet(xSet)
 		End If
+
+		MyBase.EventUpdate(Msg)
 	End Sub
 
 	Public Overrides Sub EventRemove(ByRef Msg As UCServer.QueueMessage)

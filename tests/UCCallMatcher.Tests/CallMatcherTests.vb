@@ -4,17 +4,17 @@ Imports Xunit
 
 Public Class CallMatcherTests
     <Fact> Public Sub WithoutTheMatchingLicenceItSaysSoAndStaysIdle()
-        Using srv As New FakeUcServer
-            Dim prog As Process = FakeUcServer.StartProgram("UCCallMatcher.exe", "-debug -Server=127.0.0.1:" & srv.Port)
+        Using srv As New UcServer(22470, "uc_srv3_matcher")
+            srv.Create("SystemPage", "<Id>MATCHING</Id><Name>Call matching</Name>")
+            Dim prog As Process = UcServer.StartProgram("UCCallMatcher.exe", "-debug -Server=127.0.0.1:" & srv.Port)
             Try
-                Assert.Equal("UC Call Matcher", srv.WaitFor("LoginService").Value("Application"))
-                Assert.Equal("MATCHING", srv.WaitFor("RequestResource").Value("Resource"))
-                Assert.NotNull(srv.WaitFor(Function(p) p.Value("Filter\Id") = "MATCHING" AndAlso p.Value("Values\State") = "NOLICENSE"))
+                Dim Page = Function() srv.Admin.Request("<Command>Get</Command><Entity>SystemPage</Entity><Id>MATCHING</Id>")
+                Assert.True(UcServer.WaitUntil(Function() Page().Contains("<State>NOLICENSE</State>"), 30))
+                Assert.Contains("<Text>No license found</Text>", Page())
                 Threading.Thread.Sleep(6000)
-                SyncLock srv.Received
-                    Assert.Equal(1, srv.Received.Where(Function(p) p.Value("Command") = "GetId").Count)
-                    Assert.DoesNotContain(srv.Received, Function(p) p.Value("Command") = "Monitor" OrElse p.Value("Command") = "Host")
-                End SyncLock
+                Assert.Contains("<State>NOLICENSE</State>", Page())
+                Dim sSessions As String = srv.Admin.Request("<Command>Get</Command><Entity>Session</Entity>")
+                Assert.Equal(1, Split(sSessions, "<Application>UC Call Matcher</Application>").Length - 1)
             Finally
                 prog.Kill()
             End Try

@@ -57,4 +57,38 @@ Public Class HostTests
       Assert.DoesNotContain(c.Events, Function(e) e.Contains("D401") AndAlso e.Contains("<ShortName>402<"))
     End Using
   End Sub
+
+  <Fact> Public Sub ConnectionsOfOneHostCallShareACallThatEndsInCallHistory()
+    Using a As New Client, h As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sEq As String = Client.Value(a.Request("<Command>Create</Command><Entity>Equipment</Entity><Values><Name>E3</Name><ClassType>EP</ClassType></Values>"), "Id")
+      Dim sDev As String = Client.Value(a.Request("<Command>Create</Command><Entity>Device</Entity><Values><ShortName>411</ShortName><ClassType>DE</ClassType><EquipmentId>" & sEq & "</EquipmentId></Values>"), "Id")
+      Dim sSid As String = Client.Value(h.Request("<Command>GetId</Command><Entity>Session</Entity>"), "SessionId")
+      h.Request("<Command>LoginService</Command><Application>Tel</Application><Password>" & UCClient.Common.EncodeHash(UCase("Tel:SVC:" & sSid)) & "</Password>")
+
+      ' Like UCTelephony, the host names no Call: two legs carry its call id, a third has none and is known by its parties.
+      For Each s In {"L1,DIALING,<HostCallId>C1</HostCallId>", "L1,RINGBACK,<HostCallId>C1</HostCallId><Caller><Tel>411</Tel></Caller><Called><Tel>412</Tel></Called>",
+                     "L2,RINGING,<HostCallId>C1</HostCallId><Caller><Tel>411</Tel></Caller><Called><Tel>412</Tel></Called>", "L3,RINGING,<Caller><Tel>0612345678</Tel></Caller><Called><Tel>411</Tel></Called>"}
+        Dim v() As String = s.Split(","c)
+        h.Send("<Packet Type=""Event""><Event>Update</Event><Entity>Connection</Entity><Id>" & v(0) & "</Id><Values><DeviceId>" & sDev & "</DeviceId><State>" & v(1) & "</State>" & v(2) & "</Values></Packet>")
+      Next
+      Dim CallOf = Function(sConn As String) Client.Value(a.Request("<Command>Get</Command><Entity>Connection</Entity><Id>" & sConn & "</Id>"), "CallId")
+      Threading.Thread.Sleep(500)
+      Dim sCall As String = CallOf("L1")
+      Assert.Equal(sCall, CallOf("L2"))
+      Assert.NotEqual(sCall, CallOf("L3"))
+      Dim sLive As String = a.Request("<Command>Get</Command><Entity>Call</Entity><Id>" & CallOf("L3") & "</Id>")
+      Assert.Contains("<Direction>I</Direction>", sLive)
+      Assert.Contains("<CallerContact><Tel>0612345678</Tel></CallerContact>", sLive)
+
+      h.Send("<Packet Type=""Event""><Event>Remove</Event><Entity>Connection</Entity><Id>L1</Id></Packet>")
+      h.Send("<Packet Type=""Event""><Event>Remove</Event><Entity>Connection</Entity><Id>L2</Id></Packet>")
+      Threading.Thread.Sleep(500)
+      Dim sHistory As String = a.Request("<Command>Get</Command><Entity>CallHistory</Entity><Id>" & sCall & "</Id>")
+      Assert.Contains("<Direction>O</Direction>", sHistory)
+      Assert.Contains("<CalledContact><Tel>412</Tel></CalledContact>", sHistory)
+      Assert.Contains("<LastState>RINGING</LastState>", sHistory)
+      Assert.Contains("<Count>0</Count>", a.Request("<Command>Get</Command><Entity>Call</Entity><Id>" & sCall & "</Id>"))
+    End Using
+  End Sub
 End Class
