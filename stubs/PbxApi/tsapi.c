@@ -329,15 +329,22 @@ static const char *other(pbx_call *c, const char *dn)
     return "";
 }
 
+/* The party reached by the consultation (the transferred-to or added party): the other end of the active call. */
+static void consulted(const conn_t *active, char *dn)
+{
+    pbx_call *c;
+    snprintf(dn, 32, "%s", party_of(active, &c) ? other(c, active->deviceID) : "");
+}
+
 int cstaTransferCall(int h, int inv, conn_t *held, conn_t *active, int priv)
 {
     LOCKED(
+        char to[32];
+        consulted(active, to);
         pbx_call *old, *c = merge(held, active, &old);
         if (!c) failure(inv, 13);
         else {
             conf(24, inv);
-            char to[32];
-            snprintf(to, sizeof to, "%s", other(c, active->deviceID));
             int oldid = old->id;
             pbx_call_free(old);
             pbx_party_remove(c, active->deviceID);
@@ -350,11 +357,12 @@ int cstaTransferCall(int h, int inv, conn_t *held, conn_t *active, int priv)
 int cstaConferenceCall(int h, int inv, conn_t *held, conn_t *active, int priv)
 {
     LOCKED(
+        char added[32];
+        consulted(active, added);
         pbx_call *old, *c = merge(held, active, &old);
         if (!c) failure(inv, 13);
         else {
             conf(24, inv);
-            const char *added = other(c, active->deviceID);
             int oldid = old->id;
             pbx_call_free(old);
             report(c, 0, 55, oldid, held->deviceID, c->id, active->deviceID, active->deviceID, added, 0);
@@ -380,7 +388,17 @@ REFUSED(cstaQueryAgentState, const char *dn, int priv)
 REFUSED(cstaSetAgentState, const char *dn, int mode, const char *agent, const char *group, const char *pw, const char *priv)
 REFUSED(cstaQueryForwarding, const char *dn, int priv)
 REFUSED(cstaQueryMsgWaitingInd, const char *dn, int priv)
-REFUSED(cstaSnapshotDeviceReq, const char *dn, int priv)
+
+/* A device snapshot: its hook state at byte 12 (0 on hook) and, off hook, the connection of its call at byte 28. */
+int cstaSnapshotDeviceReq(int h, int inv, const char *dn, int priv)
+{
+    LOCKED(
+        pbx_call *c = pbx_call_of(dn, -1);
+        event_t *e = ev_new(CSTACONF, 123, inv);
+        put32(e->buf, 12, c != NULL);
+        if (c) putconn(e->buf, 28, c->id, dn));
+    return 0;
+}
 
 /* attprv32: private data for the escape service. Byte 34 names the service, its arguments follow. */
 static void att_header(unsigned char *b, int service, int len)
