@@ -83,10 +83,11 @@ static void drop(pbx_call *c, const char *dn)
     if (c->n == 0) pbx_call_free(c);
 }
 
-static void offer(pbx_call *c, const char *to, const char *from)
+/* Originated and offered name the set's own line (callDn) at 10; the far end comes with the call info. */
+static void offer(pbx_call *c, const char *to)
 {
     pbx_party_add(c, to, P_ALERTING);
-    putstr(cp(CP_OFFERED, to, c->id, 0), 10, from, 31);
+    putstr(cp(CP_OFFERED, to, c->id, 0), 10, to, 31);
     unsigned char *d = cp(CP_CALL_INFO, to, c->id, 0);
     if (mon_of(to)) { put16(d, 2, c->id); call_info(d, c, to); }
 }
@@ -124,6 +125,34 @@ short mbQueryServerVersion(char **buf, short size)
     char *s = malloc(32);
     strcpy(s, "CTE stand-in 1.0");
     *buf = s;
+    return 0;
+}
+
+/* The directory: the stations as a comma list ("201,202,203"), and the groups as 18-byte entries
+   (dn 8, name 8, number of extensions: a stand-in group rings every station). */
+short mbGetDeviceListEx(char **list, short bitmap, short size)
+{
+    char *s = calloc(size > 0 ? size : 1, 1);
+    LOCKED(
+        for (int i = 0; i < pbx_ndevices; i++)
+            if (!pbx_devices[i].group && strlen(s) + strlen(pbx_devices[i].dn) + 2 < (size_t)size)
+                sprintf(s + strlen(s), "%s%s", *s ? "," : "", pbx_devices[i].dn));
+    *list = s;
+    return 0;
+}
+
+short mbGetHuntGroupList(short *n, unsigned char *list)
+{
+    LOCKED(
+        int stations = 0;
+        *n = 0;
+        for (int i = 0; i < pbx_ndevices; i++) stations += !pbx_devices[i].group;
+        for (int i = 0; i < pbx_ndevices && *n < 30; i++)
+            if (pbx_devices[i].group) {
+                unsigned char *e = list + 18 * (*n)++;
+                strncpy((char *)e, pbx_devices[i].dn, 8); strncpy((char *)e + 8, pbx_devices[i].name, 8);
+                put16(e, 16, stations);
+            });
     return 0;
 }
 
@@ -189,9 +218,9 @@ short mtMakeCall(short dev, char **dial, char **facility, int *trans)
             pbx_party_add(c, dn, P_INITIATED);
             putstr(cp(CP_INITIATED, dn, c->id, 0), 8, dn, 31);
             pbx_party_find(c, dn)->state = P_CONNECTED;
-            putstr(cp(CP_ORIGINATED, dn, c->id, 0), 10, *dial, 31);
+            putstr(cp(CP_ORIGINATED, dn, c->id, 0), 10, dn, 31);
             pbx_device *d = pbx_device_find(*dial);
-            if (d && !d->group) offer(c, *dial, dn); else pbx_party_add(c, *dial, P_CONNECTED);
+            if (d && !d->group) offer(c, *dial); else pbx_party_add(c, *dial, P_CONNECTED);
             pbx_trace("call %d: %s -> %s", c->id, dn, *dial);
         });
     return rc;
@@ -242,9 +271,8 @@ short mtRedirectCall(short dev, short call, char **to, int *trans)
         CALL_OF(dev, call);
         if (p && p->state == P_ALERTING && pbx_device_find(*to)) {
             rc = 0;
-            char from[32]; strcpy(from, c->p[0].dn);
             pbx_party_remove(c, dn); cp(CP_DISCONNECT, dn, c->id, 0);
-            offer(c, *to, from);
+            offer(c, *to);
             pbx_trace("call %d: %s redirected to %s", c->id, dn, *to);
         });
     return rc;
@@ -257,9 +285,8 @@ short mtTransferCall(short dev, short call, char **to, int *trans)
         CALL_OF(dev, call);
         if (p && pbx_device_find(*to)) {
             rc = 0;
-            char from[32]; snprintf(from, 32, "%s", c->p[0].dn);
             pbx_party_remove(c, dn); cp(CP_TRANSFER_IMMED, dn, c->id, 0);
-            offer(c, *to, strcmp(from, dn) ? from : c->p[0].dn);
+            offer(c, *to);
             pbx_trace("call %d: %s transferred to %s", c->id, dn, *to);
         });
     return rc;
