@@ -63,6 +63,8 @@ SkipError:
 			Dim sHostCallId As String = Msg("Values\HostCallId", "")
 			If Len(sHostCallId) = 0 Then sHostCallId = Msg("Values\Caller\Tel", "") & ">" & Msg("Values\Called\Tel", "")
 			Dim entCall As dbEntity = gDefCall.Cache.GetItem(New dbFilter(sHostCall, sHostCallId))
+			' A call whose caller had not yet named the called party is keyed "Caller>": the called party's leg joins it.
+			If entCall Is Nothing AndAlso Len(Msg("Values\HostCallId", "")) = 0 Then entCall = gDefCall.Cache.GetItem(New dbFilter(sHostCall, Msg("Values\Caller\Tel", "") & ">"))
 			If entCall Is Nothing Then
 				Dim sDirection As String = Left(Msg("Values\ForceDirection", ""), 1)
 				If Len(sDirection) = 0 Then sDirection = IIf(UCase(Msg("Values\State", "")) = "RINGING", "I", "O")
@@ -85,6 +87,8 @@ SkipError:
 			For Each sParty As String In {"Caller", "Called"}
 				If Len(Msg("Values\" & sParty & "\Tel", "")) > 0 AndAlso Len(QuickValue("CALL", sCallId, sParty & "Contact\Tel")) = 0 Then
 					xSet.Packet.Value("Values\" & sParty & "Contact\Tel") = Msg("Values\" & sParty & "\Tel", "")
+					' ... and is keyed by both parties once it has them, so that the caller's next call starts a Call of its own.
+					If sParty = "Called" AndAlso QuickValue("CALL", sCallId, sHostCall) = QuickValue("CALL", sCallId, "CallerContact\Tel") & ">" Then xSet.Packet.Value("Values\" & sHostCall) = QuickValue("CALL", sCallId, sHostCall) & Msg("Values\Called\Tel", "")
 				End If
 			Next
 			gDefCall.ProcessSet(xSet)
