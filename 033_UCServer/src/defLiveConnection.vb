@@ -87,10 +87,13 @@ SkipError:
 			For Each sParty As String In {"Caller", "Called"}
 				If Len(Msg("Values\" & sParty & "\Tel", "")) > 0 AndAlso Len(QuickValue("CALL", sCallId, sParty & "Contact\Tel")) = 0 Then
 					xSet.Packet.Value("Values\" & sParty & "Contact\Tel") = Msg("Values\" & sParty & "\Tel", "")
-					' ... and is keyed by both parties once it has them, so that the caller's next call starts a Call of its own.
-					If sParty = "Called" AndAlso QuickValue("CALL", sCallId, sHostCall) = QuickValue("CALL", sCallId, "CallerContact\Tel") & ">" Then xSet.Packet.Value("Values\" & sHostCall) = QuickValue("CALL", sCallId, sHostCall) & Msg("Values\Called\Tel", "")
 				End If
 			Next
+			' A Call keyed by its parties before it had both is keyed by both once it has them, so that the called
+			' party's leg finds it and the caller's next call starts a Call of its own.
+			Dim sKey As String = QuickValue("CALL", sCallId, sHostCall)
+			Dim sParties As String = xSet.Packet.Value("Values\CallerContact\Tel", QuickValue("CALL", sCallId, "CallerContact\Tel")) & ">" & xSet.Packet.Value("Values\CalledContact\Tel", QuickValue("CALL", sCallId, "CalledContact\Tel"))
+			If (Left(sKey, 1) = ">" Or Right(sKey, 1) = ">") AndAlso Left(sParties, 1) <> ">" AndAlso Right(sParties, 1) <> ">" Then xSet.Packet.Value("Values\" & sHostCall) = sParties
 			gDefCall.ProcessSet(xSet)
 		End If
 

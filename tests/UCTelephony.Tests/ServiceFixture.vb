@@ -40,9 +40,11 @@ Public Class ServiceFixture
         Service = Start("UCTelephony.exe", "-exe -Server=127.0.0.1 -Port=" & Port)
     End Sub
 
-    Private Shared Function Start(ByVal sExe As String, ByVal sArgs As String) As Process
+    Friend Shared Function Start(ByVal sExe As String, ByVal sArgs As String) As Process
         Dim o As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sExe) & """ " & sArgs) With {.UseShellExecute = False}
         o.EnvironmentVariables("MONO_IOMAP") = "all"
+        ' The switch of the native stand-ins (stubs/PbxApi) that the drivers of DriverJobTests load.
+        o.EnvironmentVariables("PBX_STANDIN_CONF") = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "tests", "UCTelephony.Tests", "pbx-standin.conf")
         Return Process.Start(o)
     End Function
 

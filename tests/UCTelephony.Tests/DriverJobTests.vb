@@ -1,0 +1,94 @@
+Imports UCClient
+
+''' <summary>
+''' Drivers of other PbxTypes through the same host and server, each on an equipment of its own against its stand-in
+''' (stubs/PbxApi with this folder's pbx-standin.conf, stubs/AmiStandIn); the equipment and its devices go after.
+''' </summary>
+<Collection("Service")>
+Public Class DriverJobTests
+    Private ReadOnly f As ServiceFixture
+
+    Public Sub New(ByVal fixture As ServiceFixture)
+        f = fixture
+    End Sub
+
+    Private Function Equipment(ByVal sValues As String) As String
+        Return f.Client.dbCreate("EQUIPMENT", New dbValues("ClassType=EP,AutoCreate=1," & sValues)).Value("Id")
+    End Function
+
+    Private Function Devices(ByVal sEquipment As String) As List(Of dbPacket)
+        Return f.Get("DEVICE").Where(Function(d) d.Value("EquipmentId") = sEquipment).ToList()
+    End Function
+
+    Private Function Legs(ByVal sShortName As String) As List(Of dbPacket)
+        Dim sDevice As String = f.Device(sShortName).Id
+        Return f.Get("CONNECTION").Where(Function(c) c.Value("DeviceId") = sDevice).ToList()
+    End Function
+
+    ''' <summary>A command as the client sends it; these drivers answer PENDING and their events follow.</summary>
+    Private Sub Send(ByVal sEntity As String, ByVal sCommand As String, ByVal sValues As String)
+        f.Client.dbCommand(sEntity, sCommand, New dbValues(sValues), "D" & GetGuid(True))
+    End Sub
+
+    ''' <summary>Clears the calls of the devices, then removes the equipment and its devices.</summary>
+    Private Sub Remove(ByVal sEquipment As String, ByVal aDevices() As String)
+        For Each s As String In aDevices
+            If f.Device(s) IsNot Nothing Then Legs(s).ForEach(Sub(c) Send("CONNECTION", "Hangup", "Id=" & c.Id))
+        Next
+        f.WaitUntil(Function() aDevices.All(Function(s) f.Device(s) Is Nothing OrElse Legs(s).Count = 0))
+        f.Client.dbDelete("DEVICE", New dbFilter("EquipmentId", sEquipment))
+        f.Client.dbDelete("EQUIPMENT", New dbFilter("Id", sEquipment))
+    End Sub
+
+    ''' <summary>
+    ''' 012 reaches its TSAPI stand-in through the dllmap beside it, the host's snapshot shows the stations on hook, and a
+    ''' consultation conferenced in leaves each party one connection.
+    ''' </summary>
+    <Fact> Public Sub AvayaStationsShowOnHookAndAConferenceLeavesOneConnectionAParty()
+        Dim aDevices() As String = {"301", "302", "303"}
+        Dim sEquipment As String = Equipment("Name=Avaya,PbxType=Avaya,TsapiServer=AES,TsapiUser=ctiuser,TsapiPassword=secret")
+        Try
+            For Each s As String In aDevices
+                Assert.True(f.WaitUntil(Function() Devices(sEquipment).Any(Function(d) d.Value("ShortName") = s AndAlso d.Value("State") = "ONHOOK")), s)
+            Next
+            Send("DEVICE", "MakeCall", "Id=" & f.Device("301").Id & ",Destination=302")
+            Send("CONNECTION", "Answer", "Id=" & f.Leg("302", "RINGING").Id)
+            Dim sHeld As String = f.Leg("301", "CONNECTED").Id
+            Send("CONNECTION", "SetupTransfer", "Id=" & sHeld & ",Destination=303")
+            Send("CONNECTION", "Answer", "Id=" & f.Leg("303", "RINGING").Id)
+            Send("CONNECTION", "ConferenceComplete", "Id=" & sHeld & ",ConsultId=" & f.Leg("301", "CONNECTED").Id)
+            For Each s As String In aDevices
+                Assert.True(f.WaitUntil(Function() Legs(s).Count = 1 AndAlso Legs(s)(0).Value("State") = "CONFERENCED"), s)
+            Next
+        Finally
+            Remove(sEquipment, aDevices)
+        End Try
+    End Sub
+
+    ''' <summary>037's directory, asked by the host for AutoCreate, makes the CTE stations devices.</summary>
+    <Fact> Public Sub NortelDirectoryMakesTheStationsDevices()
+        Dim sEquipment As String = Equipment("Name=Nortel,PbxType=Nortel,Ip=127.0.0.1")
+        Try
+            Assert.True(f.WaitUntil(Function() Devices(sEquipment).Count >= 3))
+            Assert.Equal({"301", "302", "303"}, Devices(sEquipment).Select(Function(d) CStr(d.Value("ShortName"))).OrderBy(Function(s) s).ToArray())
+        Finally
+            Remove(sEquipment, {"301", "302", "303"})
+        End Try
+    End Sub
+
+    ''' <summary>035 gives no call id of its own: the caller's and the called party's legs join one Call.</summary>
+    <Fact> Public Sub AsteriskCallLegsJoinOneCall()
+        Dim Pbx As Process = ServiceFixture.Start("AmiStandIn.exe", "22890 admin amp111 311=Ann 312=Ben")
+        Threading.Thread.Sleep(2000)
+        Dim sEquipment As String = Equipment("Name=Asterisk,PbxType=Asterisk,Ip=127.0.0.1:22890,User=admin,Password=amp111")
+        Try
+            Assert.True(f.WaitUntil(Function() Devices(sEquipment).Any(Function(d) d.Value("ShortName") = "312" AndAlso d.Value("State") = "ONHOOK")))
+            Send("DEVICE", "MakeCall", "Id=" & f.Device("311").Id & ",Destination=312")
+            Dim sCall As String = f.Leg("312", "RINGING").Value("CallId")
+            Assert.Equal(sCall, Legs("311").Single().Value("CallId"))
+        Finally
+            Remove(sEquipment, {"311", "312"})
+            Pbx.Kill()
+        End Try
+    End Sub
+End Class
