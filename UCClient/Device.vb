@@ -5,7 +5,7 @@
 ''' connection's fields, STATEUPDATE with the device's, READY once loaded).
 ''' </summary>
 Public Class Device
-  Implements Interfaces.IDeviceTelephony
+  Implements Interfaces.IDeviceTelephony, Interfaces.IDevicePeers
 
   Public Event PeerEvent(Packet As dbPacket)
   Public Event PendingEvent(pendingData As dbResult) Implements Interfaces.IDevice.PendingEvent
@@ -161,6 +161,13 @@ Public Class Device
         Return If(m_Entity Is Nothing, New dbPacket("Capabilities"), m_Entity.SubPacket("Capabilities", True))
       Case "LOCATION"
         Return If(m_Entity Is Nothing, New dbPacket("Location"), m_Entity.SubPacket("Location", True))
+      Case "PEERTYPES"
+        Dim xTypes As New dbPacket("PeerTypes")
+        For Each sType As String In New String() {"User", "Device"}
+          xTypes.Value(sType & "\Name") = sType
+          xTypes.Value(sType & "\ShortName") = UCase(sType)
+        Next
+        Return xTypes
     End Select
     If m_Entity Is Nothing Then Return ""
     Return m_Entity.Value(sProperty, "")
@@ -211,6 +218,54 @@ Public Class Device
       p.Value(a) = a
     Next
     Return p
+  End Function
+
+  ''' <summary>
+  ''' The users and devices on the server as peers: PeerType USER or DEVICE (both when empty), the rest of the
+  ''' filter matched here (Operator Like: holds the text; Condition.Or: one of its fields). Each carries its type
+  ''' as Type (value and attribute).
+  ''' </summary>
+  Public Function GetPeers(Filter As dbPacket) As dbPacket Implements Interfaces.IDevicePeers.GetPeers
+    Dim xPeers As New dbPacket("Peers")
+    If Session Is Nothing Then Return xPeers
+    Dim xFilter As dbPacket = If(Filter Is Nothing, New dbPacket("Filter"), Filter.Clone("Filter"))
+    Dim sType As String = UCase(xFilter.Value("PeerType", ""))
+    xFilter.Remove("PeerType")
+    xFilter.Remove("All")
+    For Each sEntity As String In New String() {"USER", "DEVICE"}
+      If Len(sType) > 0 AndAlso sType <> sEntity Then Continue For
+      For Each e As dbPacket In Session.dbGet(sEntity, New dbFilter("All")).Entities
+        If Not Fits(e, xFilter) Then Continue For
+        Dim p As dbPacket = e.Clone("Peer")
+        p.Attribute("Type") = sEntity
+        p.Value("Type") = sEntity
+        ' A device is reached at its own number.
+        If sEntity = "DEVICE" AndAlso Len(p.Value("CurrentTel", "")) = 0 Then p.Value("CurrentTel") = p.Value("ShortName", "")
+        xPeers.Append(p)
+      Next
+    Next
+    Return xPeers
+  End Function
+
+  Private Shared Function Fits(p As dbPacket, xFilter As dbPacket) As Boolean
+    For Each f As dbPacket In xFilter.SubPackets
+      Dim bFit As Boolean = False
+      If UCase(f.Name) = "CONDITION.OR" Then
+        For Each g As dbPacket In f.SubPackets
+          If FitsField(p, g) Then bFit = True
+        Next
+      Else
+        bFit = FitsField(p, f)
+      End If
+      If Not bFit Then Return False
+    Next
+    Return True
+  End Function
+
+  Private Shared Function FitsField(p As dbPacket, f As dbPacket) As Boolean
+    Dim s As String = CStr(p.Value(f.Name, ""))
+    If UCase(f.Attribute("Operator", "")) = "LIKE" Then Return InStr(s, f.InnerText, CompareMethod.Text) > 0 OrElse Len(f.InnerText) = 0
+    Return String.Equals(s, f.InnerText, StringComparison.OrdinalIgnoreCase)
   End Function
 
   Public Function Search(sType As String, Filter As dbPacket) As dbResult Implements Interfaces.IDevice.Search

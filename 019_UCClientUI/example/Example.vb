@@ -82,6 +82,8 @@ Public Module Example
         UCClientUi.InitializeLocal("UC Client", xConfig)
         Dim r As dbResult = UCClientUi.AutoLogin(xConfig.Value("Machine\Server"), "UC Client", xConfig.Value("User\Username"), xConfig.Value("User\Password"), "ADMINISTRATOR")
         If Not r.Success Then Return r
+        ' The peers picker reads through the common device, which reads through the session.
+        UCClientUi.devCommon.SetProperty("Session", UCClientUi.Session)
 
         MainForm = New Form
         MainForm.Text = "UC Client (administrator)"
@@ -103,16 +105,26 @@ Public Module Example
         menu.Items.Add("Select peers", Nothing, Sub() ShowPicked(UCClientUi.SelectPeers("USER", Nothing, True)))
         MainForm.Controls.Add(tabs)
         MainForm.Controls.Add(menu)
-        ' Once the form is shown, so that the controls lay out at their size.
+        ' Once the form is shown, each on its page in view, so that the controls lay out at their size.
         AddHandler MainForm.Shown, Sub()
-                                       presence.Initialize("DEVICE", New dbFilter("All"))
-                                       history.Initialize("CallHistory", New dbFilter("All"))
+                                       tabs.SelectedIndex = 2
                                        contacts.Initialize(New dbFilter("All"))
+                                       tabs.SelectedIndex = 1
+                                       history.Initialize("CallHistory", New dbFilter("All"))
+                                       tabs.SelectedIndex = 0
+                                       presence.Initialize("DEVICE", New dbFilter("All"))
                                    End Sub
         Return r
     End Function
 
     Private Sub ShowPicked(ByVal r As dbResult)
-        MainForm.Text = "UC Client (administrator): " & IIf(r.Success, r.Packet.InnerText, r.ErrorCode)
+        Dim sPicked As String = r.ErrorCode
+        If r.Success Then
+            sPicked = r.Packet.Value("Name", "")
+            For Each xEntity As dbPacket In r.Packet.SubPacket("Entities").SubPackets
+                sPicked &= xEntity.Value("Name", "") & ";"
+            Next
+        End If
+        MainForm.Text = "UC Client (administrator): " & sPicked
     End Sub
 End Module

@@ -34,7 +34,10 @@ Partial Public Class frmConfig
             Case "0" : sCondition = Trim(sCondition & " " & QT("Internal"))
             Case "1" : sCondition = Trim(sCondition & " " & QT("External"))
         End Select
-        SetGridRow(grdEvents.Rows(iRow), xEvent, xEvent.Value("Text", QT(xEvent.Value("Id", ""))), sCondition, xEvent.Value("Application", ""), xEvent.Value("Parameters", ""))
+        ' The event as frmEvent lists it ("Call: Ringing"); a button shows its label.
+        Dim sEvent As String = xEvent.Value("Text", "")
+        If Len(sEvent) = 0 Then sEvent = QT(xEvent.Value("Category", "Call")) & ": " & QT(xEvent.Value("Id", ""))
+        SetGridRow(grdEvents.Rows(iRow), xEvent, sEvent, sCondition, xEvent.Value("Application", ""), xEvent.Value("Parameters", ""))
     End Sub
 
     Private Sub SetSocRow(ByVal iRow As Integer, ByVal xDevice As dbPacket)

@@ -180,7 +180,7 @@ L1:
         ' at Entries.
         For Each Item In Grid.Rows
             nCount += 1
-            oEntry = oGroup.SubPacket("Entry" & nCount)
+            oEntry = oGroup.SubPacket("Entry" & nCount, True)
             oEntry.Value("ShortName") = Item.Cells(1).Value
             oEntry.Value("Name") = Item.Cells(2).Value
         Next

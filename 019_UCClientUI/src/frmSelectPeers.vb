@@ -72,6 +72,7 @@ ErrorHandler:
     Translate(Me)
 
     pckRequest.Value("Name") = QT("All", False, "", "")
+    pckRequest.ToStringName = "Name"
     cmbType.Items.Clear()
 
     pckTypes = Device.GetProperty("PeerTypes")
