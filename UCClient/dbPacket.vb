@@ -86,7 +86,7 @@ Public Class dbPacket
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing Then Return If(oDefault, "")
       If Len(sPath) > 0 AndAlso HasChildElements(x) Then Return New dbPacket(x)
       Return x.InnerText
     End Get
@@ -96,14 +96,15 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing. Write: creates the path; a blank value is
-  ''' not written when the second argument is False ("allow blank"); a packet value replaces the node's content.
+  ''' Read: the text at the path, or the default when it is missing ("" without one, as callers read .ToString of
+  ''' it). Write: creates the path; a blank value is not written when the second argument is False ("allow
+  ''' blank"); a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
-      If m_xNode Is Nothing Then Return oDefault
+      If m_xNode Is Nothing Then Return If(oDefault, "")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing Then Return If(oDefault, "")
       Return x.InnerText
     End Get
     Set(value As Object)
@@ -129,7 +130,7 @@ Public Class dbPacket
     If value Is Nothing OrElse IsDBNull(value) Then Return ""
     If TypeOf value Is Date Then Return CDate(value).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
     If TypeOf value Is Boolean Then Return If(CBool(value), "1", "0")
-    Return CStr(value)
+    Return If(TypeOf value Is IConvertible, CStr(value), value.ToString())
   End Function
 
   Private Shared Function HasChildElements(x As XmlNode) As Boolean
@@ -537,6 +538,11 @@ Public Class dbResult : Inherits dbPacket
     MyBase.New("Packet")
     If p IsNot Nothing AndAlso p.Valid Then m_xNode = CType(p.Clone().ToObject, XmlElement)
   End Sub
+
+  ''' <summary>The result text: SUCCESS, FAILURE or PENDING.</summary>
+  Public Overrides Function ToString() As String
+    Return CStr(Value("Result", ""))
+  End Function
 
   Public ReadOnly Property Success As Boolean
     Get
