@@ -1,0 +1,121 @@
+Imports Xunit
+
+''' <summary>
+''' The jobs against the running server, through the library as the example joins it: the client's log-in
+''' (UCClientUi.Initialize with the tray), and the controls and pickers that need only the session, logged in as
+''' the admin program does (UCClientUi.AutoLogin, resource ADMINISTRATOR).
+''' </summary>
+<Collection("Server")>
+Public Class JobTests
+  Private Const Password As String = "SYSTEM_PASSWORD_PLACEHOLDER"
+  Private ReadOnly f As ServerFixture
+
+  Public Sub New(fixture As ServerFixture)
+    f = fixture
+    ' Each test starts from a session of its own; the one before is dropped unheard.
+    Dim old As Session = UCClientUi.gSession
+    UCClientUi.gSession = New Session
+    old.Close()
+  End Sub
+
+  Private Shared Sub AdminLogIn()
+    UCClientUi.InitializeLocal("UC Client", New dbPacket("Settings"))
+    Assert.True(UCClientUi.AutoLogin(ServerFixture.Server, "UC Client", "system", Password, "ADMINISTRATOR").Success)
+    UCClientUi.devCommon.SetProperty("Session", UCClientUi.Session)
+  End Sub
+
+  Private Shared Function Balloon(sText As String) As Boolean
+    Return Application.OpenForms.Cast(Of Form).Any(Function(x) InStr(x.Text, sText) > 0)
+  End Function
+
+  <Fact> Public Sub ClientLogInIsRefusedForAWrongPasswordThenForWantOfTheClientLicence()
+    Dim tray As New TrayMenu
+    tray.Initialize("UC Client", New dbPacket("Menu"), UCClientUi.Session.CommonDevice)
+    Dim xConfig As New dbPacket("Settings")
+    xConfig.Value("Machine\Server") = ServerFixture.Server
+    xConfig.Value("Machine\UserMode") = "SIMPLE"
+    xConfig.Value("User\Username") = "system"
+    xConfig.Value("User\Password") = "wrong"
+    UCClientUi.Initialize("UC Client", "CLIENT", xConfig, True)
+    Assert.False(UCClientUi.Session.Connected)
+    Assert.Null(UCClientUi.Session.User)
+    Assert.True(ServerFixture.WaitUntil(Function() Balloon("The user/password specified was invalid.")))
+
+    ' The right password logs in; the server, without a licence, refuses the CLIENT resource, and the
+    ' client loads no device.
+    xConfig.Value("User\Password") = Password
+    UCClientUi.Initialize("UC Client", "CLIENT", xConfig, True)
+    Assert.Equal("SYSTEM", UCase(UCClientUi.Session.User.Value("ShortName")))
+    Assert.Equal("", UCClientUi.Device.Id)
+    Assert.True(ServerFixture.WaitUntil(Function() Balloon("is not licensed.")))
+    tray.HideTrayIcon()
+  End Sub
+
+  <Fact> Public Sub PresenceListFollowsTheDevicesLive()
+    AdminLogIn()
+    Dim frm As New Form, lst As New PresenceList With {.Dock = DockStyle.Fill}
+    frm.Controls.Add(lst)
+    frm.Show()
+    lst.Initialize("DEVICE", New dbFilter("All"))
+    Dim grid As DataGridView = ServerFixture.Member(lst, "Grid")
+    Dim Row = Function(sTel As String) grid.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) CStr(r.Cells("colCurrentTel").Value) = sTel)
+    Assert.NotNull(Row("201"))
+
+    ' A device that the server gains shows up; its state follows the server's.
+    f.Admin.dbCreate("DEVICE", New dbValues("ClassType=DE,ShortName=203,Name=Carl Dahl"))
+    Assert.True(ServerFixture.WaitUntil(Function() Row("203") IsNot Nothing), String.Join(";", grid.Rows.Cast(Of DataGridViewRow).Select(Function(x) x.Cells("colCurrentTel").Value & "/" & x.Cells("colName").Value)))
+    Assert.Equal("Carl Dahl", Row("203").Cells("colName").Value)
+    f.Admin.dbSet("DEVICE", New dbFilter("ShortName", "203"), New dbValues("State=RINGING"))
+    Assert.True(ServerFixture.WaitUntil(Function() CStr(Row("203").Cells("colState").Value) = "Ringing"), CStr(Row("203").Cells("colState").Value))
+    frm.Close()
+  End Sub
+
+  <Fact> Public Sub PickersReturnTheSelection()
+    AdminLogIn()
+    ServerFixture.OnForm("frmSelectEntity", Sub(dlg)
+                                              Dim grid As DataGridView = ServerFixture.Member(dlg, "Grid")
+                                              grid.Rows.Cast(Of DataGridViewRow).First(Function(x) CStr(x.Cells("ShortName").Value) = "SYSTEM").Selected = True
+                                              ServerFixture.Click(dlg, "OK")
+                                            End Sub)
+    Dim r As dbResult = UCClientUi.SelectEntity("USER", "", Nothing)
+    Assert.True(r.Success, r.OuterXml)
+    Assert.Equal("System", r.Packet.SubPacket("Entities\#1").Value("Name"))
+
+    ' The peers picker searches the devices by name through the common device.
+    ServerFixture.OnForm("frmSelectPeers", Sub(dlg)
+                                             CType(ServerFixture.Member(dlg, "txtName"), TextBox).Text = "carter"
+                                             ServerFixture.Click(dlg, "Search")
+                                             Dim grid As DataGridView = ServerFixture.Member(dlg, "Grid")
+                                             Assert.Equal(1, grid.Rows.Count)
+                                             grid.Rows(0).Selected = True
+                                             ServerFixture.Click(dlg, "OK")
+                                           End Sub)
+    r = UCClientUi.SelectPeers("", Nothing, False)
+    Assert.True(r.Success, r.OuterXml)
+    Dim xPeer As dbPacket = r.Packet.SubPacket("Entities\#1")
+    Assert.Equal("Ben Carter", xPeer.Value("Name"))
+    Assert.Equal("202", xPeer.Value("CurrentTel"))
+    Assert.Equal("DEVICE", xPeer.Value("Type"))
+  End Sub
+
+  <Fact> Public Sub GroupPickerSavesTheMembersAdded()
+    AdminLogIn()
+    f.Admin.dbCreate("EXTRADATA", New dbValues("Name=Sales,Type=Group,EntityType=US,EntityId=" & UCClientUi.Session.User.Id))
+    ServerFixture.OnForm("frmSelectGroup", Sub(dlg)
+                                             ServerFixture.OnForm("frmGroupEntry", Sub(entry)
+                                                                                     CType(ServerFixture.Member(entry, "txtUser"), TextBox).Text = "202"
+                                                                                     CType(ServerFixture.Member(entry, "txtPassword"), TextBox).Text = "Ben Carter"
+                                                                                     ServerFixture.Click(entry, "OK")
+                                                                                     ServerFixture.Click(dlg, "OK")
+                                                                                   End Sub)
+                                             ServerFixture.Click(dlg, "btnMemberAdd")
+                                           End Sub)
+    Dim r As dbResult = UCClientUi.SelectGroup("")
+    Assert.True(r.Success, r.OuterXml)
+    Assert.Equal("Sales", r.Packet.Value("Name"))
+    Dim xGroup As dbPacket = f.Admin.dbGet("EXTRADATA", New dbFilter("Id", r.Packet.Id)).FirstEntity
+    Assert.Equal("1", xGroup.Value("Entries"))
+    Assert.Equal("202", xGroup.Value("Entry1\ShortName"))
+    Assert.Equal("Ben Carter", xGroup.Value("Entry1\Name"))
+  End Sub
+End Class
