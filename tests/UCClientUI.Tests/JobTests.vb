@@ -41,11 +41,12 @@ Public Class JobTests
     Assert.Null(UCClientUi.Session.User)
     Assert.True(ServerFixture.WaitUntil(Function() Balloon("The user/password specified was invalid.")))
 
-    ' The right password logs in; the server, without a licence, refuses the CLIENT resource, and the
-    ' client loads no device.
+    ' The right password logs in; the server, without a licence, refuses the CLIENT resource: the link
+    ' closes and the client loads no device.
     xConfig.Value("User\Password") = Password
     UCClientUi.Initialize("UC Client", "CLIENT", xConfig, True)
     Assert.Equal("SYSTEM", UCase(UCClientUi.Session.User.Value("ShortName")))
+    Assert.False(UCClientUi.Session.Connected)
     Assert.Equal("", UCClientUi.Device.Id)
     Assert.True(ServerFixture.WaitUntil(Function() Balloon("is not licensed.")))
     tray.HideTrayIcon()
