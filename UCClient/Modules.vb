@@ -168,6 +168,48 @@ Public Module Common
     Return d.ToShortDateString & " " & Format(d, "HH:mm")
   End Function
 
+  ''' <summary>A time range as NiceDateTime shows each end; an end not set (no date) is left out, and with
+  ''' bSameDayTime an end on the start's day shows the time alone.</summary>
+  Public Function NiceDateTimeRange(oStart As Object, oUntil As Object, Optional bSameDayTime As Boolean = False) As String
+    Dim bStart As Boolean = IsDate(oStart) AndAlso CDate(oStart).Year > 1
+    Dim bUntil As Boolean = IsDate(oUntil) AndAlso CDate(oUntil).Year > 1
+    Dim sUntil As String = ""
+    If bUntil Then
+      sUntil = NiceDateTime(oUntil)
+      If bSameDayTime AndAlso bStart AndAlso CDate(oStart).Date = CDate(oUntil).Date Then sUntil = Format(CDate(oUntil), "HH:mm")
+    End If
+    If bStart AndAlso bUntil Then Return NiceDateTime(oStart) & " - " & sUntil
+    If bStart Then Return NiceDateTime(oStart) & " -"
+    If bUntil Then Return "- " & sUntil
+    Return ""
+  End Function
+
+  ''' <summary>A duration in seconds in words, largest unit first, with at most iParts units ("2 hours 5
+  ''' minutes"); bShort gives "2h 5m".</summary>
+  Public Function NiceDuration(lSeconds As Long, Optional iParts As Integer = 2, Optional bShort As Boolean = False) As String
+    Dim sNames() As String = {"day", "hour", "minute", "second"}
+    Dim lSizes() As Long = {86400, 3600, 60, 1}
+    Dim s As String = ""
+    For i As Integer = 0 To 3
+      Dim n As Long = lSeconds \ lSizes(i)
+      If n > 0 AndAlso iParts > 0 Then
+        lSeconds -= n * lSizes(i)
+        iParts -= 1
+        s &= " " & n & If(bShort, Left(sNames(i), 1), " " & sNames(i) & If(n = 1, "", "s"))
+      ElseIf Len(s) > 0 Then
+        iParts -= 1
+      End If
+    Next
+    Return Trim(s)
+  End Function
+
+  ''' <summary>The text of a gzip-compressed file (a software package).</summary>
+  Public Function UncompressFile(sFile As String) As String
+    Using xStream As New IO.Compression.GZipStream(File.OpenRead(sFile), IO.Compression.CompressionMode.Decompress), xReader As New StreamReader(xStream)
+      Return xReader.ReadToEnd
+    End Using
+  End Function
+
   ''' <summary>MD5 over the text's UTF-16 bytes, as upper-case hex.</summary>
   Public Function EncodeHash(s As String) As String
     Return Hash(Text.Encoding.Unicode.GetBytes(If(s, "")))

@@ -247,10 +247,13 @@ Public Class dbPacket
     End Set
   End Property
   ''' <summary>The bytes the packet carries as base64 text (a downloaded file's Data, 019 DownloadPackages).</summary>
-  Public ReadOnly Property Data As Byte()
+  Public Property Data As Byte()
     Get
       Return Convert.FromBase64String(InnerText)
     End Get
+    Set(value As Byte())
+      InnerText = Convert.ToBase64String(If(value, New Byte() {}))
+    End Set
   End Property
 
   Public Property InnerXml As String

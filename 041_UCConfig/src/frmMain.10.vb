@@ -79,7 +79,7 @@ step_2:
         ' The picture key is the text before the first "-", with spaces removed. Appending "-"
         ' guarantees InStr finds one, so a name without a hyphen uses its whole text. Example:
         ' "Abc Def-2" gives "AbcDef", and "Abc Def" also gives "AbcDef".
-        pbxPicture.Image = GetPicture(Replace(Left(pbxType.Text, InStr(pbxType.Text & "-", "-") - 1), " ", ""))
+        pbxPicture.Image = GetPicture(Replace(Strings.Left(pbxType.Text, InStr(pbxType.Text & "-", "-") - 1), " ", ""))
         ' The picture is shown by default. Only the demonstration branch hides it.
         pnlPicture.Visible = True
 
@@ -87,7 +87,7 @@ step_2:
         pnlPbxAuto.Visible = True
 
         ' Get the type
-        pbxType.Tag = Left(pbxType.Text, InStr(pbxType.Text & " ", " ") - 1)
+        pbxType.Tag = Strings.Left(pbxType.Text, InStr(pbxType.Text & " ", " ") - 1)
         ' The help topic is copied from the default driver key before any branch runs. A branch
         ' that changes pbxType.Tag but not lnkNotes.Tag keeps the first word as its help topic.
         lnkNotes.Tag = pbxType.Tag
@@ -310,7 +310,7 @@ step_2:
                 ' The help topic is the text before the first space. No space is appended here, so
                 ' this relies on every name in this Case containing a space. Example: "Abc Def"
                 ' gives "Abc".
-                lnkNotes.Tag = Left(pbxType.Text, InStr(pbxType.Text, " ") - 1)
+                lnkNotes.Tag = Strings.Left(pbxType.Text, InStr(pbxType.Text, " ") - 1)
 
 
             Case "ZYCOO COOVOX"
@@ -328,7 +328,7 @@ step_2:
                 pbxType.Tag = "Asterisk"
                 ' Same first-word rule as above. The matched name contains a space, so InStr never
                 ' returns zero here.
-                lnkNotes.Tag = Left(pbxType.Text, InStr(pbxType.Text, " ") - 1)
+                lnkNotes.Tag = Strings.Left(pbxType.Text, InStr(pbxType.Text, " ") - 1)
 
 
             Case "AASTRA 400"

@@ -232,7 +232,7 @@ Partial Public Class frmMain
                                         ' Read from the decrypting stream
                                         csDecrypt.Read(bytOutput, 0, 8)
                                         csDecrypt.FlushFinalBlock()
-                                        sUnlocked = Text.Encoding.Default.GetString(bytOutput)
+                                        sUnlocked = System.Text.Encoding.Default.GetString(bytOutput)
                                     End If
                                 End If
                             End If

@@ -230,8 +230,6 @@ eh:
 
     End Sub
 
-    Delegate Sub Delegate_LicenseWebResult(xValues As dbValues)
-
     Sub LicenseWeb(state As Object)
 
         Dim sReply() As String

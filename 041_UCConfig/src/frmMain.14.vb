@@ -64,7 +64,7 @@ Partial Public Class frmMain
                         If Row.Cells(lCount).Value IsNot Nothing Then
                             ' Compare mode 1 is a text compare, so the match ignores case. Only
                             ' visible columns are searched, and empty cells are skipped.
-                            If InStr(Row.Cells(lCount).Value.ToString, sText, 1) Then
+                            If InStr(Row.Cells(lCount).Value.ToString, sText, CompareMethod.Text) Then
                                 bFound = True
                                 Exit For
                             End If
@@ -173,7 +173,7 @@ ErrorHandler:
         Dim Result As dbResult
         On Error GoTo ErrorHandler
 
-        Result = SelectEntity("Certificate")
+        Result = SelectEntity("Certificate", "", Nothing)
         If Result.Success Then
             ocsCertificate.Text = Result.FirstEntity.Value("Subject")
             ocsCertificate.Tag = Result.FirstEntity.Id

@@ -197,7 +197,7 @@ Succeeded:
           .Add("TapiOptions", "Options")
 
         End With
-        Call DrawPage("TAPIOPTIONS")
+        Call DrawPage("TAPIOPTIONS", "")
 
         lSite.Text = QT("Location")
         DirEQUIPMENTAll = gSession.dbGet("EQUIPMENT", New dbFilter("ClassType", "EP"), New dbFields("Id,Name,DeviceClasses"), New dbSorts("Name"))
@@ -568,7 +568,7 @@ Succeeded:
 
     End If
 
-    grdPolicy.Initialize("Policy")
+    grdPolicy.Initialize("Policy", "")
 
     'Pbx type combobox
     If IsTrue(libBranding.GetBrandingText("DemoPbx", "1")) Then

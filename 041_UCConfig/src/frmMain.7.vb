@@ -306,11 +306,11 @@ ErrorHandler:
                 ' The first character of DialingRule governs calls within the area itself: 7 drops
                 ' the area code, D keeps it without the leading 1, and X dials full national
                 ' numbers except listed local prefixes.
-                If Left(L.DialingRule, 1) = "7" Then
+                If Strings.Left(L.DialingRule, 1) = "7" Then
                     S = QT("Calls to numbers within this area code will be dialed without the area code.", False, "", "")
-                ElseIf Left(L.DialingRule, 1) = "D" Then
+                ElseIf Strings.Left(L.DialingRule, 1) = "D" Then
                     S = QT("Calls to numbers within this area code will be dialed with the area code but without the leading 1.", False, "", "")
-                ElseIf Left(L.DialingRule, 1) = "X" Then
+                ElseIf Strings.Left(L.DialingRule, 1) = "X" Then
                     S = QT("Calls will be dialed as full national numbers except numbers that begin with entries in the 'Local numbers' box. These will be dialed as a seven digit number.", False, "", "") & " " & QT("For example, to make calls to <1> as local then enter <2>. You can seperate with commas.", False, "[" & L.Code & "] 123 xxxx", L.Code & "123")
                 End If
                 ' The trailing space separates the two sentences. Trim removes it when no overlay
