@@ -214,7 +214,7 @@ NotUseConnection:
         Vars.Value("DynamicId") = Connections(i).Value("DynamicId")
         ' Merging happens before the state is written. For an UPDATE or empty state, the packet
         ' then takes the slot's current state, so the client always receives a State value.
-        Connections(i).Merge(Vars)
+        Connections(i).Merge(Vars, False)
         If Len(sState) > 0 And UCase(sState) <> "UPDATE" Then
             Connections(i).Value("State") = sState
         Else
@@ -1192,7 +1192,7 @@ N:      Common.DealError(Err.Description & " @ Disconnect")
         Resume Next
     End Function
     Dim m_DndOn As String, m_DndOff As String
-    Public Function FeatureCommand(ByVal Packet As dbPacket) As dbResult
+    Public Function FeatureCommand(ByVal Packet As dbPacket) As dbResult Implements Interfaces.IEquipment.FeatureCommand
         On Error GoTo N
         Dim ErrCode As Integer
         Select Case UCase(Packet.Value("Feature"))
