@@ -10,7 +10,7 @@ Module basUCConfig
     Public gDepartments As Entities
     Public gTenants As Entities
     Public WithEvents gSession As Session
-    Public gLocConn As New OleDb.OleDbConnection
+    Public gLocConn As OleDb.OleDbConnection
     Public gCurrPath As String
     Public gfrmLoad As frmLoad
     Public gfrmMain As frmMain
