@@ -183,6 +183,18 @@ ErrHandler:
         Resume Next
     End Sub
 
+    Private Sub gSession_AsyncResponse(ByVal sRequestId As String, ByVal Result As dbResult) Handles gSession.AsyncResponse
+        On Error GoTo ErrHandler
+        ' The reply to frmLoad's "CONNECT" request goes to frmLoad.Connected on the form's thread.
+        If sRequestId = "CONNECT" Then
+            gfrmLoad.BeginInvoke(New Delegate_Connected(AddressOf gfrmLoad.Connected), Result)
+        End If
+        Exit Sub
+ErrHandler:
+        Common.DealError(Err.Description & "  @  basUCConfig.gSession_AsyncResponse")
+        Resume Next
+    End Sub
+
     Public Function CurrentDomain_AssemblyResolve(ByVal sender As Object, ByVal args As System.ResolveEventArgs) As System.Reflection.Assembly
         On Error Resume Next
         Dim strName As String = Mid(args.Name, 1, InStr(args.Name & ",", ",", CompareMethod.Text) - 1)

@@ -285,7 +285,7 @@ PROC_ERR:
         Resume Next
     End Sub
 
-    Private Sub btnSupport_Click(sender As Object, e As EventArgs)
+    Private Sub btnSupport_Click(sender As Object, e As EventArgs) Handles btnSupport.Click
         On Error GoTo PROC_ERR
 
         ' The address comes from branding text, with an empty default.

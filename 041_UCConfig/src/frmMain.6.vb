@@ -709,7 +709,7 @@ StartPage:
                 ' Get latest data from monitoring
                 dsSysPage = gSession.dbMonitor(
                                                 "SYSTEMPAGE",
-                                                "PARTNERGATEWAY-STATE",
+                                                "PARTNER-STATE",
                                                 New dbFilter("Id", "PARTNERGATEWAY"),
                                                 New dbEvents("State,Text"),
                                                 New dbFields("State,Text"))

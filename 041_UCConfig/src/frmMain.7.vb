@@ -117,7 +117,7 @@ ErrorHandler:
                         D = New editDeviceDP
                         G = grdDevice_DP
                     Case "DS"
-                        D = New editDeviceDT
+                        D = New editDeviceDS
                         G = grdDevice_DS
                     Case "DA"
                         D = New editDeviceDA

@@ -24,7 +24,7 @@ Partial Public Class frmMain
         ocsSave.Click, _
         secSave.Click, _
         recSave.Click, _
-        licNext.Click
+        licNext.Click, tapSave.Click, parSave.Click
     ' Any failing statement is reported through DealError and then execution resumes at the next
     ' line. A failed write therefore still disables buttons, redraws the page and advances the
     ' wizard.

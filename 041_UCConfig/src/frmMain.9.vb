@@ -9,7 +9,7 @@ Partial Public Class frmMain
     Private Sub Cancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
         siteCancel.Click, pbxCancel.Click, extBack.Click, licBack.Click, matchCancel.Click,
         fedCancel.Click, archCancel.Click, ocsCancel.Click, recCancel.Click, adsCancel.Click,
-        calCancel.Click, secCancel.Click, advCancel.Click
+        calCancel.Click, secCancel.Click, advCancel.Click, tapCancel.Click, parCancel.Click, onlineCancel.Click, geoCancel.Click
         On Error GoTo Err_Handler
         ' In the wizard each Back goes to the previous step; outside it the page is reloaded
         ' instead.
@@ -60,7 +60,7 @@ Partial Public Class frmMain
                 Case "SEC"
                     ItemClick("SECURITY")
                 Case "ADS"
-                    ItemClick("USERSYNC")
+                    ItemClick("AD")
                     adButtons.Enabled = False
                 Case "CAL"
                     ItemClick("CALENDAR")
