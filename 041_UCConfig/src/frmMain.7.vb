@@ -39,7 +39,7 @@ ErrorHandler:
         Call DealError(Err.Description & "  @  frmMain.pbxStopStart _Click")
         Resume Next
     End Sub
-    Private Sub grd_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdUser.CellDoubleClick, grdGroup.CellDoubleClick, grdPolicy.CellDoubleClick, grdDevice_DE.CellDoubleClick, grdDevice_DA.CellDoubleClick, grdDevice_DT.CellDoubleClick, grdDevice_DF.CellDoubleClick, grdComputer_PC.CellDoubleClick, grdUserProfile.CellDoubleClick, grdPackage_PC.CellDoubleClick, grdSession.CellDoubleClick, grdFederation.CellDoubleClick, grdAddressBook.CellDoubleClick, grdRule.CellDoubleClick, grdChannel.CellDoubleClick, grdDevice_DG.CellDoubleClick, grdDevice_DS.CellDoubleClick, grdComputer_PM.CellDoubleClick, grdGeoLocation.CellDoubleClick, grdAvailability.CellDoubleClick, grdTenant.CellDoubleClick
+    Private Sub grd_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdUser.CellDoubleClick, grdGroup.CellDoubleClick, grdPolicy.CellDoubleClick, grdDevice_DE.CellDoubleClick, grdDevice_DA.CellDoubleClick, grdDevice_DT.CellDoubleClick, grdDevice_DF.CellDoubleClick, grdComputer_PC.CellDoubleClick, grdUserProfile.CellDoubleClick, grdPackage_PC.CellDoubleClick, grdSession.CellDoubleClick, grdFederation.CellDoubleClick, grdAddressBook.CellDoubleClick, grdRule.CellDoubleClick, grdChannel.CellDoubleClick, grdDevice_DG.CellDoubleClick, grdDevice_DS.CellDoubleClick, grdComputer_PM.CellDoubleClick, grdGeoLocation.CellDoubleClick, grdAvailability.CellDoubleClick, grdTenant.CellDoubleClick, grdDevice_DP.CellDoubleClick, grdDevice_DV.CellDoubleClick
         On Error GoTo ErrorHandler
         ' A negative RowIndex is the header row, which has no entity to edit.
         If e.RowIndex < 0 Then Return
@@ -51,7 +51,7 @@ ErrorHandler:
         Call DealError(Err.Description & "  @  frmMain.grd_CellDoubleClick")
         Resume Next
     End Sub
-    Private Sub tsButtonClick(ByVal sender As Object, ByVal sButton As String) Handles tsUser.ButtonClick, tsGroup.ButtonClick, tsPolicy.ButtonClick, tsDevice_DE.ButtonClick, tsDevice_DT.ButtonClick, tsDevice_DA.ButtonClick, tsComputer_PC.ButtonClick, tsPackage_PC.ButtonClick, tsUserProfile.ButtonClick, tsCall.ButtonClick, tsSession.ButtonClick, tsFederation.ButtonClick, tsAddressBook.ButtonClick, tsRule.ButtonClick, tsMatching.ButtonClick, tsDevice_DG.ButtonClick, tsDevice_DS.ButtonClick, tsComputer_PM.ButtonClick, tsGeoLocation.ButtonClick, tsAvailability.ButtonClick, tsTenant.ButtonClick
+    Private Sub tsButtonClick(ByVal sender As Object, ByVal sButton As String) Handles tsUser.ButtonClick, tsGroup.ButtonClick, tsPolicy.ButtonClick, tsDevice_DE.ButtonClick, tsDevice_DT.ButtonClick, tsDevice_DA.ButtonClick, tsComputer_PC.ButtonClick, tsPackage_PC.ButtonClick, tsUserProfile.ButtonClick, tsCall.ButtonClick, tsSession.ButtonClick, tsFederation.ButtonClick, tsAddressBook.ButtonClick, tsRule.ButtonClick, tsMatching.ButtonClick, tsDevice_DG.ButtonClick, tsDevice_DS.ButtonClick, tsComputer_PM.ButtonClick, tsGeoLocation.ButtonClick, tsAvailability.ButtonClick, tsTenant.ButtonClick, tsDevice_DP.ButtonClick, tsDevice_DV.ButtonClick
         On Error GoTo ErrorHandler
         tsButtonClick2(UCase(sender.EntityType.ToString), sButton)
         Return
