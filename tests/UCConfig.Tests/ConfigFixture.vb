@@ -56,6 +56,8 @@ Public Class ConfigFixture
           f.Show()
         End Sub)
     Assert.True(WaitFor(Function() gfrmMain IsNot Nothing AndAlso gfrmMain.Visible), "frmMain is not shown")
+    ' The first page offers the installation wizard or the classic menu: the classic menu.
+    Run(Sub() gfrmMain.btnClassic.PerformClick())
   End Sub
 
   ''' <summary>Runs the steps on the program's thread.</summary>
@@ -91,6 +93,17 @@ Public Class ConfigFixture
               Return f IsNot Nothing
             End Function)
     Return f
+  End Function
+
+  ''' <summary>The messages shown while the steps ran.</summary>
+  Public Function Shown(a As Action) As String
+    SyncLock Messages
+      Messages.Clear()
+    End SyncLock
+    Run(a)
+    SyncLock Messages
+      Return String.Join(vbLf, Messages)
+    End SyncLock
   End Function
 
   Private Sub AnswerDialogs(sender As Object, e As EventArgs)
