@@ -117,4 +117,52 @@ Public Class JobTests
     P.Run(Sub() gfrmMain.tsDevice_DE.tsRemove.PerformClick())
     Assert.True(P.WaitFor(Function() Len(gSession.dbGet("DEVICE", New dbFilter("Id", x.Id)).FirstEntity.Id) = 0))
   End Sub
+
+  <Fact> Public Sub EachDeviceClassOpensItsEditorAndVirtualDevicesNeedALicence()
+    Dim sEq As String = Site()
+    For Each o In {({"DA", GetType(editDeviceDA)}), ({"DT", GetType(editDeviceDT)}), ({"DP", GetType(editDeviceDP)}),
+                   ({"DG", GetType(editDeviceDG)}), ({"DS", GetType(editDeviceDS)})}
+      Dim d As frmEdit = Nothing
+      P.Run(Sub()
+              gfrmMain.ItemClick("DEVICES" & o(0) & ":" & sEq)
+              CType(gfrmMain.Controls.Find("tsDevice_" & o(0), True)(0), ctlToolbar).tsAdd.PerformClick()
+            End Sub)
+      Assert.True(P.WaitFor(Function()
+                              d = Application.OpenForms.OfType(Of frmEdit).FirstOrDefault
+                              Return d IsNot Nothing
+                            End Function), o(0))
+      P.Run(Sub() d.Cancel_Button.PerformClick())
+      Assert.Equal(o(1), d.GetType)
+    Next
+    Assert.Contains("Number of licenses exceeded: 0", P.Shown(Sub()
+                                                                  gfrmMain.ItemClick("DEVICESDV")
+                                                                  gfrmMain.tsDevice_DV.tsAdd.PerformClick()
+                                                                End Sub))
+    Assert.Empty(Application.OpenForms.OfType(Of frmEdit))
+  End Sub
+
+  <Fact> Public Sub DeviceRangesAreParsedAndBounded()
+    Dim sEq As String = Site()
+    P.Run(Sub()
+            gfrmMain.ItemClick("DEVICESDT:" & sEq)
+            gfrmMain.tsDevice_DT.tsAdd.PerformClick()
+          End Sub)
+    Dim d As editDeviceDT = P.OpenForm(Of editDeviceDT)()
+    Assert.Contains("The range 9-3 is invalid", P.Shown(Sub()
+                                                          d.txtShortName.Text = "9-3"
+                                                          d.OK_Button.PerformClick()
+                                                        End Sub))
+    Assert.Contains("The range 100-700 is to large", P.Shown(Sub()
+                                                               d.txtShortName.Text = "100-700"
+                                                               d.OK_Button.PerformClick()
+                                                             End Sub))
+    ' A prefix letter stays on each short name; a single number is a range of one.
+    P.Run(Sub()
+            d.txtShortName.Text = "L301-302,305"
+            d.OK_Button.PerformClick()
+          End Sub)
+    Dim x As dbPacket = Find("DEVICE", "EquipmentId=" & sEq & ",ShortName=L305")
+    Assert.Equal("Trunk 305", x.Value("Name"))
+    Assert.Equal({"L301", "L302", "L305"}, gSession.dbGet("DEVICE", New dbFilter("EquipmentId=" & sEq & ",ClassType=DT")).Entities.Cast(Of dbPacket).Select(Function(e) CStr(e.Value("ShortName"))).OrderBy(Function(n) n))
+  End Sub
 End Class
