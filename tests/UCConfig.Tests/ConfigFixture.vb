@@ -14,7 +14,10 @@ Public Class ConfigFixture
   Public Const Password As String = "SYSTEM_PASSWORD_PLACEHOLDER"
   Public ReadOnly Messages As New List(Of String)
   Public Answer As DialogResult = DialogResult.OK
+  ''' <summary>Fills in and closes any other modal dialog (frmLicense...).</summary>
+  Public Dialog As Action(Of Form)
   Private ReadOnly m_Server As Process
+  Private ReadOnly m_Registration As Process
   Private m_Ui As Form
 
   Public Sub New()
@@ -27,6 +30,10 @@ Public Class ConfigFixture
     Dim sExe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCServer.exe")
     Dim oStart As New ProcessStartInfo("mono", """" & sExe & """ -exe -port=21990 -dbname=uc_cfg_test") With {.UseShellExecute = False}
     m_Server = Process.Start(oStart)
+    ' The registration service's address (a setting of 033's proxy) points at its stand-in.
+    Dim oSettings As Configuration.SettingsBase = Type.GetType("UCServer.My.MySettings, UCServer").GetProperty("Default").GetValue(Nothing)
+    oSettings("UCServer_GalnotecReg_GalnotecReg") = "http://127.0.0.1:21991/"
+    m_Registration = Process.Start(New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GalnotecRegStandIn.exe") & """ -port=21991") With {.UseShellExecute = False})
     Dim bUp As Boolean = False
     For i As Integer = 1 To 60
       Thread.Sleep(1000)
@@ -118,12 +125,15 @@ Public Class ConfigFixture
             Messages.Add(CStr(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
           End SyncLock
           f.DialogResult = Answer
+        Case Else
+          If f.Modal AndAlso Dialog IsNot Nothing Then Dialog(f)
       End Select
     Next
   End Sub
 
   Public Sub Dispose() Implements IDisposable.Dispose
     If Not m_Server.HasExited Then m_Server.Kill()
+    If Not m_Registration.HasExited Then m_Registration.Kill()
   End Sub
 End Class
 

@@ -165,4 +165,55 @@ Public Class JobTests
     Assert.Equal("Trunk 305", x.Value("Name"))
     Assert.Equal({"L301", "L302", "L305"}, gSession.dbGet("DEVICE", New dbFilter("EquipmentId=" & sEq & ",ClassType=DT")).Entities.Cast(Of dbPacket).Select(Function(e) CStr(e.Value("ShortName"))).OrderBy(Function(n) n))
   End Sub
+
+  <Fact> Public Sub TenantsNeedALicenceAndPoliciesAreCreatedAndEdited()
+    Assert.Contains("Number of licenses exceeded: 0", P.Shown(Sub()
+                                                                  gfrmMain.ItemClick("TENANT")
+                                                                  gfrmMain.tsTenant.tsAdd.PerformClick()
+                                                                End Sub))
+    P.Run(Sub()
+            gfrmMain.ItemClick("POLICY")
+            gfrmMain.tsPolicy.tsAdd.PerformClick()
+          End Sub)
+    Dim d As editPolicy = P.OpenForm(Of editPolicy)()
+    P.Run(Sub()
+            d.txtName.Text = "Supervisors"
+            d.chkAdministrator.CheckState = CheckState.Checked
+            d.OK_Button.PerformClick()
+          End Sub)
+    Dim x As dbPacket = Find("POLICY", "Name=Supervisors")
+    Assert.Equal("1", x.Value("Administrator"))
+    SelectRow(gfrmMain.grdPolicy, x.Id)
+    P.Run(Sub() gfrmMain.tsPolicy.tsEdit.PerformClick())
+    d = P.OpenForm(Of editPolicy)()
+    P.Run(Sub()
+            Assert.True(d.chkAdministrator.Checked)
+            d.chkAdministrator.CheckState = CheckState.Unchecked
+            d.OK_Button.PerformClick()
+          End Sub)
+    Assert.NotNull(Find("POLICY", "Name=Supervisors,Administrator=0"))
+  End Sub
+
+  <Fact> Public Sub LicensingReadsTheLicencesAndRefusesABadCodeAndOnlineRegistration()
+    P.Run(Sub()
+            gfrmMain.ItemClick("LICENSING")
+            Assert.Equal("Number of clients", gfrmMain.grdLicenses.Rows(0).Cells(0).Value)
+            gfrmMain.licCustomer.Text = "Acme Ltd"
+            gfrmMain.licAddress.Text = "1 High Street"
+            gfrmMain.licTown.Text = "London"
+            gfrmMain.licContact.Text = "Jane Roe"
+            gfrmMain.licCountry.Text = "United Kingdom"
+            gfrmMain.licEmail.Text = "jane@acme.example"
+            gfrmMain.licTelephone.Text = "020 7946 0000"
+            gfrmMain.licSerial.Text = "1111111E"
+          End Sub)
+    P.Dialog = Sub(f)
+                 CType(f, frmLicense).txtUnlock.Text = "0123456789ABCDEF"
+                 CType(f, frmLicense).btnOk.PerformClick()
+               End Sub
+    Assert.Contains("An invalid unlock code was entered", P.Shown(Sub() gfrmMain.licRegisterPhone.PerformClick()))
+    P.Shown(Sub() gfrmMain.licRegisterWeb.PerformClick())
+    Assert.True(P.WaitFor(Function() P.Messages.Any(Function(m) m.Contains("This registration service accepts no registrations."))), String.Join("|", P.Messages))
+    Assert.Equal("", gSession.dbGet("SYSTEMPAGE", New dbFilter("Id", "LICENSE"), New dbFields("All")).FirstEntity.Value("Licenses\CLIENT\Value", ""))
+  End Sub
 End Class
