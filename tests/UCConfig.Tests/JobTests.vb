@@ -216,4 +216,30 @@ Public Class JobTests
     Assert.True(P.WaitFor(Function() P.Messages.Any(Function(m) m.Contains("This registration service accepts no registrations."))), String.Join("|", P.Messages))
     Assert.Equal("", gSession.dbGet("SYSTEMPAGE", New dbFilter("Id", "LICENSE"), New dbFields("All")).FirstEntity.Value("Licenses\CLIENT\Value", ""))
   End Sub
+
+  <Fact> Public Sub ServicePagesSaveTheirSettingsAndShowTheServiceState()
+    P.Run(Sub()
+            gfrmMain.ItemClick("CALENDAR")
+            gfrmMain.excActivate.Checked = True
+            gfrmMain.excServer.Text = "https://mail.example/EWS/Exchange.asmx"
+            gfrmMain.calSave.PerformClick()
+            gfrmMain.ItemClick("PARTNER")
+            gfrmMain.parUserIdMatch.Text = "^9"
+            gfrmMain.parSave.PerformClick()
+            gfrmMain.ItemClick("AD")
+            gfrmMain.adDomain.Text = "typed.example"
+            gfrmMain.adsCancel.PerformClick()
+            Assert.True(gfrmMain.pnlAD.Visible)
+            Assert.Equal("", gfrmMain.adDomain.Text)
+            gfrmMain.ItemClick("PARTNER")
+          End Sub)
+    Assert.Equal("https://mail.example/EWS/Exchange.asmx", Find("SYSTEMPAGE", "Id=CALENDAR").Value("EWSURL"))
+    Assert.Equal("^9", Find("SYSTEMPAGE", "Id=PARTNERGATEWAY").Value("UserIdMatch"))
+    ' The partner gateway service reports its state on its page: the page's monitor shows it.
+    Dim oService As New Session
+    oService.AutoConnect(ConfigFixture.Server, "Partner gateway", "SYSTEM", ConfigFixture.Password, "")
+    oService.dbSet("SYSTEMPAGE", New dbFilter("Id", "PARTNERGATEWAY"), New dbValues("State=RUNNING,Text=Connected to the partner"))
+    Assert.True(P.WaitFor(Function() gfrmMain.parStatus.Text = "RUNNING"))
+    P.Run(Sub() Assert.EndsWith("Connected to the partner", CStr(gfrmMain.parLog.Items(gfrmMain.parLog.Items.Count - 1))))
+  End Sub
 End Class
