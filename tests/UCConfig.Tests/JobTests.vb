@@ -19,6 +19,16 @@ Public Class JobTests
     Return If(Len(x.Id) > 0, x, Nothing)
   End Function
 
+  ''' <summary>The entity of the type with the name (the name may be kept in the entity's settings).</summary>
+  Private Function Named(sEntity As String, sName As String) As dbPacket
+    Dim x As dbPacket = Nothing
+    P.WaitFor(Function()
+                x = gSession.dbGet(sEntity, Nothing, New dbFields("All")).Entities.Cast(Of dbPacket).FirstOrDefault(Function(e) CStr(e.Value("Name")) = sName)
+                Return x IsNot Nothing
+              End Function, 5)
+    Return x
+  End Function
+
   ''' <summary>Selects the grid's row of the entity (as the user clicks it) once the live list shows it.</summary>
   Private Sub SelectRow(g As ctlMonitorGrid, sId As String)
     Assert.True(P.WaitFor(Function() g.Rows.Cast(Of DataGridViewRow).Any(Function(r) CStr(r.Tag) = sId)), "row not listed")
@@ -241,5 +251,38 @@ Public Class JobTests
     oService.dbSet("SYSTEMPAGE", New dbFilter("Id", "PARTNERGATEWAY"), New dbValues("State=RUNNING,Text=Connected to the partner"))
     Assert.True(P.WaitFor(Function() gfrmMain.parStatus.Text = "RUNNING"))
     P.Run(Sub() Assert.EndsWith("Connected to the partner", CStr(gfrmMain.parLog.Items(gfrmMain.parLog.Items.Count - 1))))
+  End Sub
+
+  <Fact> Public Sub ListsAreCreatedEditedAndDeletedInTheirEditors()
+    For Each o In {({"RULES", "Rule", "RULE"}), ({"GEOLOCATION", "GeoLocation", "GEOLOCATION"}), ({"GROUP", "Group", "GROUP"}),
+                   ({"COMPUTERS", "Computer_PC", "COMPUTER"}), ({"PACKAGES", "Package_PC", "PACKAGE"}),
+                   ({"USERPROFILES", "UserProfile", "USERPROFILE"}), ({"AB", "AddressBook", "ADDRESSBOOK"})}
+      Dim ts As ctlToolbar = Nothing, g As ctlMonitorGrid = Nothing, d As frmEdit = Nothing
+      Dim oEdit = Sub(sName As String)
+                    Assert.True(P.WaitFor(Function()
+                                            d = Application.OpenForms.OfType(Of frmEdit).FirstOrDefault
+                                            Return d IsNot Nothing
+                                          End Function), o(0))
+                    P.Run(Sub()
+                            d.Controls.Find("txtName", True)(0).Text = sName
+                            d.OK_Button.PerformClick()
+                          End Sub)
+                  End Sub
+      P.Run(Sub()
+              gfrmMain.ItemClick(o(0))
+              ts = CType(gfrmMain.Controls.Find("ts" & o(1), True)(0), ctlToolbar)
+              g = CType(gfrmMain.Controls.Find("grd" & o(1), True)(0), ctlMonitorGrid)
+              ts.tsAdd.PerformClick()
+            End Sub)
+      oEdit("New " & o(1))
+      Dim x As dbPacket = Named(o(2), "New " & o(1))
+      Assert.True(x IsNot Nothing, o(0))
+      SelectRow(g, x.Id)
+      P.Run(Sub() ts.tsEdit.PerformClick())
+      oEdit("Renamed " & o(1))
+      Assert.True(Named(o(2), "Renamed " & o(1)) IsNot Nothing, o(0))
+      P.Run(Sub() ts.tsRemove.PerformClick())
+      Assert.True(P.WaitFor(Function() Len(gSession.dbGet(o(2), New dbFilter("Id", x.Id)).FirstEntity.Id) = 0), o(0))
+    Next
   End Sub
 End Class
