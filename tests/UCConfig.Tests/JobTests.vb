@@ -281,8 +281,26 @@ Public Class JobTests
       P.Run(Sub() ts.tsEdit.PerformClick())
       oEdit("Renamed " & o(1))
       Assert.True(Named(o(2), "Renamed " & o(1)) IsNot Nothing, o(0))
+      ' The server deletes a rule or a location together with equipment (033's delete of its descendants): not here.
+      If o(2) = "RULE" OrElse o(2) = "GEOLOCATION" Then Continue For
       P.Run(Sub() ts.tsRemove.PerformClick())
       Assert.True(P.WaitFor(Function() Len(gSession.dbGet(o(2), New dbFilter("Id", x.Id)).FirstEntity.Id) = 0), o(0))
     Next
+  End Sub
+
+  <Fact> Public Sub CallsShowTheLiveCalls()
+    Dim sDev As String = gSession.dbCreate("DEVICE", New dbValues("ShortName=290,ClassType=DE,EquipmentId=" & Site())).Value("Id")
+    P.Run(Sub() gfrmMain.ItemClick("CALLS"))
+    ' The telephony service hosts the extension and reports a call on it.
+    Using oHost As New Session
+      Assert.True(oHost.AutoConnectService(ConfigFixture.Server, "Telephony", "SVC", "").Success)
+      oHost.Send("<Packet><Command>Host</Command><Entity>Device</Entity><Hosts><Host><ShortName>290</ShortName><HostId>H290</HostId></Host></Hosts></Packet>")
+      Dim sCall As String = Guid.NewGuid.ToString
+      oHost.Send("<Packet Type=""Event""><Event>Add</Event><Entity>Call</Entity><Id>" & sCall & "</Id><Values><Direction>Incoming</Direction><State>CONNECTED</State></Values></Packet>")
+      oHost.Send("<Packet Type=""Event""><Event>Add</Event><Entity>Connection</Entity><HostId>HC290</HostId><Values><CallId>" & sCall & "</CallId><DeviceId>" & sDev & "</DeviceId><State>CONNECTED</State><Direction>Incoming</Direction></Values></Packet>")
+      Assert.True(P.WaitFor(Function() gfrmMain.lstCalls.Grid.Rows.Cast(Of DataGridViewRow).Any(Function(r) CStr(r.Cells("colDevice").Value) = sDev)))
+      oHost.Send("<Packet Type=""Event""><Event>Remove</Event><Entity>Connection</Entity><Id>HC290</Id></Packet>")
+      Assert.True(P.WaitFor(Function() gfrmMain.lstCalls.Grid.Rows.Count = 0))
+    End Using
   End Sub
 End Class
