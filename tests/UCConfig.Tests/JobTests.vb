@@ -54,6 +54,7 @@ Public Class JobTests
     P.Run(Sub()
             Assert.True(gSession.Connected)
             Assert.Equal("SYSTEM", gSession.User.Value("ShortName"))
+            Assert.Equal("1", gSession.Policy.Value("Administrator"))
           End Sub)
   End Sub
 
