@@ -49,18 +49,18 @@ Public Module Common
 #End Region
 
 #Region "Text"
-  ''' <summary>"1", "-1", "TRUE" or "YES", in any case.</summary>
+  ''' <summary>"1", "-1", "TRUE", "YES" or "ON", in any case.</summary>
   Public Function IsTrue(o As Object) As Boolean
     If o Is Nothing OrElse IsDBNull(o) Then Return False
     Select Case UCase(CStr(o))
-      Case "1", "-1", "TRUE", "YES" : Return True
+      Case "1", "-1", "TRUE", "YES", "ON" : Return True
     End Select
     Return False
   End Function
 
-  ''' <summary>"0", "FALSE" or "NO", in any case.</summary>
+  ''' <summary>Empty, "0", "FALSE" or "NO", in any case.</summary>
   Public Function IsFalse(o As Object) As Boolean
-    If o Is Nothing OrElse IsDBNull(o) Then Return False
+    If o Is Nothing OrElse IsDBNull(o) OrElse Len(o) = 0 Then Return True
     Select Case UCase(CStr(o))
       Case "0", "FALSE", "NO" : Return True
     End Select

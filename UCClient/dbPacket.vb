@@ -86,7 +86,7 @@ Public Class dbPacket
     Get
       If TypeOf oDefault Is Boolean Then Return SubPacket(sPath, CBool(oDefault))
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing Then Return If(oDefault, "")
       If Len(sPath) > 0 AndAlso HasChildElements(x) Then Return New dbPacket(x)
       Return x.InnerText
     End Get
@@ -96,14 +96,15 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing. Write: creates the path; a blank value is
-  ''' not written when the second argument is False ("allow blank"); a packet value replaces the node's content.
+  ''' Read: the text at the path, or the default when it is missing ("" without one, as callers read .ToString
+  ''' of it). Write: creates the path; a blank value is written only when the second argument is True (force),
+  ''' else it takes the field away; a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
-      If m_xNode Is Nothing Then Return oDefault
+      If m_xNode Is Nothing Then Return If(oDefault, "")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, False)
-      If x Is Nothing Then Return oDefault
+      If x Is Nothing Then Return If(oDefault, "")
       Return x.InnerText
     End Get
     Set(value As Object)
@@ -115,9 +116,11 @@ Public Class dbPacket
         Exit Property
       End If
       Dim sValue As String = ToText(value)
-      If Len(sValue) = 0 AndAlso TypeOf oDefault Is Boolean AndAlso Not CBool(oDefault) Then Exit Property
-      ' A blank for no name at all (an optional name left empty, as in GetEntity(sField, sValue, "", "")) writes nothing
-      If Len(sPath) = 0 AndAlso Len(sValue) = 0 Then Exit Property
+      ' A blank is written only when forced (Value(path, True)); otherwise it takes the field away.
+      If Len(sValue) = 0 AndAlso Not (TypeOf oDefault Is Boolean AndAlso CBool(oDefault)) Then
+        If Len(sPath) > 0 Then Remove(sPath)
+        Exit Property
+      End If
       If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement("Packet")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, True)
       If x IsNot Nothing Then x.InnerText = sValue
@@ -129,7 +132,7 @@ Public Class dbPacket
     If value Is Nothing OrElse IsDBNull(value) Then Return ""
     If TypeOf value Is Date Then Return CDate(value).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
     If TypeOf value Is Boolean Then Return If(CBool(value), "1", "0")
-    Return CStr(value)
+    Return If(TypeOf value Is IConvertible, CStr(value), value.ToString())
   End Function
 
   Private Shared Function HasChildElements(x As XmlNode) As Boolean
@@ -289,6 +292,8 @@ Public Class dbPacket
       Return XmlHelper.GetElement(m_xNode, sPath, False)
     End Get
     Set(value As XmlElement)
+      ' Passing XmlElement ByRef (as XmlHelper.GetElement takes it) writes the same node back.
+      If value Is m_xNode Then Exit Property
       If Len(sPath) = 0 Then
         Dim xNew As XmlElement = CType(XmlHelper.gxDoc.ImportNode(value, True), XmlElement)
         If m_xNode IsNot Nothing AndAlso m_xNode.ParentNode IsNot Nothing Then m_xNode.ParentNode.ReplaceChild(xNew, m_xNode)
@@ -538,6 +543,11 @@ Public Class dbResult : Inherits dbPacket
     MyBase.New("Packet")
     If p IsNot Nothing AndAlso p.Valid Then m_xNode = CType(p.Clone().ToObject, XmlElement)
   End Sub
+
+  ''' <summary>The result text: SUCCESS, FAILURE or PENDING.</summary>
+  Public Overrides Function ToString() As String
+    Return CStr(Value("Result", ""))
+  End Function
 
   Public ReadOnly Property Success As Boolean
     Get

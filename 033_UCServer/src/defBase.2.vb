@@ -127,7 +127,7 @@ dstart:
                 End SyncLock
             End If
 
-            If aMatches.Count = 0 AndAlso Msg.HasValue("CanCreate") AndAlso Not IsFalse(Msg("CanCreate")) Then
+            If aMatches.Count = 0 AndAlso Msg.HasValue("CanCreate") AndAlso (Len(Msg("CanCreate")) = 0 OrElse IsTrue(Msg("CanCreate"))) Then
                 If Len(oValues.Value("Id", "")) = 0 Then oValues.Value("Id") = Msg("Id", sId)
                 If Len(oValues.Value("HostId", "")) = 0 Then oValues.Value("HostId", False) = Msg("HostId", "")
                 Dim oRes As Response = ProcessCreate(Msg)
@@ -144,6 +144,7 @@ dstart:
                 nCount += 1
                 If Storage <> "LIVE" Then WriteStored(oEnt, False)
                 Monitor.CheckMatch("UPDATE", Name, oEnt, sChanges, oOld)
+                ProcessCustom("SET", CustomMessage(oEnt, sChanges, Msg))
                 If oEnt.HostSession IsNot Nothing AndAlso Not Msg.HasValue("NoSendToHost") AndAlso Len(Msg("Event", "")) = 0 _
                    AndAlso InStr(",EQUIPMENT,SERVICE,DEVICE,CONNECTION,ADDRESSBOOK,SYSTEMPAGE,", "," & Name & ",") > 0 Then
                     Msg.Packet.Value("NoPending") = "1"
@@ -154,7 +155,6 @@ dstart:
         End If
 
         If nCount > 0 Then LastChanged = Now
-        ProcessCustom("SET", Msg)
         oOut.Value("RowsAffected", True) = nCount
         Return New Response("SUCCESS", oOut)
     End Function
@@ -221,7 +221,7 @@ dstart:
         Msg.Packet.Value("Id") = sId
         LastChanged = Now
         Monitor.CheckMatch("ADD", sTable, oEnt, "*", Nothing)
-        ProcessCustom("CREATE", Msg)
+        If Not Msg.HasValue("NoCustom") Then ProcessCustom("CREATE", CustomMessage(oEnt, "*", Msg))
 
         Dim oOut As dbPacket = oEnt.Clone()
         oOut.Rename("Packet")
@@ -310,13 +310,21 @@ dstart:
             If Len(sChanges) = 0 Then Continue For
             If WriteStored(oEnt, False, sTable) Then nCount += 1
             Monitor.CheckMatch("UPDATE", sTable, oEnt, sChanges, oOld)
+            ProcessCustom("SET", CustomMessage(oEnt, sChanges, Msg))
         Next
         Return nCount
     End Function
 
+    ''' <summary>The CREATE and SET hooks take the entity's values, with the changed fields under Changes (NoCustom: no CREATE hook).</summary>
+    Private Shared Function CustomMessage(ByVal oEnt As dbEntity, ByVal sChanges As String, ByVal Msg As QueueMessage) As QueueMessage
+        Dim oCustom As New QueueMessage(CType(oEnt, dbPacket).Clone("Packet"), Msg.m_TcpSession)
+        oCustom.Packet.Value("Changes") = sChanges
+        Return oCustom
+    End Function
+
     ''' <summary>
-    ''' Monitor: MonitorId, Filter, Events (names, none for all), Fields, ChangesOnly; InitialValues sends an Add
-    ''' event for each entity that matches now, SendValues puts them in the reply.
+    ''' Monitor: MonitorId, Filter, Events (names; none or All for all), Fields, ChangesOnly; InitialValues sends an
+    ''' INITIAL event for each entity that matches now, SendValues puts them in the reply.
     ''' </summary>
     Public Overridable Function ProcessMonitor(ByRef Msg As QueueMessage) As Response
         On Error GoTo derror
@@ -339,10 +347,11 @@ dstart:
                 oMon.Events &= oE.Name & ","
             Next
         End If
+        If InStr("," & oMon.Events, ",All,", CompareMethod.Text) > 0 Then oMon.Events = ""
         oMon.Events = IIf(Len(oMon.Events) = 0, "*", oMon.Events)
         oMon.Fields = FieldList(Msg.SubPacket("Fields", False))
         oMon.FieldPacket = Msg.SubPacket("Fields", False)
-        oMon.ChangesOnly = Msg.HasValue("ChangesOnly") AndAlso Not IsFalse(Msg("ChangesOnly"))
+        oMon.ChangesOnly = Msg.HasValue("ChangesOnly") AndAlso (Len(Msg("ChangesOnly")) = 0 OrElse IsTrue(Msg("ChangesOnly")))
 
         SyncLock Monitors
             For i As Integer = Monitors.Count - 1 To 0 Step -1
@@ -368,10 +377,34 @@ dstart:
             End If
             If Msg.HasValue("InitialValues") Then
                 For Each oEnt As dbEntity In oNow
-                    oMon.SendUpdate("ADD", oEnt, "*", "*")
+                    oMon.SendUpdate(EventName.Initial, oEnt, "*", "*")
                 Next
             End If
         End If
+        Return New Response("SUCCESS", oOut)
+    End Function
+
+    ''' <summary>GetSchema: the entity's columns, one Field each under Schema; a live entity has those of its history table.</summary>
+    Public Function ProcessGetSchema(ByRef Msg As QueueMessage) As Response
+        On Error GoTo derror
+        GoTo dstart
+derror:
+        DealErrorSvr(Err.Description & "  @  ProcessGetSchema")
+        Return New Response("FAILURE", "DATAERROR", Err.Description)
+dstart:
+        Dim sTable As String = UCase(IIf(Name = "GENERAL", Msg("Entity", "Session", False), Name)) & IIf(Storage = "LIVE", "HISTORY", "")
+        Database.DbCheck()
+        Dim dbComm As System.Data.Common.DbCommand = Database.NewSqlCommand("select * from [" & sTable & "] where 1=0", Database.dbConn)
+        Dim dataReader As System.Data.Common.DbDataReader = dbComm.ExecuteReader()
+        Dim oOut As New dbPacket("Packet")
+        Dim oSchema As dbPacket = oOut("Schema", True)
+        For i As Integer = 0 To dataReader.FieldCount - 1
+            Dim oField As New dbPacket("Field")
+            oField.InnerText = dataReader.GetName(i)
+            oSchema.Append(oField)
+        Next
+        dataReader.Close()
+        dbComm.Dispose()
         Return New Response("SUCCESS", oOut)
     End Function
 

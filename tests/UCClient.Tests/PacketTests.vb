@@ -9,20 +9,20 @@ Public Class PacketTests
     p.Append(New dbPacket("Item", "Id=x2,Name=Second"))
     Assert.Equal("Second", p.Value("#3\Name"))
     Assert.Equal("First", p.Value("!X1\Name"))
-    Assert.Null(p.Value("Missing"))
+    Assert.Equal("", p.Value("Missing"))
     Assert.Equal("dflt", p.Value("Missing", "dflt"))
     Assert.IsType(Of dbPacket)(p("A"))
     Assert.Equal("1", p("A\B"))
   End Sub
 
-  <Fact> Public Sub BlankIsNotWrittenWhenNotAllowed()
-    Dim p As New dbValues
+  <Fact> Public Sub BlankIsWrittenOnlyWhenForced()
+    Dim p As New dbValues("Name=n,Ddi=d")
     p.Value("Name", False) = ""
     p.Value("Email", True) = ""
     p.Value("Ddi") = ""
     Assert.False(p.HasValue("Name"))
     Assert.True(p.HasValue("Email"))
-    Assert.True(p.HasValue("Ddi"))
+    Assert.False(p.HasValue("Ddi"))
   End Sub
 
   <Fact> Public Sub CloneRenamesAndMergeReportsChanges()
