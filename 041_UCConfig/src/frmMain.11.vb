@@ -120,7 +120,7 @@ suffering:
         DealError(Err.Description & "  @  pbxDirMode_SelectedIndexChanged")
         Resume Next
     End Sub
-    Private Sub tapi_TextChanged(sender As Object, e As EventArgs)
+    Private Sub tapi_TextChanged(sender As Object, e As EventArgs) Handles tapMode1.CheckedChanged, tapMode2.CheckedChanged, tapNumberName.CheckedChanged, tapRepresentTransfer.CheckedChanged
         On Error GoTo suffering
 
         bDirty = True

@@ -158,7 +158,7 @@ ErrorHandler:
         DealError(Err.Description & "  @  ocs_TextChanged")
         Resume Next
     End Sub
-    Private Sub par_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles parCdcSwitchWebServiceUrl.TextChanged, parUserIdReplace.TextChanged
+    Private Sub par_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles parCdcSwitchWebServiceUrl.TextChanged, parUserIdReplace.TextChanged, parUserIdMatch.TextChanged, parDefaultCdcWebServiceUrl.TextChanged, parActivate.CheckedChanged
         On Error GoTo ErrorHandler
 
         bDirty = True

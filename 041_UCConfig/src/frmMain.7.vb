@@ -280,7 +280,7 @@ ErrorHandler:
     End Sub
 
 #End Region
-    Private Sub site_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles siteCountry.TextChanged, siteArea.TextChanged, siteLanguage.TextChanged, siteName.TextChanged, siteTapi.CheckedChanged, siteLocal.TextChanged, siteInter.TextChanged
+    Private Sub site_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles siteCountry.TextChanged, siteArea.TextChanged, siteLanguage.TextChanged, siteName.TextChanged, siteTapi.CheckedChanged, siteLocal.TextChanged, siteInter.TextChanged, siteTenantId.TextChanged
         On Error GoTo ErrorHandler
         Dim L As basUCConfig.Location
 
@@ -376,7 +376,7 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Private Sub adv_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles advDISA.TextChanged, advPublicIP.TextChanged, advRegisterTimer.TextChanged
+    Private Sub adv_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles advDISA.TextChanged, advPublicIP.TextChanged, advRegisterTimer.TextChanged, advDomain.TextChanged, advAAMode.CheckedChanged
         On Error GoTo ErrorHandler
         bDirty = True
         advButtons.Enabled = True
