@@ -29,6 +29,7 @@ Public Class ConfigFixture
     End Try
     Dim sExe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCServer.exe")
     Dim oStart As New ProcessStartInfo("mono", """" & sExe & """ -exe -port=21990 -dbname=uc_cfg_test") With {.UseShellExecute = False}
+    oStart.EnvironmentVariables("MONO_IOMAP") = "all"
     m_Server = Process.Start(oStart)
     ' The registration service's address (a setting of 033's proxy) points at its stand-in.
     Dim oSettings As Configuration.SettingsBase = Type.GetType("UCServer.My.MySettings, UCServer").GetProperty("Default").GetValue(Nothing)

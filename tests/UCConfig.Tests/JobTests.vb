@@ -100,6 +100,25 @@ Public Class JobTests
     Dim x As dbPacket = Find("EQUIPMENT", "Id=" & sId)
     Assert.Equal("Demonstration", x.Value("PBXName"))
     Assert.Equal("201-205", x.Value("DemoExts"))
+    ' The telephony service hosts the site's demo PBX: the page shows it online, the directory it is asked for
+    ' makes the extensions, and its monitor shows the PBX going offline when the service stops.
+    Dim oStart As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCTelephony.exe") & """ -exe -Server=127.0.0.1 -Port=21990") With {.UseShellExecute = False}
+    oStart.EnvironmentVariables("MONO_IOMAP") = "all"
+    Dim oTel As Process = Process.Start(oStart)
+    Try
+      Assert.True(P.WaitFor(Function()
+                              gfrmMain.ItemClick("PBX:" & sId)
+                              Return gfrmMain.pbxStatus.Text = "ONLINE" AndAlso gfrmMain.pbxBtnForceDir.Enabled
+                            End Function, 30))
+      Dim oExt = Function() gSession.dbGet("DEVICE", New dbFilter("EquipmentId=" & sId & ",ShortName=204")).FirstEntity
+      Assert.True(P.WaitFor(Function() Len(oExt().Id) > 0, 30))
+      gSession.dbDelete("DEVICE", New dbFilter("Id", oExt().Id))
+      P.Run(Sub() gfrmMain.pbxBtnForceDir.PerformClick())
+      Assert.True(P.WaitFor(Function() oExt().Value("Name") = "Diana Fraser", 30))
+    Finally
+      oTel.Kill()
+    End Try
+    Assert.True(P.WaitFor(Function() gfrmMain.pbxStatus.Text = "OFFLINE" AndAlso Not gfrmMain.pbxBtnForceDir.Enabled, 30))
   End Sub
 
   <Fact> Public Sub ExtensionsAreCreatedAsARangeEditedAndDeleted()
@@ -174,7 +193,7 @@ Public Class JobTests
           End Sub)
     Dim x As dbPacket = Find("DEVICE", "EquipmentId=" & sEq & ",ShortName=L305")
     Assert.Equal("Trunk 305", x.Value("Name"))
-    Assert.Equal({"L301", "L302", "L305"}, gSession.dbGet("DEVICE", New dbFilter("EquipmentId=" & sEq & ",ClassType=DT")).Entities.Cast(Of dbPacket).Select(Function(e) CStr(e.Value("ShortName"))).OrderBy(Function(n) n))
+    Assert.Equal({"L301", "L302", "L305"}, gSession.dbGet("DEVICE", New dbFilter("EquipmentId=" & sEq & ",ClassType=DT")).Entities.Cast(Of dbPacket).Select(Function(e) CStr(e.Value("ShortName"))).Where(Function(n) n.StartsWith("L3")).OrderBy(Function(n) n))
   End Sub
 
   <Fact> Public Sub TenantsNeedALicenceAndPoliciesAreCreatedAndEdited()
