@@ -10,7 +10,7 @@ Module basUCConfig
     Public gDepartments As Entities
     Public gTenants As Entities
     Public WithEvents gSession As Session
-    Public gLocConn As New OleDb.OleDbConnection
+    Public gLocConn As OleDb.OleDbConnection
     Public gCurrPath As String
     Public gfrmLoad As frmLoad
     Public gfrmMain As frmMain
@@ -180,6 +180,18 @@ ErrHandler:
         Exit Sub
 ErrHandler:
         Common.DealError(Err.Description & "  @  basUCConfig.gSession_AsyncMonitor")
+        Resume Next
+    End Sub
+
+    Private Sub gSession_AsyncResponse(ByVal sRequestId As String, ByVal Result As dbResult) Handles gSession.AsyncResponse
+        On Error GoTo ErrHandler
+        ' The reply to frmLoad's "CONNECT" request goes to frmLoad.Connected on the form's thread.
+        If sRequestId = "CONNECT" Then
+            gfrmLoad.BeginInvoke(New Delegate_Connected(AddressOf gfrmLoad.Connected), Result)
+        End If
+        Exit Sub
+ErrHandler:
+        Common.DealError(Err.Description & "  @  basUCConfig.gSession_AsyncResponse")
         Resume Next
     End Sub
 
