@@ -96,9 +96,9 @@ Public Class dbPacket
   End Property
 
   ''' <summary>
-  ''' Read: the text at the path, or the default when it is missing ("" without one, as callers read .ToString of
-  ''' it). Write: creates the path; a blank value is not written when the second argument is False ("allow
-  ''' blank"); a packet value replaces the node's content.
+  ''' Read: the text at the path, or the default when it is missing ("" without one, as callers read .ToString
+  ''' of it). Write: creates the path; a blank value is written only when the second argument is True (force),
+  ''' else it takes the field away; a packet value replaces the node's content.
   ''' </summary>
   Public Property Value(sPath As String, Optional oDefault As Object = Nothing) As Object
     Get
@@ -116,9 +116,11 @@ Public Class dbPacket
         Exit Property
       End If
       Dim sValue As String = ToText(value)
-      If Len(sValue) = 0 AndAlso TypeOf oDefault Is Boolean AndAlso Not CBool(oDefault) Then Exit Property
-      ' A blank for no name at all (an optional name left empty, as in GetEntity(sField, sValue, "", "")) writes nothing
-      If Len(sPath) = 0 AndAlso Len(sValue) = 0 Then Exit Property
+      ' A blank is written only when forced (Value(path, True)); otherwise it takes the field away.
+      If Len(sValue) = 0 AndAlso Not (TypeOf oDefault Is Boolean AndAlso CBool(oDefault)) Then
+        If Len(sPath) > 0 Then Remove(sPath)
+        Exit Property
+      End If
       If m_xNode Is Nothing Then m_xNode = XmlHelper.CreateElement("Packet")
       Dim x As XmlElement = XmlHelper.GetElement(m_xNode, sPath, True)
       If x IsNot Nothing Then x.InnerText = sValue
@@ -257,10 +259,13 @@ Public Class dbPacket
     End Set
   End Property
   ''' <summary>The bytes the packet carries as base64 text (a downloaded file's Data, 019 DownloadPackages).</summary>
-  Public ReadOnly Property Data As Byte()
+  Public Property Data As Byte()
     Get
       Return Convert.FromBase64String(InnerText)
     End Get
+    Set(value As Byte())
+      InnerText = Convert.ToBase64String(If(value, New Byte() {}))
+    End Set
   End Property
 
   Public Property InnerXml As String

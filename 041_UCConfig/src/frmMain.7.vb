@@ -39,7 +39,7 @@ ErrorHandler:
         Call DealError(Err.Description & "  @  frmMain.pbxStopStart _Click")
         Resume Next
     End Sub
-    Private Sub grd_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdUser.CellDoubleClick, grdGroup.CellDoubleClick, grdPolicy.CellDoubleClick, grdDevice_DE.CellDoubleClick, grdDevice_DA.CellDoubleClick, grdDevice_DT.CellDoubleClick, grdDevice_DF.CellDoubleClick, grdComputer_PC.CellDoubleClick, grdUserProfile.CellDoubleClick, grdPackage_PC.CellDoubleClick, grdSession.CellDoubleClick, grdFederation.CellDoubleClick, grdAddressBook.CellDoubleClick, grdRule.CellDoubleClick, grdChannel.CellDoubleClick, grdDevice_DG.CellDoubleClick, grdDevice_DS.CellDoubleClick, grdComputer_PM.CellDoubleClick, grdGeoLocation.CellDoubleClick, grdAvailability.CellDoubleClick, grdTenant.CellDoubleClick
+    Private Sub grd_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles grdUser.CellDoubleClick, grdGroup.CellDoubleClick, grdPolicy.CellDoubleClick, grdDevice_DE.CellDoubleClick, grdDevice_DA.CellDoubleClick, grdDevice_DT.CellDoubleClick, grdDevice_DF.CellDoubleClick, grdComputer_PC.CellDoubleClick, grdUserProfile.CellDoubleClick, grdPackage_PC.CellDoubleClick, grdSession.CellDoubleClick, grdFederation.CellDoubleClick, grdAddressBook.CellDoubleClick, grdRule.CellDoubleClick, grdChannel.CellDoubleClick, grdDevice_DG.CellDoubleClick, grdDevice_DS.CellDoubleClick, grdComputer_PM.CellDoubleClick, grdGeoLocation.CellDoubleClick, grdAvailability.CellDoubleClick, grdTenant.CellDoubleClick, grdDevice_DP.CellDoubleClick, grdDevice_DV.CellDoubleClick
         On Error GoTo ErrorHandler
         ' A negative RowIndex is the header row, which has no entity to edit.
         If e.RowIndex < 0 Then Return
@@ -51,7 +51,7 @@ ErrorHandler:
         Call DealError(Err.Description & "  @  frmMain.grd_CellDoubleClick")
         Resume Next
     End Sub
-    Private Sub tsButtonClick(ByVal sender As Object, ByVal sButton As String) Handles tsUser.ButtonClick, tsGroup.ButtonClick, tsPolicy.ButtonClick, tsDevice_DE.ButtonClick, tsDevice_DT.ButtonClick, tsDevice_DA.ButtonClick, tsComputer_PC.ButtonClick, tsPackage_PC.ButtonClick, tsUserProfile.ButtonClick, tsCall.ButtonClick, tsSession.ButtonClick, tsFederation.ButtonClick, tsAddressBook.ButtonClick, tsRule.ButtonClick, tsMatching.ButtonClick, tsDevice_DG.ButtonClick, tsDevice_DS.ButtonClick, tsComputer_PM.ButtonClick, tsGeoLocation.ButtonClick, tsAvailability.ButtonClick, tsTenant.ButtonClick
+    Private Sub tsButtonClick(ByVal sender As Object, ByVal sButton As String) Handles tsUser.ButtonClick, tsGroup.ButtonClick, tsPolicy.ButtonClick, tsDevice_DE.ButtonClick, tsDevice_DT.ButtonClick, tsDevice_DA.ButtonClick, tsComputer_PC.ButtonClick, tsPackage_PC.ButtonClick, tsUserProfile.ButtonClick, tsCall.ButtonClick, tsSession.ButtonClick, tsFederation.ButtonClick, tsAddressBook.ButtonClick, tsRule.ButtonClick, tsMatching.ButtonClick, tsDevice_DG.ButtonClick, tsDevice_DS.ButtonClick, tsComputer_PM.ButtonClick, tsGeoLocation.ButtonClick, tsAvailability.ButtonClick, tsTenant.ButtonClick, tsDevice_DP.ButtonClick, tsDevice_DV.ButtonClick
         On Error GoTo ErrorHandler
         tsButtonClick2(UCase(sender.EntityType.ToString), sButton)
         Return
@@ -117,7 +117,7 @@ ErrorHandler:
                         D = New editDeviceDP
                         G = grdDevice_DP
                     Case "DS"
-                        D = New editDeviceDT
+                        D = New editDeviceDS
                         G = grdDevice_DS
                     Case "DA"
                         D = New editDeviceDA
@@ -280,7 +280,7 @@ ErrorHandler:
     End Sub
 
 #End Region
-    Private Sub site_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles siteCountry.TextChanged, siteArea.TextChanged, siteLanguage.TextChanged, siteName.TextChanged, siteTapi.CheckedChanged, siteLocal.TextChanged, siteInter.TextChanged
+    Private Sub site_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles siteCountry.TextChanged, siteArea.TextChanged, siteLanguage.TextChanged, siteName.TextChanged, siteTapi.CheckedChanged, siteLocal.TextChanged, siteInter.TextChanged, siteTenantId.TextChanged
         On Error GoTo ErrorHandler
         Dim L As basUCConfig.Location
 
@@ -306,11 +306,11 @@ ErrorHandler:
                 ' The first character of DialingRule governs calls within the area itself: 7 drops
                 ' the area code, D keeps it without the leading 1, and X dials full national
                 ' numbers except listed local prefixes.
-                If Left(L.DialingRule, 1) = "7" Then
+                If Strings.Left(L.DialingRule, 1) = "7" Then
                     S = QT("Calls to numbers within this area code will be dialed without the area code.", False, "", "")
-                ElseIf Left(L.DialingRule, 1) = "D" Then
+                ElseIf Strings.Left(L.DialingRule, 1) = "D" Then
                     S = QT("Calls to numbers within this area code will be dialed with the area code but without the leading 1.", False, "", "")
-                ElseIf Left(L.DialingRule, 1) = "X" Then
+                ElseIf Strings.Left(L.DialingRule, 1) = "X" Then
                     S = QT("Calls will be dialed as full national numbers except numbers that begin with entries in the 'Local numbers' box. These will be dialed as a seven digit number.", False, "", "") & " " & QT("For example, to make calls to <1> as local then enter <2>. You can seperate with commas.", False, "[" & L.Code & "] 123 xxxx", L.Code & "123")
                 End If
                 ' The trailing space separates the two sentences. Trim removes it when no overlay
@@ -376,7 +376,7 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Private Sub adv_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles advDISA.TextChanged, advPublicIP.TextChanged, advRegisterTimer.TextChanged
+    Private Sub adv_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles advDISA.TextChanged, advPublicIP.TextChanged, advRegisterTimer.TextChanged, advDomain.TextChanged, advAAMode.CheckedChanged
         On Error GoTo ErrorHandler
         bDirty = True
         advButtons.Enabled = True
