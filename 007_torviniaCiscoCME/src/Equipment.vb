@@ -553,6 +553,7 @@ Block1:
     ''' "201,Phone;202,Phone;" yields 201 and Phone. An empty queue clears the wait and returns
     ''' True.
     ''' </summary>
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.Synchronized)> ' The host's calls and the event thread's "#Next" share the queue
     Public Function MonitorWaitCheck(ByRef sDevice As String, ByRef sClassType As String) As Boolean
         On Error GoTo Block0
         GoTo Block1

@@ -496,6 +496,7 @@ ErrorHandler:
 	''' <param name="sDevice"></param>
 	''' <param name="sClassType"></param>
 	''' <returns></returns>
+	<Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.Synchronized)> ' The host's calls and the event thread's "#Next" share the queue
 	Public Function MonitorWaitCheck(ByRef sDevice As String, ByRef sClassType As String) As Boolean
 		On Error GoTo ErrorHandler
 

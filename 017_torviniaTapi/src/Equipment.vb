@@ -497,6 +497,7 @@ L1:
         Loop
     End Function
 
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.Synchronized)> ' The host's calls and the event thread's "#Next" share the queue
     Public Function MonitorWaitCheck(ByRef sDevice As String, ByRef sClassType As String) As Boolean
         ' Used for device monitoring and snapshotting in the agent
         ' Queue the monitor request from the agent

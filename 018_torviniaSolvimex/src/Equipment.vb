@@ -1892,6 +1892,7 @@ vbErrorHandler:
     ''' Returns True when the caller must not send now. For "#Next" it takes the next queued
     ''' "device,class" from MonitorTodo into the ByRef arguments.
     ''' </summary>
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.Synchronized)> ' The host's calls and the event thread's "#Next" share the queue
     Public Function MonitorWaitCheck(ByRef sDevice As String, ByRef sClassType As String) As Boolean
         On Error GoTo vbErrorHandler
 

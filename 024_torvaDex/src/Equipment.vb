@@ -426,6 +426,7 @@ DealError:
         Resume Next
     End Function
 
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.Synchronized)> ' The host's calls and the event thread's "#Next" share the queue
     Public Function MonitorWaitCheck(ByRef sDevice As String, ByRef sClassType As String) As Boolean
         On Error GoTo DealError
 

@@ -2141,6 +2141,7 @@ alles_fout:
     ''' queue as "device,class;" and return True. "#Next" pops one, e.g. "201,DE;202,DE;" yields
     ''' 201/DE, and returns True once the queue is empty.
     ''' </summary>
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.Synchronized)> ' The host's calls and the event thread's "#Next" share the queue
     Public Function MonitorWaitCheck(ByRef sDevice As String, ByRef sClassType As String) As Boolean
         On Error GoTo alles_fout
         If sDevice = "#Next" Then

@@ -76,10 +76,12 @@ L1:
         Dim Dev As tDevice = state
         ' Commands that arrive within this 250 ms window run on the still-open session.
         Thread.Sleep(250)
+        SyncLock CmdQueue
         If Dev.AcquireId > 0 Then
             Dim nRc As Integer : CteApi.mtRelease(Dev.AcquireId, nRc)
         End If
         Dev.AcquireId = 0
+        End SyncLock
     End Sub
 
     ''' <summary>

@@ -135,7 +135,6 @@ L1:
             CmdQueue(I).Packet = Packet : CmdQueue(I).Time = Now
             ' Holds -1 until a command stores the API transaction id.
             CmdQueue(I).TransId = -1
-        End SyncLock
 
         If m_Debug > 2 Then DiagnosticsOutput("Acquiring: " & sDevice)
         If Device.AcquireId = 0 Then
@@ -150,6 +149,8 @@ L1:
             If m_Debug > 2 Then DiagnosticsOutput("Acquired: " & sDevice)
             DoCmd(Device)
         End If
+        ' The session's release (ReleaseAcquire) takes the same lock, so a command never meets a half-released session.
+        End SyncLock
 
         Return New dbResult("PENDING")
     End Function

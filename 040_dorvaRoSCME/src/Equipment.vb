@@ -1884,6 +1884,7 @@ ErrorHandler:
     ''' request was queued or the queue is empty. "#Next" takes one queued entry. For example,
     ''' "2001,DA;2002,;" yields 2001 with class DA.
     ''' </summary>
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.Synchronized)> ' The host's calls and the event thread's "#Next" share the queue
     Public Function MonitorWaitCheck(ByRef sDevice As String, ByRef sClassType As String) As Boolean
         On Error GoTo ErrorHandler
         ' Monitor devices one batch at a time, "#Next" continues with the queue

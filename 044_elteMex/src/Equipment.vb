@@ -2792,6 +2792,7 @@ HandleError:
     ''' callers are queued (True). "#Next" pops the next entry into the ByRef arguments and returns
     ''' True once the queue is empty.
     ''' </summary>
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.Synchronized)> ' The host's calls and the event thread's "#Next" share the queue
     Public Function MonitorWaitCheck(ByRef sDevice As String, ByRef sClassType As String) As Boolean
         On Error GoTo HandleError
         If sDevice = "#Next" Then
