@@ -223,6 +223,8 @@ Public Module Common
   ''' <summary>Loads an assembly from a path (relative to the program's folder) and creates one of its classes.</summary>
   Public Function CreateNetObjectFrom(sFile As String, sClass As String) As Object
     Try
+      ' A "\"-joined path in the runtime's own form, so that Mono finds the plug-in's .dll.config (its dllmaps).
+      sFile = sFile.Replace("\"c, Path.DirectorySeparatorChar)
       If Not Path.IsPathRooted(sFile) Then sFile = Path.Combine(AppFolder, sFile)
       If Not File.Exists(sFile) Then Return Nothing
       Return Reflection.Assembly.LoadFrom(sFile).CreateInstance(sClass, True)

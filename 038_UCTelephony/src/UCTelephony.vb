@@ -886,7 +886,7 @@ ErrorHandler:
                 EquipmentUpdate(xPacket.SubPacket("Values"))
             ElseIf sEventName = "UPDATE" Then
                 Dim sChanges As String
-                sChanges = xPacket.Value("Values\Changes", "")
+                sChanges = xPacket.Value("Changes", "")
                 ' An UPDATE is ignored when its change list holds only Text, State and
                 ' Capabilities entries. Each entry is removed together with its trailing comma:
                 ' "Text,State,Ip" leaves "Ip" and is applied, while "Text,State," leaves nothing.
