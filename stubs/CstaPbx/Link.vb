@@ -150,7 +150,11 @@ Public Class Link
     Private Sub Walk(ByVal e As Element, ByVal conns As List(Of KeyValuePair(Of Integer, String)), ByVal plain As List(Of Element))
         If e.Tag = &H6B OrElse (e.Tag = &HA0 AndAlso e.Find(&H6B) Is Nothing AndAlso e.Find(&HA1) IsNot Nothing) Then
             Dim lv As List(Of Element) = e.Leaves()
-            conns.Add(New KeyValuePair(Of Integer, String)(CInt(ToLong(lv(0).Value)), If(lv.Count > 1, lv(1).Value, "")))
+            If lv.Count = 1 AndAlso lv(0).Tag = &H80 Then ' the device alone (024's OpenCom): its call is found by Invoke
+                conns.Add(New KeyValuePair(Of Integer, String)(0, lv(0).Value))
+            Else
+                conns.Add(New KeyValuePair(Of Integer, String)(CInt(ToLong(lv(0).Value)), If(lv.Count > 1, lv(1).Value, "")))
+            End If
         ElseIf e.Tag And &H20 Then
             For Each c As Element In e.Children
                 Walk(c, conns, plain)
@@ -168,6 +172,17 @@ Public Class Link
         Dim conns As New List(Of KeyValuePair(Of Integer, String)), plain As New List(Of Element)
         For i As Integer = 2 To ch.Count - 1
             Walk(ch(i), conns, plain)
+        Next
+        ' A connection named by its device alone is the device's call in the state the service works on: the
+        ' ringing one to answer, the held one to retrieve or to join to the active one (transfer, conference),
+        ' else the active one.
+        For i As Integer = 0 To conns.Count - 1
+            If conns(i).Key <> 0 Then Continue For
+            Dim sWant As String = If(iOp = 2, "Alerting", If(iOp = 14 OrElse ((iOp = 16 OrElse iOp = 6) AndAlso i = 0), "Held", "Connected"))
+            SyncLock Sw.Lock
+                Dim l As List(Of KeyValuePair(Of PbxCall, Party)) = Sw.PartiesOf(conns(i).Value)
+                conns(i) = New KeyValuePair(Of Integer, String)(l.Where(Function(x) x.Value.State = sWant).Concat(l).Select(Function(x) x.Key.Id).FirstOrDefault(), conns(i).Value)
+            End SyncLock
         Next
         Dim sDevice As String = plain.Where(Function(e) e.Tag = &H80).Select(Function(e) e.Value).FirstOrDefault()
         Dim sTo As String = plain.Where(Function(e) e.Tag = &H80).Select(Function(e) e.Value).Skip(1).FirstOrDefault()
@@ -238,6 +253,12 @@ Public Class Link
                 Dim sTarget As String = plain.Where(Function(e) e.Tag = &H16).Select(Function(e) e.Value).FirstOrDefault()
                 Dim bOff As Boolean = plain.Any(Function(e) e.Tag = &HA AndAlso ToLong(e.Value) = 1)
                 sError = If(eDnd IsNot Nothing, Sw.SetDnd(sDevice, ToLong(eDnd.Value) <> 0), Sw.SetForward(sDevice, If(bOff, "", sTarget)))
+            Case 51 ' EscapeService (024's directory request): the extensions as the switch's private data, one active entry each
+                Dim sDir As String = ""
+                For Each d As PbxDevice In Sw.Devices
+                    sDir &= Tlv(&H30, Num(2, 0) & Tlv(&H80, d.ShortName) & Num(2, 1) & Num(2, Sw.Devices.IndexOf(d) + 1))
+                Next
+                sResult = Tlv(&H7E, Tlv(&HA1, Tlv(6, ChrW(&H2B) & ChrW(6) & ChrW(1) & ChrW(4) & ChrW(1) & ChrW(&H81) & ChrW(&HCC) & ChrW(&H1A)) & Tlv(&HA8, sDir)))
             Case 12 ' QueryDevice: device, feature 1 DND / 2 forward
                 Dim d As PbxDevice = Sw.Device(sDevice)
                 If d Is Nothing Then
