@@ -4,7 +4,9 @@ Imports UCClient
 ''' <summary>
 ''' The telephony service as its users start it: the server (UCServer.exe -exe) on port 21370 with a database of
 ''' its own (emptied of equipment and devices), an Equipment of PbxType Demo with devices 201 and 202, then UCTelephony.exe -exe pointed
-''' at that server. A client session logged in as system watches and drives it.
+''' at that server. A client session logged in as system watches and drives it. Beside the Demo PBX: an Intelbras
+''' switch (the stand-in CSTA switch, extensions 401 and 402) and, when a test asks, a Cisco CME (ephones 301-303 on
+''' the stand-in console, lines on the stand-in TAPI provider), both with AutoCreate.
 ''' </summary>
 Public Class ServiceFixture
     Implements IDisposable
@@ -16,6 +18,10 @@ Public Class ServiceFixture
     Private ReadOnly m_Server As Process
     Private ReadOnly m_Responses As New ConcurrentDictionary(Of String, dbResult)
     Private m_Request As Integer = 0
+    Public Const CmePort As Integer = 22790, CstaPort As Integer = 22791
+    Private ReadOnly m_Cme As CmeConsole.CmeConsole
+    Private m_CiscoId As String = ""
+    Public ReadOnly Csta As New CstaPbx.Pbx("csta2", "401:Lena Ortiz,402:Milo Park") With {.Password = "secret"}
 
     Public Sub New()
         m_Server = Start("UCServer.exe", "-exe -port=" & Port & " -dbname=uc_tel_test")
@@ -37,13 +43,39 @@ Public Class ServiceFixture
         For Each s As String In {"201", "202"}
             Client.dbCreate("DEVICE", New dbValues("ClassType=DE,EquipmentId=" & EquipmentId & ",ShortName=" & s & ",Name=Ext " & s))
         Next
+        Dim sEphones As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllLines(sEphones, {"1 MAC=0011.2233.4411 IP=127.0.0.1 Model=7960 Number=301 Username=ida Password=p1",
+                                         "2 MAC=0011.2233.4412 IP=127.0.0.1 Model=7960 Number=302 Username=jon Password=p2",
+                                         "3 MAC=0011.2233.4413 IP=127.0.0.1 Model=7960 Number=303 Username=kim Password=p3"})
+        m_Cme = New CmeConsole.CmeConsole(CmePort, sEphones, "cisco", "cme")
+        Csta.Start("127.0.0.1", CstaPort)
+        Client.dbCreate("EQUIPMENT", New dbValues("ClassType=EP,Name=Intelbras,PbxType=CSTA2,Ip=127.0.0.1,CstaPort=" & CstaPort & ",PbxFullType=Intelbras Impacta,User=cti,Password=secret,AutoCreate=1"))
         Service = Start("UCTelephony.exe", "-exe -Server=127.0.0.1 -Port=" & Port)
     End Sub
 
     Private Shared Function Start(ByVal sExe As String, ByVal sArgs As String) As Process
         Dim o As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sExe) & """ " & sArgs) With {.UseShellExecute = False}
         o.EnvironmentVariables("MONO_IOMAP") = "all"
+        o.EnvironmentVariables("TAPI_STANDIN_LINES") = "301,302,303"
         Return Process.Start(o)
+    End Function
+
+    ''' <summary>
+    ''' Waits for the Demo PBX to connect. Its driver, like 007's, asks for an exclusive start: while one equipment's
+    ''' claim stands, the host holds another back (WAITING) until its retry timer, two minutes on.
+    ''' </summary>
+    Public Function DemoConnected() As Boolean
+        Return WaitUntil(Function() [Get]("EQUIPMENT").First(Function(e) e.Id = EquipmentId).HasValue("Capabilities"), 30)
+    End Function
+
+    ''' <summary>The Cisco CME equipment, made once the Demo PBX has connected; True when its lines show ONHOOK.</summary>
+    Public Function Cisco() As Boolean
+        SyncLock m_Cme
+            If Len(m_CiscoId) = 0 AndAlso DemoConnected() Then
+                m_CiscoId = Client.dbCreate("EQUIPMENT", New dbValues("ClassType=EP,Name=CME,PbxType=CiscoCME,Ip=127.0.0.1:" & CmePort & ",User=cisco,Password=cme,AutoCreate=1")).Value("Id")
+            End If
+        End SyncLock
+        Return WaitUntil(Function() {"301", "302", "303"}.All(Function(s) Device(s) IsNot Nothing AndAlso Device(s).Value("State") = "ONHOOK"), 60)
     End Function
 
     ''' <summary>The entities the server holds now.</summary>
@@ -66,8 +98,8 @@ Public Class ServiceFixture
         Return c
     End Function
 
-    Public Function WaitUntil(ByVal f As Func(Of Boolean)) As Boolean
-        For i As Integer = 1 To 100
+    Public Function WaitUntil(ByVal f As Func(Of Boolean), Optional ByVal iSeconds As Integer = 10) As Boolean
+        For i As Integer = 1 To iSeconds * 10
             If f() Then Return True
             Threading.Thread.Sleep(100)
         Next
@@ -87,6 +119,7 @@ Public Class ServiceFixture
         For Each p As Process In {Service, m_Server}
             If p IsNot Nothing AndAlso Not p.HasExited Then p.Kill()
         Next
+        Csta.Stop()
         Client.Close()
     End Sub
 End Class
