@@ -2,7 +2,7 @@ Imports UCClient
 
 ''' <summary>
 ''' Drivers of other PbxTypes through the same host and server, each on an equipment of its own against its stand-in
-''' (stubs/PbxApi with this folder's pbx-standin.conf, stubs/AmiStandIn); the equipment and its devices go after.
+''' (stubs/PbxApi with this folder's pbx-standin.conf, stubs/AmiStandIn, stubs/Tapi, stubs/CstaPbx); the equipment and its devices go after.
 ''' </summary>
 <Collection("Service")>
 Public Class DriverJobTests
@@ -90,5 +90,50 @@ Public Class DriverJobTests
             Remove(sEquipment, {"311", "312"})
             Pbx.Kill()
         End Try
+    End Sub
+
+    ''' <summary>The host loads the driver so that Mono reads its .dll.config: the lines open on the stand-in TAPI provider.</summary>
+    <Fact> Public Sub CiscoLinesOpenOnTheirProviderAndShowTheirState()
+        Assert.True(f.Cisco())
+    End Sub
+
+    ''' <summary>A blind transfer goes through a consultation whose dial tone dials the destination, then completes.</summary>
+    <Fact> Public Sub CiscoBlindTransferRingsTheDestination()
+        Assert.True(f.Cisco())
+        Assert.True(f.Command("DEVICE", "MakeCall", "Id=" & f.Device("501").Id & ",Destination=502").Success)
+        Dim b As dbPacket = f.Leg("502", "RINGING")
+        f.Command("CONNECTION", "Answer", "Id=" & b.Id)
+        Assert.NotNull(f.Leg("502", "CONNECTED"))
+        f.Command("CONNECTION", "TransferBlind", "Id=" & b.Id & ",Destination=503")
+        Dim c As dbPacket = f.Leg("503", "RINGING")
+        Assert.NotNull(c)
+        f.Command("CONNECTION", "Answer", "Id=" & c.Id)
+        Assert.NotNull(f.Leg("503", "CONNECTED"))
+        f.Command("CONNECTION", "Hangup", "Id=" & c.Id)
+        Assert.True(f.WaitUntil(Function() f.Get("CONNECTION").Count = 0))
+    End Sub
+
+    ''' <summary>The Intelbras directory answers its escape request; when the link goes, the host marks the devices OFFLINE.</summary>
+    <Fact> Public Sub IntelbrasDirectoryMakesTheDevicesAndALostLinkTakesThemOffline()
+        For Each s As String In {"401", "402"}
+            Assert.True(f.WaitUntil(Function() f.Device(s) IsNot Nothing AndAlso f.Device(s).Value("State") = "ONHOOK", 30), s)
+        Next
+        f.Csta.Stop()
+        Try
+            Assert.True(f.WaitUntil(Function() f.Device("401").Value("State") = "OFFLINE" AndAlso f.Device("402").Value("State") = "OFFLINE"))
+        Finally
+            ' The host's retry timer takes the link up again.
+            f.Csta.Start("127.0.0.1", ServiceFixture.CstaPort)
+        End Try
+    End Sub
+
+    ''' <summary>An equipment changed to a PbxType that has a driver gets it: the host reads the change list of the server's update.</summary>
+    <Fact> Public Sub EquipmentChangedToADriversPbxTypeLoadsIt()
+        Assert.True(f.DemoConnected())
+        Dim sId As String = f.Client.dbCreate("EQUIPMENT", New dbValues("ClassType=EP,Name=Later,PbxType=Nosuch")).Value("Id")
+        Threading.Thread.Sleep(2000)
+        f.Client.dbSet("EQUIPMENT", New dbFilter("Id", sId), New dbValues("PbxType=Demo"))
+        Assert.True(f.WaitUntil(Function() f.Get("EQUIPMENT").Single(Function(e) e.Id = sId).Value("Capabilities\BlindTransfer") = "Yes"))
+        f.Client.dbDelete("EQUIPMENT", New dbFilter("Id", sId))
     End Sub
 End Class
