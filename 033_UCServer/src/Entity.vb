@@ -115,7 +115,8 @@ ErrorHandler:
             End If
         Next
         For i = 0 To rdr.FieldCount - 1
-            If UCase(rdr.GetName(i)) <> "SETTINGS" Then Me(rdr.GetName(i)) = rdr.GetValue(i)
+            ' A joined entity's field comes as ENTITY_Field (BuildSqlFields): it goes under Entity\Field
+            If UCase(rdr.GetName(i)) <> "SETTINGS" Then Me(Replace(rdr.GetName(i), "_", "\", 1, 1)) = rdr.GetValue(i)
         Next
         State = "UNKNOWN"
 

@@ -42,8 +42,8 @@ dstart:
             Next
         Else
             Dim sJoins As String = ""
-            Dim sWhere As String = Database.BuildSqlFilter(oFilter, sTable, sJoins)
             Dim sFields As String = Database.BuildSqlFields(oFields, sTable, sJoins)
+            Dim sWhere As String = Database.BuildSqlFilter(oFilter, sTable, sJoins)
             Dim sSql As String = "select top " & iMax * iPage & " " & sFields & " from [" & sTable & "] " & sJoins & sWhere & Msg("Exists", "") & Database.BuildSqlSort(oSort, sTable)
             sSql = Replace(Replace(sSql, "[[", "["), "]]", "]")
             ServerDiagnostics("SQL", sSql)
@@ -428,6 +428,12 @@ dstart:
             Dim oValues As dbPacket = Entity.Clone()
             oValues.Value("LastState") = Entity.State
             oValues.Value("Finish", True) = Now.ToUniversalTime()
+            If Name = "CALL" Then
+                ' The history row keeps the parties' numbers and whether the call was ever connected
+                oValues.Value("CallerTel") = Entity("CallerContact\Tel", "")
+                oValues.Value("CalledTel") = Entity("CalledContact\Tel", "")
+                oValues.Value("Missed") = IIf(Entity.HasValue("DurationConnected"), "0", "1")
+            End If
             For Each oV As dbPacket In oValues.SubPackets.Cast(Of dbPacket)().ToList()
                 If Left(oV.Name, 1) = "_" Then oValues.Remove(oV)
             Next

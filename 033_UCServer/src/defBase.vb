@@ -536,6 +536,7 @@ dstart:
 
                     If InStr("EQUIPMENT,SERVICE", Name) > 0 Then
                         oDb.State = "ONLINE"
+                        Monitor.CheckMatch("UPDATE", Name, oDb, "State")
                     End If
 
                 End If

@@ -81,7 +81,7 @@ ErrHandler:
             ' A fresh message is used so the EnterpriseId filter is not carried into the deletes.
             ' The one message is reused, with Id overwritten for each equipment.
             m = New QueueMessage()
-            For Each P As dbPacket In res2.Packet("Entities").SubPackets
+            For Each P As dbPacket In res2.Packet.SubPacket("Entities").SubPackets
                 m.Packet.Value("Id") = P.Id
                 Dim Res_ As Response = gDefEquipment.ProcessDelete(m)
             Next

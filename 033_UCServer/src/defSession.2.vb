@@ -55,6 +55,21 @@ Body:
             Case "GETPBXDATA"
                 oPacket.Append(GetPBXData(Msg("PBX")))
                 Return New Response("SUCCESS", oPacket)
+            Case "GETCALL"
+                Return GetCall(Msg("CallId", ""))
+            Case "STARTSERVICE", "STOPSERVICE"
+                Return ServiceCommand(Msg)
+            Case "UPLOADFILE"
+                ' Files are kept in the server's Files folder; a photo gets a name of its own so users' photos don't clash
+                oPacket.Value("Filename") = IIf(IsTrue(Msg("Photo")), Common.GetGuid(False) & IO.Path.GetExtension(Msg("Name", "")), Common.FileEnd(Msg("Name", "")))
+                IO.Directory.CreateDirectory(gCurrPath & "Files")
+                IO.File.WriteAllBytes(gCurrPath & "Files\" & oPacket.Value("Filename"), Convert.FromBase64String(Msg("Data", "")))
+                Return New Response("SUCCESS", oPacket)
+            Case "DOWNLOADFILE"
+                Dim sFile As String = gCurrPath & "Files\" & Common.FileEnd(Msg("File", ""))
+                If Not Common.Exist(sFile) Then Return New Response("FAILURE", "NOENTITY")
+                oPacket.Value("Data") = Convert.ToBase64String(IO.File.ReadAllBytes(sFile))
+                Return New Response("SUCCESS", oPacket)
         End Select
         Return MyBase.ProcessOther(Msg)
     End Function
@@ -75,6 +90,31 @@ Body:
         oSet.Packet.Value("Values\Debug") = "1"
         ProcessSet(oSet)
         Return oResponse
+    End Function
+
+    ''' <summary>GetCall: the ended call (CallHistory) with its parties' contacts, and its legs (ConnectionHistory) as Connections.</summary>
+    Private Function GetCall(ByVal sCallId As String) As Response
+        Dim oGet As New QueueMessage("<Packet><Fields><All/><CallerContact><Name/><ClassType/></CallerContact><CalledContact><Name/><ClassType/></CalledContact></Fields></Packet>")
+        oGet.Packet.Value("Filter\Id", True) = sCallId
+        Dim oCall As dbPacket = gDefCallHistory.ProcessGet(oGet).Packet.SubPacket("Entities", True).SubPackets.Cast(Of dbPacket)().FirstOrDefault()
+        If oCall Is Nothing Then Return New Response("FAILURE", "NOENTITY")
+        oGet = New QueueMessage("<Packet><Fields><All/></Fields><Sort><Start/></Sort></Packet>")
+        oGet.Packet.Value("Filter\CallHistoryId", True) = sCallId
+        oCall.Append(gDefConnectionHistory.ProcessGet(oGet).Packet.SubPacket("Entities", True).Clone("Connections"))
+        Dim oPacket As New dbPacket("Packet")
+        oPacket.Append(oCall.Clone("Call"))
+        Return New Response("SUCCESS", oPacket)
+    End Function
+
+    ''' <summary>StartService/StopService: the service of this machine that Service names (the one that hosts an equipment).</summary>
+    Private Function ServiceCommand(ByVal Msg As QueueMessage) As Response
+        Try
+            Dim oService As New ServiceProcess.ServiceController(Msg("Service", ""))
+            If UCase(Msg("Command")) = "STARTSERVICE" Then oService.Start() Else oService.Stop()
+            Return New Response("SUCCESS")
+        Catch ex As Exception
+            Return New Response("FAILURE", "NOTAVAILABLE", ex.Message)
+        End Try
     End Function
 
 End Class

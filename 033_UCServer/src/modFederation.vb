@@ -23,7 +23,7 @@ Module modFederation 'Used only if Gateway server
 
         'Get all federation entities
         GetResponse = gDefGeneral.ProcessGet(New QueueMessage("<Packet><Entity>ExtraData</Entity><Filter><EntityType>FD</EntityType></Filter></Packet>"))
-        ResponsePacket = GetResponse.Packet("Entities")
+        ResponsePacket = GetResponse.Packet.SubPacket("Entities")
         entFederation = QuickEntity("SYSTEMPAGE", "FEDERATION")
 
         'Enable federation if present and enabled
@@ -449,7 +449,7 @@ ErrorHandler:
                 Case "EQUIPMENTS", "DEVICES"
                     Dim Def As defBase, QMessage As New QueueMessage, Entity As dbPacket
                     Def = IIf(UCase(sResponseId) = "EQUIPMENTS", gDefEquipment, gDefDevice)
-                    For Each Entity In Packet("Entities").SubPackets
+                    For Each Entity In Packet.SubPacket("Entities").SubPackets
                         'Skip entities that are remote on the other system
                         If IsTrue(CType(Entity.Value("Remote"), String)) Then Continue For
                         QMessage.Packet.Value("CanCreate") = "1"

@@ -158,6 +158,7 @@ CREATE TABLE [Contact] (
 CREATE TABLE [Company] (
   [Id] uniqueidentifier NOT NULL DEFAULT (newid()) PRIMARY KEY,
   [Name] nvarchar(255) NULL,
+  [DisplayName] nvarchar(255) NULL,
   [ClassType] varchar(2) NULL DEFAULT (''),
   [TenantId] uniqueidentifier NULL,
   [Settings] ntext NULL
@@ -284,6 +285,9 @@ CREATE TABLE [CallHistory] (
   [EquipmentId] uniqueidentifier NULL,
   [CallerContactId] uniqueidentifier NULL,
   [CalledContactId] uniqueidentifier NULL,
+  [CallerTel] varchar(255) NULL,
+  [CalledTel] varchar(255) NULL,
+  [Missed] int NULL,
   [Deleted] int NULL DEFAULT (0),
   [TenantId] uniqueidentifier NULL,
   [Settings] ntext NULL

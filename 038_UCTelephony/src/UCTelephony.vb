@@ -305,6 +305,8 @@ ErrorHandler:
                 sId = Mid(Command(), InStr(Command() & "-id=", "-id=", CompareMethod.Text) + 4)
                 sId = Left(sId, InStr(sId & " ", " ") - 1)
                 If Len(sId) > 0 Then xFilter.Add("Id", sId)
+                ' The equipments that this service hosts name it as their Service (the administrator starts and stops it)
+                scSession.dbSet("EQUIPMENT", xFilter, New dbValues("Service=" & sName))
                 Tenants = scSession.dbGetEntities("TENANT", New dbFilter("Id", "ffffffff-ffff-ffff-ffff-ffffffffffff", "NE"), , True)
                 Dim xRes As dbResult = scSession.dbMonitor("EQUIPMENT", "EquipList", xFilter, New dbEvents("All,LocationArea\All"), New dbFields("All,LocationArea\All"), New dbOptions("SendValues"))
                 ' A Machine\MaxExtLength setting overrides the equipment list's value, which in

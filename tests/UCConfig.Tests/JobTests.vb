@@ -274,6 +274,7 @@ Public Class JobTests
   End Sub
 
   <Fact> Public Sub ListsAreCreatedEditedAndDeletedInTheirEditors()
+    Dim sSite As String = Site()
     For Each o In {({"RULES", "Rule", "RULE"}), ({"GEOLOCATION", "GeoLocation", "GEOLOCATION"}), ({"GROUP", "Group", "GROUP"}),
                    ({"COMPUTERS", "Computer_PC", "COMPUTER"}), ({"PACKAGES", "Package_PC", "PACKAGE"}),
                    ({"USERPROFILES", "UserProfile", "USERPROFILE"}), ({"AB", "AddressBook", "ADDRESSBOOK"})}
@@ -301,11 +302,112 @@ Public Class JobTests
       P.Run(Sub() ts.tsEdit.PerformClick())
       oEdit("Renamed " & o(1))
       Assert.True(Named(o(2), "Renamed " & o(1)) IsNot Nothing, o(0))
-      ' The server deletes a rule or a location together with equipment (033's delete of its descendants): not here.
-      If o(2) = "RULE" OrElse o(2) = "GEOLOCATION" Then Continue For
       P.Run(Sub() ts.tsRemove.PerformClick())
       Assert.True(P.WaitFor(Function() Len(gSession.dbGet(o(2), New dbFilter("Id", x.Id)).FirstEntity.Id) = 0), o(0))
     Next
+    ' A rule's or a location's own equipment goes with it (none here): the site stays.
+    Assert.Equal(sSite, gSession.dbGet("EQUIPMENT", New dbFilter("Id", sSite)).FirstEntity.Id)
+  End Sub
+
+  <Fact> Public Sub CallHistoryShowsTheEndedCallsWithTheirNumbers()
+    Dim sDev As String = gSession.dbCreate("DEVICE", New dbValues("ShortName=292,ClassType=DE,EquipmentId=" & Site())).Value("Id")
+    Using oHost As New Session
+      Assert.True(oHost.AutoConnectService(ConfigFixture.Server, "Telephony", "SVC", "").Success)
+      oHost.Send("<Packet><Command>Host</Command><Entity>Device</Entity><Hosts><Host><ShortName>292</ShortName><HostId>H292</HostId></Host></Hosts></Packet>")
+      ' A call that only rings, then one that is answered, as the telephony service reports them
+      For Each s In {"HM1,0201,RINGING", "HM2,0202,RINGING", "HM2,0202,CONNECTED", "HM1,,", "HM2,,"}
+        Dim v() As String = s.Split(","c)
+        oHost.Send("<Packet Type=""Event""><Event>" & IIf(Len(v(1)) > 0, "Update", "Remove") & "</Event><Entity>Connection</Entity><Id>" & v(0) & "</Id><Values><DeviceId>" & sDev &
+                   "</DeviceId><State>" & v(2) & "</State><Caller><Tel>" & v(1) & "</Tel></Caller><Called><Tel>292</Tel></Called></Values></Packet>")
+        Threading.Thread.Sleep(200)
+      Next
+    End Using
+    Dim oRow = Function(sTel As String) gfrmMain.lstCallHistory.Grid.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) InStr(CStr(r.Cells(3).Value), sTel) = 1)
+    Assert.True(P.WaitFor(Function()
+                            gfrmMain.ItemClick("CALLHISTORY")
+                            Return oRow("0201") IsNot Nothing AndAlso oRow("0202") IsNot Nothing
+                          End Function))
+    P.Run(Sub()
+            Assert.StartsWith("292", CStr(oRow("0201").Cells(4).Value))
+            Assert.Equal("1", CType(oRow("0201").Tag, dbPacket).Value("Missed"))
+            Assert.Equal("0", CType(oRow("0202").Tag, dbPacket).Value("Missed"))
+          End Sub)
+  End Sub
+
+  <Fact> Public Sub UsersPhotoIsUploadedToTheServer()
+    Dim sPhoto As String = IO.Path.Combine(IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "uc_config_photo")).FullName, "photo.png")
+    Using b As New Drawing.Bitmap(8, 8)
+      b.Save(sPhoto, Drawing.Imaging.ImageFormat.Png)
+    End Using
+    Dim sUser As String = gSession.dbCreate("USER", New dbValues("ShortName=photo1,Name=Pat Photo")).Value("Id")
+    P.Run(Sub() gfrmMain.ItemClick("USER"))
+    SelectRow(gfrmMain.grdUser, sUser)
+    P.Run(Sub() gfrmMain.tsUser.tsEdit.PerformClick())
+    Dim d As editUser = P.OpenForm(Of editUser)()
+    ' The file dialog is answered with the picture's name and Open. (Mono's dialog hangs on Open while it still makes
+    ' thumbnails of a big folder: it opens in the picture's own folder, as when the user last took a file from there.)
+    d.dlg.InitialDirectory = IO.Path.GetDirectoryName(sPhoto)
+    P.Dialog = Sub(f)
+                 If f.GetType.Name <> "DialogForm" OrElse Not f.Visible Then Return
+                 P.Dialog = Nothing
+                 Dim oField = Function(s As String) GetType(FileDialog).GetField(s, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(d.dlg)
+                 CType(oField("fileNameComboBox"), ComboBox).Text = IO.Path.GetFileName(sPhoto)
+                 CType(oField("openSaveButton"), Button).PerformClick()
+               End Sub
+    Try
+      P.Run(Sub() GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d.btnSelectImage, {New LinkLabelLinkClickedEventArgs(d.btnSelectImage.Links(0))}))
+    Finally
+      P.Dialog = Nothing
+    End Try
+    Dim sName As String = Find("USER", "Id=" & sUser).Value("Photo")
+    Assert.EndsWith(".png", sName)
+    Assert.Equal(IO.File.ReadAllBytes(sPhoto), Convert.FromBase64String(gSession.DownloadFile(sName, "").Value("Data")))
+  End Sub
+
+  <Fact> Public Sub HostedPbxShowsOnlineOnItsPage()
+    Dim sId As String = Site()
+    P.Run(Sub() gfrmMain.ItemClick("PBX:" & sId))
+    Using oHost As New Session
+      Assert.True(oHost.AutoConnectService(ConfigFixture.Server, "Telephony", "SVC", "").Success)
+      oHost.Send("<Packet><Command>Host</Command><Entity>Equipment</Entity><Hosts><Host><Id>" & sId & "</Id><HostId>E1</HostId></Host></Hosts></Packet>")
+      Assert.True(P.WaitFor(Function() gfrmMain.pbxStatus.Text = "ONLINE"))
+    End Using
+    Assert.True(P.WaitFor(Function() gfrmMain.pbxStatus.Text = "OFFLINE"))
+  End Sub
+
+  <Fact> Public Sub PbxServiceIsStartedAndStoppedFromItsPage()
+    Dim sId As String = Site()
+    P.Run(Sub()
+            gfrmMain.ItemClick("PBX:" & sId)
+            gfrmMain.pbxType.SelectedItem = "Demonstration"
+            gfrmMain.pbxDemoExts.Text = "201-205"
+            gfrmMain.pbxSave.PerformClick()
+          End Sub)
+    ' The telephony service's settings: this test's server
+    Dim sSettings As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCTelephony.machine.xml")
+    IO.File.WriteAllText(sSettings, "<Machine><Server>127.0.0.1</Server><Port>" & ConfigFixture.Server.Split(":"c)(1) & "</Port></Machine>")
+    Try
+      ' The service has run once: the site names it, and the page offers to stop it while it runs.
+      Dim oStart As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCTelephony.exe") & """ -exe") With {.UseShellExecute = False}
+      oStart.EnvironmentVariables("MONO_IOMAP") = "all"
+      Dim oTel As Process = Process.Start(oStart)
+      Try
+        Assert.True(P.WaitFor(Function()
+                                gfrmMain.ItemClick("PBX:" & sId)
+                                Return gfrmMain.pbxStopStart.Enabled AndAlso gfrmMain.pbxStatus.Text <> "OFFLINE"
+                              End Function, 30))
+      Finally
+        oTel.Kill()
+      End Try
+      Assert.True(P.WaitFor(Function() gfrmMain.pbxStatus.Text = "OFFLINE", 30))
+      P.Run(Sub() gfrmMain.pbxStopStart.PerformClick())
+      Assert.True(P.WaitFor(Function() gfrmMain.pbxStatus.Text = "CONNECTED" AndAlso gfrmMain.pbxBtnForceDir.Enabled, 30))
+      P.Run(Sub() gfrmMain.pbxStopStart.PerformClick())
+      Assert.True(P.WaitFor(Function() gfrmMain.pbxStatus.Text = "OFFLINE", 30))
+    Finally
+      gSession.dbCommand("SESSION", "StopService", New dbPacket("Packet", "Service=UCTELEPHONY"))
+      IO.File.Delete(sSettings)
+    End Try
   End Sub
 
   <Fact> Public Sub CallsShowTheLiveCalls()

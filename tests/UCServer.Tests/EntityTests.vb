@@ -35,6 +35,8 @@ Public Class EntityTests
       Dim sGet As String = a.Request("<Command>Get</Command><Entity>Contact</Entity><Filter><Tel>5550100</Tel></Filter>")
       Assert.Contains("<Name>O'Brien</Name>", sGet)
       Assert.Contains("<Company>Acme</Company>", sGet)
+      ' The client's company search lists them by display name
+      Assert.Contains("<Result>SUCCESS</Result>", a.Request("<Command>Get</Command><Entity>Company</Entity><Sort><DisplayName/></Sort>"))
       a.Request("<Command>Set</Command><Entity>Contact</Entity><Id>" & sId & "</Id><Values><Name>Brien</Name></Values>")
       Assert.Contains("<Name>Brien</Name>", a.Request("<Command>Get</Command><Entity>Contact</Entity><Id>" & sId & "</Id>"))
       Assert.Equal("1", Client.Value(a.Request("<Command>Count</Command><Entity>Contact</Entity><Filter><Tel>5550100</Tel></Filter>"), "Count"))

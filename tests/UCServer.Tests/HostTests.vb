@@ -91,4 +91,36 @@ Public Class HostTests
       Assert.Contains("<Count>0</Count>", a.Request("<Command>Get</Command><Entity>Call</Entity><Id>" & sCall & "</Id>"))
     End Using
   End Sub
+
+  <Fact> Public Sub EndedCallsAreFoundByNumberWithTheirCallsNumbersAndMissedFlag()
+    Using a As New Client, h As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sEq As String = Client.Value(a.Request("<Command>Create</Command><Entity>Equipment</Entity><Values><Name>E4</Name><ClassType>EP</ClassType></Values>"), "Id")
+      Dim sDev As String = Client.Value(a.Request("<Command>Create</Command><Entity>Device</Entity><Values><ShortName>421</ShortName><ClassType>DE</ClassType><EquipmentId>" & sEq & "</EquipmentId></Values>"), "Id")
+      Dim sSid As String = Client.Value(h.Request("<Command>GetId</Command><Entity>Session</Entity>"), "SessionId")
+      h.Request("<Command>LoginService</Command><Application>Tel</Application><Password>" & UCClient.Common.EncodeHash(UCase("Tel:SVC:" & sSid)) & "</Password>")
+      ' One call rings and is given up, the other is answered
+      For Each s In {"M1,0611000001,RINGING", "M2,0611000002,RINGING", "M2,0611000002,CONNECTED"}
+        Dim v() As String = s.Split(","c)
+        h.Send("<Packet Type=""Event""><Event>Update</Event><Entity>Connection</Entity><Id>" & v(0) & "</Id><Values><DeviceId>" & sDev & "</DeviceId><State>" & v(2) & "</State><Caller><Tel>" & v(1) & "</Tel></Caller><Called><Tel>421</Tel></Called></Values></Packet>")
+      Next
+      Threading.Thread.Sleep(500)
+      h.Send("<Packet Type=""Event""><Event>Remove</Event><Entity>Connection</Entity><Id>M1</Id></Packet><Packet Type=""Event""><Event>Remove</Event><Entity>Connection</Entity><Id>M2</Id></Packet>")
+      Threading.Thread.Sleep(500)
+      ' A contact's call history as the client asks it: the connections whose call had the number at either end
+      Dim sGet As String = ""
+      For Each s In {"0611000001,1", "0611000002,0"}
+        Dim v() As String = s.Split(","c)
+        sGet = a.Request("<Command>Get</Command><Entity>ConnectionHistory</Entity><Fields><Start/><CallHistoryId/><CallHistory><DurationTotal/><CallerTel/><CalledTel/><Missed/></CallHistory></Fields>" &
+                                       "<Filter><Condition.Or><CallHistory.CallerTel>" & v(0) & "</CallHistory.CallerTel><CallHistory.CalledTel>" & v(0) & "</CallHistory.CalledTel></Condition.Or></Filter>")
+        Assert.Equal("1", Client.Value(sGet, "Count"))
+        Assert.Contains("<CallerTel>" & v(0) & "</CallerTel><CalledTel>421</CalledTel><Missed>" & v(1) & "</Missed></CALLHISTORY>", sGet)
+      Next
+      ' The answered call as the client's call window asks for it: the call with its leg
+      Dim sCall As String = a.Request("<Command>GetCall</Command><Entity>Session</Entity><CallId>" & Client.Value(sGet, "CallHistoryId") & "</CallId>")
+      Assert.Contains("<CallerTel>0611000002</CallerTel>", sCall)
+      Assert.Matches("(?s)<Connections>.*<Id>M2</Id>.*</Connections>", sCall)
+      Assert.DoesNotContain("<Id>M1</Id>", sCall)
+    End Using
+  End Sub
 End Class
