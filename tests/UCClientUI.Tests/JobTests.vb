@@ -71,6 +71,17 @@ Public Class JobTests
     frm.Close()
   End Sub
 
+  <Fact> Public Sub CallWindowShowsAnEndedCallWithItsLegs()
+    AdminLogIn()
+    Dim sCall As String = f.Admin.dbCreate("CALLHISTORY", New dbValues("CallerTel=0611000003,CalledTel=202,Direction=I,Start=2026-12-01 10:00:00,DurationTotal=65,Missed=0")).Value("Id")
+    f.Admin.dbCreate("CONNECTIONHISTORY", New dbValues("CallHistoryId=" & sCall & ",ContactTel=0611000003,Direction=I,Start=2026-12-01 10:00:00,DurationTotal=65,ClassType=XC"))
+    UCClientUi.ShowCall(sCall, Nothing)
+    Dim frm As Form = Application.OpenForms.Cast(Of Form).First(Function(x) x.GetType().Name = "frmCall")
+    Assert.Equal("0611000003", CType(ServerFixture.Member(frm, "txtCaller"), TextBox).Text)
+    Assert.Equal(1, CType(ServerFixture.Member(frm, "Grid"), DataGridView).Rows.Count)
+    frm.Close()
+  End Sub
+
   <Fact> Public Sub PickersReturnTheSelection()
     AdminLogIn()
     ServerFixture.OnForm("frmSelectEntity", Sub(dlg)
