@@ -39,4 +39,25 @@ Public Class Tapi32Tests
         Assert.NotEqual("", Marshal.PtrToStringAnsi(Caps + iOffset))
         Tapi.lineShutdown(Marshal.ReadInt32(hApp))
     End Sub
+
+    <Fact> Public Sub ConfigDialogSavesTheServerItShows()
+        Dim sKey As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony"
+        My.Computer.Registry.SetValue(sKey, "Server", "127.0.0.1:21559")
+        Dim sShown As String = ""
+        Dim Clicker As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler Clicker.Tick, Sub()
+                                     For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                                         If f.Name <> "frmConfig" Then Continue For
+                                         Clicker.Stop()
+                                         sShown = f.Controls("txtServer").Text
+                                         f.Controls("txtServer").Text = " 127.0.0.1:21558 "
+                                         CType(f.Controls("btnConnect"), Windows.Forms.Button).PerformClick()
+                                         Exit For
+                                     Next
+                                 End Sub
+        Clicker.Start()
+        Assert.Equal(0, New Tapi32Lib.Tapi32().lineConfigDialog(False, 0, 0, "tapi/line"))
+        Assert.Equal("127.0.0.1:21559", sShown)
+        Assert.Equal("127.0.0.1:21558", My.Computer.Registry.GetValue(sKey, "Server", ""))
+    End Sub
 End Class
