@@ -39,4 +39,15 @@ Public Class LgTests
         Probe.Command("Command=Hangup", "Device=202", "Connection=" & sRing)
         Probe.WaitFor("CONNECTION", "Remove", "Device=202", "Connection=" & sRing)
     End Sub
+
+    <Fact> Public Sub DndAndForwardAreSetOnTheLine()
+        Probe.Equipment.Monitor("203", "DE", "")
+        Probe.WaitFor("DEVICE", "Update", "Device=203", "State=ONLINE")
+        Assert.True(Probe.Feature("Feature=DND", "Device=203", "State=ON").Success)
+        Probe.WaitFor("DEVICE", "Update", "Device=203", "DndState=ON")
+        Assert.True(Probe.Feature("Feature=Forward", "Device=203", "State=201").Success)
+        Probe.WaitFor("DEVICE", "Update", "Device=203", "ForwardState=201")
+        Assert.True(Probe.Feature("Feature=Forward", "Device=203", "State=OFF").Success)
+        Probe.WaitFor("DEVICE", "Update", "Device=203", "ForwardState=OFF")
+    End Sub
 End Class
