@@ -37,6 +37,8 @@ Public Class Tapi32Tests
         Assert.Equal(252 + iSize, Marshal.ReadInt32(Caps, 16))      ' the provider name follows it
         Assert.Equal(252 + iSize + Marshal.ReadInt32(Caps, 12) + Marshal.ReadInt32(Caps, 20), Marshal.ReadInt32(Caps, 8))
         Assert.NotEqual("", Marshal.PtrToStringAnsi(Caps + iOffset))
+        Dim hLine As IntPtr = Buffer(4)                             ' the TAPI resource is refused: LINEERR_RESOURCEUNAVAIL
+        Assert.Equal(&H8000004B, Tapi.lineOpen(False, Marshal.ReadInt32(hApp), 0, hLine.ToInt64, &H20000, 0, 0, 2, 4, 0, 0))
         Tapi.lineShutdown(Marshal.ReadInt32(hApp))
     End Sub
 
