@@ -507,7 +507,7 @@ ErrorHandler:
     ''' <summary>The list ordered by one field (text, ignoring case; "Field desc" turns it round), keeping the order of equal ones.</summary>
     Private Shared Function SortedBy(oList As List(Of dbEntity), sSort As String) As List(Of dbEntity)
         Dim bDesc As Boolean = LCase(sSort).EndsWith(" desc")
-        Dim sField As String = IIf(bDesc, Trim(Left(sSort, Len(sSort) - 5)), sSort)
+        Dim sField As String = If(bDesc, Trim(Left(sSort, Len(sSort) - 5)), sSort)
         Dim aKeys As List(Of String) = oList.Select(Function(e) CStr(e(sField, ""))).ToList()
         Dim aOrder As IEnumerable(Of Integer) = Enumerable.Range(0, oList.Count)
         aOrder = If(bDesc, aOrder.OrderByDescending(Function(n) aKeys(n), StringComparer.OrdinalIgnoreCase),

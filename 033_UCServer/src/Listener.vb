@@ -146,7 +146,7 @@ ErrorHandler:
         MyBase.New()
         On Error GoTo ErrorHandler
 
-        m_Socket = Nothing
+        m_Socket = TcpSession.Client
         m_qiCommand = New QueueInfo("Session", New Queue(Of QueueMessage), New Threading.ManualResetEvent(False))
         m_Session = gDefSession.AddNew
         m_Session.HostSession = Me

@@ -155,6 +155,12 @@ dstart:
         AddListener(Val(Common.GetSetting("Machine\ApiPort", "0")), TcpSession.ClientSessionType.Text, "API")
         AddListener(Val(Common.GetSetting("Machine\SmdrPort", "0")), TcpSession.ClientSessionType.Text, "SMDR")
         AddListener(Val(Common.GetSetting("Machine\WsPort", "0")), TcpSession.ClientSessionType.Text, "WS")
+        ' WSS and TLS (packets) need the server's certificate: the .pfx file that Machine\Certificate names
+        If Len(Common.GetSetting("Machine\Certificate", "")) > 0 Then
+            serverCertificate = New X509Certificate2(Common.GetSetting("Machine\Certificate", ""))
+            AddListener(Val(Common.GetSetting("Machine\WssPort", "0")), TcpSession.ClientSessionType.Text, "WSS")
+            AddListener(Val(Common.GetSetting("Machine\TlsPort", "0")), TcpSession.ClientSessionType.Packet, "TLS")
+        End If
 
         ' FindServer: a client's UDP broadcast is answered with the server's port
         udpFind = New UdpClient(gBaseTcp + 9)
