@@ -23,6 +23,9 @@ Public Class EntityTests
       Dim s301 As String = Client.Value(a.Request("<Command>Get</Command><Entity>Device</Entity><Filter><ShortName>301</ShortName></Filter>"), "Id")
       Assert.Contains("<Result>SUCCESS</Result>", a.Request("<Command>Set</Command><Entity>Device</Entity><Id>" & s301 & "</Id><Values><Name>Front desk</Name></Values>"))
       Assert.Contains("<Name>Front desk</Name>", a.Request("<Command>Get</Command><Entity>Device</Entity><Id>" & s301 & "</Id>"))
+      ' A field name shorter than " desc" sorts too
+      sGet = a.Request("<Command>Get</Command><Entity>Device</Entity><Filter><EquipmentId>" & sEq & "</EquipmentId></Filter><Sort><Name/></Sort>")
+      Assert.True(sGet.IndexOf("<ShortName>302<") < sGet.IndexOf("<ShortName>301<"))
       Assert.Contains("<RowsAffected>1</RowsAffected>", a.Request("<Command>Delete</Command><Entity>Device</Entity><Id>" & s301 & "</Id>"))
       Assert.Equal("2", Client.Value(a.Request("<Command>Count</Command><Entity>Device</Entity><Filter><EquipmentId>" & sEq & "</EquipmentId></Filter>"), "Count"))
     End Using

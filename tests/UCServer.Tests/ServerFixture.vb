@@ -54,7 +54,7 @@ End Class
 
 ''' <summary>
 ''' A second server (port 22150, database uc_srv2_test) with the text protocols open: a copy of the program in a folder
-''' of its own whose settings give telnet 22151, OAI 22152, API 22153, SMDR 22154 and WebSocket 22155.
+''' of its own whose settings give telnet 22151, OAI 22152, API 22153, SMDR 22154, WebSocket 22155, WSS 22156 and TLS 22157.
 ''' </summary>
 Public Class TextServerFixture
   Implements IDisposable
@@ -68,8 +68,13 @@ Public Class TextServerFixture
     For Each sFile As String In {"UCServer.exe", "UCServer.exe.config"}
       IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sFile), IO.Path.Combine(sFolder, sFile), True)
     Next
+    ' WSS (22156) and TLS (22157) take the certificate that Machine\Certificate names, made here by openssl
+    Dim oOpenSsl As New ProcessStartInfo("sh", "-c ""openssl req -x509 -newkey rsa:2048 -nodes -subj /CN=localhost -days 2 -keyout k.pem -out c.pem && " &
+                                         "openssl pkcs12 -export -legacy -inkey k.pem -in c.pem -out server.pfx -passout pass:""") With {.UseShellExecute = False, .WorkingDirectory = sFolder}
+    Process.Start(oOpenSsl).WaitForExit()
     IO.File.WriteAllText(IO.Path.Combine(sFolder, "UCServer.machine.xml"), "<Machine><TelnetPort>22151</TelnetPort><OaiPort>22152</OaiPort>" &
-                         "<ApiPort>22153</ApiPort><SmdrPort>22154</SmdrPort><WsPort>22155</WsPort></Machine>")
+                         "<ApiPort>22153</ApiPort><SmdrPort>22154</SmdrPort><WsPort>22155</WsPort><WssPort>22156</WssPort><TlsPort>22157</TlsPort>" &
+                         "<Certificate>" & IO.Path.Combine(sFolder, "server.pfx") & "</Certificate></Machine>")
     m_Server = ServerFixture.StartServer(sFolder, Port, "uc_srv2_test")
   End Sub
 

@@ -58,6 +58,20 @@ Public Class SessionTests
     End Using
   End Sub
 
+  <Fact> Public Sub DeviceLoginMakesTheDeviceTheUsersCurrentTelUntilLogout()
+    CreateUser("erin", "pw3", "10000000-1000-1000-1000-100000000c01")
+    Using a As New Client, u As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sDev As String = Client.Value(a.Request("<Command>Create</Command><Entity>Device</Entity><Values><ShortName>701</ShortName><ClassType>DE</ClassType></Values>"), "Id")
+      Dim sUser As String = Client.Value(u.Login("erin", "pw3"), "UserId")
+      Dim sIds As String = "<Entity>User</Entity><Id>" & sUser & "</Id><DeviceId>" & sDev & "</DeviceId>"
+      Assert.Contains("<Result>SUCCESS</Result>", u.Request("<Command>DeviceLogin</Command>" & sIds))
+      Assert.Contains("<CurrentTel>701</CurrentTel>", u.Request("<Command>Get</Command><Entity>User</Entity><Id>" & sUser & "</Id>"))
+      Assert.Contains("<Result>SUCCESS</Result>", u.Request("<Command>DeviceLogout</Command>" & sIds))
+      Assert.DoesNotContain("<CurrentTel>701</CurrentTel>", u.Request("<Command>Get</Command><Entity>User</Entity><Id>" & sUser & "</Id>"))
+    End Using
+  End Sub
+
   <Fact> Public Sub FindServerBroadcastIsAnswered()
     Using u As New UdpClient
       Dim b() As Byte = Text.Encoding.Unicode.GetBytes("<packet><command>FindServer</command></packet>")

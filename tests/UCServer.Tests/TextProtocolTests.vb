@@ -2,7 +2,7 @@ Imports System.Net.Sockets
 Imports System.Text
 Imports Xunit
 
-''' <summary>The text protocols of the server: telnet console, API and OAI links, SMDR output and the WebSocket gateway.</summary>
+''' <summary>The text protocols of the server: telnet console, API and OAI links, SMDR output and the WebSocket gateway (also over TLS).</summary>
 <Collection("TextServer")>
 Public Class TextProtocolTests
 
@@ -10,7 +10,7 @@ Public Class TextProtocolTests
   End Sub
 
   ''' <summary>What the connection sends until sMark has come (or 10 s have passed, or it is closed).</summary>
-  Private Shared Function ReadUntil(s As NetworkStream, sMark As String) As String
+  Private Shared Function ReadUntil(s As IO.Stream, sMark As String) As String
     Dim sText As String = ""
     Dim dEnd As Date = Now.AddSeconds(10)
     Do While Not sText.Contains(sMark) AndAlso Now < dEnd
@@ -28,7 +28,7 @@ Public Class TextProtocolTests
     Return sText
   End Function
 
-  Private Shared Function Say(s As NetworkStream, sLine As String, sMark As String) As String
+  Private Shared Function Say(s As IO.Stream, sLine As String, sMark As String) As String
     Dim b() As Byte = Encoding.UTF8.GetBytes(sLine & vbCrLf)
     s.Write(b, 0, b.Length)
     Return ReadUntil(s, sMark)
@@ -102,6 +102,20 @@ Public Class TextProtocolTests
       sAnswer = ReadUntil(s, "</Packet>")
       Assert.DoesNotContain("<Packet", sAnswer.Substring(0, 1))
       Assert.Contains("<RequestId>W1</RequestId><Result>SUCCESS</Result>", sAnswer)
+    End Using
+  End Sub
+
+  <Fact> Public Sub SecureWebSocketAndTlsTakeTheConfiguredCertificate()
+    Using t As New TcpClient("127.0.0.1", 22157), w As New TcpClient("127.0.0.1", 22156)
+      Dim s As New Net.Security.SslStream(t.GetStream, False, Function() True)
+      s.AuthenticateAsClient("localhost")
+      Assert.Contains("<Result>SUCCESS</Result>", Say(s, "<Packet><RequestId>L1</RequestId><Command>Login</Command><User>system</User><Password>SYSTEM_PASSWORD_PLACEHOLDER</Password></Packet>", "</Packet>"))
+      Dim ws As New Net.Security.SslStream(w.GetStream, False, Function() True)
+      ws.AuthenticateAsClient("localhost")
+      Assert.Contains("HTTP/1.1 402 Not Licensed", Say(ws, "GET / HTTP/1.1" & vbCrLf & "Upgrade: websocket" & vbCrLf & "Sec-WebSocket-Key: x" & vbCrLf, "Licensed" & vbCrLf & vbCrLf))
+      ' and closes the connection
+      ws.ReadTimeout = 5000
+      Assert.Equal(0, ws.Read(New Byte(0) {}, 0, 1))
     End Using
   End Sub
 End Class
