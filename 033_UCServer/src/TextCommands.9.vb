@@ -9,15 +9,18 @@ Partial Module TextCommands
     Public Sub SendSMDREvent(ByVal Session As TcpSession, ByVal Packet As dbPacket)
         On Error GoTo ErrHand
         Dim smdr As String = ""
-        Dim sExtension As String
+        Dim sExtension As String, sOther As String
         ' Replies only to monitor ids with this prefix, one record for each connection that has ended (its history row
         ' is added): start, seconds, extension, direction, other party, trunk and call.
         If Left(Packet.Value("MonitorId", Nothing), 12) = "$#SMDRCONNS-" AndAlso UCase(Packet.Value("Event")) = "ADD" Then
             sExtension = QuickValue("DEVICE", Packet.Value("Values\DeviceId"), "ShortName")
+            ' The other party: the connection's ContactTel, else its caller or called number that is not the extension's
+            sOther = Packet.Value("Values\ContactTel", "")
+            If Len(sOther) = 0 Then sOther = If(Packet.Value("Values\Caller\Tel", "") = sExtension, Packet.Value("Values\Called\Tel", ""), Packet.Value("Values\Caller\Tel", ""))
             If gSmdrDevice = 1 Then sExtension = QuickValue("DEVICE", Packet.Value("Values\DeviceId"), "Department") & "\" & sExtension
             If Len(sExtension) = 0 Then sExtension = "{[-]}"
             smdr = Packet.Value("Values\Start", "{[-]}") & "{[9]}" & Val(Packet.Value("Values\DurationTotal", "0")) & "{[9]}" & sExtension & "{[9]}" &
-                Packet.Value("Values\Direction", "{[-]}") & "{[9]}" & Packet.Value("Values\ContactTel", "{[-]}") & "{[9]}" &
+                Packet.Value("Values\Direction", "{[-]}") & "{[9]}" & IIf(Len(sOther) = 0, "{[-]}", sOther) & "{[9]}" &
                 Packet.Value("Values\Trunk", "{[-]}") & "{[9]}" & Packet.Value("Values\CallHistoryId", "{[-]}")
             SendAPI(Session, smdr, "")
         End If

@@ -73,6 +73,12 @@ Public Class TextProtocolTests
              "</CallId><DeviceId>" & sDev & "</DeviceId><State>CONNECTED</State><Direction>Outgoing</Direction><ContactTel>5550123</ContactTel></Values></Packet>")
       h.Send("<Packet Type=""Event""><Event>Remove</Event><Entity>Connection</Entity><Id>HS1</Id></Packet>")
       Assert.Matches(vbTab & "\d+" & vbTab & "611" & vbTab & "Outgoing" & vbTab & "5550123" & vbTab, ReadUntil(s, "5550123"))
+      ' As UCTelephony reports a connection: its caller and called numbers, the other party is the one that is not the extension
+      Dim sConn As String = Guid.NewGuid.ToString
+      h.Send("<Packet Type=""Event""><Event>Update</Event><Entity>Connection</Entity><Id>" & sConn & "</Id><Values><DeviceId>" & sDev &
+             "</DeviceId><State>RINGING</State><Caller><Tel>5550124</Tel></Caller><Called><Tel>611</Tel></Called></Values></Packet>")
+      h.Send("<Packet Type=""Event""><Event>Remove</Event><Entity>Connection</Entity><Id>" & sConn & "</Id></Packet>")
+      Assert.Matches(vbTab & "611" & vbTab & vbTab & "5550124" & vbTab, ReadUntil(s, "5550124"))
     End Using
   End Sub
 
