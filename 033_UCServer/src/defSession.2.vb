@@ -55,6 +55,10 @@ Body:
             Case "GETPBXDATA"
                 oPacket.Append(GetPBXData(Msg("PBX")))
                 Return New Response("SUCCESS", oPacket)
+            Case "GETLOCATIONS"
+                ' The locations (area and country of each equipment's LocationAreaId) looked up so far: Loc<id> entries
+                oPacket.Append(Areas.gLocations.Clone("Locations"))
+                Return New Response("SUCCESS", oPacket)
             Case "GETCALL"
                 Return GetCall(Msg("CallId", ""))
             Case "STARTSERVICE", "STOPSERVICE"
