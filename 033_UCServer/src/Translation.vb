@@ -97,7 +97,8 @@ Public Class Translation
             ' TranslateWord reverses text instead of returning it as is. sLanguage is compared as
             ' passed, so only upper-case "TEST" gets this.
             If sLanguage = "TEST" Then
-                m_Conn = New OleDb.OleDbConnection()
+                ' Mono implements no OleDb: there the connection can't be made, and a half-made one ends the program when it is collected
+                If Type.GetType("Mono.Runtime") Is Nothing Then m_Conn = New OleDb.OleDbConnection()
             Else
                 m_Conn = Nothing
             End If

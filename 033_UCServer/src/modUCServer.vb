@@ -104,6 +104,8 @@ dstart:
         LoadSettings(gAppName)
         gCurrPath = My.Application.Info.DirectoryPath & "\"
         LoadBranding()
+        ' The server's phrases, made on this thread: its window loop serves the translator window (Language\Debug, -Translator)
+        trPool("UCSERVER") = New Translation("UCServer", Common.GetSetting("Machine\Language", ""))
 
         Database.dbName = "UCServer"
         For Each sArg As String In Environment.GetCommandLineArgs()
