@@ -150,7 +150,7 @@ ErrorHandler:
         m_qiCommand = New QueueInfo("Session", New Queue(Of QueueMessage), New Threading.ManualResetEvent(False))
         m_Session = gDefSession.AddNew
         m_Session.HostSession = Me
-        m_Session("Start") = Now
+        m_Session("Start") = Now.ToUniversalTime
         Valid = True
         Monitor.CheckMatch("ADD", "SESSION", m_Session, "ID,", Nothing)
 
@@ -170,7 +170,7 @@ ErrorHandler:
         m_qiCommand = New QueueInfo("Session", New Queue(Of QueueMessage), New Threading.ManualResetEvent(False))
         m_Session = gDefSession.AddNew
         m_Session.HostSession = Me
-        m_Session("Start") = Now
+        m_Session("Start") = Now.ToUniversalTime
         Valid = True
         Monitor.CheckMatch("ADD", "SESSION", m_Session, "ID,", Nothing)
         Exit Sub
