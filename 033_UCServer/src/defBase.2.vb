@@ -72,7 +72,8 @@ dstart:
         Dim sList As String = ""
         For Each oFld As dbPacket In oFields.SubPackets
             If UCase(oFld.Name) = "ALL" Then Return ""
-            If oFld.Count = 0 Then sList &= oFld.Name & ","
+            ' A field with sub-fields names a related entity: its key (XId) is kept for AddRelated
+            sList &= oFld.Name & IIf(oFld.Count = 0, ",", "Id,")
         Next
         Return sList
     End Function

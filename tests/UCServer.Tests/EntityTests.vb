@@ -19,6 +19,9 @@ Public Class EntityTests
       Assert.Equal("2", Client.Value(sGet, "Count"))
       Assert.True(sGet.IndexOf("<ShortName>303<") < sGet.IndexOf("<ShortName>302<"))
       Assert.DoesNotContain("<EquipmentId>", sGet)
+      ' The fields of a related entity come with it, though its key is not asked for
+      Assert.Contains("<Equipment><Id>" & sEq & "</Id><Name>E1</Name>", a.Request("<Command>Get</Command><Entity>Device</Entity><Filter><EquipmentId>" & sEq &
+                      "</EquipmentId></Filter><Fields><ShortName/><Equipment><Name/></Equipment></Fields>"))
 
       Dim s301 As String = Client.Value(a.Request("<Command>Get</Command><Entity>Device</Entity><Filter><ShortName>301</ShortName></Filter>"), "Id")
       Assert.Contains("<Result>SUCCESS</Result>", a.Request("<Command>Set</Command><Entity>Device</Entity><Id>" & s301 & "</Id><Values><Name>Front desk</Name></Values>"))
