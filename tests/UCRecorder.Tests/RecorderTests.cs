@@ -157,6 +157,56 @@ namespace UCRecorder.Tests
             server.Close();
         }
 
+        [Fact]
+        public void EngineHostsTheRecorderItsChannelsAndItsCallsOnTheServer()
+        {
+            const int port = 24490;
+            using (var drop = new SqlServerOnMariaDb.SqlCommand("Drop Database uc_aud5_recorder", new SqlServerOnMariaDb.SqlConnection("Server=(local)\\UCSERVER;Database=Master")))
+            {
+                try { drop.ExecuteNonQuery(); } catch (Exception) { }
+            }
+            var start = new System.Diagnostics.ProcessStartInfo("mono", "\"" + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCServer.exe") + "\" -exe -port=" + port + " -dbname=uc_aud5_recorder") { UseShellExecute = false };
+            start.EnvironmentVariables["MONO_IOMAP"] = "all";
+            var server = System.Diagnostics.Process.Start(start);
+            var recorder = new HyperEngine.Recorder(0, 2);
+            recorder.Start();
+            var admin = new Session();
+            Type engine = typeof(IDriver).Assembly.GetType("UCRecorder.Engine");
+            try
+            {
+                Assert.True(SpinWait.SpinUntil(() => { Thread.Sleep(500); return admin.AutoConnect("127.0.0.1:" + port, "Tests", "system", "SYSTEM_PASSWORD_PLACEHOLDER", "").Success; }, 60000));
+                // The recorder equipment, its driver pointed at the stand-in; the service logs in as the program starts it.
+                var er = new dbValues("Name=Rec,ClassType=ER,Recorder=HYPER");
+                er.get_SubPacket("DriverSettings", true).set_Value("HyperPort", null, recorder.Port);
+                er.get_SubPacket("DriverSettings", true).set_Value("DisableDataInjection", null, "0");
+                string id = admin.dbCreate("EQUIPMENT", er).Packet.Id;
+                var settings = (System.Configuration.ApplicationSettingsBase)typeof(IDriver).Assembly.GetType("UCRecorder.Properties.Settings").GetProperty("Default").GetValue(null);
+                settings["UCServer"] = "127.0.0.1:" + port;
+                engine.GetMethod("Start", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, null);
+
+                Func<string, dbFilter, string> get = (entity, filter) => admin.dbGet(entity, filter).Packet.OuterXml;
+                Assert.True(SpinWait.SpinUntil(() => get("EQUIPMENT", new dbFilter("Id", id)).Contains("<State>CONNECTED</State>"), 30000));
+                Assert.True(SpinWait.SpinUntil(() => admin.dbGet("DEVICE", new dbFilter("State", "ONLINE")).Entities.Count == 2, 30000));
+                string channel = admin.dbGet("DEVICE", new dbFilter("ShortName", "C001")).FirstEntity.Id;
+
+                recorder.StartCall(0, 1, false, "0201", "301");
+                Assert.True(SpinWait.SpinUntil(() => get("CONNECTION", new dbFilter("DeviceId", channel)).Contains("<Caller><Tel>0201</Tel></Caller>"), 10000));
+                admin.dbCommand("EQUIPMENT", "Mute", new dbValues("Id=" + id + ",DeviceId=" + channel), "IGNORE");
+                Assert.True(SpinWait.SpinUntil(() => recorder.Call(0, 1).Recording == "Silence", 10000));
+                admin.dbCommand("EQUIPMENT", "SetData", new dbValues("Id=" + id + ",DeviceId=" + channel + ",Data=order-42"), "IGNORE");
+                Assert.True(SpinWait.SpinUntil(() => recorder.Call(0, 1).Injected.ContainsValue("order-42"), 10000));
+                recorder.Command("hangup 0 1");
+                Assert.True(SpinWait.SpinUntil(() => get("CONNECTIONHISTORY", new dbFilter("DeviceId", channel)).Contains("0201"), 10000));
+            }
+            finally
+            {
+                engine.GetMethod("Stop", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, null);
+                admin.Close();
+                recorder.Stop();
+                server.Kill();
+            }
+        }
+
         private static string Read(TcpClient server, int idleSeconds, int wait)
         {
             var text = new StringBuilder();
