@@ -1,7 +1,7 @@
 // Stand-in for the Windows service control manager (the advapi32 service functions that 036_TenantManager's
 // ServiceInstaller calls). A service is its key under HKLM\SYSTEM\CurrentControlSet\services in Mono's registry
-// (ImagePath, DisplayName, Type, Start, ErrorControl); starting it runs its ImagePath as a process (under Mono
-// for an .exe) and keeps the process id in the key, stopping it ends that process.
+// (ImagePath, DisplayName, Type, Start, ErrorControl); starting it runs its ImagePath as a process (under
+// mono-service for an .exe) and keeps the process id in the key, stopping it ends that process.
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -106,8 +106,9 @@ namespace Advapi32
             var info = new ProcessStartInfo { UseShellExecute = false, WorkingDirectory = Path.GetDirectoryName(exe) };
             if (Path.DirectorySeparatorChar == '/' && exe.EndsWith(".exe", StringComparison.OrdinalIgnoreCase))
             {
-                info.FileName = "mono";
-                info.Arguments = "\"" + exe + "\" " + args;
+                // A .NET service runs under Mono's service host, in the foreground, with a lock file of its own.
+                info.FileName = "mono-service";
+                info.Arguments = "--debug \"-l:" + Path.Combine(Path.GetTempPath(), _name + ".lock") + "\" \"" + exe + "\" " + args;
             }
             else
             {
