@@ -136,6 +136,66 @@ namespace PartnerGateway.Tests
             }
         }
 
+        [Fact]
+        public void CrmDialMakesTheCallOnTheUsersDevice()
+        {
+            const int port = 24491;
+            using (var drop = new SqlServerOnMariaDb.SqlCommand("Drop Database uc_aud5_partner", new SqlServerOnMariaDb.SqlConnection("Server=(local)\\UCSERVER;Database=Master")))
+            {
+                try { drop.ExecuteNonQuery(); } catch (Exception) { }
+            }
+            var start = new System.Diagnostics.ProcessStartInfo("mono", "\"" + System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCServer.exe") + "\" -exe -port=" + port + " -dbname=uc_aud5_partner") { UseShellExecute = false };
+            start.EnvironmentVariables["MONO_IOMAP"] = "all";
+            var server = System.Diagnostics.Process.Start(start);
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            int crmPort = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            var crm = new CdcWebService.Service(crmPort);
+            crm.Start();
+            var admin = new Session();
+            var host = new Session();
+            CdcUser user = null;
+            try
+            {
+                Assert.True(SpinWait.SpinUntil(() => { Thread.Sleep(500); return admin.AutoConnect("127.0.0.1:" + port, "Tests", "system", "SYSTEM_PASSWORD_PLACEHOLDER", "").Success; }, 60000));
+                string equipment = admin.dbCreate("EQUIPMENT", new dbValues("Name=PBX,ClassType=EP")).Packet.Id;
+                string device = admin.dbCreate("DEVICE", new dbValues("ShortName=201,ClassType=DE,EquipmentId=" + equipment)).Packet.Id;
+                // The PBX's host takes the device and answers the commands that the server relays to it.
+                dbPacket made = null;
+                host.AsyncEvents = true;
+                host.AsyncEvent += (category, name, p) =>
+                {
+                    if (!"MAKECALL".Equals(p.get_Value("Command", "").ToString(), StringComparison.OrdinalIgnoreCase)) return;
+                    made = p;
+                    host.Send(new dbResult("SUCCESS"), p.get_Value("HostRequestId", "").ToString(), "MakeCall");
+                };
+                Assert.True(host.AutoConnectService("127.0.0.1:" + port, "Tel", "SVC", "").Success);
+                host.dbHost("DEVICE", "", new dbHosts(device + "=H201"));
+
+                engine.GetField("UCCallInfo", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, new Dictionary<string, UCCallInfo>());
+                engine.GetField("switchWebServiceUrl", BindingFlags.NonPublic | BindingFlags.Static)
+                    .SetValue(null, $"http://127.0.0.1:{crmPort}/Switch/Switch.asmx");
+                user = new CdcUser("bob@acme", "pw", "", device, "1.0", "DEMO", 0, admin);
+                Assert.True(SpinWait.SpinUntil(() => Status(crmPort, "bob@acme") != null, 15000));
+                new WebClient().DownloadString($"http://127.0.0.1:{crmPort}/Crm/Command?participantId=bob%40acme&Perform={(int)Command.COMMAND_DIAL}&Number=202");
+                Assert.True(SpinWait.SpinUntil(() => made != null, 15000));
+                Assert.Equal("H201", made.get_Value("HostId", "").ToString());
+                Assert.Equal("202", made.get_Value("Destination", "").ToString());
+                // The CRM learns of the call being dialled.
+                Assert.True(SpinWait.SpinUntil(() => Status(crmPort, "bob@acme")["Actions"].Any(), 15000));
+                Assert.Equal((int)Action.ACTION_DIALINGCALL, (int)Status(crmPort, "bob@acme")["Actions"].Single()["Perform"]);
+            }
+            finally
+            {
+                user?.Dispose();
+                crm.Stop();
+                host.Close();
+                admin.Close();
+                server.Kill();
+            }
+        }
+
         private static JObject Status(int port, string participant)
         {
             string s = new WebClient().DownloadString($"http://127.0.0.1:{port}/Crm/Status?participantId={Uri.EscapeDataString(participant)}");
