@@ -147,7 +147,8 @@ suffering:
 
         bWizard = bShow
         pnlFull.Visible = bWizard
-        Splitter.Visible = Not bWizard
+        ' Mono lays out no hidden control: the splitter is shown before the form takes its size, and hidden after.
+        If Not bWizard Then Splitter.Visible = True
 
         siteButtons.Controls.Clear()
         pbxButtons.Controls.Clear()
@@ -202,6 +203,7 @@ suffering:
             siteButtons.Controls.Add(siteSave, 0, 0)
             siteButtons.Controls.Add(siteCancel, 1, 0)
         End If
+        Splitter.Visible = Not bWizard
         ' The site buttons copy the PBX buttons, so the PBX text and images must be set before
         ' this point.
         siteSave.Text = pbxSave.Text
