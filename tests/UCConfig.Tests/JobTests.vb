@@ -86,6 +86,15 @@ Public Class JobTests
     Assert.True(P.WaitFor(Function() Len(gSession.dbGet("USER", New dbFilter("Id", xUser.Id)).FirstEntity.Id) = 0))
   End Sub
 
+  <Fact> Public Sub ClassicPagesKeepTheirButtonsInTheWindow()
+    ' The classic menu came after the wizard: a page's Save button is where the user can click it.
+    P.Run(Sub()
+            gfrmMain.ItemClick("SITE")
+            Dim r As Drawing.Rectangle = gfrmMain.RectangleToClient(gfrmMain.siteSave.RectangleToScreen(gfrmMain.siteSave.ClientRectangle))
+            Assert.True(gfrmMain.ClientRectangle.Contains(r), r.ToString & " outside " & gfrmMain.ClientRectangle.ToString)
+          End Sub)
+  End Sub
+
   <Fact> Public Sub SiteAndDemoPbxAreSaved()
     Dim sId As String = Site()
     ' Without a PBX licence a second site is refused.
