@@ -107,10 +107,10 @@ Public Module Common
     Return String.Join(If(bCommas, ",", " "), words)
   End Function
 
-  ''' <summary>How many times sFind stands in s.</summary>
+  ''' <summary>How many times the pattern sFind (a regular expression: 043 counts "\)") matches in s.</summary>
   Public Function Occur(s As String, sFind As String) As Integer
     If Len(s) = 0 OrElse Len(sFind) = 0 Then Return 0
-    Return (s.Length - s.Replace(sFind, "").Length) \ sFind.Length
+    Return Text.RegularExpressions.Regex.Matches(s, sFind).Count
   End Function
 
   ''' <summary>"0A 1B " for each character of a string or each byte of an array (iLen 0 or less: to the end).</summary>
