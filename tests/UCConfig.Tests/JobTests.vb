@@ -419,6 +419,31 @@ Public Class JobTests
     End Try
   End Sub
 
+  <Fact> Public Sub DemoPbxGeneratedCallsShowOnTheCallsPage()
+    Dim sId As String = Site()
+    P.Run(Sub()
+            gfrmMain.ItemClick("PBX:" & sId)
+            gfrmMain.pbxType.SelectedItem = "Demonstration"
+            gfrmMain.pbxDemoAuto.Checked = True
+            gfrmMain.pbxDemoExts.Text = "201,202,203,204,"
+            gfrmMain.pbxSave.PerformClick()
+            gfrmMain.ItemClick("CALLS")
+          End Sub)
+    Dim oStart As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCTelephony.exe") & """ -exe -Server=127.0.0.1 -Port=21990") With {.UseShellExecute = False}
+    oStart.EnvironmentVariables("MONO_IOMAP") = "all"
+    Dim oTel As Process = Process.Start(oStart)
+    Try
+      Assert.True(P.WaitFor(Function() gfrmMain.lstCalls.Grid.Rows.Count > 0, 60))
+    Finally
+      oTel.Kill()
+      P.Run(Sub()
+              gfrmMain.ItemClick("PBX:" & sId)
+              gfrmMain.pbxDemoAuto.Checked = False
+              gfrmMain.pbxSave.PerformClick()
+            End Sub)
+    End Try
+  End Sub
+
   <Fact> Public Sub CallsShowTheLiveCalls()
     Dim sDev As String = gSession.dbCreate("DEVICE", New dbValues("ShortName=290,ClassType=DE,EquipmentId=" & Site())).Value("Id")
     P.Run(Sub() gfrmMain.ItemClick("CALLS"))
