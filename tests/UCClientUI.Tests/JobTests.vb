@@ -82,6 +82,23 @@ Public Class JobTests
     frm.Close()
   End Sub
 
+  <Fact> Public Sub ConnectionHistoryFillsAndFollowsTheServer()
+    AdminLogIn()
+    Dim sCall As String = f.Admin.dbCreate("CALLHISTORY", New dbValues("CallerTel=0611000004,CalledTel=201,Direction=I,DurationTotal=5,Missed=0")).Value("Id")
+    f.Admin.dbCreate("CONNECTIONHISTORY", New dbValues("CallHistoryId=" & sCall & ",ContactTel=0611000004,Direction=I,Start=" & Format(Now.ToUniversalTime.AddMinutes(-1), "yyyy-MM-dd HH:mm:ss") & ",DurationTotal=5,ClassType=XC"))
+    Dim frm As New Form, history As New CallHistory With {.Dock = DockStyle.Fill}
+    frm.Controls.Add(history)
+    frm.Show()
+    history.Initialize("CONNECTION", New dbFilter("All"))
+    Dim grid As DataGridView = ServerFixture.Member(history, "m_Grid")
+    Dim Shows = Function(sTel As String) grid.Rows.Cast(Of DataGridViewRow).Any(Function(r) r.Cells.Cast(Of DataGridViewCell).Any(Function(c) TypeOf c.Value Is String AndAlso InStr(CStr(c.Value), sTel) > 0))
+    Assert.True(ServerFixture.WaitUntil(Function() Shows("0611000004")))
+    ' A connection that ends later is added at the top while the first page shows.
+    f.Admin.dbCreate("CONNECTIONHISTORY", New dbValues("CallHistoryId=" & sCall & ",ContactTel=0611000005,Direction=O,Start=" & Format(Now.ToUniversalTime, "yyyy-MM-dd HH:mm:ss") & ",DurationTotal=7,ClassType=XC"))
+    Assert.True(ServerFixture.WaitUntil(Function() Shows("0611000005")))
+    frm.Close()
+  End Sub
+
   <Fact> Public Sub PickersReturnTheSelection()
     AdminLogIn()
     ServerFixture.OnForm("frmSelectEntity", Sub(dlg)
