@@ -86,6 +86,15 @@ Public Class JobTests
     Assert.True(P.WaitFor(Function() Len(gSession.dbGet("USER", New dbFilter("Id", xUser.Id)).FirstEntity.Id) = 0))
   End Sub
 
+  <Fact> Public Sub ClassicPagesKeepTheirButtonsInTheWindow()
+    ' The classic menu came after the wizard: a page's Save button is where the user can click it.
+    P.Run(Sub()
+            gfrmMain.ItemClick("SITE")
+            Dim r As Drawing.Rectangle = gfrmMain.RectangleToClient(gfrmMain.siteSave.RectangleToScreen(gfrmMain.siteSave.ClientRectangle))
+            Assert.True(gfrmMain.ClientRectangle.Contains(r), r.ToString & " outside " & gfrmMain.ClientRectangle.ToString)
+          End Sub)
+  End Sub
+
   <Fact> Public Sub SiteAndDemoPbxAreSaved()
     Dim sId As String = Site()
     ' Without a PBX licence a second site is refused.
@@ -407,6 +416,31 @@ Public Class JobTests
     Finally
       gSession.dbCommand("SESSION", "StopService", New dbPacket("Packet", "Service=UCTELEPHONY"))
       IO.File.Delete(sSettings)
+    End Try
+  End Sub
+
+  <Fact> Public Sub DemoPbxGeneratedCallsShowOnTheCallsPage()
+    Dim sId As String = Site()
+    P.Run(Sub()
+            gfrmMain.ItemClick("PBX:" & sId)
+            gfrmMain.pbxType.SelectedItem = "Demonstration"
+            gfrmMain.pbxDemoAuto.Checked = True
+            gfrmMain.pbxDemoExts.Text = "201,202,203,204,"
+            gfrmMain.pbxSave.PerformClick()
+            gfrmMain.ItemClick("CALLS")
+          End Sub)
+    Dim oStart As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UCTelephony.exe") & """ -exe -Server=127.0.0.1 -Port=21990") With {.UseShellExecute = False}
+    oStart.EnvironmentVariables("MONO_IOMAP") = "all"
+    Dim oTel As Process = Process.Start(oStart)
+    Try
+      Assert.True(P.WaitFor(Function() gfrmMain.lstCalls.Grid.Rows.Count > 0, 60))
+    Finally
+      oTel.Kill()
+      P.Run(Sub()
+              gfrmMain.ItemClick("PBX:" & sId)
+              gfrmMain.pbxDemoAuto.Checked = False
+              gfrmMain.pbxSave.PerformClick()
+            End Sub)
     End Try
   End Sub
 
