@@ -7,6 +7,11 @@ Imports System.Threading
 Partial Class defSession
     Private Shared OnlineTimer As Timer
 
+    ''' <summary>A session is made by its connection: a Create that names no entity (041's licence page) makes none.</summary>
+    Public Overrides Function ProcessCreate(ByRef Msg As QueueMessage) As Response
+        Return New Response("FAILURE", "COMMANDNOTSUPPORTED")
+    End Function
+
     Public Overrides Function ProcessOther(ByRef Msg As QueueMessage) As Response
         On Error GoTo ErrorHandler
         GoTo Body

@@ -43,6 +43,8 @@ Public Class EntityTests
       Assert.Contains("<Company>Acme</Company>", sGet)
       ' The client's company search lists them by display name
       Assert.Contains("<Result>SUCCESS</Result>", a.Request("<Command>Get</Command><Entity>Company</Entity><Sort><DisplayName/></Sort>"))
+      ' A Create that names no entity (the admin program's licence page) gives no Id for the wizard to take as its site
+      Assert.DoesNotContain("<Id>", a.Request("<Command>Create</Command><Values><Name>Licence</Name></Values>"))
       a.Request("<Command>Set</Command><Entity>Contact</Entity><Id>" & sId & "</Id><Values><Name>Brien</Name></Values>")
       Assert.Contains("<Name>Brien</Name>", a.Request("<Command>Get</Command><Entity>Contact</Entity><Id>" & sId & "</Id>"))
       Assert.Equal("1", Client.Value(a.Request("<Command>Count</Command><Entity>Contact</Entity><Filter><Tel>5550100</Tel></Filter>"), "Count"))
