@@ -261,6 +261,13 @@ Public Class Switch
             Dim ev As New CallEvent With {.Kind = "Conferenced", .CallId = h.Id, .OtherCallId = a.Id, .Device = sDevice, .Subject = sDevice, .Caller = h.Caller, .Called = h.Called}
             ev.Devices.AddRange(h.Parties.Select(Function(p) p.Device))
             Send(ev)
+            ' The consultation call is gone: its connections are reported cleared after the Conferenced
+            ' event (024 keeps its events in order for this, Equipment.vb:1460).
+            For Each p As Party In a.Parties
+                Dim cl As New CallEvent With {.Kind = "Cleared", .CallId = a.Id, .Device = p.Device, .Subject = p.Device, .Caller = a.Caller, .Called = a.Called}
+                cl.Devices.Add(p.Device)
+                Send(cl)
+            Next
             Return ""
         End SyncLock
     End Function
