@@ -53,7 +53,7 @@ namespace UCUsers.Tests
             Engine.Start(null);
             string online = Monitor.Receive("<State>ONLINE</State>", 30000) + Monitor.Receive("<State>ONLINE</State>", 30000);
             Online = online.Contains("<Id>USERSYNC</Id>") && online.Contains("<Id>CALENDAR</Id>");
-            SpinWait.SpinUntil(() => Users != null && Users["ANN"] != null, 10000);
+            SpinWait.SpinUntil(() => Users != null && User("ANN") != null, 10000);
             Thread.Sleep(1000); // the pages' settings come after
         }
 
@@ -64,6 +64,16 @@ namespace UCUsers.Tests
         internal UCServerUsers Users
         {
             get { return (UCServerUsers)typeof(Engine).GetField("uc", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).GetValue(null); }
+        }
+
+        /// <summary>The engine's user of that name; its event thread changes the list while a test reads it, so a read that meets a change is taken again.</summary>
+        internal UCClient.dbPacket User(string shortName)
+        {
+            while (true)
+            {
+                try { return Users[shortName]; }
+                catch (InvalidOperationException) { }
+            }
         }
 
         /// <summary>Waits up to 20 s for a page's state.</summary>

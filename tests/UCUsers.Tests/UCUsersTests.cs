@@ -27,13 +27,13 @@ namespace UCUsers.Tests
         [Fact]
         public void UsersAreLoadedAndFollowTheServer()
         {
-            Assert.NotNull(service.Users["ANN"]);
+            Assert.NotNull(service.User("ANN"));
             using (var admin = new Client(true))
             {
                 admin.Request("<Entity>User</Entity><Command>Create</Command><Values><ShortName>BOB</ShortName><Name>Bob</Name></Values>");
-                Assert.True(SpinWait.SpinUntil(() => service.Users["BOB"] != null, 10000));
+                Assert.True(SpinWait.SpinUntil(() => service.User("BOB") != null, 10000));
                 admin.Request("<Entity>User</Entity><Command>Set</Command><Filter><ShortName>BOB</ShortName></Filter><Values><Department>Sales</Department></Values>");
-                Assert.True(SpinWait.SpinUntil(() => service.Users["BOB"].get_Value("Department", "").ToString() == "Sales", 10000));
+                Assert.True(SpinWait.SpinUntil(() => service.User("BOB")?.get_Value("Department", "").ToString() == "Sales", 10000));
             }
         }
 
