@@ -654,8 +654,11 @@ L1:
                 Dim EventData As CteApi.tSessionStartedEvt = CType(GetEvent(EventMsg, GetType(CteApi.tSessionStartedEvt), EventOffset), CteApi.tSessionStartedEvt)
                 Device = GetDevice(new String(EventData.deviceInfo.dn))
                 ' GetDevice trims the fixed-length name, so the raw field can be passed.
-                Device.AcquireId = EventData.deviceId
-                DoCmd(Device)
+                ' Under the queue's lock: a pending release (ReleaseAcquire) does not end this new session before its commands run.
+                SyncLock CmdQueue
+                    Device.AcquireId = EventData.deviceId
+                    DoCmd(Device)
+                End SyncLock
 
             Case CteApi.tEventTypes.EVENTSESSIONREFRESHED
             Case CteApi.tEventTypes.EVENTSESSIONBACKUP
@@ -705,8 +708,10 @@ L1:
             Case CteApi.tEventTypes.ACQUIRERESP
                 Dim EventData As CteApi.tAcquireResp = CType(GetEvent(EventMsg, GetType(CteApi.tAcquireResp), ResponseOffset), CteApi.tAcquireResp)
                 Device = GetDevice(ZTrim(new String(EventData.name)))
-                Device.AcquireId = EventData.deviceId
-                DoCmd(Device)
+                SyncLock CmdQueue
+                    Device.AcquireId = EventData.deviceId
+                    DoCmd(Device)
+                End SyncLock
 
             Case CteApi.tEventTypes.QUERYDEVICERESP
                 Dim EventData As CteApi.tQueryDeviceResp = CType(GetEvent(EventMsg, GetType(CteApi.tQueryDeviceResp), ResponseOffset), CteApi.tQueryDeviceResp)
