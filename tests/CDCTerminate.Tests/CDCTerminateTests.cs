@@ -84,7 +84,7 @@ namespace CDCTerminate.Tests
             try
             {
                 Assert.NotNull(Registry.CurrentUser.OpenSubKey(basePath + @"\OCTI"));
-                Assert.True(System.Threading.SpinWait.SpinUntil(() => (connector = Connector()) != null, 30000));
+                Assert.True(System.Threading.SpinWait.SpinUntil(() => (connector = Connector()) != null, 10000));
                 Assert.False(connector.HasExited);
             }
             finally
