@@ -34,10 +34,10 @@ ErrorHandler:
     ''' <summary>
     ''' The sort menu: the item's Tag names the column to sort by.
     ''' </summary>
-    Private Sub mnuSort_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSortAgentState.Click, mnuSortAvailability.Click, mnuSortDept.Click, mnuSortDirection.Click, mnuSortLocation.Click, mnuSortName.Click, mnuSortState.Click, mnuSortTel.Click, mnuSortUserState.Click
+    Private Sub mnuSort_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSortAgentState.Click, mnuSortAvailability.Click, mnuSortDept.Click, mnuSortDirection.Click, mnuSortEquipment.Click, mnuSortLocation.Click, mnuSortName.Click, mnuSortState.Click, mnuSortTel.Click, mnuSortUserState.Click
         On Error GoTo ErrorHandler
 
-        For Each mnu As ToolStripMenuItem In New ToolStripMenuItem() {mnuSortAgentState, mnuSortAvailability, mnuSortDept, mnuSortDirection, mnuSortLocation, mnuSortName, mnuSortState, mnuSortTel, mnuSortUserState}
+        For Each mnu As ToolStripMenuItem In New ToolStripMenuItem() {mnuSortAgentState, mnuSortAvailability, mnuSortDept, mnuSortDirection, mnuSortEquipment, mnuSortLocation, mnuSortName, mnuSortState, mnuSortTel, mnuSortUserState}
             mnu.Checked = mnu Is sender
         Next
         GroupAndSort("", sender.Tag & "")

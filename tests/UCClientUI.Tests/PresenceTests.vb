@@ -12,7 +12,7 @@ Public Class PresenceTests
   Private Shared Function NewList() As PresenceList
     Dim lst As New PresenceList
     Dim add As MethodInfo = GetType(PresenceList).GetMethod("Devices_Added", BindingFlags.Instance Or BindingFlags.NonPublic)
-    For Each sPeer As String In {"Id=2,Name=Bob,Department=Sales,ShortName=202", "Id=3,Name=Alice,Department=Sales,ShortName=203", "Id=1,Name=Carl,Department=Admin,ShortName=201"}
+    For Each sPeer As String In {"Id=2,Name=Bob,Department=Sales,ShortName=202,Equipment=PBX C", "Id=3,Name=Alice,Department=Sales,ShortName=203,Equipment=PBX A", "Id=1,Name=Carl,Department=Admin,ShortName=201,Equipment=PBX B"}
       Dim p As New dbPacket("Device", sPeer)
       p.Attribute("Type") = "DEVICE"
       add.Invoke(lst, New Object() {p.Id, p})
@@ -43,11 +43,17 @@ Public Class PresenceTests
     CType(Member(lst, "mnuSortTel"), ToolStripMenuItem).PerformClick()
     Assert.Equal("Carl;Bob;Alice;", Shown(lst))
 
+    ' The Equipment item sorts by the equipment column and takes the check from the others.
+    CType(Member(lst, "mnuSortEquipment"), ToolStripMenuItem).PerformClick()
+    Assert.Equal("Alice;Carl;Bob;", Shown(lst))
+    Assert.True(CType(Member(lst, "mnuSortEquipment"), ToolStripMenuItem).Checked)
+    Assert.False(CType(Member(lst, "mnuSortTel"), ToolStripMenuItem).Checked)
+
     ' The search box keeps the peers whose name or number holds the text.
     Dim search As ToolStripTextBox = Member(lst, "tsSearch")
     search.ForeColor = Drawing.Color.Black
     search.Text = "20"
-    Assert.Equal("Carl;Bob;Alice;", Shown(lst))
+    Assert.Equal("Alice;Carl;Bob;", Shown(lst))
     search.Text = "ali"
     Assert.Equal("Alice;", Shown(lst))
   End Sub
