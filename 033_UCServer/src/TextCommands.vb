@@ -203,6 +203,7 @@ Err_:
                     Queue.EnqueuePacket(UCDatabase.StringToPacket("<Packet><Command>Monitor</Command><Entity>Device</Entity><MonitorId>$#APIDEVS-ALL</MonitorId><Fields><ShortName/><Department/><DndState/><ForwardState/></Fields></Packet>"), Msg.m_TcpSession, Nothing)
                 Else
                     SendAPI(Msg.m_TcpSession, "REJE{[9]}No license", "")
+                    Msg.m_TcpSession.m_Socket.Close()
                 End If
             Case "SMDR"
                 If Msg.HasSession() Then Msg.m_TcpSession.Secured = True

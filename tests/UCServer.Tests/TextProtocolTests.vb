@@ -52,10 +52,20 @@ Public Class TextProtocolTests
   End Sub
 
   <Fact> Public Sub ApiAndOaiLinksAreRefusedWithoutLicence()
-    Using t As New TcpClient("127.0.0.1", 22153)
+    Using t As New TcpClient("127.0.0.1", 22153), a As New Client(TextServerFixture.Port)
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      a.Request("<Command>Create</Command><Entity>Device</Entity><Values><ShortName>621</ShortName><Name>Kept</Name><ClassType>DE</ClassType></Values>")
       Dim s As NetworkStream = t.GetStream
       Assert.Matches(" - 001" & vbTab & "REJE" & vbTab & "No license", ReadUntil(s, "No license"))
-      Assert.Contains(vbTab & "RESP" & vbTab & "7" & vbTab & "SUCCESS", Say(s, "7" & vbTab & "NOP", "SUCCESS"))
+      ' The refused link is closed: a command sent past the refusal is not carried out.
+      Dim sAnswer As String = ""
+      Try
+        sAnswer = Say(s, "7" & vbTab & "SET" & vbTab & "Device" & vbTab & "621" & vbTab & "Name" & vbTab & "Changed", "RESP")
+      Catch ex As IO.IOException
+      End Try
+      Assert.DoesNotContain("RESP", sAnswer)
+      Threading.Thread.Sleep(1000)
+      Assert.Contains("<Name>Kept</Name>", a.Request("<Command>Get</Command><Entity>Device</Entity><Filter><ShortName>621</ShortName></Filter><Fields><Name/></Fields>"))
     End Using
     Using t As New TcpClient("127.0.0.1", 22152)
       Dim s As NetworkStream = t.GetStream
