@@ -345,7 +345,7 @@ lSkipErr:
 
                 ' On a match, the caller's contact is linked to the first directory entry found.
                 ' No reply is sent for SEARCHTEL.
-                If rslt.Success Then
+                If rslt.Success AndAlso Len(rslt.FirstEntity.Id) > 0 Then
                     Dim pktSet As dbPacket = UCDatabase.StringToPacket("<Packet><Command>Set</Command><Entity>Contact</Entity></Packet>")
                     pktSet.Value("Id") = xPacket.Value("ContactId")
                     pktSet.Value("Values\ForeignId") = rslt.FirstEntity.Id

@@ -87,6 +87,8 @@ SkipError:
 			For Each sParty As String In {"Caller", "Called"}
 				If Len(Msg("Values\" & sParty & "\Tel", "")) > 0 AndAlso Len(QuickValue("CALL", sCallId, sParty & "Contact\Tel")) = 0 Then
 					xSet.Packet.Value("Values\" & sParty & "Contact\Tel") = Msg("Values\" & sParty & "\Tel", "")
+					' The party's contact: that of a number no device holds is made and offered to the address books
+					ContactEquipment(Msg("Values\" & sParty & "\Tel", ""), Msg("Values\" & sParty & "\Name", ""), gDefEquipment.Cache.GetItem(QuickValue("CALL", sCallId, "EquipmentId")), "", "", False)
 				End If
 			Next
 			' A Call keyed by its parties before it had both is keyed by both once it has them, so that the called
@@ -324,7 +326,11 @@ SkipError:
 		Msg.Packet.Value("Tel") = sTel
 		Msg.Packet.Value("ContactId") = xContact.Id
 
-		gDefAddressBook.ProcessCustom("SEARCHTEL", Msg)
+		SyncLock gDefAddressBook.Cache.m_Dictionary
+			For Each entBook As dbEntity In gDefAddressBook.Cache.m_Dictionary.Values
+				gDefAddressBook.ProcessCommandToHost("SearchTel", Msg, entBook, "")
+			Next
+		End SyncLock
 	End Sub
 
 	Function ContactEquipment(ByRef sTel As String, sName As String, ByRef entEquip As dbEntity, ByRef sUserId As String, sTenantId As String, bExternalOnly As Boolean) As dbPacket
@@ -437,6 +443,7 @@ SkipError:
 				xPacket.Value("Tel") = sTel
 				xPacket.Value("ClassType") = "CI"
 				xPacket.Value("Name") = sName
+				OfferToAddressBooks(sTel, xPacket)
 			Else
 				sId = xPacket.Value("Id")
 
