@@ -499,7 +499,7 @@ L1:
                     sState = "UPDATE"
                 End If
                 Rc = CteApi.mtQueryCall(EventData.deviceId, EventData.callId2, Id)
-                sCallId = EventData.callId2
+                sCallId = IIf(EventData.callId2 = 0, EventData.callId, EventData.callId2)
             Case CteApi.tEventTypes.CONSTUNCONFERENCEEVT
             Case CteApi.tEventTypes.CONSTUNHOLDEVT
                 Dim EventData As CteApi.tCpUnholdEvt = CType(GetEvent(EventMsg, GetType(CteApi.tCpUnholdEvt), EventOffset), CteApi.tCpUnholdEvt)

@@ -90,6 +90,24 @@ Public Class NortelTests
         p.WaitFor("CONNECTION", "Remove", "Device=203", "Connection=203-" & sCall)
     End Sub
 
+    <Fact> Public Sub AnsweredCallIsBlindTransferred()
+        Dim p As EquipmentProbe = Connected()
+        p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
+        Monitored(p, "201", "202", "203")
+        p.Command("Command=MakeCall", "Device=201", "Destination=202")
+        Dim sCall As String = p.WaitFor("CONNECTION", "Update", "Device=202", "State=RINGING").Value("Call")
+        p.Command("Command=Answer", "Device=202", "Connection=202-" & sCall)
+        p.WaitFor("CONNECTION", "Update", "Device=202", "State=CONNECTED")
+        ' The transferring party's leg ends; 201 and 203 stay on the call.
+        p.Command("Command=TransferBlind", "Device=202", "Connection=202-" & sCall, "Destination=203")
+        p.WaitFor("CONNECTION", "Remove", "Device=202", "Connection=202-" & sCall)
+        p.WaitFor("CONNECTION", "Update", "Device=203", "State=RINGING", "Connection=203-" & sCall, "CallerTel=201")
+        p.Command("Command=Answer", "Device=203", "Connection=203-" & sCall)
+        p.WaitFor("CONNECTION", "Update", "Device=203", "State=CONNECTED", "Connection=203-" & sCall)
+        p.Command("Command=Hangup", "Device=201", "Connection=201-" & sCall)
+        p.WaitFor("CONNECTION", "Remove", "Device=203", "Connection=203-" & sCall)
+    End Sub
+
     <Fact> Public Sub DoNotDisturbAndForwardAreSetAndCleared()
         Dim p As EquipmentProbe = Connected()
         p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
