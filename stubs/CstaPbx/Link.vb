@@ -340,6 +340,23 @@ Public Class Link
                 ' calls list &HA6 with the far end and the target (040).
                 Return Tlv(&HA0, Tlv(&HAD, Conn(iOwn, ev.Subject) & Conn(iOther, ev.Subject) & Dev(&H63, ev.Subject) & Dev(&H63, ev.Target) _
                     & Tlv(&H6C, Conn(ev.CallId, ev.Target)) & Tlv(&HA6, Conn(ev.CallId, ev.Target) & Tlv(&H80, ev.Far) & Tlv(&H80, ev.Target)) & Num(&H4E, iState)))
+            Case "Conferenced"
+                ' The old calls, the conferencing device, the added party, and each party's connection in the conference.
+                Dim sList As String = Tlv(&H30, String.Concat(ev.Devices.Select(Function(d) Tlv(&H30, Tlv(&HA0, Conn(ev.CallId, d))))))
+                If bSiemens Then
+                    ' 009: the added party's own old call first (it clears it), the conference connection as ConnectionConnectionId.
+                    Dim iOwn As Integer = If(sMonitored = ev.Target, ev.OtherCallId, ev.CallId)
+                    Dim iOther As Integer = If(iOwn = ev.CallId, ev.OtherCallId, ev.CallId)
+                    Return Tlv(&HA0, Tlv(&HA2, Conn(iOwn, ev.Subject) & Tlv(&HA0, Mid(Conn(iOther, ev.Subject), 3)) _
+                        & Dev(&H63, ev.Subject) & Dev(&H63, ev.Target) & sList & Num(&H4E, iState)))
+                End If
+                ' 018 takes the event for the device of its first connection, 024 for its subject: the monitored
+                ' device's connection in the conference comes first, and in csta2 its device is the subject.
+                Return Tlv(&HA0, Tlv(&HA1, Conn(ev.CallId, sMonitored) & Conn(ev.OtherCallId, ev.Subject) & Dev(&H63, If(Dialect = "solvimex", ev.Subject, sMonitored)) _
+                    & Dev(&H63, ev.Target) & sList & Num(&H4E, iState)))
+            Case "Cleared"
+                ' 024 ends its device's connection on any Cleared event of the call: a party that stays in it is not told.
+                If (Dialect = "csta2" Or Dialect = "opencom") AndAlso sMonitored <> ev.Device AndAlso iState <> 0 Then Return ""
         End Select
 
         Dim iTag As Integer
@@ -353,7 +370,6 @@ Public Class Link
             Case "Cleared" : iTag = If(bSiemens, &HA3, &HA2)
             Case "Diverted" : iTag = If(bSiemens, &HA6, &HA4)
             Case "Network" : iTag = If(bSiemens, &HAB, &HA8)
-            Case "Conferenced" : iTag = If(bSiemens, &HA2, &HA1)
             Case Else : Return ""
         End Select
         Return Tlv(&HA0, Tlv(iTag, Conn(ev.CallId, ev.Device) & Dev(&H63, ev.Subject) & Dev(&H61, ev.Caller) & Dev(&H62, ev.Called) _

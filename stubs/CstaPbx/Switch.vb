@@ -23,7 +23,9 @@ End Class
 ''' What happened, in the switch's terms; each link encodes it in its own dialect for every
 ''' monitor of a device in Devices. For Transferred, CallId is the held call, OtherCallId the
 ''' consultation call, Subject the transferring device, Target the device it went to and Far the
-''' device that stays; the call that remains keeps CallId.
+''' device that stays; the call that remains keeps CallId. For Conferenced, CallId is the held call
+''' (the conference), OtherCallId the consultation call, Subject the conferencing device and Target
+''' the party it added.
 ''' </summary>
 Public Class CallEvent
     Public Kind As String
@@ -258,11 +260,13 @@ Public Class Switch
                 If p.Device <> sDevice Then h.Parties.Add(p)
             Next
             Calls.Remove(a.Id)
-            Dim ev As New CallEvent With {.Kind = "Conferenced", .CallId = h.Id, .OtherCallId = a.Id, .Device = sDevice, .Subject = sDevice, .Caller = h.Caller, .Called = h.Called}
+            Dim ev As New CallEvent With {.Kind = "Conferenced", .CallId = h.Id, .OtherCallId = a.Id, .Device = sDevice, .Subject = sDevice, .Caller = h.Caller, .Called = h.Called,
+                .Target = a.Parties.Where(Function(p) p.Device <> sDevice).Select(Function(p) p.Device).FirstOrDefault()}
             ev.Devices.AddRange(h.Parties.Select(Function(p) p.Device))
             Send(ev)
             ' The consultation call is gone: its connections are reported cleared after the Conferenced
-            ' event (024 keeps its events in order for this, Equipment.vb:1460).
+            ' event (018 and 024 read no old connection from it; 024 keeps its events in order for this,
+            ' Equipment.vb:1460).
             For Each p As Party In a.Parties
                 Dim cl As New CallEvent With {.Kind = "Cleared", .CallId = a.Id, .Device = p.Device, .Subject = p.Device, .Caller = a.Caller, .Called = a.Called}
                 cl.Devices.Add(p.Device)

@@ -7,7 +7,7 @@ Public Class ScmeAndCsta2Tests
         Return d
     End Function
 
-    Private Shared Function Csta2(ByVal iPort As Integer) As Driver
+    Friend Shared Function Csta2(ByVal iPort As Integer) As Driver
         Dim d As New Driver(New torvaDex.Equipment, "csta2", iPort, "CstaPort=" & iPort & ",PbxFullType=Intelbras Impacta,User=cti,Password=secret")
         d.Pbx.Password = "secret"
         d.Eq.Connect()
@@ -48,29 +48,6 @@ Public Class ScmeAndCsta2Tests
         Using d As Driver = Csta2(21335)
             Assert.True(d.State("CONNECTED") IsNot Nothing, d.Dump())
             MakeAnswerHoldTransferClear(d)
-        End Using
-    End Sub
-
-    <Fact> Public Sub Csta2ConferenceEndsTheConsultationLegs()
-        Using d As Driver = Csta2(21337)
-            Assert.True(d.State("CONNECTED") IsNot Nothing, d.Dump())
-            For Each s As String In {"201", "202", "203"}
-                d.Eq.Monitor(s, "DE", "")
-                Assert.True(d.Monitored(s) IsNot Nothing, d.Dump())
-            Next
-            d.Command("Command=MakeCall,Device=201,Destination=202")
-            Dim a As String = d.Leg("201", "RINGBACK"), b As String = d.Leg("202", "RINGING")
-            d.Command("Command=Answer,Device=202,Connection=" & b)
-            Assert.True(d.Leg("201", "CONNECTED") = a, d.Dump())
-            d.Command("Command=SetupTransfer,Device=201,Connection=" & a & ",Destination=203")
-            Dim c As String = d.Leg("203", "RINGING")
-            d.Command("Command=Answer,Device=203,Connection=" & c)
-            Dim a2 As String = d.Leg("201", "CONNECTED")
-            d.Command("Command=ConferenceComplete,Device=201,Connection=" & a & ",Consultation=" & a2)
-            Assert.True(d.Leg("201", "CONFERENCED") = a, d.Dump())
-            For Each s As String In {a2, c}
-                Assert.True(d.WaitFor("CONNECTION", "Remove", Function(x) x.Value("Connection") = s) IsNot Nothing, d.Dump())
-            Next
         End Using
     End Sub
 

@@ -1,7 +1,7 @@
 ''' <summary>009_torviniaSiemens against the stand-in switch (siemens dialect), job by job.</summary>
 <Collection("Switch")>
 Public Class SiemensTests
-    Private Function Start(ByVal iPort As Integer) As Driver
+    Friend Shared Function Start(ByVal iPort As Integer) As Driver
         Dim d As New Driver(New torviniaSiemens.Equipment, "siemens", iPort, "CstaPort=" & iPort & ",FirstTrunk=7801,LastTrunk=7802")
         d.Eq.Connect()
         Return d

@@ -1,7 +1,7 @@
 ''' <summary>018_torviniaSolvimex against the stand-in switch (solvimex dialect), job by job.</summary>
 <Collection("Switch")>
 Public Class SolvimexTests
-    Private Function Start(ByVal iPort As Integer) As Driver
+    Friend Shared Function Start(ByVal iPort As Integer) As Driver
         Dim d As New Driver(New torviniaSolvimex.Equipment, "solvimex", iPort, "Port=" & iPort & ",Password=public,ClearDelay=0")
         d.Eq.Connect()
         Return d
