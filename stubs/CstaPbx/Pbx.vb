@@ -56,7 +56,7 @@ End Class
 Module Program
     ''' <summary>
     ''' CstaPbx -dialect=siemens|solvimex|csta2|scme -ip=127.0.0.1 -port=7001 -devices=201:Name,202:Name
-    ''' [-community=public] [-snmp=1] [-password=x] [-http=80]. Runs until its input ends.
+    ''' [-community=public] [-snmp=1] [-password=x] [-http=80]. Runs until it is ended, its input closed or not.
     ''' </summary>
     Sub Main(ByVal args() As String)
         Dim o As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
@@ -74,8 +74,6 @@ Module Program
         End If
         If o.ContainsKey("http") Then Call New WebPages(pbx.Switch).Start(Get_("ip", "127.0.0.1"), CInt(o("http")))
         Console.WriteLine("CstaPbx " & pbx.Dialect & " on " & Get_("ip", "127.0.0.1") & ":" & Get_("port", "7001"))
-        Do While Console.ReadLine() IsNot Nothing
-        Loop
-        pbx.Stop()
+        Thread.Sleep(Timeout.Infinite)
     End Sub
 End Module
