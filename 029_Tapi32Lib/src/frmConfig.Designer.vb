@@ -110,7 +110,7 @@ Partial Class frmConfig
         Me.Controls.Add(Me.Label2)
         Me.Controls.Add(Me.Panel1)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.Icon = New System.Drawing.Icon(resources.GetStream("$this.Icon"))
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "frmConfig"

@@ -43,23 +43,16 @@ Public Class Tapi32Tests
     End Sub
 
     <Fact> Public Sub ConfigDialogSavesTheServerItShows()
-        Dim sKey As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony"
-        My.Computer.Registry.SetValue(sKey, "Server", "127.0.0.1:21559")
-        Dim sShown As String = ""
-        Dim Clicker As New Windows.Forms.Timer With {.Interval = 200}
-        AddHandler Clicker.Tick, Sub()
-                                     For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms
-                                         If f.Name <> "frmConfig" Then Continue For
-                                         Clicker.Stop()
-                                         sShown = f.Controls("txtServer").Text
-                                         f.Controls("txtServer").Text = " 127.0.0.1:21558 "
-                                         CType(f.Controls("btnConnect"), Windows.Forms.Button).PerformClick()
-                                         Exit For
-                                     Next
-                                 End Sub
-        Clicker.Start()
-        Assert.Equal(0, New Tapi32Lib.Tapi32().lineConfigDialog(False, 0, 0, "tapi/line"))
-        Assert.Equal("127.0.0.1:21559", sShown)
-        Assert.Equal("127.0.0.1:21558", My.Computer.Registry.GetValue(sKey, "Server", ""))
+        ' In the program that loads 029, as the README's example does: Mono's csharp, whose own folder is not bin/.
+        IO.File.WriteAllText("configdialog.cs", "using System.Windows.Forms;
+            var sKey = @""HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony""; Microsoft.Win32.Registry.SetValue(sKey, ""Server"", ""127.0.0.1:21559"");
+            var sShown = """"; var Clicker = new Timer { Interval = 200 };
+            Clicker.Tick += (s, e) => { foreach (Form f in Application.OpenForms) if (f.Name == ""frmConfig"") { Clicker.Stop(); sShown = f.Controls[""txtServer""].Text;
+                f.Controls[""txtServer""].Text = "" 127.0.0.1:21558 ""; ((Button)f.Controls[""btnConnect""]).PerformClick(); break; } };
+            Clicker.Start(); Console.WriteLine(new Tapi32Lib.Tapi32().lineConfigDialog(false, 0, 0, ""tapi/line"") + "" "" + sShown + "" "" + Microsoft.Win32.Registry.GetValue(sKey, ""Server"", """"));")
+        Dim p As Process = Process.Start(New ProcessStartInfo("csharp", "-r:System.Windows.Forms -r:Tapi32Lib.dll -r:UCClient.dll configdialog.cs") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim sOut As String = p.StandardOutput.ReadToEnd
+        p.WaitForExit()
+        Assert.Contains("0 127.0.0.1:21559 127.0.0.1:21558", sOut)
     End Sub
 End Class

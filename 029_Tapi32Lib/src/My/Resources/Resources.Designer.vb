@@ -48,8 +48,7 @@ Namespace My.Resources
         
         Friend ReadOnly Property telephone() As System.Drawing.Icon
             Get
-                Dim obj As Object = ResourceManager.GetObject("telephone", resourceCulture)
-                Return CType(obj,System.Drawing.Icon)
+                Return New System.Drawing.Icon(ResourceManager.GetStream("telephone", resourceCulture))
             End Get
         End Property
     End Module
