@@ -282,6 +282,26 @@ Public Class JobTests
     P.Run(Sub() Assert.EndsWith("Connected to the partner", CStr(gfrmMain.parLog.Items(gfrmMain.parLog.Items.Count - 1))))
   End Sub
 
+  <Fact> Public Sub OnlinePageSavesActiveAndRemote()
+    ' Ticked as a click ticks them (CheckState): Active's change enables Save.
+    P.Run(Sub()
+            gfrmMain.ItemClick("ONLINE")
+            gfrmMain.onlineActivate.CheckState = CheckState.Checked
+            gfrmMain.remoteActivate.CheckState = CheckState.Checked
+            gfrmMain.onlineSave.PerformClick()
+          End Sub)
+    Assert.NotNull(Find("SYSTEMPAGE", "Id=ONLINE,Active=1,RemoteActive=1"))
+    P.Run(Sub()
+            gfrmMain.ItemClick("ARCHIVE")
+            gfrmMain.ItemClick("ONLINE")
+            Assert.True(gfrmMain.onlineActivate.Checked)
+            Assert.True(gfrmMain.remoteActivate.Checked)
+            gfrmMain.onlineActivate.CheckState = CheckState.Unchecked
+            gfrmMain.onlineSave.PerformClick()
+          End Sub)
+    Assert.NotNull(Find("SYSTEMPAGE", "Id=ONLINE,Active=0"))
+  End Sub
+
   <Fact> Public Sub ListsAreCreatedEditedAndDeletedInTheirEditors()
     Dim sSite As String = Site()
     For Each o In {({"RULES", "Rule", "RULE"}), ({"GEOLOCATION", "GeoLocation", "GEOLOCATION"}), ({"GROUP", "Group", "GROUP"}),
