@@ -376,8 +376,13 @@ Public Class JobTests
     ' The file dialog is answered with the picture's name and Open. (Mono's dialog hangs on Open while it still makes
     ' thumbnails of a big folder: it opens in the picture's own folder, as when the user last took a file from there.)
     d.dlg.InitialDirectory = IO.Path.GetDirectoryName(sPhoto)
+    ' Open is pressed once the dialog has been shown a while: pressed while it still makes the file's thumbnail, Mono's
+    ' dialog waits for its thumbnail thread, which waits for the window thread (it hung now and then).
+    Dim dShown As Date = Date.MaxValue
     P.Dialog = Sub(f)
                  If f.GetType.Name <> "DialogForm" OrElse Not f.Visible Then Return
+                 If dShown = Date.MaxValue Then dShown = Now
+                 If Now < dShown.AddSeconds(2) Then Return
                  P.Dialog = Nothing
                  Dim oField = Function(s As String) GetType(FileDialog).GetField(s, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(d.dlg)
                  CType(oField("fileNameComboBox"), ComboBox).Text = IO.Path.GetFileName(sPhoto)
