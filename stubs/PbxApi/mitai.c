@@ -7,7 +7,8 @@
    then data holding the leg's connection id at 0, its state at 4, the cause at 8 (its two low
    bits tell whose action it was: 1 another device's, 2 the monitored device's own), the party
    count at 22, the remote, other and local party blocks, and the call id. A device's legs keep one
-   connection id, also on a consultation call it makes. Feature events (DND, make busy, forward,
+   connection id, also on a consultation call it makes, and that call returns once its events are
+   reported, as a call server's reply may come after them. Feature events (DND, make busy, forward,
    agent login) go to the monitors whose device features are on. */
 #include "pbx.h"
 #include <string.h>
@@ -71,8 +72,9 @@ static int busy[PBX_MAXDEV];
 
 typedef struct qitem { struct qitem *next; callback_t cb; unsigned char rec[HDR + DATA]; } qitem;
 static qitem *qhead, *qtail;
-static int started;
-static pthread_cond_t qcond = PTHREAD_COND_INITIALIZER;
+static int started, delivering;
+static pthread_t dispatcher;
+static pthread_cond_t qcond = PTHREAD_COND_INITIALIZER, qidle = PTHREAD_COND_INITIALIZER;
 
 #define LOCKED(...) do { pthread_mutex_lock(&pbx_lock); pbx_load(); __VA_ARGS__; pthread_mutex_unlock(&pbx_lock); } while (0)
 
@@ -83,9 +85,14 @@ static void *dispatch(void *arg)
         while (!qhead) pthread_cond_wait(&qcond, &pbx_lock);
         qitem *q = qhead;
         if (!(qhead = q->next)) qtail = NULL;
+        delivering = 1;
         pthread_mutex_unlock(&pbx_lock);
         q->cb(q->rec, 0);
         free(q);
+        pthread_mutex_lock(&pbx_lock);
+        delivering = 0;
+        pthread_cond_broadcast(&qidle);
+        pthread_mutex_unlock(&pbx_lock);
     }
     return NULL;
 }
@@ -99,6 +106,7 @@ static void forget(callback_t cb)
         *q = gone->next;
         free(gone);
     }
+    pthread_cond_broadcast(&qidle);
     for (qtail = qhead; qtail && qtail->next; qtail = qtail->next) ;
 }
 
@@ -303,7 +311,7 @@ int mtSetCallback(int h, callback_t cb)
     int rc = E_INVALID_PBX_HANDLE;
     LOCKED(
         if (valid(h)) { rc = 0; pbxs[h].cb = cb; }
-        if (!started) { pthread_t t; started = 1; pthread_create(&t, NULL, dispatch, NULL); pthread_detach(t); });
+        if (!started) { started = 1; pthread_create(&dispatcher, NULL, dispatch, NULL); pthread_detach(dispatcher); });
     return rc;
 }
 
@@ -506,6 +514,9 @@ int mtConsultationCall(int mon, int conn, const char *dest, int *ref)
             for (int i = 0; i < h->n; i++) if (&h->p[i] != p) call_event(EV_HELD, h, &h->p[i], C_CONSCALL, REL_OTHER);
             originate(a, dn, dest, p->conn, C_CONSCALL);
         });
+    pthread_mutex_lock(&pbx_lock);
+    while (!rc && !pthread_equal(pthread_self(), dispatcher) && (qhead || delivering)) pthread_cond_wait(&qidle, &pbx_lock);
+    pthread_mutex_unlock(&pbx_lock);
     return rc;
 }
 
