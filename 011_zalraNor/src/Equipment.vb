@@ -796,10 +796,14 @@ ErrorLabel:
             Case "SETACCOUNTCODE"
                 Result = Mitai.mtSetAccountCode(lMon, lConn, Packet.Value("Code"), oData)
             Case "TRANSFERBLIND"
+                ' Stored before the call, as its CONSCALLINVOKED event may come before it returns.
+                SyncLock m_Transfers
+                    m_Transfers.Value("X" & lMon) = lConn
+                End SyncLock
                 Result = Mitai.mtConsultationCall(lMon, lConn, sDevice, oData)
-                If Result = 0 Then
+                If Result <> 0 Then
                     SyncLock m_Transfers
-                        m_Transfers.Value("X" & lMon) = lConn
+                        m_Transfers.Value("X" & lMon) = ""
                     End SyncLock
                 End If
             Case "TRANSFERCOMPLETE"

@@ -10,10 +10,14 @@ Public Class ZalraNorTests
         Return New EquipmentProbe(New zalraNor.Equipment, "Ip=" & sIp, "MitelPort=22010", "Lpr1Port=22011", "User=ctiuser", "Password=secret")
     End Function
 
-    Private Shared Function Connected() As EquipmentProbe
+    Private Shared Function Connected(ParamArray aDevices() As String) As EquipmentProbe
         Dim p As EquipmentProbe = Probe()
         Assert.True(p.Equipment.Connect().Pending)
         p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
+        For Each s As String In aDevices
+            p.Equipment.Monitor(s, "DE", "")
+            p.WaitFor("DEVICE", "Update", "Device=" & s, "State=ONHOOK")
+        Next
         Return p
     End Function
 
@@ -56,11 +60,7 @@ Public Class ZalraNorTests
     End Sub
 
     <Fact> Public Sub CallIsMadeAnsweredHeldRetrievedTransferredAndCleared()
-        Dim p As EquipmentProbe = Connected()
-        For Each s As String In {"201", "202", "203"}
-            p.Equipment.Monitor(s, "DE", "")
-            p.WaitFor("DEVICE", "Update", "Device=" & s, "State=ONHOOK")
-        Next
+        Dim p As EquipmentProbe = Connected("201", "202", "203")
         Assert.True(p.Command("Command=MakeCall", "Device=201", "Destination=202").Pending)
         Dim sCaller As String = p.WaitFor("CONNECTION", "Update", "Device=201", "State=DIALTONE").Value("Connection")
         p.WaitFor("CONNECTION", "Update", "Device=201", "State=RINGBACK", "Connection=" & sCaller, "CalledTel=202", "CalledName=Bob")
@@ -94,6 +94,22 @@ Public Class ZalraNorTests
         p.WaitFor("CONNECTION", "Remove", "Device=202", "Connection=" & sCalled)
         p.WaitFor("CONNECTION", "Remove", "Device=203", "Connection=" & sConsulted)
         Assert.False(p.Command("Command=Hangup", "Device=202", "Connection=" & sCalled).Success)
+        p.Equipment.Disconnect()
+    End Sub
+
+    <Fact> Public Sub BlindTransferCompletesOnItsConsultation()
+        Dim p As EquipmentProbe = Connected("201", "202", "203")
+        p.Command("Command=MakeCall", "Device=201", "Destination=202")
+        Dim sCaller As String = p.WaitFor("CONNECTION", "Update", "Device=201", "State=DIALTONE").Value("Connection")
+        Dim sCalled As String = p.WaitFor("CONNECTION", "Update", "Device=202", "State=RINGING", "CallerTel=201").Value("Connection")
+        p.Command("Command=Answer", "Device=202", "Connection=" & sCalled)
+        p.WaitFor("CONNECTION", "Update", "Device=202", "State=CONNECTED", "Connection=" & sCalled)
+        ' Completed on its consultation call: 203 rings from 201, 202 leaves, and 201's hang-up ends it.
+        Assert.True(p.Command("Command=TransferBlind", "Device=202", "Connection=" & sCalled, "Destination=203").Pending)
+        Dim sTarget As String = p.WaitFor("CONNECTION", "Update", "Device=203", "State=RINGING", "CallerTel=201", "Cause=TransferInvoked").Value("Connection")
+        p.WaitFor("CONNECTION", "Remove", "Device=202", "Connection=" & sCalled)
+        p.Command("Command=Hangup", "Device=201", "Connection=" & sCaller)
+        p.WaitFor("CONNECTION", "Remove", "Device=203", "Connection=" & sTarget)
         p.Equipment.Disconnect()
     End Sub
 
