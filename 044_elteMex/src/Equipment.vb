@@ -1427,13 +1427,17 @@ HandleError:
             Case "SETACCOUNTCODE"
                 iResult = Mitai.mtSetAccountCode(hConn, hDevice, CStr(Packet.Value("Code")), I)
             Case "TRANSFERBLIND"
+                SyncLock m_Transfers
+                    ' Remembers, per monitor, the call a blind transfer started from. The
+                    ' CONSCALLINVOKED handling in ProcessCallEvent reads this entry to
+                    ' complete the transfer without a second command. It is stored before the
+                    ' call, as that event may come before the call returns.
+                    m_Transfers.Value("X" & hConn) = hDevice
+                End SyncLock
                 iResult = Mitai.mtConsultationCall(hConn, hDevice, iDest, I)
-                If iResult = 0 Then
+                If iResult <> 0 Then
                     SyncLock m_Transfers
-                        ' Remembers, per monitor, the call a blind transfer started from. The
-                        ' CONSCALLINVOKED handling in ProcessCallEvent reads this entry to
-                        ' complete the transfer without a second command.
-                        m_Transfers.Value("X" & hConn) = hDevice
+                        m_Transfers.Value("X" & hConn) = ""
                     End SyncLock
                 End If
 

@@ -90,6 +90,22 @@ Public Class ElteMexTests
         p.Equipment.Disconnect()
     End Sub
 
+    <Fact> Public Sub BlindTransferCompletesOnItsConsultation()
+        Dim p As EquipmentProbe = Monitored("201", "202", "203")
+        p.Command("Command=MakeCall", "Device=201", "Destination=202")
+        Dim sCaller As String = p.WaitFor("CONNECTION", "Update", "Device=201", "State=DIALTONE").Value("Connection")
+        Dim sCalled As String = p.WaitFor("CONNECTION", "Update", "Device=202", "State=RINGING", "CallerTel=201").Value("Connection")
+        p.Command("Command=Answer", "Device=202", "Connection=" & sCalled)
+        p.WaitFor("CONNECTION", "Update", "Device=202", "State=CONNECTED", "Connection=" & sCalled)
+        ' Completed on its consultation call: 203 rings from 201, 202 leaves, and 201's hang-up ends it.
+        Assert.True(p.Command("Command=TransferBlind", "Device=202", "Connection=" & sCalled, "Destination=203").Pending)
+        Dim sTarget As String = p.WaitFor("CONNECTION", "Update", "Device=203", "State=RINGING", "CallerTel=201", "Cause=TransferInvoked").Value("Connection")
+        p.WaitFor("CONNECTION", "Remove", "Device=202", "Connection=" & sCalled)
+        p.Command("Command=Hangup", "Device=201", "Connection=" & sCaller)
+        p.WaitFor("CONNECTION", "Remove", "Device=203", "Connection=" & sTarget)
+        p.Equipment.Disconnect()
+    End Sub
+
     ''' <summary>An agent command as the host sends it.</summary>
     Private Shared Function Agent(p As EquipmentProbe, ParamArray a() As String) As dbResult
         Dim x As New dbPacket("Packet")
