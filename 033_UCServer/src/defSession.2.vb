@@ -68,6 +68,12 @@ Body:
                 Return GetCall(Msg("CallId", ""))
             Case "STARTSERVICE", "STOPSERVICE"
                 Return ServiceCommand(Msg)
+            Case "RESET"
+                ' Reset ends a session: its link is closed, as a refused link is, and its OnClose takes it from the list
+                Dim oReset As dbEntity = GetEntity(Msg("Id", ""))
+                If oReset Is Nothing OrElse oReset.HostSession Is Nothing OrElse oReset.HostSession.m_Socket Is Nothing Then Return New Response("FAILURE", "NOENTITY")
+                oReset.HostSession.m_Socket.Close()
+                Return New Response("SUCCESS")
             Case "UPLOADFILE"
                 ' Files are kept in the server's Files folder; a photo gets a name of its own so users' photos don't clash
                 oPacket.Value("Filename") = IIf(IsTrue(Msg("Photo")), Common.GetGuid(False) & IO.Path.GetExtension(Msg("Name", "")), Common.FileEnd(Msg("Name", "")))
@@ -115,10 +121,14 @@ Body:
         Return New Response("SUCCESS", oPacket)
     End Function
 
-    ''' <summary>StartService/StopService: the service of this machine that Service names (the one that hosts an equipment).</summary>
+    ''' <summary>
+    ''' StartService/StopService: the service of this machine that Service names, or, where Service is an equipment's Id
+    ''' (041's wizard), the one that hosts it: its Service, else the telephony service (038) for a PBX not hosted yet.
+    ''' </summary>
     Private Function ServiceCommand(ByVal Msg As QueueMessage) As Response
         Try
-            Dim oService As New ServiceProcess.ServiceController(Msg("Service", ""))
+            Dim oEquipment As dbEntity = gDefEquipment.GetEntity(Msg("Service", ""))
+            Dim oService As New ServiceProcess.ServiceController(If(oEquipment Is Nothing, Msg("Service", ""), If(Len(oEquipment("Service")) > 0, oEquipment("Service"), "UCTELEPHONY")))
             If UCase(Msg("Command")) = "STARTSERVICE" Then oService.Start() Else oService.Stop()
             Return New Response("SUCCESS")
         Catch ex As Exception

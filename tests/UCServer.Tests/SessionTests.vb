@@ -82,4 +82,32 @@ Public Class SessionTests
       Assert.Contains("<Port>" & ServerFixture.Port & "</Port>", sAnswer)
     End Using
   End Sub
+  <Fact> Public Sub ResetEndsTheNamedSessionOnly()
+    Using a As New Client, u As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sId As String = Client.Value(u.Request("<Command>GetId</Command><Entity>Session</Entity>"), "SessionId")
+      Assert.Contains("<ErrorCode>NOENTITY</ErrorCode>", a.Request("<Command>Reset</Command><Entity>Session</Entity><Id>" & Guid.NewGuid.ToString & "</Id>"))
+      Assert.Contains("<Result>SUCCESS</Result>", a.Request("<Command>Reset</Command><Entity>Session</Entity><Id>" & sId & "</Id>"))
+      Assert.Equal("", u.Request("<Command>Ping</Command><Entity>Session</Entity>"))
+      Dim sList As String = ""
+      For i As Integer = 1 To 20
+        sList = a.Request("<Command>Get</Command><Entity>Session</Entity>")
+        If Not sList.Contains(sId) Then Exit For
+        Threading.Thread.Sleep(250)
+      Next
+      Assert.DoesNotContain(sId, sList)
+      Assert.Contains("<Result>SUCCESS</Result>", sList)
+    End Using
+  End Sub
+
+  ''' <summary>An equipment's Id (the wizard's PBX step) starts and stops the service that hosts it: the telephony service for a new PBX.</summary>
+  <Fact> Public Sub StartServiceTakesAnEquipmentsIdForItsService()
+    Using a As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sEquip As String = Client.Value(a.Request("<Command>Create</Command><Entity>Equipment</Entity><Values><Name>Wizard PBX</Name><ClassType>EP</ClassType><PbxType>Demo</PbxType></Values>"), "Id")
+      Assert.Contains("<Result>SUCCESS</Result>", a.Request("<Command>StartService</Command><Entity>Session</Entity><Service>" & sEquip & "</Service>"))
+      Assert.Contains("<Result>SUCCESS</Result>", a.Request("<Command>StopService</Command><Entity>Session</Entity><Service>UCTELEPHONY</Service>"))
+      Assert.Contains("<ErrorCode>NOTAVAILABLE</ErrorCode>", a.Request("<Command>StopService</Command><Entity>Session</Entity><Service>" & sEquip & "</Service>"))
+    End Using
+  End Sub
 End Class
