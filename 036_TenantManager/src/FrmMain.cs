@@ -540,6 +540,9 @@ namespace TenantManager
             if (txt_filter.Text == Resources.txt_filter_Validated) { return; }
             try
             {
+                // A bound grid refuses to hide the row at its currency position, so the first matching row is made current.
+                var firstMatch = dgv_services.Rows.Cast<DataGridViewRow>().FirstOrDefault(r => (r.Cells["TenantName"].Value as string)?.Contains(filter) == true);
+                dgv_services.CurrentCell = firstMatch?.Cells["TenantName"];
                 foreach (DataGridViewRow row in dgv_services.Rows)
                 {
 

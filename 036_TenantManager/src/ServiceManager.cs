@@ -524,10 +524,22 @@ namespace TenantManager
         {
             try
             {
-                var writer = new System.Xml.XmlTextWriter(p, Encoding.UTF8);
-                foreach (var item in LocalServices)
+                using (var writer = new System.Xml.XmlTextWriter(p, Encoding.UTF8) { Formatting = System.Xml.Formatting.Indented })
                 {
-
+                    writer.WriteStartDocument();
+                    writer.WriteStartElement("Services");
+                    foreach (var item in LocalServices)
+                    {
+                        writer.WriteStartElement("Service");
+                        writer.WriteAttributeString("ServiceName", item.ServiceName);
+                        writer.WriteAttributeString("TenantName", item.TenantName);
+                        writer.WriteAttributeString("DisplayName", item.DisplayName);
+                        writer.WriteAttributeString("ImagePath", item.ImagePath);
+                        writer.WriteAttributeString("Port", item.Port);
+                        writer.WriteAttributeString("DBName", item.DBName);
+                        writer.WriteEndElement();
+                    }
+                    writer.WriteEndDocument();
                 }
 
                 

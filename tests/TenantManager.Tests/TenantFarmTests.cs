@@ -1,9 +1,12 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
+using System.Reflection;
 using System.Windows.Forms;
+using System.Xml.Linq;
 using Microsoft.Win32;
 using Xunit;
 
@@ -79,6 +82,67 @@ namespace TenantManager.Tests
             {
                 listener.Stop();
             }
+        }
+
+        private static Service Tenant(string name, string port) =>
+            new Service { ServiceName = "UCServer-" + name, TenantName = name, DisplayName = "UCServer-" + name, DBName = "uc_" + name,
+                Port = port, ImagePath = "/opt/uc/UCServer.exe -port=" + port + " -dbname=uc_" + name + " -tenantname=" + name };
+
+        [Fact]
+        public void BackupWritesEachTenantOfTheFarmToAClosedFile()
+        {
+            var sm = new TenantFarm("localhost", new Timer()).sm;
+            sm.LocalServices.Clear();
+            sm.LocalServices.Add(Tenant("cst1", "22050"));
+            sm.LocalServices.Add(Tenant("cst2", "22060"));
+            string file = Path.Combine(dir, "backup.xml");
+            typeof(ServiceManager).GetMethod("SaveToFile", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(sm, new object[] { file });
+
+            // Opening it unshared fails while the writer still holds it.
+            using (var stream = new FileStream(file, FileMode.Open, FileAccess.Read, FileShare.None))
+            {
+                var saved = XDocument.Load(stream).Root.Elements().Select(e => string.Join("|", e.Attributes().Select(a => a.Name + "=" + a.Value)));
+                Assert.Equal(sm.LocalServices.Select(t => $"ServiceName={t.ServiceName}|TenantName={t.TenantName}|DisplayName={t.DisplayName}" +
+                    $"|ImagePath={t.ImagePath}|Port={t.Port}|DBName={t.DBName}"), saved);
+            }
+        }
+
+        [Fact]
+        public void FilterShowsOnlyMatchingTenantsWhicheverRowIsCurrent()
+        {
+            var shown = new List<string>();
+            var answer = new Timer { Interval = 100, Enabled = true };
+            answer.Tick += (s, e) =>
+            {
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+                {
+                    shown.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
+                    f.DialogResult = DialogResult.No;
+                }
+            };
+            using (var form = new FrmMain())
+            {
+                form.Show();
+                form.Controls["Farms"].Text = "localhost";
+                ((Button)form.Controls["btnConnect"]).PerformClick();
+                form._serviceManager.LocalServices.Clear();
+                form._serviceManager.LocalServices.Add(Tenant("cst1", "22050"));
+                form._serviceManager.LocalServices.Add(Tenant("cst2", "22060"));
+                var grid = (DataGridView)form.Controls["dgv_services"];
+                Func<string> visible = () => string.Join(",", grid.Rows.Cast<DataGridViewRow>().Where(r => r.Visible).Select(r => r.Cells["TenantName"].Value));
+                shown.Clear();
+
+                foreach (var row in new[] { 0, 1 })
+                {
+                    grid.CurrentCell = grid.Rows[row].Cells["TenantName"];
+                    form.Controls["txt_filter"].Text = "cst2";
+                    Assert.Equal("cst2", visible());
+                    form.Controls["txt_filter"].Text = "";
+                    Assert.Equal("cst1,cst2", visible());
+                }
+                Assert.Empty(shown);
+            }
+            answer.Dispose();
         }
     }
 }
