@@ -31,13 +31,13 @@ L1:
         PostEquipmentInformation("Monitoring: " & sDevice)
         ' Set before the response arrives, so calls made in the meantime are queued.
         MonitorWait = True
+        ' ONLINE means the request was made; it is posted before the request, as the response
+        ' (MONITORDEVICEBEGINRESP, which fills in MonitorId, then QUERYDEVICERESP's ONHOOK) may
+        ' come on the library's thread before the call returns. A refused request ends OFFLINE.
+        PostDeviceEvent("UPDATE", sDevice, New dbValues("State=ONLINE"))
         Rc = CteApi.mtMonitorDeviceBegin(sDevice, MonitorId)
         If Rc <> 0 Then PostEquipmentInformation("Error: " & CteApi.cteGetText("Failure", Rc))
-        If Rc = 0 Then
-            ' ONLINE means the request was accepted. MonitorId is filled in by
-            ' MONITORDEVICEBEGINRESP.
-            PostDeviceEvent("UPDATE", sDevice, New dbValues("State=ONLINE"))
-        Else
+        If Rc <> 0 Then
             PostDeviceEvent("UPDATE", sDevice, New dbValues("State=OFFLINE"))
         End If
         Monitor = CteResult(Rc)

@@ -165,7 +165,13 @@ L1:
         Vars.Value("Device") = sDevice
 
         DebugOutput(sDevice, sEvent & ": " & Vars.OuterXml)
-        System.Threading.ThreadPool.QueueUserWorkItem(AddressOf RaisePoolEvent, Vars)
+        ' As with connections, raised on the calling thread unless m_EventPool is set: pool threads
+        ' could hand a device's events on out of order (a late ONLINE after its ONHOOK).
+        If m_EventPool = True Then
+            System.Threading.ThreadPool.QueueUserWorkItem(AddressOf RaisePoolEvent, Vars)
+        Else
+            RaisePoolEvent(Vars)
+        End If
     End Sub
 
     ''' <summary>

@@ -41,6 +41,20 @@ Public Class NortelTests
         Next
     End Sub
 
+    <Fact> Public Sub EachMonitoredExtensionEndsOnHook()
+        ' The last State handed on for each device, kept before the probe sees the event.
+        Dim Last As New Concurrent.ConcurrentDictionary(Of String, String), Nortel As New ralsaRio.Equipment
+        AddHandler Nortel.EquipmentEvent, Sub(v) If v.Value("Entity") = "DEVICE" AndAlso Len(v.Value("State")) > 0 Then Last(v.Value("Device")) = v.Value("State")
+        Probe = New EquipmentProbe(Nortel, "Ip=127.0.0.1", "ClearDelay=10")
+        Probe.Equipment.Connect()
+        Probe.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
+        ' The query's ONHOOK comes on the library's thread, and may come before the request returns.
+        Monitored(Probe, "201", "202", "203")
+        For Each s As String In {"201", "202", "203"}
+            Assert.Equal(s & " ONHOOK", s & " " & Last(s))
+        Next
+    End Sub
+
     <Fact> Public Sub CallIsMadeAnsweredHeldTransferredJoinedRedirectedAndCleared()
         Dim p As EquipmentProbe = Connected()
         p.WaitFor("EQUIPMENT", "Update", "Values\State=CONNECTED")
