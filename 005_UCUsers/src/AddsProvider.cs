@@ -109,6 +109,7 @@ namespace UCUsers
             catch (Exception ex)
             {
                 log.Fatal("Exception while updating user in AD", ex);
+                throw;
             }
         }
 

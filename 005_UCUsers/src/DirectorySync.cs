@@ -73,7 +73,15 @@ namespace UCUsers
         public void UpdateUserInDirectory(DirectoryUser directoryUser)
         {
             OnLog("UpdateUserInDirectory: " + directoryUser.Id, 1);
-            directoryProvider.UpdateUserInDirectory(directoryUser);
+            try
+            {
+                directoryProvider.UpdateUserInDirectory(directoryUser);
+            }
+            catch (Exception)
+            {
+                // logged by the provider; the directory was not changed
+                return;
+            }
             OnUserUpdate(directoryUser);
         }
 
