@@ -185,6 +185,7 @@ namespace UCUsers
                                         OnLog(string.Format("Existing user updated: {0}", directoryUser.DisplayName), 130);
                                         OnLog(string.Format("ID of existing user: {0}", directoryUser.Id), 0);
                                         directoryUserByGuid[directoryUser.Id] = directoryUser;
+                                        directoryUserByLogon.Remove(cachedDirectoryUser.Logon.ToUpperInvariant());
                                         directoryUserByLogon[directoryUser.Logon.ToUpperInvariant()] = directoryUser;
                                         updateUsers.Add(directoryUser);
                                     }
@@ -211,6 +212,7 @@ namespace UCUsers
                 {
                     log.Fatal("Exception while syncing ADUsers", ex);
                     OnLog("Exception while downloading: " + ex.Message, 131);
+                    deletedGuids.Clear();
                 }
 
                 foreach (Guid? id in deletedGuids)
