@@ -1323,6 +1323,7 @@ namespace UCUsers
                     {
                         log.Fatal("Exception during FormDebug.buttonRemoveUser_Click", ex);
                         this.AddLogRow("Exception while removing user: " + ex.ToString(), false, 4);
+                        this.listViewUsers.SelectedItems[0].Selected = false;
                     }
                 }
             }
@@ -1662,8 +1663,8 @@ namespace UCUsers
                 var thumbnailBytes = e.Item.SubItems["thumbnailPhotoBytes"].Tag as byte[];
                 if (thumbnailBytes != null && thumbnailBytes.Length > 0)
                 {
-                    using (var ms = new System.IO.MemoryStream(thumbnailBytes))
-                        ShowImageTip(Image.FromStream(ms), System.Windows.Forms.Cursor.Position);
+                    var ms = new System.IO.MemoryStream(thumbnailBytes);
+                    ShowImageTip(Image.FromStream(ms), System.Windows.Forms.Cursor.Position);
                 }
             }
         }
