@@ -68,13 +68,13 @@ namespace UCUsers
 
             if (compare == null) return false;
 
-            if (compare.State != null && !State.Equals(compare.State, StringComparison.OrdinalIgnoreCase)) return false;
-            if (compare.Message != null && !Message.Equals(compare.Message, StringComparison.OrdinalIgnoreCase)) return false;
+            if (compare.State != null && !string.Equals(State, compare.State, StringComparison.OrdinalIgnoreCase)) return false;
+            if (compare.Message != null && !string.Equals(Message, compare.Message, StringComparison.OrdinalIgnoreCase)) return false;
             if (compare.From != DateTime.MinValue && !From.Equals(compare.From)) return false;
             if (compare.Until != DateTime.MinValue && !Until.Equals(compare.Until)) return false;
 
-            if (compare.NextState != null && !NextState.Equals(compare.NextState, StringComparison.OrdinalIgnoreCase)) return false;
-            if (compare.NextMessage != null && !NextMessage.Equals(compare.NextMessage, StringComparison.OrdinalIgnoreCase)) return false;
+            if (compare.NextState != null && !string.Equals(NextState, compare.NextState, StringComparison.OrdinalIgnoreCase)) return false;
+            if (compare.NextMessage != null && !string.Equals(NextMessage, compare.NextMessage, StringComparison.OrdinalIgnoreCase)) return false;
             if (compare.NextFrom != default(DateTime) && !NextFrom.Equals(compare.NextFrom)) return false;
             if (compare.NextUntil != default(DateTime) && !NextUntil.Equals(compare.NextUntil)) return false;
 
