@@ -816,8 +816,9 @@ namespace UCUsers
                 {
                     try
                     {
-                        // add user
-                        Add(entity);
+                        // add user, unless it is already known from an earlier connection
+                        if (!Contains(entity.get_Value("ShortName", "").ToString()))
+                            Add(entity);
                     }
                     catch (Exception ex)
                     {
@@ -965,14 +966,17 @@ namespace UCUsers
                             OnLog("Successfully updated UC server user state: " + id.Substring(10), LogLevelDebug);
                             Guid id1 = new Guid(id.Substring(10, id.IndexOf('=') - 10));
                             var user = this[id1];
-                            user.set_Value("Availability", null, id.Substring(id.IndexOf('=') + 1));
-                            var user2 = this[user.get_Value("Upn").ToString()];
-                            if (user2 == null)
+                            if (user != null)
                             {
-                                user2 = this[user.get_Value("ShortName").ToString()];
+                                user.set_Value("Availability", null, id.Substring(id.IndexOf('=') + 1));
+                                var user2 = this[user.get_Value("Upn").ToString()];
+                                if (user2 == null)
+                                {
+                                    user2 = this[user.get_Value("ShortName").ToString()];
+                                }
+                                user2.set_Value("Availability", null, id.Substring(id.IndexOf('=') + 1));
+                                OnUserChanged(user);
                             }
-                            user2.set_Value("Availability", null, id.Substring(id.IndexOf('=') + 1));
-                            OnUserChanged(user);
                         }
                         else
                             OnLog("Failed to update UC server user state: " + evt.OuterXml, LogLevelWarn);
