@@ -151,22 +151,33 @@ namespace UCUsers
 
             OnLog("Listing users from WAAD", 1);
             PagedResults results = null;
+            Microsoft.Azure.ActiveDirectory.GraphClient.Group group = null;
 
             if (!String.IsNullOrEmpty(groupId))
             {
-                Microsoft.Azure.ActiveDirectory.GraphClient.Group group = graphConnection.Get<global::Microsoft.Azure.ActiveDirectory.GraphClient.Group>(groupId);
-                results = graphConnection.GetLinks(group, "members", "");
-            }
-            else
-            {
-                results = graphConnection.List<global::Microsoft.Azure.ActiveDirectory.GraphClient.User>(String.Empty, filterGenerator);
+                group = graphConnection.Get<global::Microsoft.Azure.ActiveDirectory.GraphClient.Group>(groupId);
             }
 
-            foreach (DirectoryObject obj in results.Results)
+            string pageToken = String.Empty;
+            do
             {
-                var user = new DirectoryUser(obj as global::Microsoft.Azure.ActiveDirectory.GraphClient.User);
-                yield return user;
-            }
+                if (group != null)
+                {
+                    results = graphConnection.GetLinks(group, "members", pageToken);
+                }
+                else
+                {
+                    results = graphConnection.List<global::Microsoft.Azure.ActiveDirectory.GraphClient.User>(pageToken, filterGenerator);
+                }
+
+                foreach (DirectoryObject obj in results.Results)
+                {
+                    var user = new DirectoryUser(obj as global::Microsoft.Azure.ActiveDirectory.GraphClient.User);
+                    yield return user;
+                }
+
+                pageToken = results.PageToken;
+            } while (!results.IsLastPage);
         }
 
         void OnLog(string msg, int level = 0)

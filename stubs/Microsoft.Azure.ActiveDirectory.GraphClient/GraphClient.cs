@@ -50,6 +50,8 @@ namespace Microsoft.Azure.ActiveDirectory.GraphClient
     public class PagedResults
     {
         public IList<DirectoryObject> Results { get; } = new List<DirectoryObject>();
+        public string PageToken { get; set; }
+        public bool IsLastPage => string.IsNullOrEmpty(PageToken);
     }
 
     public class GraphConnection
