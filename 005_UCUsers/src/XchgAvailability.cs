@@ -19,6 +19,7 @@ namespace UCUsers
     {
         static readonly ILog log = LogManager.GetLogger(typeof(XchgAvailability));
         private ExchangeService es;
+        private readonly object esLock = new object();
 
         private ServiceHost host = null;
         private ListenService listener;
@@ -346,6 +347,7 @@ namespace UCUsers
 
                 List<Appointment> updatedAppointments = new List<Appointment>();
 
+                Monitor.Enter(this.esLock);
                 try
                 {
                     OnLog(String.Format("Finding next 7 days of appointments for user '{0}'...", user), 1);
@@ -396,7 +398,11 @@ namespace UCUsers
                     log.Fatal("Exception getting next week's appointments of user", e);
                     OnLog("Could not find appointments of user '" + user + "' because: " + e.Message, 132);
                 }
-                this.es.ImpersonatedUserId = null;
+                finally
+                {
+                    this.es.ImpersonatedUserId = null;
+                    Monitor.Exit(this.esLock);
+                }
 
                 this.UpdateAppointmentEvents(user, "CREATE", updatedAppointments.ToArray());
             }
@@ -421,12 +427,19 @@ namespace UCUsers
                 }
                 this.Users.RemoveAll(sub => sub.User == user);
 
-                IEnumerable<ItemId> idsToDelete = from ae in appointmentEvents.FindAll(ae => (ae.User == user))
-                                                  select ae.AppointmentId;
+                IEnumerable<ItemId> idsToDelete;
+                lock (this.appointmentEvents)
+                {
+                    idsToDelete = (from ae in appointmentEvents.FindAll(ae => (ae.User == user))
+                                   select ae.AppointmentId).ToList();
+                }
                 foreach (ItemId id in idsToDelete.Distinct())
                 {
                     this.DeleteAppointmentEvents(user, id);
-                    this.appointments.Remove(id);
+                    lock (this.appointments)
+                    {
+                        this.appointments.Remove(id);
+                    }
                 }
 
                 lock (this.oofs)
@@ -721,13 +734,12 @@ namespace UCUsers
                     }
                 } // lock (this.appointmentEvents)
 
+                List<ItemId> deletedIds = new List<ItemId>();
+                String lastUser = null;
                 foreach (AppointmentEvent dueEvent in dueEvents)
                 {
                     OnLog(String.Format("Due event: {0}", dueEvent.GetDebugString()), 1);
                     this.OnAppointmentBeginEnd(dueEvent);
-
-                    List<ItemId> deletedIds = new List<ItemId>();
-                    String lastUser = dueEvent.User;
 
                     if (!dueEvent.IsStart)
                     {
@@ -738,7 +750,7 @@ namespace UCUsers
                         }
                         OnLog("Unlocked appointments while processing an appointment event");
 
-                        if (!lastUser.Equals(dueEvent.User, StringComparison.OrdinalIgnoreCase))
+                        if (lastUser == null || !lastUser.Equals(dueEvent.User, StringComparison.OrdinalIgnoreCase))
                         {
                             if (deletedIds.Count > 0)
                             {
@@ -755,6 +767,10 @@ namespace UCUsers
 
                     } // if (!dueEvent.IsStart)
                 } // foreach (AppointmentEvent dueEvent in dueEvents)
+                if (deletedIds.Count > 0)
+                {
+                    this.OnAppointmentsDelete(lastUser, deletedIds.ToArray());
+                }
                 if (dueEvents.Count > 0)
                 {
                     this.OnAppointmentEventsUpdate(dueEvents.ToArray(), "DELETE");
@@ -858,6 +874,7 @@ namespace UCUsers
             OofSettings oof = null;
             ImpersonatedUserId uid = new ImpersonatedUserId(ConnectingIdType.SmtpAddress, user);
 
+            Monitor.Enter(this.esLock);
             try
             {
                 lastOp = "calling GetUserOofSettings";
@@ -960,6 +977,10 @@ namespace UCUsers
                 OnLog(String.Format("Could not get OutOf settings for '{0}' while {1} because: {2}",
                         user, lastOp, e.Message), 132);
             }
+            finally
+            {
+                Monitor.Exit(this.esLock);
+            }
 
             return oof;
         }
@@ -967,6 +988,7 @@ namespace UCUsers
         private OofSettings getOofSettingsFromWorkingHours(string user, OofSettings oof)
         {
             string lastOp = "starting to get oof settings from working hours";
+            Monitor.Enter(this.esLock);
             try
             {
                 bool isTodayWorkingDay = false;
@@ -1038,6 +1060,10 @@ namespace UCUsers
             catch (Exception e)
             {
                 log.Fatal("Exceptiongetting working hours while " + lastOp + ", assuming at work", e);
+            }
+            finally
+            {
+                Monitor.Exit(this.esLock);
             }
             return oof;
         }
@@ -1216,9 +1242,12 @@ namespace UCUsers
             Item item = null;
             try
             {
-                this.es.ImpersonatedUserId = uid;
-                item = Item.Bind(this.es, pie.ItemId);
-                this.es.ImpersonatedUserId = null;
+                lock (this.esLock)
+                {
+                    this.es.ImpersonatedUserId = uid;
+                    item = Item.Bind(this.es, pie.ItemId);
+                    this.es.ImpersonatedUserId = null;
+                }
             }
             catch (ServiceResponseException sre)
             {
@@ -1284,6 +1313,7 @@ namespace UCUsers
             bool allAppointmentsAreNew = false;
 
             OnLog("Locking appointments to process a recurring master item event");
+            lock (this.esLock)
             lock (this.appointments)
             {
                 if (this.appointments.ContainsKey(pushedAppointment.Id))
@@ -1453,10 +1483,13 @@ namespace UCUsers
                         Folder folder = null;
                         try
                         {
-                            this.es.ImpersonatedUserId = uid;
+                            lock (this.esLock)
+                            {
+                                this.es.ImpersonatedUserId = uid;
 
-                            folder = Folder.Bind(this.es, pie.ParentFolderId);
-                            this.es.ImpersonatedUserId = null;
+                                folder = Folder.Bind(this.es, pie.ParentFolderId);
+                                this.es.ImpersonatedUserId = null;
+                            }
 
                         }
                         catch (ServiceResponseException sre)
