@@ -46,7 +46,7 @@ namespace UCRecorder
     public bool Equals( Channel ch )
     {
       return (ch != null &&
-              ch.Group.Equals( Group , System.StringComparison.OrdinalIgnoreCase ) &&
+              string.Equals( ch.Group, Group , System.StringComparison.OrdinalIgnoreCase ) &&
               ch.Index == Index);
     }
     /// <summary>
@@ -55,7 +55,7 @@ namespace UCRecorder
     /// <returns>Hash code of the Channel instance</returns>
     public override int GetHashCode()
     {
-      return Index.GetHashCode() + System.StringComparer.OrdinalIgnoreCase.GetHashCode( Group );
+      return Index.GetHashCode() + ( Group == null ? 0 : System.StringComparer.OrdinalIgnoreCase.GetHashCode( Group ) );
     }
 	}
 }
