@@ -488,6 +488,8 @@ namespace UCRecorder
                 {
                     Trace.WriteLine(string.Format("Initializing {0} ERs...", equipments.Count), "ucevent");
 
+                    foreach (IDriver oldRecorder in recorders)
+                        oldRecorder.Stop();
                     recorders = new List<IDriver>(equipments.Count);
                     dbFilter chFilter = new dbFilter();
                     foreach (dbPacket equipment in equipments)
