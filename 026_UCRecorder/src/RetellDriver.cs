@@ -276,7 +276,7 @@ namespace UCRecorder{
                                 try {
                                     if (string.IsNullOrEmpty(p1.get_Value("FILENAME", string.Empty).ToString()) &&
                                         !string.IsNullOrEmpty(p1.get_Value("CONTACTTEL", string.Empty).ToString())) {
-                                        DateTime connstart = DateTime.Parse(p1.get_Value("START", "1970-01-01 00:00:00").ToString() + "+0");
+                                        DateTime connstart = DateTime.Parse(p1.get_Value("START", "1970-01-01 00:00:00").ToString() + "+0").ToUniversalTime();
                                         DateTime time1970 = new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc);
                                         int connDur = Convert.ToInt32(p1.get_Value("DURATIONTOTAL", 0));
 
@@ -377,7 +377,7 @@ namespace UCRecorder{
                 // find existing phonebook entry
                 cmd.CommandText = "SELECT name, edited FROM phonebook WHERE number=@tel";
                 cmd.Parameters.AddWithValue("@tel", tel);
-                SqlDataReader r = cmd.ExecuteReader();
+                using (SqlDataReader r = cmd.ExecuteReader()) {
                 if (!r.HasRows) {
                     r.Close();
                     r.Dispose();
@@ -400,6 +400,7 @@ namespace UCRecorder{
                         r.Close();
                         r.Dispose();
                     }
+                }
                 }
             } catch (Exception ex) {
                 Trace.WriteLine("Exception saving contact: " + ex.Message, "exception");
