@@ -187,12 +187,16 @@ namespace UCRecorder
 
         public void DeviceEnterConnection(Channel channel, string tel)
         {
-            if (!calls.ContainsKey(channel))
+            HyperCall call;
+            lock (calls)
             {
-                Trace.WriteLine(string.Format("Ignoring Enter because no call on channel {0}", channel.ToString()), "driver");
-                return;
+                if (!calls.ContainsKey(channel))
+                {
+                    Trace.WriteLine(string.Format("Ignoring Enter because no call on channel {0}", channel.ToString()), "driver");
+                    return;
+                }
+                call = calls[channel];
             }
-            HyperCall call = calls[channel];
             Trace.WriteLine(string.Format("Number {0} enters call on channel {1}", tel, channel.ToString()), "driver");
 
             if (disableDataInjection)
@@ -211,12 +215,16 @@ namespace UCRecorder
 
         public void SetData(Channel channel, string data)
         {
-            if (!calls.ContainsKey(channel))
+            HyperCall call;
+            lock (calls)
             {
-                Trace.WriteLine(string.Format("Ignoring SetData because no call on channel {0}", channel.ToString()), "driver");
-                return;
+                if (!calls.ContainsKey(channel))
+                {
+                    Trace.WriteLine(string.Format("Ignoring SetData because no call on channel {0}", channel.ToString()), "driver");
+                    return;
+                }
+                call = calls[channel];
             }
-            HyperCall call = calls[channel];
             Trace.WriteLine(string.Format("Data {0} to be saved to call on channel {1}", data, channel.ToString()), "driver");
 
             if (disableDataInjection)
@@ -231,12 +239,16 @@ namespace UCRecorder
 
         public void DeviceLeaveConnection(Channel channel, string tel)
         {
-            if (!calls.ContainsKey(channel))
+            HyperCall call;
+            lock (calls)
             {
-                Trace.WriteLine(string.Format("Ignoring Leave because no call on channel {0}", channel.ToString()), "driver");
-                return;
+                if (!calls.ContainsKey(channel))
+                {
+                    Trace.WriteLine(string.Format("Ignoring Leave because no call on channel {0}", channel.ToString()), "driver");
+                    return;
+                }
+                call = calls[channel];
             }
-            HyperCall call = calls[channel];
             Trace.WriteLine(string.Format("Number {0} leaves call on channel {1}", tel, channel.ToString()), "driver");
 
             if (disableDataInjection)
@@ -313,10 +325,13 @@ namespace UCRecorder
                     return SaveCTIDataResult.Failed;
                 }
                 Channel channel = null;
-                foreach (HyperCall hypercall in calls.Values)
+                lock (calls)
                 {
-                    if (hypercall.Filename.Equals(procStartFilename, StringComparison.OrdinalIgnoreCase))
-                        channel = hypercall.HyperChannel;
+                    foreach (HyperCall hypercall in calls.Values)
+                    {
+                        if (hypercall.Filename.Equals(procStartFilename, StringComparison.OrdinalIgnoreCase))
+                            channel = hypercall.HyperChannel;
+                    }
                 }
                 if (channel != null)
                 {
@@ -348,32 +363,41 @@ namespace UCRecorder
         void HyperWriter(object streamWriter)
         {
             StreamWriter writer = (StreamWriter)streamWriter;
+            Queue queue = this.apiQueue;
 
-            while (hyperRunning)
+            while (hyperRunning && queue == this.apiQueue)
             {
                 string nextCommand = string.Empty;
-                lock (this.apiQueue)
+                lock (queue)
                 {
                     Trace.WriteLine("Waiting for commands", "driver");
-                    if (this.apiQueue.Count == 0)
+                    if (queue.Count == 0)
                     {
-                        Monitor.Wait(this.apiQueue);
+                        Monitor.Wait(queue);
                     }
 
-                    if (!hyperRunning)
+                    if (!hyperRunning || queue != this.apiQueue)
                     {
                         // must be exiting
                         return;
                     }
-                    while (this.apiQueue.Count > 0)
+                    try
                     {
-                        nextCommand = this.apiQueue.Dequeue().ToString();
-                        Trace.WriteLine("Write: " + nextCommand, "driver");
-                        writer.WriteLine(nextCommand);
-                        writer.Flush();
+                        while (queue.Count > 0)
+                        {
+                            nextCommand = queue.Dequeue().ToString();
+                            Trace.WriteLine("Write: " + nextCommand, "driver");
+                            writer.WriteLine(nextCommand);
+                            writer.Flush();
+                        }
+                    }
+                    catch (Exception ex)
+                    {
+                        Trace.WriteLine("Exception in SumihiroDriver.HyperWriter: " + ex.Message, "exception");
+                        return;
                     }
 
-                    Monitor.PulseAll(this.apiQueue);
+                    Monitor.PulseAll(queue);
                 }
             }
             Trace.WriteLine("Command writer thread exiting", "driver");
@@ -426,7 +450,15 @@ namespace UCRecorder
                 {
                     this.LogDeviceInfo(string.Format("Connecting to {0}:{1}", server, port));
                     mTCPClient = new TcpClient(server,Convert.ToInt32(port));
+                    Queue oldQueue = this.apiQueue;
                     this.apiQueue = Queue.Synchronized(new Queue());
+                    if (oldQueue != null)
+                    {
+                        lock (oldQueue)
+                        {
+                            Monitor.PulseAll(oldQueue);
+                        }
+                    }
 
                     // Thread to queue write() contents
                     NetworkStream tcpStream = mTCPClient.GetStream();
@@ -503,12 +535,15 @@ namespace UCRecorder
                         string channelStr = text.Substring(text.IndexOf("=[") + 2, text.IndexOf("].") - text.IndexOf("=[") - 2);
                         Channel channel = new Channel(channelStr.Substring(0, channelStr.IndexOf(';')), int.Parse(channelStr.Substring(channelStr.IndexOf(';') + 1)));
                         Trace.WriteLine("Processing HyperEngine event for channel " + channel.ToString(), "driver");
-                        foreach (HyperCall call in calls.Values)
+                        lock (calls)
                         {
-                            if (call.HyperChannel.Equals(channel))
+                            foreach (HyperCall call in calls.Values)
                             {
-                                ev.CallId = call.Filename;
-                                break;
+                                if (call.HyperChannel.Equals(channel))
+                                {
+                                    ev.CallId = call.Filename;
+                                    break;
+                                }
                             }
                         }
                         if (ev.CallId != null)
@@ -569,27 +604,33 @@ namespace UCRecorder
                         Trace.WriteLine("Disconnected, forcing record resume just in case this channel is paused", "driver");
                         this.ContinueRecording(channel);
                         // remove call from memory
-                        if (calls.ContainsKey(channel))
+                        lock (calls)
                         {
-                            calls.Remove(channel);
-                            Trace.WriteLine("Disconnected causes call removal. There are now " + calls.Count, "calls");
-                        }
-                        else
-                        {
-                            Trace.WriteLine(string.Format("Disconnected unknown call {0}. Ignoring", ev.Filename), "calls");
+                            if (calls.ContainsKey(channel))
+                            {
+                                calls.Remove(channel);
+                                Trace.WriteLine("Disconnected causes call removal. There are now " + calls.Count, "calls");
+                            }
+                            else
+                            {
+                                Trace.WriteLine(string.Format("Disconnected unknown call {0}. Ignoring", ev.Filename), "calls");
+                            }
                         }
                         break;
                     default:
-                        if (!calls.ContainsKey(channel))
+                        lock (calls)
                         {
-                            calls.Add(channel, new HyperCall());
-                            calls[channel].Filename = ev.Filename;
-                            calls[channel].HyperChannel = channel;
-                            Trace.WriteLine(string.Format("Event {0} causes call addition. There are now {1} calls", ev.EventType, calls.Count), "calls");
-                        }
-                        else
-                        {
-                            Trace.WriteLine(string.Format("Event {0} for known call", ev.EventType), "calls");
+                            if (!calls.ContainsKey(channel))
+                            {
+                                calls.Add(channel, new HyperCall());
+                                calls[channel].Filename = ev.Filename;
+                                calls[channel].HyperChannel = channel;
+                                Trace.WriteLine(string.Format("Event {0} causes call addition. There are now {1} calls", ev.EventType, calls.Count), "calls");
+                            }
+                            else
+                            {
+                                Trace.WriteLine(string.Format("Event {0} for known call", ev.EventType), "calls");
+                            }
                         }
                         break;
                 }
