@@ -306,6 +306,7 @@ namespace PartnerGateway
 			if (monitorId == null)
 			{
 				Log(TraceEventType.Warning, msg_MAIN, "Cannot process async monitor with null id.");
+				return;
 			}
 			switch (monitorId.ToUpperInvariant())
 			{
@@ -962,7 +963,7 @@ namespace PartnerGateway
 			// add event to queue
 			try
 			{
-				Log(TraceEventType.Verbose, msg_UC, string.Format("Event {0}.{1}: {2}", sEventCategory, sEventName, xPacket.OuterXml));
+				Log(TraceEventType.Verbose, msg_UC, string.Format("Event {0}.{1}: {2}", sEventCategory, sEventName, (xPacket != null) ? xPacket.OuterXml : string.Empty));
 				if (!eventQueue.IsAddingCompleted)
 				{
 					dbPacket packet = new dbPacket("AsyncEvent");
