@@ -422,7 +422,7 @@ namespace TenantManager
 
         private void configure_Click(object sender, EventArgs e)
         {
-            if (dgv_services.SelectedRows.Count == 0)
+            if (dgv_services.SelectedRows.Count == 0 || _TenantFarm == null)
             {
                 return;
             }
@@ -651,11 +651,12 @@ namespace TenantManager
         {
             try
             {
+                var newFarm = new TenantFarm(servername, statusCheckTimer);
                 if(_TenantFarm != null)
                 {
                     _TenantFarm = null;
                 }
-                _TenantFarm = new TenantFarm(servername, statusCheckTimer);
+                _TenantFarm = newFarm;
                 svrConnected.Text = _TenantFarm.Machinename;
                 _serviceManager = _TenantFarm.sm;
                 // Binding triggers DataBindingComplete, which lays out columns and reapplies the
