@@ -40,7 +40,7 @@ namespace TenantManager
 
             // Else check version
             FileVersionInfo fileInfo = FileVersionInfo.GetVersionInfo(path);
-            string fileVersion = fileInfo.FileVersion;
+            string fileVersion = fileInfo.FileVersion ?? "";
 
             return GalnotecFileVersion(fileVersion);
 
@@ -124,6 +124,7 @@ namespace TenantManager
                 // bound controls.
                 this.Items.Clear();
                 foreach (T item in list) this.Items.Add(item);
+                this.ResetBindings();
             }
         }
     }
