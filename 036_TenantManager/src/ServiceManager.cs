@@ -52,7 +52,7 @@ namespace TenantManager
 			catch (IOException x)
 			{
 				Console.WriteLine("{0}: {1}", x.GetType().Name, x.Message);
-				return;
+				throw;
 			}
 			Initialise();
 			//allows the local services list to be updated on each timer tick, to see if any services have been removed
@@ -442,7 +442,7 @@ namespace TenantManager
             TcpConnectionInformation[] tcpEndPoints = ipProperties.GetActiveTcpConnections();
 			
 			//List of ports currently in use
-            var uniquelocalports = (from tcpi in tcpEndPoints select tcpi.LocalEndPoint.Port).ToList(); 
+            var uniquelocalports = (from tcpi in tcpEndPoints select tcpi.LocalEndPoint.Port).Concat(from l in ipProperties.GetActiveTcpListeners() select l.Port).ToList(); 
 			do
 			{
 				if (uniquelocalports.Contains(ranges + loop))
