@@ -1,4 +1,5 @@
 using System;
+using System.Threading;
 using Microsoft.Exchange.WebServices.Data;
 
 namespace UCUsers
@@ -11,6 +12,7 @@ namespace UCUsers
         /// </summary>
         private string subscribeToUser(string user)
         {
+            Monitor.Enter(this.esLock);
             try
             {
                 this.es.ImpersonatedUserId = new ImpersonatedUserId(ConnectingIdType.SmtpAddress, user);
@@ -29,6 +31,7 @@ namespace UCUsers
             finally
             {
                 this.es.ImpersonatedUserId = null;
+                Monitor.Exit(this.esLock);
             }
         }
     }
