@@ -117,6 +117,7 @@ namespace UCUsers
             catch (Exception ex)
             {
                 log.Fatal("Exception while updating user in WAAD", ex);
+                throw;
             }
         }
 
