@@ -15,7 +15,12 @@ namespace UCUsers.Tests
 
         IEnumerable IDirectoryProvider.FindAll()
         {
-            return directory;
+            // a null entry stands for the directory dropping the query there
+            foreach (DirectoryUser user in directory)
+            {
+                if (user == null) throw new System.Net.WebException("The directory can't be reached.");
+                yield return user;
+            }
         }
 
         void IDirectoryProvider.UpdateUserInDirectory(DirectoryUser directoryUser)
@@ -25,6 +30,51 @@ namespace UCUsers.Tests
         private static DirectoryUser User(int n, bool enabled = true, string department = "")
         {
             return new DirectoryUser(new User { ObjectId = new Guid(n, 0, 0, new byte[8]).ToString(), UserPrincipalName = "u" + n + "@acme.test", AccountEnabled = enabled, Department = department });
+        }
+
+        private DirectorySync Sync(List<string> changes)
+        {
+            var sync = new DirectorySync { LicenseCount = 999 };
+            typeof(DirectorySync).GetProperty("directoryUserByGuid").SetValue(sync, new Dictionary<Guid?, DirectoryUser>());
+            typeof(DirectorySync).GetProperty("directoryUserByLogon").SetValue(sync, new Dictionary<string, DirectoryUser>());
+            typeof(DirectorySync).GetField("directoryProvider", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).SetValue(sync, this);
+            sync.UserCreate += (s, e) => changes.Add("create " + e.User.Logon);
+            sync.UserUpdate += (s, e) => changes.Add("update " + e.User.Logon);
+            sync.UserDelete += (s, e) => changes.Add("delete " + e.Id.Value.ToString().Substring(0, 8));
+            return sync;
+        }
+
+        [Fact]
+        public void SyncThatFailsPartwayDeletesNoUser()
+        {
+            var changes = new List<string>();
+            var sync = Sync(changes);
+            directory = new List<DirectoryUser> { User(1), User(2) };
+            sync.DoSync();
+
+            changes.Clear();
+            directory = new List<DirectoryUser> { User(2), null };
+            sync.DoSync();
+            Assert.Empty(changes);
+            Assert.NotNull(sync["u1"]);
+        }
+
+        [Fact]
+        public void SyncFollowsARenamedLogon()
+        {
+            var changes = new List<string>();
+            var sync = Sync(changes);
+            directory = new List<DirectoryUser> { User(1) };
+            sync.DoSync();
+
+            changes.Clear();
+            var renamed = User(1);
+            renamed.SamAccountName = "ann";
+            directory = new List<DirectoryUser> { renamed };
+            sync.DoSync();
+            Assert.Equal(new[] { "update ann" }, changes);
+            Assert.Null(sync["u1"]);
+            Assert.NotNull(sync["ANN"]);
         }
 
         [Fact]
