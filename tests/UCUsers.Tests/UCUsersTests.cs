@@ -38,6 +38,28 @@ namespace UCUsers.Tests
         }
 
         [Fact]
+        public void UsersAreNotAddedAgainWhenTheListIsFetchedAgain()
+        {
+            Assert.NotNull(service.User("ANN"));
+            int count = service.Users.Count;
+            // as on the server's READY after a reconnect
+            typeof(UCServerUsers).GetMethod("GetUCUsers", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(service.Users, null);
+            SpinWait.SpinUntil(() => service.Users.Count != count, 3000);
+            Assert.Equal(count, service.Users.Count);
+        }
+
+        [Fact]
+        public void AStateAnswerForAUserNoLongerListedEndsTheWait()
+        {
+            service.Users.PendingChanges++;
+            var answer = new UCClient.dbPacket("AsyncResponse");
+            answer.set_Value("Packet\\Result", null, "SUCCESS");
+            typeof(UCServerUsers).GetMethod("ProcessUCResponse", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                .Invoke(service.Users, new object[] { "UserState:" + Guid.NewGuid() + "=BUSY", answer });
+            Assert.Equal(0, service.Users.PendingChanges);
+        }
+
+        [Fact]
         public void DirectorySyncStopsWithoutTheDirectoryLicence()
         {
             using (var admin = new Client(true))
