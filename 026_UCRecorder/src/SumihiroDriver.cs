@@ -473,7 +473,7 @@ namespace UCRecorder
                     while (hyperRunning && mTCPClient.Connected && !sr.EndOfStream)
                     {
                         string inData = sr.ReadLine();
-                        if (!string.IsNullOrEmpty(inData))
+                        if (hyperRunning && !string.IsNullOrEmpty(inData))
                         {
                             Trace.WriteLine(string.Format("Read: {0}", inData), "driver");
                             this.ProcessHyperText(inData);
