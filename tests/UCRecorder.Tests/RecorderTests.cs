@@ -118,6 +118,41 @@ namespace UCRecorder.Tests
         }
 
         [Fact]
+        public void TheEquipmentFetchedAgainStopsTheDriversOfTheFirstFetch()
+        {
+            var recorder = new HyperEngine.Recorder(0, 1);
+            recorder.Start();
+            Type engine = typeof(IDriver).Assembly.GetType("UCRecorder.Engine");
+            engine.GetField("sessUC", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, new Session());
+            MethodInfo gotERs = engine.GetMethod("OnGotERs", BindingFlags.NonPublic | BindingFlags.Static);
+            FieldInfo recorders = engine.GetField("recorders", BindingFlags.NonPublic | BindingFlags.Static);
+            var er = new dbPacket("Entity", "Id=" + Guid.NewGuid() + ",Recorder=HYPER");
+            er.get_SubPacket("DriverSettings", true).set_Value("HyperPort", null, recorder.Port);
+            var ers = new dbPacket("Entities");
+            ers.Append(er);
+            gotERs.Invoke(null, new object[] { ers.SubPackets });
+            IDriver first = ((List<IDriver>)recorders.GetValue(null))[0];
+            int online = 0, updates = 0;
+            first.DevicesOnline += (s, e) => Interlocked.Increment(ref online);
+            first.ConnectionUpdate += (s, e) => Interlocked.Increment(ref updates);
+            first.Start();
+            try
+            {
+                Assert.True(SpinWait.SpinUntil(() => online == 1, 10000));
+                // The server reconnected and is ready again: the equipment comes a second time.
+                gotERs.Invoke(null, new object[] { ers.SubPackets });
+                recorder.StartCall(0, 0, false, "0201", "301");
+                Thread.Sleep(1000);
+                Assert.Equal(0, updates);
+            }
+            finally
+            {
+                first.Stop();
+                recorder.Stop();
+            }
+        }
+
+        [Fact]
         public void ChangesWithinTheCombiningTimeoutGoToTheServerAsOneEvent()
         {
             var listener = new TcpListener(IPAddress.Loopback, 0);
