@@ -51,7 +51,7 @@ namespace UCRecorder {
             if (args.Name.StartsWith("UCClient", StringComparison.InvariantCultureIgnoreCase)) {
                 return Assembly.LoadFile(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "UCClient.dll"));
             }
-            throw new TypeLoadException();
+            return null;
         }
 
         internal static Assembly CurrentDomain_AssemblyResolve(object sender, ResolveEventArgs args) {
