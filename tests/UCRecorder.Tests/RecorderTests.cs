@@ -153,6 +153,16 @@ namespace UCRecorder.Tests
         }
 
         [Fact]
+        public void AnAssemblyTheProgramDoesNotShipIsLeftToTheRuntime()
+        {
+            // The German satellite of the program's resources, which the forms look for under a German culture.
+            Type program = typeof(IDriver).Assembly.GetType("UCRecorder.Program");
+            var satellite = new ResolveEventArgs("UCRecorder.resources, Version=1.0.0.0, Culture=de, PublicKeyToken=null");
+            foreach (string handler in new[] { "CurrentDomain_AssemblyResolve", "CurrentDomain_ReflectionOnlyAssemblyResolve" })
+                Assert.Null(program.GetMethod(handler, BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { null, satellite }));
+        }
+
+        [Fact]
         public void ChangesWithinTheCombiningTimeoutGoToTheServerAsOneEvent()
         {
             var listener = new TcpListener(IPAddress.Loopback, 0);
