@@ -307,6 +307,11 @@ namespace TenantManager
 
         private void newService_Click(object sender, EventArgs e)
         {
+            if (_TenantFarm == null)
+            {
+                return;
+            }
+
             var f = new FrmService(_TenantFarm);
 
             DialogResult res = f.ShowAddService(this);
