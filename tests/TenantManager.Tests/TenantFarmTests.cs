@@ -108,6 +108,14 @@ namespace TenantManager.Tests
         }
 
         [Fact]
+        public void VersionOfAProgramWithoutVersionResourceIsEmpty()
+        {
+            string script = Path.Combine(dir, "UCServer.sh");
+            File.WriteAllText(script, "#!/bin/sh\n");
+            Assert.Equal("", Helpers.GalnotecFileVersionFromPath(script));
+        }
+
+        [Fact]
         public void FilterShowsOnlyMatchingTenantsWhicheverRowIsCurrent()
         {
             var shown = new List<string>();
