@@ -78,8 +78,7 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Constructor", ex2.Message));
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Constructor", ex.Message));
 				ProjectData.ClearProjectError();
 			}
 			try
@@ -122,8 +121,7 @@ namespace BrandingLib
 			catch (Exception ex3)
 			{
 				ProjectData.SetProjectError(ex3);
-				Exception ex2 = ex3;
-				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Constructor", ex2.Message));
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Constructor", ex3.Message));
 				ProjectData.ClearProjectError();
 			}
 		}
@@ -149,8 +147,7 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				Common.DealError(string.Format("@{0}.{1} {2}", Id, "DecryptFile", ex2.Message));
+				Common.DealError(string.Format("@{0}.{1} {2}", Id, "DecryptFile", ex.Message));
 				result = null;
 				ProjectData.ClearProjectError();
 			}
@@ -169,8 +166,7 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				Common.DealError(string.Format("@{0}.{1} {2}", Id, "GetMemoryStream", ex2.Message));
+				Common.DealError(string.Format("@{0}.{1} {2}", Id, "GetMemoryStream", ex.Message));
 				result = null;
 				ProjectData.ClearProjectError();
 			}
@@ -226,7 +222,6 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				color = cDefault;
 				ProjectData.ClearProjectError();
 			}
@@ -258,7 +253,6 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				result = iDefault;
 				ProjectData.ClearProjectError();
 			}
@@ -288,7 +282,6 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				result = iDefault;
 				ProjectData.ClearProjectError();
 			}
@@ -317,7 +310,6 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
 				result = sDefault;
 				ProjectData.ClearProjectError();
 			}
@@ -334,8 +326,7 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Configure", ex2.Message));
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Configure", ex.Message));
 				result = new dbResult("SUCCESS");
 				ProjectData.ClearProjectError();
 			}
@@ -367,8 +358,7 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Initialize", ex2.Message));
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Initialize", ex.Message));
 				result = new dbResult("SUCCESS");
 				ProjectData.ClearProjectError();
 			}
@@ -385,8 +375,7 @@ namespace BrandingLib
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Load", ex2.Message));
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Load", ex.Message));
 				result = new dbResult("SUCCESS");
 				ProjectData.ClearProjectError();
 			}
@@ -410,8 +399,7 @@ namespace BrandingLib
 				catch (Exception ex)
 				{
 					ProjectData.SetProjectError(ex);
-					Exception ex2 = ex;
-					Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Unload", ex2.Message));
+					Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Unload", ex.Message));
 					ProjectData.ClearProjectError();
 				}
 			}
@@ -432,8 +420,7 @@ namespace BrandingLib
 				catch (Exception ex)
 				{
 					ProjectData.SetProjectError(ex);
-					Exception ex2 = ex;
-					Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Dispose", ex2));
+					Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Dispose", ex));
 					ProjectData.ClearProjectError();
 				}
 			}
