@@ -92,10 +92,8 @@ namespace BrandingLib
 					rr = new ResourceReader(GetMemoryStream(input));
 				}
 				System.Collections.IDictionaryEnumerator enumerator = rr.GetEnumerator();
-				int num = 0;
 				while (enumerator.MoveNext())
 				{
-					num = checked(num + 1);
 					string key = enumerator.Key.ToString();
 					string value = enumerator.Value.ToString();
 					dic.Add(key, value);
