@@ -98,28 +98,28 @@ namespace BrandingLib
 					string value = enumerator.Value.ToString();
 					dic.Add(key, value);
 				}
-				string value2 = "";
-				if (dic.TryGetValue(Logid, out value2))
+				string brandingId = "";
+				if (dic.TryGetValue(Logid, out brandingId))
 				{
-					_brandingId = value2;
+					_brandingId = brandingId;
 				}
 				else
 				{
-					if (dic.TryGetValue(company, out value2))
+					if (dic.TryGetValue(company, out brandingId))
 					{
-						_brandingId = value2;
+						_brandingId = brandingId;
 					}
-					string value3 = "";
-					if (dic.TryGetValue(brand, out value3))
+					string brandName = "";
+					if (dic.TryGetValue(brand, out brandName))
 					{
-						_brandingId = _brandingId + "." + value3;
+						_brandingId = _brandingId + "." + brandName;
 					}
 				}
 			}
-			catch (Exception ex3)
+			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex3);
-				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Constructor", ex3.Message));
+				ProjectData.SetProjectError(ex);
+				Common.DealError(string.Format("@ {0}.{1} {2}", Id, "Constructor", ex.Message));
 				ProjectData.ClearProjectError();
 			}
 		}
@@ -184,18 +184,18 @@ namespace BrandingLib
 					{
 						if (value.Contains("#"))
 						{
-							object obj;
-							obj = new ColorConverter().ConvertFromString(value);
-							Color color2;
-							if (obj == null)
+							object converted;
+							converted = new ColorConverter().ConvertFromString(value);
+							Color hexColor;
+							if (converted == null)
 							{
-								color2 = default(Color);
+								hexColor = default(Color);
 							}
 							else
 							{
-								color2 = (Color)obj;
+								hexColor = (Color)converted;
 							}
-							color = color2;
+							color = hexColor;
 						}
 						else if (value.Contains("["))
 						{
@@ -210,8 +210,8 @@ namespace BrandingLib
 								int red = Convert.ToInt32(array[1].Substring(array[1].IndexOf("=") + 1));
 								int green = Convert.ToInt32(array[2].Substring(array[2].IndexOf("=") + 1));
 								int blue = Convert.ToInt32(array[3].Substring(array[3].IndexOf("=") + 1));
-								Color color3 = Color.FromArgb(alpha, red, green, blue);
-								color = color3;
+								Color argbColor = Color.FromArgb(alpha, red, green, blue);
+								color = argbColor;
 							}
 						}
 					}
@@ -262,15 +262,15 @@ namespace BrandingLib
 			int result;
 			try
 			{
-				int result2;
+				int parsed;
 				string value = "";
-				if (dic.TryGetValue(sName.ToUpper(), out value) && Operators.CompareString(value, "", false) != 0 && int.TryParse(value, out result2))
+				if (dic.TryGetValue(sName.ToUpper(), out value) && Operators.CompareString(value, "", false) != 0 && int.TryParse(value, out parsed))
 				{
-					result = result2;
+					result = parsed;
 				}
-				else if (dic.TryGetValue(sName, out value) && Operators.CompareString(value, "", false) != 0 && int.TryParse(value, out result2))
+				else if (dic.TryGetValue(sName, out value) && Operators.CompareString(value, "", false) != 0 && int.TryParse(value, out parsed))
 				{
-					result = result2;
+					result = parsed;
 				}
 				else
 				{
