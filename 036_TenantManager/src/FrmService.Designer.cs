@@ -48,8 +48,8 @@ namespace TenantManager
             }
 
             string spokenlangs = Settings.Default.AddServiceServerLanguages;
-            string[] ALrray = spokenlangs.Split(',');
-            foreach (string lang in ALrray)
+            string[] languages = spokenlangs.Split(',');
+            foreach (string lang in languages)
             {
                 cbo_language.Items.Add(lang);
             }
@@ -77,9 +77,9 @@ namespace TenantManager
                 int locationindex = service.ImagePath.IndexOf(tempExe, StringComparison.InvariantCultureIgnoreCase);
 
                 txt_imagepath.Text = _service.Imagebase;
-                string fullue = _service.ImagePath.Substring(0, locationindex + tempExe.Length);
+                string serviceExePath = _service.ImagePath.Substring(0, locationindex + tempExe.Length);
 
-                txt_version.Text = Helpers.GalnotecFileVersionFromPath(fullue);
+                txt_version.Text = Helpers.GalnotecFileVersionFromPath(serviceExePath);
                 txt_port.Text = _service.Port;
                 txt_database.Text = _service.DBName;
 
@@ -283,11 +283,11 @@ namespace TenantManager
         private bool CheckFolderPath(string path)
         {
             string[] files = Directory.GetFiles(path);
-            string checkmyfolders = $"{path}{Path.DirectorySeparatorChar}{Settings.Default.ServiceExe}";
+            string expectedExePath = $"{path}{Path.DirectorySeparatorChar}{Settings.Default.ServiceExe}";
 
-            bool yepthere = files.Contains(checkmyfolders, StringComparer.InvariantCultureIgnoreCase);
+            bool exeFound = files.Contains(expectedExePath, StringComparer.InvariantCultureIgnoreCase);
 
-            return yepthere;
+            return exeFound;
         }
 
         private void cbServerinstance_SelectedValueChanged(object sender, EventArgs e)
