@@ -220,10 +220,10 @@ namespace TenantManager
             if (result == DialogResult.OK)
             {
                 // Check server folder and it's version
-                bool exePath = CheckFolderPath(seldir.SelectedPath);
+                bool serverFound = CheckFolderPath(seldir.SelectedPath);
 
                 // Return if invalid - nothing good comes from continuing
-                if (!exePath) return;
+                if (!serverFound) return;
 
                 // On submit of the form, just re-construct the service's path.
                 string direxe = $"{seldir.SelectedPath}{Path.DirectorySeparatorChar}{Settings.Default.ServiceExe}";
