@@ -239,7 +239,7 @@ namespace UCUsers
             {
                 while (!stop.WaitOne(0, false))
                 {
-                    UCClient.dbPacket thingie = null;
+                    UCClient.dbPacket ucEvent = null;
                     
                     try
                     {
@@ -256,7 +256,7 @@ namespace UCUsers
 
                         if (queueUCEvents.Count > 0)
                         {
-                            thingie = queueUCEvents.Dequeue().Clone("");
+                            ucEvent = queueUCEvents.Dequeue().Clone("");
                         }
 
                         OnLog("Event dequeued. Pulsing queue");
@@ -268,11 +268,11 @@ namespace UCUsers
                         OnLog("ServiceUCEvents released lock on event queue");
                     }
 
-                    if (thingie != null)
+                    if (ucEvent != null)
                     {
-                        OnPacketDequeued(thingie);
-                        ProcessUC(thingie);
-                        thingie = null;
+                        OnPacketDequeued(ucEvent);
+                        ProcessUC(ucEvent);
+                        ucEvent = null;
                     }
                 }
             }
