@@ -1547,9 +1547,9 @@ namespace UCUsers
                 List<dbPacket> ucUsers = new List<dbPacket>();
                 lock (uc)
                 {
-                    dbPacket[] uucus = new dbPacket[uc.Count];
-                    uc.Copy(ref uucus);
-                    ucUsers.AddRange(uucus);
+                    dbPacket[] ucUserArray = new dbPacket[uc.Count];
+                    uc.Copy(ref ucUserArray);
+                    ucUsers.AddRange(ucUserArray);
                 }
 
                 // so to make a list of users to delete that are no longer in AD, we get the AD User list and if we find the user as we work on the UCUsers list-copy, we remove it from that list instead of copying!
