@@ -348,7 +348,7 @@ namespace UCRecorder
                             evt = queueUCEvents.Dequeue();
                         Monitor.PulseAll(queueUCEvents);
                     }
-                    if ((object)evt != null)
+                    if (evt != null)
                     {
                         // Process event
                         ProcessUCEvent(evt);
@@ -469,7 +469,7 @@ namespace UCRecorder
         {
             try
             {
-                if ((object)equipments == null || equipments.Count == 0)
+                if (equipments == null || equipments.Count == 0)
                 {
                     Trace.WriteLine("No ERs returned. Creating...", "ucevent");
 
@@ -551,7 +551,7 @@ namespace UCRecorder
         {
             try
             {
-                if ((object)channels != null)
+                if (channels != null)
                 {
                     Trace.WriteLine(string.Format("Found {0} DCs for equipment {1}", channels.Count, recorder.ProgramSettings.EquipmentId), "ucevent");
                     foreach (dbPacket channel in channels)
@@ -581,14 +581,14 @@ namespace UCRecorder
             try
             {
                 string pout = string.Empty;
-                if ((object)packet != null)
+                if (packet != null)
                     pout = packet.OuterXml;
                 Trace.WriteLine(string.Format("Event '{0}'.'{1}' received: {2}", eventCategory, eventName, pout), "ucevent");
 
                 dbPacket final = new dbPacket("AsyncEvent");
                 final.set_Value("Category", null, eventCategory);
                 final.set_Value("Name", null, eventName);
-                if ((object)packet != null)
+                if (packet != null)
                     final.Append(packet);
 
                 // Queue event
