@@ -467,7 +467,7 @@ namespace UCUsers
                             item.SubItems["id"].Text = user.Id.ToString();
 
                             this.ensureSubitem(item, "thumbnailPhotoBytes");
-                            item.SubItems["thumbnailPhotoBytes"].Text = (user.ThumbnailPhotoBytes == null ? (string)null : user.ThumbnailPhotoBytes.Length.ToString());
+                            item.SubItems["thumbnailPhotoBytes"].Text = (user.ThumbnailPhotoBytes == null ? null : user.ThumbnailPhotoBytes.Length.ToString());
                             item.SubItems["thumbnailPhotoBytes"].Tag = user.ThumbnailPhotoBytes;
 
                             listViewAD.Items.Add(item);
@@ -629,7 +629,7 @@ namespace UCUsers
                     item.SubItems["disabled"].Text = e.User.Disabled ? "1" : "0";
 
                     this.ensureSubitem(item, "thumbnailPhotoBytes");
-                    item.SubItems["thumbnailPhotoBytes"].Text = (e.User.ThumbnailPhotoBytes == null ? (string)null : e.User.ThumbnailPhotoBytes.Length.ToString());
+                    item.SubItems["thumbnailPhotoBytes"].Text = (e.User.ThumbnailPhotoBytes == null ? null : e.User.ThumbnailPhotoBytes.Length.ToString());
                     item.SubItems["thumbnailPhotoBytes"].Tag = e.User.ThumbnailPhotoBytes;
                 }
                 catch (Exception ex)
@@ -1223,7 +1223,7 @@ namespace UCUsers
                         {
                             return;
                         }
-                        listBoxEvents.Items.Add(string.Format("({0}) {1}", (object)msgLevel, (object)msg));
+                        listBoxEvents.Items.Add(string.Format("({0}) {1}", msgLevel, msg));
                         if (listBoxEvents.Items.Count > 10000)
                         {
                             listBoxEvents.Items.RemoveAt(0);
