@@ -1257,7 +1257,7 @@ namespace PartnerGateway
             try
             {
                 string connectionId = packet.Id;
-                string newState = packet.get_Value("Values\\State", (object)null).ToString();
+                string newState = packet.get_Value("Values\\State", null).ToString();
                 Engine.Log(TraceEventType.Information, 1000 + this.UserNumber, String.Format("Connection '{0}' updated. State is '{1}'", connectionId, newState));
                 CtiObject.UpdateAction(packet);
             }
