@@ -116,7 +116,7 @@ Block1:
 
                 ' "ephone-12 ..." gives Index 12.
                 sValue = Mid(Lines(i), 8)
-                sValue = Left(sValue, InStr(CStr(sValue & " "), CStr(" ")))
+                sValue = Left(sValue, InStr(sValue & " ", " "))
 
                 xExt.Value("Index") = Val(sValue) & ""
 
@@ -129,7 +129,7 @@ Block1:
 
                 ' The appended " MAC:" makes a missing MAC yield an empty value rather than an
                 ' error. The same pattern is used below.
-                sValue = Mid(Lines(i), InStr(CStr(Lines(i) & " MAC:"), CStr(" MAC:"), CompareMethod.Text) + 5)
+                sValue = Mid(Lines(i), InStr(Lines(i) & " MAC:", " MAC:", CompareMethod.Text) + 5)
 
                 sValue = Left(sValue, InStr(sValue & " ", " ") - 1)
 
@@ -141,24 +141,24 @@ Block1:
                 ' after the second space up to the first double space.
                 If Left(Lines(i), 3) = "IP:" Then
                     sValue = Mid(Lines(i), 4)
-                    sValue = Left(sValue, InStr(CStr(sValue & " "), CStr(" ")) - 1)
+                    sValue = Left(sValue, InStr(sValue & " ", " ") - 1)
 
                     xExt.Value("IP") = sValue
 
-                    sValue = Mid(Lines(i), InStr(CStr(Lines(i) & " "), CStr(" ")) + 1)
-                    sValue = Mid(sValue, InStr(CStr(sValue & " "), CStr(" ")) + 1)
-                    sValue = Left(sValue, InStr(CStr(sValue & "  "), CStr("  ")) - 1)
+                    sValue = Mid(Lines(i), InStr(Lines(i) & " ", " ") + 1)
+                    sValue = Mid(sValue, InStr(sValue & " ", " ") + 1)
+                    sValue = Left(sValue, InStr(sValue & "  ", "  ") - 1)
 
                     xExt.Value("Model") = sValue
 
                 ElseIf Left(Lines(i), 9) = "button 1:" Then
-                    sValue = Mid(Lines(i), InStr(CStr(Lines(i) & " number "), CStr(" number "), CompareMethod.Text) + 8)
-                    sValue = Left(sValue, InStr(CStr(sValue & " "), CStr(" ")) - 1)
+                    sValue = Mid(Lines(i), InStr(Lines(i) & " number ", " number ", CompareMethod.Text) + 8)
+                    sValue = Left(sValue, InStr(sValue & " ", " ") - 1)
 
                     ' If button 1 shows no number on its own line, the next line is read.
                     If Len(sValue) = 0 Then
-                        sValue = Mid(Lines(i + 1), InStr(CStr(Lines(i + 1) & " number "), CStr(" number "), CompareMethod.Text) + 8)
-                        sValue = Left(sValue, InStr(CStr(sValue & " "), CStr(" ")) - 1)
+                        sValue = Mid(Lines(i + 1), InStr(Lines(i + 1) & " number ", " number ", CompareMethod.Text) + 8)
+                        sValue = Left(sValue, InStr(sValue & " ", " ") - 1)
                     End If
 
                     xExt.Value("ShortName") = sValue
@@ -169,8 +169,8 @@ Block1:
 
                     xExt.Value("User") = sValue
 
-                    sValue = Mid(Lines(i), InStr(CStr(Lines(i) & " Password: "), CStr(" Password: "), CompareMethod.Text) + 11)
-                    sValue = Left(sValue, InStr(CStr(sValue & " "), CStr(" ")) - 1)
+                    sValue = Mid(Lines(i), InStr(Lines(i) & " Password: ", " Password: ", CompareMethod.Text) + 11)
+                    sValue = Left(sValue, InStr(sValue & " ", " ") - 1)
 
                     xExt.Value("Password") = sValue
                 ElseIf Len(Lines(i)) <= 1 Then
