@@ -316,16 +316,16 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         ' Get the current images
-        picTL = libBranding.GetBrandingImage(CStr(m_Name & "TL"))
-        picT = libBranding.GetBrandingImage(CStr(m_Name & "T"))
-        picTR = libBranding.GetBrandingImage(CStr(m_Name & "TR"))
-        picRT = libBranding.GetBrandingImage(CStr(m_Name & "RT"))
-        picR = libBranding.GetBrandingImage(CStr(m_Name & "R"))
-        picBR = libBranding.GetBrandingImage(CStr(m_Name & "BR"))
-        picB = libBranding.GetBrandingImage(CStr(m_Name & "B"))
-        picBL = libBranding.GetBrandingImage(CStr(m_Name & "BL"))
-        picL = libBranding.GetBrandingImage(CStr(m_Name & "L"))
-        picLT = libBranding.GetBrandingImage(CStr(m_Name & "LT"))
+        picTL = libBranding.GetBrandingImage(m_Name & "TL")
+        picT = libBranding.GetBrandingImage(m_Name & "T")
+        picTR = libBranding.GetBrandingImage(m_Name & "TR")
+        picRT = libBranding.GetBrandingImage(m_Name & "RT")
+        picR = libBranding.GetBrandingImage(m_Name & "R")
+        picBR = libBranding.GetBrandingImage(m_Name & "BR")
+        picB = libBranding.GetBrandingImage(m_Name & "B")
+        picBL = libBranding.GetBrandingImage(m_Name & "BL")
+        picL = libBranding.GetBrandingImage(m_Name & "L")
+        picLT = libBranding.GetBrandingImage(m_Name & "LT")
 
         Dim newBmp As Image = New Bitmap(Me.Width, Me.Height)
         Dim gr As Graphics = Graphics.FromImage(newBmp)
