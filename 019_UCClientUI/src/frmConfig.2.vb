@@ -26,7 +26,7 @@ Partial Public Class frmConfig
         m_Config = xConfig
         m_Caption = sCaption
 
-        m_DevType = libBranding.GetBrandingText("Device", CStr("devUC"))
+        m_DevType = libBranding.GetBrandingText("Device", "devUC")
         ' A "-Demo1" switch anywhere on the command line, matched case-insensitively, overrides
         ' the branded device type.
         If InStr(Command(), "-Demo1", CompareMethod.Text) > 0 Then
