@@ -319,7 +319,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        DebugOutput(1, "lineGetMessage: {0}", CStr(hLineApp & "," & lpLineMessage.ToString & "," & dwTimeout))
+        DebugOutput(1, "lineGetMessage: {0}", hLineApp & "," & lpLineMessage.ToString & "," & dwTimeout)
 
         ' WaitOne runs only when the queue looks empty; a timeout falls through to the check under
         ' the lock and returns LINEERR_OPERATIONFAILED.
@@ -494,7 +494,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        DebugOutput(1, "lineGetProviderList: {0}", CStr(dwAPIVersion & "," & lpProviderList.ToString))
+        DebugOutput(1, "lineGetProviderList: {0}", dwAPIVersion & "," & lpProviderList.ToString)
 
         Dim tmpStruct As New TapiDef.LINEPROVIDERLIST
         tmpStruct.mem = New Char(400) {}
