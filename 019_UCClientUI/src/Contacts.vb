@@ -999,10 +999,10 @@ Error_Handler:
 
         ' Columns holds entries of the form name,displayIndex,width separated by ";". For example,
         ' "colAB4,2,150" sets colAB4 to width 150 at display index 2.
-        For Each sDetail As String In Columns.Split(CType(";", Char))
+        For Each sDetail As String In Columns.Split(";"c)
 
             If Len(sDetail) = 0 Then Continue For
-            sSettings = sDetail.Split(CType(",", Char))
+            sSettings = sDetail.Split(","c)
             xColumn = grdResults.Columns(sSettings(0))
             If xColumn Is Nothing Then Continue For
             ' Width is at least 10. A display index of 0 or less is not applied. An entry with
