@@ -163,7 +163,7 @@ cont:
         Static bDrawClip As Boolean = False
 
         Select Case m.Msg
-            Case &H308      '** WM_DRAWCLIPBOARD
+            Case WM_DRAWCLIPBOARD
                 If bDrawClip Then
                     If ClipDialing Then
                         ClipboardCheck()
@@ -179,7 +179,7 @@ cont:
 
             Case &H30C      '** WM_ASKCBFORMATNAME
 
-            Case &H30D      '** WM_CHANGECBCHAIN
+            Case WM_CHANGECBCHAIN
 
         End Select
 
