@@ -345,7 +345,7 @@ skiperror:
     ' WM_NCLBUTTONDOWN (&HA1) with HTCAPTION (2) makes Windows drag the borderless form as if by a
     ' title bar. The capture must be released first or the message is ignored. Setting m_Moving
     ' lets frmPreview_Move save the corner.
-    SendMessage(Me.Handle, &HA1, 2, 0)
+    SendMessage(Me.Handle, WM_NCLBUTTONDOWN, HTCAPTION, 0)
 
   End Sub
 
