@@ -106,7 +106,7 @@ EH:     DealError(Err.Description & " @ frmTray.ShowState") : Resume Next
             Win32.ReleaseCapture()
             ' Releasing capture and sending a caption hit to the non-client button-down lets
             ' Windows drag the borderless form.
-            Win32.SendMessage(Me.Handle, 161, 2, 0)
+            Win32.SendMessage(Me.Handle, WM_NCLBUTTONDOWN, HTCAPTION, 0)
         End If
 
 restart:    Return
