@@ -15,13 +15,13 @@ SkipErrorHandler:
             Return ""
         End If
 
-        Dim sLhcb As dbEntity
-        sLhcb = gDefConnection.GetEntity("DeviceId", sDevice.Id, "CallId", sCall)
-        If sLhcb Is Nothing Then
+        Dim eConnection As dbEntity
+        eConnection = gDefConnection.GetEntity("DeviceId", sDevice.Id, "CallId", sCall)
+        If eConnection Is Nothing Then
             Return ""
         End If
 
-        Return sLhcb.Id
+        Return eConnection.Id
 
     End Function
 
