@@ -1357,25 +1357,25 @@ L1:
         If m_Debug > 1 Then DiagnosticsOutput(hDevice & ", " & dwMessage & ", " & dwInstance & ", " & dwParam1 & ", " & dwParam2 & ", " & dwParam3)
         Select Case dwMessage
 
-            Case 0 ' LINE_ADDRESSSTATE
+            Case LINE_ADDRESSSTATE
                 ' We take an extension snapshot when the address state changes
                 If gTapiType = "Alcatel" Then Exit Sub
                 Snapshot(Ext)
 
-            Case 12 ' LINE_REPLY
+            Case LINE_REPLY
                 Vars.Value("Event") = "Reply"
                 Vars.Value("dwMessage") = dwMessage
                 Vars.Value("dwInstance") = dwInstance
                 Vars.Value("dwparam1") = dwParam1
                 Vars.Value("dwparam2") = dwParam2
                 Vars.Value("dwparam3") = dwParam3
-            Case 3 ' LINE_CLOSE
+            Case LINE_CLOSE
                 ' Line has closed.
                 lineClose(tDev.hLine)
                 tDev.hLine = 0
                 PostDeviceEvent("Update", Ext, New dbValues("State=OFFLINE"))
 
-            Case 19 ' LINE_CREATE - a new line has been created
+            Case LINE_CREATE ' a new line has been created
                 Dim LineCaps As New LINEADDRESSCAPS
 
                 LineCaps.dwTotalSize = &H1050
@@ -1404,7 +1404,7 @@ L1:
                     If InStr(m_Monitors, "," & Ext & ",", CompareMethod.Text) = 0 Then Exit Sub
                     Threading.ThreadPool.QueueUserWorkItem(AddressOf Monitor_Worker, Ext)
                 End If
-            Case 2 ' LINE_CALLSTATE
+            Case LINE_CALLSTATE
                 ' State change of a call.
                 Select Case dwParam1
                     Case 16384 ' Disconnected
@@ -1478,12 +1478,12 @@ L1:
 
                 ' During dialing on PBXs flagged for no inter-digit handling, CalledTel is blanked
                 ' so that partial numbers are not posted.
-                If gNoInterDigit And dwParam1 = 16 Then
+                If gNoInterDigit And dwParam1 = LINECALLSTATE_DIALING Then
                     Vars.Value("CalledTel") = ""
                 End If
                 ' This runs after GetCallInfo has read the call, because the handle is released
                 ' here and cannot be queried afterwards.
-                If dwParam1 = 1 Then DeallocateCall(hDevice)
+                If dwParam1 = LINECALLSTATE_IDLE Then DeallocateCall(hDevice)
 
                 If sState = "CLEARED" Then
                     ' Cleared events carry m_ClearDelay, which PostConnectionEvent turns into a
@@ -1495,7 +1495,7 @@ L1:
                 ' Val(Id).
                 PostConnectionEvent(Ext, hDevice, sState, Vars)
 
-            Case 1 ' LINE_CALLINFO
+            Case LINE_CALLINFO
                 Select Case dwParam1
                     Case 2048, 4096, 8192
                         GoTo Finished
@@ -1532,10 +1532,10 @@ L1:
                 End If
                 PostConnectionEvent(Ext, hDevice, sState, Vars)
 
-            Case 21 ' LINE_AGENTSPECIFIC
+            Case LINE_AGENTSPECIFIC
                 Vars.Value("Event") = "AgentSpecific"
                 Vars.Value("dwParam1") = dwParam1
-            Case 22 ' LINE_AGENTSTATUS
+            Case LINE_AGENTSTATUS
                 ' dwParam3 says what the new agent state is
                 tDev = GetDevice(hDevice)
                 If Not tDev Is Nothing Then Ext = tDev.Address
@@ -1573,7 +1573,7 @@ L1:
                 End Select
 
 
-            Case 8 ' LINE_LINEDEVSTATE
+            Case LINE_LINEDEVSTATE
                 If gPbxType = "Avaya" Then
                     If dwParam1 = 131072 Then Vars.Value("Event") = "Snapshot"
                 End If
@@ -1586,7 +1586,7 @@ L1:
                         Vars.Value("Event") = "PbxReinit"
                 End Select
 
-            Case 4 ' LINE_DEVSPECIFIC
+            Case LINE_DEVSPECIFIC
                 Dim orig As String
                 Dim DevStr As dbPacket
                 tDev = GetDevice(hDevice)
@@ -1660,21 +1660,21 @@ L1:
         iOffset = &H133
 
         Select Case lpCallInfo.dwReason
-            Case 1 ' Direct
-            Case 16 ' Picked up from another line
+            Case LINECALLREASON_DIRECT
+            Case LINECALLREASON_PICKUP ' Picked up from another line
                 vars.Value("Cause") = "PICKUP"
                 vars.Value("ForceDirection") = "I"
-            Case 32 ' Retrieved from park
+            Case LINECALLREASON_UNPARK ' Retrieved from park
                 vars.Value("Cause") = "UNPARK"
-            Case 64 ' Explicitly redirected
+            Case LINECALLREASON_REDIRECT ' Explicitly redirected
                 vars.Value("Cause") = "REDIRECT"
             Case 512
                 vars.Value("Cause") = "RECALL"
-            Case 256 ' Incoming transfer call
+            Case LINECALLREASON_TRANSFER ' Incoming transfer call
                 vars.Value("Cause") = "TRANSFER"
         End Select
 
-        If (lpCallInfo.dwOrigin And 1) > 0 Then
+        If (lpCallInfo.dwOrigin And LINECALLORIGIN_OUTBOUND) > 0 Then
             vars.Value("Direction") = "O"
         Else : vars.Value("Direction") = "I"
         End If
