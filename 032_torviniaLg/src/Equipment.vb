@@ -1177,7 +1177,7 @@ alles_fout:
 
         Select Case dwMsg
             Case 8
-            Case 25 ' LINE_REMOVE
+            Case LINE_REMOVE
                 If Len(Dev) = 0 Then Exit Sub
                 t = GetDevice(Dev)
                 If t Is Nothing Then Exit Sub
@@ -1188,7 +1188,7 @@ alles_fout:
 
             Case 12
 
-            Case 19 ' LINE_CREATE
+            Case LINE_CREATE
                 ' A created line takes the next free index, m_NumLines before the increment, and
                 ' the provider binds it to dwParam2.
                 NewIndex = m_NumLines
@@ -1290,11 +1290,11 @@ alles_fout:
             ' them matches none of these cases.
             Select Case Line_State
                 Case 500, 12
-                Case 3 ' LINE_CLOSE
+                Case LINE_CLOSE
                     Dim Dev As TapiDevice
                     Dev = GetDevice(sDevice, False) : Dev.Close()
                     PostDeviceEvent("Update", sDevice, New UCClient.dbValues("State=OFFLINE"))
-                Case 8 ' LINE_LINEDEVSTATE
+                Case LINE_LINEDEVSTATE
                     If Line_StateA = 262144 Then
                         PostEquipmentState("DISCONNECTED")
                     ElseIf Line_StateA = 128 And False Then
@@ -1321,15 +1321,15 @@ alles_fout:
                         Case 1048576
                             PostDeviceEvent("Update", sDevice, New UCClient.dbValues("State=OFFLINE"))
                     End Select
-                Case 0 ' LINE_ADDRESSSTATE
+                Case LINE_ADDRESSSTATE
                     Snapshot(sDevice)
-                Case 4 ' LINE_DEVSPECIFIC
+                Case LINE_DEVSPECIFIC
                     DevSpecific(CInt(Line_Ind), CInt(Line_AddressId), CInt(Line_State), CInt(Line_StateA), CInt(Line_StateB), CInt(Line_StateC))
                 Case 501
                 ' LINE_CALLINFO keeps the call's state: the all-ones value hits the empty Case
                 ' below, so only the call details are refreshed.
-                Case 1, 2 ' LINE_CALLINFO, LINE_CALLSTATE
-                    If Line_State = 1 Then
+                Case LINE_CALLINFO, LINE_CALLSTATE
+                    If Line_State = LINE_CALLINFO Then
                         sConn = "UPDATE"
                         Line_StateA = &HFFFFFFFFUI
                     End If
@@ -1348,7 +1348,7 @@ alles_fout:
                     Else
                         Select Case Line_StateA
                             Case &HFFFFFFFFUI
-                            Case 16384 ' LINECALLSTATE_DISCONNECTED
+                            Case LINECALLSTATE_DISCONNECTED
                                 sConn = "DISCONNECTED"
                                 Select Case Line_StateB
                                     Case 128 : Pkt.Value("Cause") = "BADADDRESS"
@@ -1369,26 +1369,26 @@ alles_fout:
                                 ' A disconnect for a call not in the table must not create a new
                                 ' connection entry.
                                 Pkt.Value("_NoCreate") = 1
-                            Case 1 ' LINECALLSTATE_IDLE
+                            Case LINECALLSTATE_IDLE
                                 sConn = "CLEARED"
 
-                            Case 2 ' LINECALLSTATE_OFFERING
+                            Case LINECALLSTATE_OFFERING
                                 sConn = "RINGING"
                                 ' An offered call without a called number is taken as ringing the
                                 ' device itself.
                                 If Len(Pkt.Value("CalledTel")) = 0 Then Pkt.Value("CalledTel") = sDevice
-                            Case 8 ' LINECALLSTATE_DIALTONE
+                            Case LINECALLSTATE_DIALTONE
                                 sConn = "DIALTONE"
                                 Pkt.Value("CallerTel") = sDevice
 
-                            Case 16 ' LINECALLSTATE_DIALING
+                            Case LINECALLSTATE_DIALING
                                 sConn = "DIALING"
 
-                            Case 32 ' LINECALLSTATE_RINGBACK
+                            Case LINECALLSTATE_RINGBACK
                                 sConn = "RINGBACK"
 
                             Case 64 : sConn = "BUSY"
-                            Case 256 ' LINECALLSTATE_CONNECTED
+                            Case LINECALLSTATE_CONNECTED
                                 sConn = "CONNECTED"
                                 Dim ConnA As Connection
 
@@ -1608,37 +1608,37 @@ alles_fout:
         Dim lInfoBase As Integer = 307
 
         Select Case Line_Info.dwOrigin
-            Case 4 ' LINECALLORIGIN_EXTERNAL
+            Case LINECALLORIGIN_EXTERNAL
                 Pkt.Value("Origin") = "EXTERNAL"
-            Case 2 ' LINECALLORIGIN_INTERNAL
+            Case LINECALLORIGIN_INTERNAL
                 Pkt.Value("Origin") = "INTERNAL"
-            Case 1 ' LINECALLORIGIN_OUTBOUND
+            Case LINECALLORIGIN_OUTBOUND
                 Pkt.Value("Origin") = "OUTBOUND"
-            Case 32 ' LINECALLORIGIN_UNAVAIL
+            Case LINECALLORIGIN_UNAVAIL
                 Pkt.Value("Origin") = "UNAVAIL"
-            Case 16 ' LINECALLORIGIN_UNKNOWN
+            Case LINECALLORIGIN_UNKNOWN
                 Pkt.Value("Origin") = "UNKNOWN"
         End Select
 
         Select Case Line_Info.dwReason
-            Case 1
-            Case 16
+            Case LINECALLREASON_DIRECT
+            Case LINECALLREASON_PICKUP
                 Pkt.Value("Cause") = "PICKUP"
                 Pkt.Value("ForceDirection") = "I"
-            Case 32
+            Case LINECALLREASON_UNPARK
                 Pkt.Value("Cause") = "UNPARK"
-            Case 64
+            Case LINECALLREASON_REDIRECT
                 Pkt.Value("Cause") = "REDIRECT"
             Case 512
                 Pkt.Value("Cause") = "RECALL"
-            Case 256
+            Case LINECALLREASON_TRANSFER
                 Pkt.Value("Cause") = "TRANSFER"
         End Select
 
         ' OUT when the outbound bit is set, IN for any other nonzero origin, and no Direction when
         ' the origin is 0.
         If Line_Info.dwOrigin Then
-            If (Line_Info.dwOrigin And 1) > 0 Then
+            If (Line_Info.dwOrigin And LINECALLORIGIN_OUTBOUND) > 0 Then
                 Pkt.Value("Direction") = "OUT"
             Else
                 Pkt.Value("Direction") = "IN"
@@ -1653,13 +1653,13 @@ alles_fout:
         End If
 
         Select Case Line_Status.dwCallState
-            Case 2 ' LINECALLSTATE_OFFERING
+            Case LINECALLSTATE_OFFERING
                 Pkt.Value("QuickState") = "RINGING"
-            Case 8, 16 ' LINECALLSTATE_DIALTONE, LINECALLSTATE_DIALING
+            Case LINECALLSTATE_DIALTONE, LINECALLSTATE_DIALING
                 Pkt.Value("QuickState") = "DIALTONE"
-            Case 1024 ' LINECALLSTATE_ONHOLD
+            Case LINECALLSTATE_ONHOLD
                 Pkt.Value("QuickState") = "HELD"
-            Case 1 ' LINECALLSTATE_IDLE
+            Case LINECALLSTATE_IDLE
                 Pkt.Value("QuickState") = "CLEARED"
                 Return Pkt
             Case Else
@@ -1684,7 +1684,7 @@ alles_fout:
 
             ' For calls not placed by the device, the connected number replaces the caller unless
             ' NoConnectedCorrection is configured.
-            If (Line_Info.dwOrigin And 1) = 0 Then
+            If (Line_Info.dwOrigin And LINECALLORIGIN_OUTBOUND) = 0 Then
                 If gEquipment.gNoConnectedCorrection = False Then
                     Pkt.Value("CallerTel") = sCall
                     Pkt.Value("CallerName") = Pkt.Value("ConnectedName")
