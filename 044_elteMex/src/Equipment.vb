@@ -440,12 +440,12 @@ HandleError:
     ''' <summary>
     ''' Called by the library. It only sets flags, so no teardown happens on the library's thread.
     ''' </summary>
-    Public Sub CommsErrorProc(hPBX As Integer, iNotUsed As Integer)
+    Public Sub CommsErrorProc(hPBX As Integer, iReason As Integer)
 
         If hPBX = m_hPBX1 Then bFail1 = True
         If hPBX = m_hPBX2 Then bFail2 = True
-        Common.DiagnosticsOutput("Comms Error: " & hPBX & ", Data: " & iNotUsed)
-        PostEquipmentInformation("Comms Error: " & hPBX & ", Data: " & iNotUsed)
+        Common.DiagnosticsOutput("Comms Error: " & hPBX & ", Data: " & iReason)
+        PostEquipmentInformation("Comms Error: " & hPBX & ", Data: " & iReason)
 
     End Sub
     Public Sub EventProc1(ByRef pEvent As Mitai.mtEvent, iNotUsed As Integer)

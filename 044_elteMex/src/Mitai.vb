@@ -198,7 +198,7 @@ Public Module Mitai
 	Public Delegate Sub EventProc_Delegate(ByRef pEvent As mtEvent, ByVal iNotUsed As Integer)
 
 	<UnmanagedFunctionPointer(CallingConvention.Cdecl)>
-	Public Delegate Sub CommsErrorProc_Delegate(hPBX As Integer, iNotUsed As Integer)
+	Public Delegate Sub CommsErrorProc_Delegate(hPBX As Integer, iReason As Integer)
 
 #End Region
 
