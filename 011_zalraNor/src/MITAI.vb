@@ -13,7 +13,7 @@ Public Module Mitai
 	''' Unlike the event callback above, this uses the platform default convention. The instance
 	''' passed to mtOpenPBX follows the same lifetime rule.
 	''' </summary>
-	<UnmanagedFunctionPointer(CallingConvention.Winapi)> Public Delegate Sub CommsErrorProc_Delegate(ByVal hPBX As Integer, ByVal iNotUsed As Integer)
+	<UnmanagedFunctionPointer(CallingConvention.Winapi)> Public Delegate Sub CommsErrorProc_Delegate(ByVal hPBX As Integer, ByVal iReason As Integer)
 
 ''' <summary>
 ''' Field order and sizes must match the library's event record, because mtGetEvent and the callback

@@ -4,8 +4,8 @@ Module modMitel
     Public gEquipment As Equipment
     Public gAddrCommsErrorProc As Mitai.CommsErrorProc_Delegate = AddressOf CommsErrorProc
     Public gAddrEventProc1 As Mitai.EventProc_Delegate = AddressOf EventProc1
-    Public Sub CommsErrorProc(ByVal hPBX As Integer, ByVal iNotUsed As Integer)
-        gEquipment.PostEquipmentInformation("Comms Error: " & hPBX & ", Reason: " & iNotUsed)
+    Public Sub CommsErrorProc(ByVal hPBX As Integer, ByVal iReason As Integer)
+        gEquipment.PostEquipmentInformation("Comms Error: " & hPBX & ", Reason: " & iReason)
     End Sub
 
     Public Sub EventProc1(ByRef pEvent As Mitai.mtEvent, ByVal iNotUsed As Integer)
