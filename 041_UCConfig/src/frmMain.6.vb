@@ -58,7 +58,6 @@ StartPage:
 
                 ' Save argument globally to identify new or existing object, since field may be disabled and blank
                 siteSave.Tag = sId
-                ' Bugfix 4338
                 sTemp = dsEquip.FirstEntity.Value("LocationCountryId")
                 If Len(sTemp) > 0 Then
                     SetComboId(siteCountry, sTemp)
@@ -376,7 +375,6 @@ StartPage:
                 ' checkbox state.
                 pbxMUX.Tag = dsEquip.FirstEntity.Value("UseMux", "")
                 pbxIP.Text = dsEquip.FirstEntity.Value("IP")
-                ' BugFix 3348
                 ' Two ipaddresses don't work for PBS, nor for labs @home (only one lab pc with mac address to all subnets)
                 pbxIP2.Text = dsEquip.FirstEntity.Value("IP2")
                 pbxPort.Text = dsEquip.FirstEntity.Value("Port")
@@ -394,7 +392,7 @@ StartPage:
                 Label19.Visible = (Len(GetBrandingText("ConfigPbxType")) = 0)
 
                 If pbxType.SelectedIndex = -1 And Len(dsEquip.FirstEntity.Value("PbxName")) > 0 Then
-                    ' Bugfix 4020: SOLVIMEX IP EDGE takes the place of SOLVIMEXIP Edge which is only for Solvimex IP hot desk
+                    ' SOLVIMEX IP EDGE takes the place of SOLVIMEXIP Edge which is only for Solvimex IP hot desk
                     Select Case UCase(dsEquip.FirstEntity.Value("PbxName"))
                         Case "SOLVIMEX CIX"
                             SetComboText(pbxType, "Solvimex Strata CIX")
@@ -423,7 +421,7 @@ StartPage:
                 pbxDemoExts.Text = dsEquip.FirstEntity.Value("DemoExts")
                 pbxDemoNumbers.Text = dsEquip.FirstEntity.Value("DemoNumbers")
 
-                ' Bugfix 2102: Fake fastcall bug
+                ' Fake fastcall bug
                 pbxFastDevs.Text = dsEquip.FirstEntity.Value("FastcallDevices")
 
                 ' Version
@@ -766,7 +764,7 @@ StartPage:
                 ' Unlike the other status pages, the state text here is passed through QT before
                 ' display.
                 adStatus.Text = QT(dsSysPage.FirstEntity.Value("State", ""))
-                ' Bugfix 4717: Gives an option for just EnableADSync
+                ' Gives an option for just EnableADSync
                 adActivate.Checked = IsTrue(dsSysPage.FirstEntity.Value("EnableADSync"))
                 adMode2.Checked = IsTrue(dsSysPage.FirstEntity.Value("AdAzure"))
                 adDomain.Text = dsSysPage.FirstEntity.Value("ADDomain", "")
