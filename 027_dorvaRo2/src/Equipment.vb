@@ -1243,7 +1243,7 @@ NoMatchByHdle:
 
 		If UCase(sState) = "DIALEDDIGIT" Then   ' Dialed digit
 
-			'----- MULTI-DIGIT BUG AND FORCED DIGIT UPDATE FIXES ADDED IN SCA-374
+			'----- MULTI-DIGIT BUG AND FORCED DIGIT UPDATE FIXES
 			If IsTrue(Vars.Value("Force")) Or UCase(Connections(Seq).Value("State")) <> "CONNECTED" Then
 				Connections(Seq).Value("DialedDigits") = Connections(Seq).Value("DialedDigits") & Vars.Value("Digit")
 				Connections(Seq).Value("_DigitXfer") = "1"
