@@ -32,6 +32,8 @@ Public Class pgmConnection
     Friend Shared NameDataBuffer() As Byte
     Private StillReceiving As Boolean = False
     Private FieldLength As Integer
+    Private PacketChapter As Byte
+    Private PacketPage As Byte
 
     Private updateNameString As String
 
@@ -66,7 +68,7 @@ ErrHandler:
         Connected = False
 
         If dataSocket IsNot Nothing Then
-            If dataSocket.Connected Then dataSocket.Close()
+            dataSocket.Close()
         End If
 
         Exit Sub
@@ -85,6 +87,7 @@ ErrHandler:
                 ProcessConnect(e)
             Case SocketAsyncOperation.Receive
                 ProcessReceive(e)
+                e.Dispose()
             Case SocketAsyncOperation.Send
                 ProcessSend(e)
             Case Else
@@ -130,9 +133,11 @@ ErrHandler:
                 Dim tempPacketBuffer(e.BytesTransferred - 19) As Byte
                 PacketLength = Buffer(10) * 256 + Buffer(11)
 
-                If tempPacketBuffer.Length > 0 Then Array.Copy(Buffer, 18, tempPacketBuffer, 0, e.BytesTransferred - 19)
+                If tempPacketBuffer.Length > 0 Then Array.Copy(Buffer, 18, tempPacketBuffer, 0, e.BytesTransferred - 18)
                 PacketBuffer.AddRange(tempPacketBuffer)
                 FieldLength = Buffer(7)
+                PacketChapter = Buffer(4)
+                PacketPage = Buffer(5)
             Else
                 Dim tempPacketBuffer(e.BytesTransferred - 1) As Byte
                 Array.Copy(Buffer, tempPacketBuffer, e.BytesTransferred)
@@ -144,14 +149,14 @@ ErrHandler:
             Dim startLen As Integer = 0
             Dim extcount As Integer = 0
 
-            If PacketBuffer.Count = PacketLength Then
+            If PacketBuffer.Count >= PacketLength Then
 
-                If Buffer(4) = &H24 And Buffer(5) = &H1 Then
+                If PacketChapter = &H24 And PacketPage = &H1 Then
                     pgmSamsung.ProcessExtID(PacketBuffer, FieldLength) 'deals with extension numbers. 
                     Connected = True
                 End If
 
-                If Buffer(4) = &HFF And Buffer(5) = &HFF Then
+                If PacketChapter = &HFF And PacketPage = &HFF Then
 
 
                     SendData(pgmSamsung.pack.LoadExtensionNumbers)
@@ -160,7 +165,7 @@ ErrHandler:
 
                 End If
                 PacketBuffer.Clear()
-                If Buffer(4) = &H0 And Buffer(5) = &H0 Then
+                If PacketChapter = &H0 And PacketPage = &H0 Then
 
                     Close()
 
@@ -219,7 +224,12 @@ ErrHandler:
             e.SetBuffer(Buffer, 0, Buffer.Length)
             AddHandler e.Completed, AddressOf GotDataEvent
 
-            dataSocket.ReceiveAsync(e)
+            Dim willRaiseEvent As Boolean = True
+            willRaiseEvent = dataSocket.ReceiveAsync(e)
+            If Not willRaiseEvent Then
+                ProcessReceive(e)
+                e.Dispose()
+            End If
         End If
 
         Exit Sub
