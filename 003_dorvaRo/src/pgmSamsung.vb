@@ -34,13 +34,15 @@ ErrHandler:
         ' mrWait is never reset in this module, so once the first change is queued the five-second
         ' wait in AsyncProgram returns at once.
         mrWait.Set()
-        FifoChanges.Enqueue(NxChange)
-        ' Only one worker runs at a time. AsyncProgram clears brunning when it finishes, and calls
-        ' made before then just add to the queue.
-        If brunning = False Then
-            brunning = True
-            Call System.Threading.ThreadPool.QueueUserWorkItem(AddressOf AsyncProgram)
-        End If
+        SyncLock FifoChanges
+            FifoChanges.Enqueue(NxChange)
+            ' Only one worker runs at a time. AsyncProgram clears brunning when it finishes, and calls
+            ' made before then just add to the queue.
+            If brunning = False Then
+                brunning = True
+                Call System.Threading.ThreadPool.QueueUserWorkItem(AddressOf AsyncProgram)
+            End If
+        End SyncLock
         Exit Sub
 ErrHandler:
         Common.DealError(Err.Description & " @ dorvaRo.ProgramChangeName")
@@ -56,7 +58,9 @@ ErrHandler:
 
         Do While FifoChanges.Count > 0
             If conn.Connected Then
-                ChgReq = FifoChanges.Dequeue
+                SyncLock FifoChanges
+                    ChgReq = FifoChanges.Dequeue
+                End SyncLock
                 conn.SendData(UpdateName(ChgReq.sDevice, ChgReq.sName))
 
             Else
@@ -72,7 +76,13 @@ ErrHandler:
         ' LogOut and StartListen run whether the queue was drained or the retries ran out.
         conn.SendData(pack.LogOut)
         conn.StartListen()
-        brunning = False
+        SyncLock FifoChanges
+            brunning = False
+            If FifoChanges.Count > 0 AndAlso RetryCount <= 10 Then
+                brunning = True
+                Call System.Threading.ThreadPool.QueueUserWorkItem(AddressOf AsyncProgram)
+            End If
+        End SyncLock
         Exit Sub
 ErrHandler:
         Common.DealError(Err.Description & " @ dorvaRo.AsyncProgram")
@@ -167,7 +177,7 @@ ErrHandler:
         dataBlock(1) = xItem.sId(1)
         ' The name starts at byte 2, ahead of the fixed bytes at 14 and 15; characters outside
         ' ASCII become "?".
-        System.Array.Copy(Encoding.ASCII.GetBytes(newName), 0, dataBlock, 2, Encoding.ASCII.GetBytes(newName).Length)
+        System.Array.Copy(Encoding.ASCII.GetBytes(newName), 0, dataBlock, 2, Math.Min(Encoding.ASCII.GetBytes(newName).Length, 12))
         dataBlock(14) = &HEE
         dataBlock(15) = &HE1
         Items.AddRange(dataBlock)
