@@ -18,6 +18,7 @@ Module UCCallMatcher
     ''' Slot 0 exists from the start. Empty slots are Nothing and get reused.
     ''' </summary>
     Public Calls(0) As clsCall
+    Public ReadOnly CallsLock As New Object
     Public WithEvents Channels As Entities = Nothing
     Public CurrPath As String = ""
     Public mrQuit As New Threading.ManualResetEvent(False)
@@ -303,7 +304,7 @@ ERROR_SendText:
         Dim iMatch As Integer
 
         'Find calls which need to be matched
-        SyncLock Calls
+        SyncLock CallsLock
             For i = 0 To UBound(Calls)
                 If Calls(i) Is Nothing Then
                     'Ignore
@@ -441,7 +442,7 @@ ERROR_scSession_AsyncMonitor:
             Case "MonCalls"
                 ' REMOVE events also need the Values sub-packet, or they are ignored.
                 If xCall Is Nothing Then Exit Sub
-                SyncLock Calls
+                SyncLock CallsLock
                     iCall = -1
                     For iCall2 = 0 To UBound(Calls)
                         If Calls(iCall2) Is Nothing Then
@@ -598,7 +599,7 @@ ERROR_DiagOutput:
             ' blank number.
             If Call1.CallerTel = Call2.CallerTel Then               'CallerTel matches
                 cpartytotal = 9
-            ElseIf Len(Call1.CallerTel) > 9 And Right(Call1.CallerTel, Len(Call1.CallerTel)) = Call2.CallerTel Then
+            ElseIf Len(Call1.CallerTel) > 9 And Len(Call2.CallerTel) > 0 And Right(Call1.CallerTel, Len(Call2.CallerTel)) = Call2.CallerTel Then
                 cpartytotal = 6
             ElseIf Len(Call1.CallerTel) > 9 And Right(Call1.CallerTel, 6) = Right(Call2.CallerTel, 6) Then
                 cpartytotal = 4 'trailing digits match
