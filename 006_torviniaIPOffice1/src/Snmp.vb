@@ -42,6 +42,7 @@ Module Snmp
         Next i
 
 TidyUpAndExit:
+        If xSnmp IsNot Nothing Then xSnmp.Dispose()
         Return (xDirectory)
 
 HandleError:
