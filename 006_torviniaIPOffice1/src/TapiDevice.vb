@@ -352,7 +352,7 @@ Failed:
                 ' call reaches dial tone, naming m_MakeCall, set here to the original call, as its
                 ' Consultation.
                 iConsult = GetNewCallId()
-                If iConnection < 10000 Then Return New dbResult("FAILURE", "DATAERROR")
+                If iConsult < 10000 Then Return New dbResult("FAILURE", "DATAERROR")
                 m_XferDest = ""
                 SyncLock iCallIds_Sync
                     iResult = TSPI_lineSetupTransfer(RequestId, iConnection, iConsult, m_ConsultCall, IntPtr.Zero)
@@ -396,10 +396,12 @@ Failed:
     ''' Request IDs cycle from 1 to 999 and are never 0, so after 999 the next is 1.
     ''' </summary>
     Public Function RequestId() As Integer
-        Static iRequestId As Integer
-        iRequestId += 1
-        If iRequestId >= 1000 Then iRequestId = 1
-        Return iRequestId
+        Static iRequestId As Integer, oRequestLock As New Object
+        SyncLock oRequestLock
+            iRequestId += 1
+            If iRequestId >= 1000 Then iRequestId = 1
+            Return iRequestId
+        End SyncLock
     End Function
 
     Public Function GetCallInfo(ByVal hDevice As Long) As dbPacket
@@ -559,9 +561,9 @@ Failed:
         ' Calls started here were given an htCall of 10000 or more, and iCallIds(htCall - 10000)
         ' holds the provider handle. This swaps the provider handle back in before the event is
         ' passed on.
-        If htCall > 10000 Then
+        If htCall >= 10000 Then
             Dim j As Integer = htCall - 10000, pkt As dbPacket
-            If j < UBound(iCallIds) Then
+            If j <= UBound(iCallIds) Then
                 SyncLock iCallIds_Sync
                     htCall = iCallIds(j)
                     ' This handles a consultation call reaching dial tone while a transfer
