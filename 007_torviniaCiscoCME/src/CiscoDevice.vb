@@ -299,6 +299,7 @@ L1:
 		On Error GoTo L0
 		GoTo L1
 L0:		DealError(Err.Description & " @ CiscoDevice.ConnectionCommand")
+		Return New dbResult("FAILURE", "UNDERLYING", Err.Description)
 		Resume Next
 L1:
 		Dim lResult As Integer
@@ -450,9 +451,12 @@ L1:
 	''' </summary>
 	Public Function RequestId() As Integer
 		Static lRequestId As Integer = 0
-		lRequestId = lRequestId + 1
-		If lRequestId >= 1000 Then lRequestId = 1
-		Return lRequestId
+		Static lSync As New Object
+		SyncLock lSync
+			lRequestId = lRequestId + 1
+			If lRequestId >= 1000 Then lRequestId = 1
+			Return lRequestId
+		End SyncLock
 	End Function
 
 	Public Function GetCallInfo(hDevice As Long) As dbPacket
