@@ -20,6 +20,10 @@ Public Class Equipment
     ''' Shared counter for all event kinds. It runs 1..100000 and wraps, so 100000 is followed by 1.
     ''' </summary>
     Dim EventNo As Integer = 0
+    ''' <summary>
+    ''' Lock object around the connection table and EventNo.
+    ''' </summary>
+    Private ConnSynch As New Object
     Protected m_Id As String = ""
     Public m_Debug As Integer = 0
     Public m_DebugDir As String = ""
@@ -127,8 +131,10 @@ Block1:
             Vars = Vars.Clone
         End If
 
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        SyncLock ConnSynch
+            EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
+            Vars.Value("EventNo") = EventNo
+        End SyncLock
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "EQUIPMENT"
 
@@ -151,8 +157,10 @@ Block1:
         If Vars Is Nothing Then Vars = New UCClient.dbPacket
         If Len(sDevice) = 0 Then Exit Sub
 
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        SyncLock ConnSynch
+            EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
+            Vars.Value("EventNo") = EventNo
+        End SyncLock
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "DEVICE"
         Vars.Value("Device") = sDevice
@@ -194,6 +202,7 @@ Block1:
 
         Vars.Value("Device") = sDevice
 
+        SyncLock ConnSynch
         Dim i As Integer
         Dim ii As Integer
         Dim sPrevId As String = Vars.Value("PreviousConnection")
@@ -342,6 +351,7 @@ NoPrev:
         Vars.Value("EventNo") = EventNo
         Vars.Value("Entity") = "CONNECTION"
         Vars.Value("Connection") = ConnId
+        End SyncLock
 
         ' Per-connection log at debug level 5 and above. / : * < > are replaced by "_" so the Id
         ' is usable as a file name.
@@ -673,6 +683,7 @@ Block1:
         ConfigTemp = Config
 
         ConfigWindow.ShowDialog()
+        ConfigWindow.Dispose()
 
         Return New UCClient.dbResult("SUCCESS", ConfigTemp)
     End Function
@@ -706,6 +717,7 @@ Block1:
         ' The result stays PENDING. CONNECTED is posted once the directory arrives.
         FetchDirectory()
 
+        If Not Timer60 Is Nothing Then Timer60.Dispose()
         Timer60 = New System.Threading.Timer(AddressOf Timer60_Timer, Nothing, 60000, 60000)
 
         Return New UCClient.dbResult("PENDING")
@@ -749,7 +761,11 @@ Block1:
         End If
 
         Dim xDev As CiscoDevice
-        For Each xDev In Devices.Values
+        Dim xDevs As List(Of CiscoDevice)
+        SyncLock Devices
+            xDevs = New List(Of CiscoDevice)(Devices.Values)
+        End SyncLock
+        For Each xDev In xDevs
             If xDev.State = "OFFLINE" Or xDev.State = "UNKNOWN" Then
                 If Len(gEquipment.m_Exts.Value("Ext" + xDev.Address + "\User")) > 0 Then
                     DiagnosticsOutput("RestartD", xDev.Address)
@@ -773,6 +789,11 @@ Block0:
 Block1:
 
         PostEquipmentInformation("Disconnecting")
+
+        If Not Timer60 Is Nothing Then
+            Timer60.Dispose()
+            Timer60 = Nothing
+        End If
 
         SyncLock Devices
             Dim xDev As CiscoDevice
@@ -919,7 +940,7 @@ Block0:
         Resume Next
 Block1:
         ' Always goes through the asynchronous path.
-        Monitor(sDevice, sClassType, True)
+        Return Monitor(sDevice, sClassType, True)
     End Function
     ''' <summary>
     ''' Creates the device entry if needed. A device with no user in the directory is marked OFFLINE
