@@ -51,6 +51,7 @@ Block1:
 
         Dim xValues As New UCClient.dbPacket("Packet")
         Dim sState As String = ""
+        Dim sCause As String = ""
         Dim sDevice As String = htLine & ""
         Dim bInhibit As Boolean
 
@@ -160,10 +161,10 @@ CallState:
                             sState = "CONFERENCED"
                         Case TapiDef.LINECALLSTATE_ONHOLDPENDCONF
                             sState = "HELDXFER"
-                            xValues.Value("Cause") = "Conference"
+                            sCause = "Conference"
                         Case TapiDef.LINECALLSTATE_ONHOLDPENDTRANSFER
                             sState = "HELDXFER"
-                            xValues.Value("Cause") = "Consultation"
+                            sCause = "Consultation"
                         Case TapiDef.LINECALLSTATE_UNKNOWN
                             sState = "Unknown"
                         Case -1
@@ -175,6 +176,8 @@ CallState:
                     xValues = xDevice.GetCallInfo(htCall)
 
                     If xValues Is Nothing Then GoTo LineExit
+
+                    If Len(sCause) > 0 Then xValues.Value("Cause") = sCause
 
                     If gEquipment.m_Debug > 3 Then DiagnosticsOutput("CallInfo:  " & xValues.DebugOutput)
 
