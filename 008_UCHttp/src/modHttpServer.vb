@@ -242,7 +242,7 @@ over:
                         sFilename = "/config/index.htm"
                         GoTo FileType
                     Else
-                        sHomePage = Replace(sFilename & "index.htm", "//", "/")
+                        sHomePage = Replace(sFilename & "/index.htm", "//", "/")
                     End If
                 End If
                 Response.StatusCode = "302"
@@ -266,7 +266,7 @@ over:
 
 FileType:
             Dim sExt As String = Right(sFilename, 10)
-            Select Case UCase(Mid(sExt, InStr(sExt & ".", ".") + 1))
+            Select Case UCase(Mid(sExt, InStrRev(sExt, ".") + 1))
                 Case "HTML", "HTM", "XML", "JSON"
                     Response.ContentType = "text/html"
                 Case "CSS"
@@ -292,10 +292,10 @@ ReadHtml:
             Else
                 'NOTE: DO NOT USE CURRENT DATE IN THE Expires HEADER!!!
                 'Any time matching the Last-Modified header will probably work, or go into the past.
-                Response.AddHeader("Expires", Format(DateAdd("d", 7, Now), "ddd, dd MMM yyyy hh:mm:ss") & " GMT")
+                Response.AddHeader("Expires", Format(DateAdd("d", 7, Now.ToUniversalTime()), "ddd, dd MMM yyyy HH:mm:ss") & " GMT")
                 If UCase(Left(sFilename, 4)) = "/V1/" Then
                     html.Process(Response, True)
-                    Response.AddHeader("Access-Control-Allow-Origin", Request.Headers("Origin"))
+                    Response.AddHeader("Access-Control-Allow-Origin", "*")
                     Response.AddHeader("Access-Control-Allow-Headers", "content-type, x-access-token, x-refresh-token, x-domain")
                     Response.AddHeader("Access-Control-Allow-Credentials", "true")
                 End If
@@ -358,6 +358,8 @@ over:
             If xResult.Success Then
                 SyncLock scPool
                     If scPool.ContainsKey(sKey) Then
+                        Session.Close()
+                        Session.Dispose()
                         Session = scPool(sKey)
                         GoTo dbOk1
                     Else
@@ -548,6 +550,10 @@ over:
                 Dim iIndex As Integer = 1
                 Dim sItem As String = ""
                 Dim sOpen As String = Left(sValue, 1)
+                If Len(sValue) > 0 AndAlso sOpen <> "{" AndAlso sOpen <> """" Then
+                    sValue = """" & Replace(sValue, ",", """,""") & """"
+                    sOpen = """"
+                End If
                 Dim sClose As String = IIf(sOpen = "{", "}", """")
                 Do While Len(sValue) > 0 And iIndex <= 500
                     If Left(sValue, 1) = sOpen Then
@@ -576,9 +582,15 @@ over:
                 End If
                 xEvent.Value(sParent & sSuffix) = sKey
             Else
-                iLevel = Math.Min(InStr(sText & ",", ","), InStr(sText & "}", "}"))
+                Dim iSkip As Integer = InStr(sText, """")
+                If iSkip > 0 AndAlso Len(Trim(Left(sText, iSkip - 1))) = 0 Then
+                    iSkip = InStr(iSkip + 1, sText & """", """")
+                Else
+                    iSkip = 1
+                End If
+                iLevel = Math.Min(InStr(iSkip, sText & ",", ","), InStr(iSkip, sText & "}", "}"))
                 sValue = Trim(Replace(Left(sText, iLevel - 1), """", ""))
-                sText = Mid(sText, InStr(sText & ",", ",") + 1)
+                sText = Mid(sText, InStr(iSkip, sText & ",", ",") + 1)
                 If xEvent.HasValue(sParent & "\" & sKey & sSuffix) Then
                     sSuffix = IIf(Val(sSuffix) = 0, "2", Val(sSuffix) + 1 & "")
                 End If
