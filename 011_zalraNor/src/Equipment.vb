@@ -33,6 +33,9 @@ Public Class Equipment
     Private m_Buffer As String = ""
     Public Connections(0) As Connection
     Private EventNo As Integer = 0
+    Private mrEventNo As New Object
+    Private mrConn As New Object
+    Private IsInit As Boolean = False
     Protected m_Id As String = ""
     Public m_Debug As Integer = 0
     Public m_DebugDir As String = ""
@@ -87,9 +90,8 @@ ErrorLabel:
     Public Sub Connect_Worker(ByVal state As Object)
         On Error GoTo ErrorLabel
         Dim xResult As New dbPacket, hPBX As UInteger, Result As Integer, hAcd As Integer, hTrunks As Integer, Description As String, Flag As Boolean = False
-        ' IsInit is static, so mtInit runs once per process, and again only after a failed attempt
-        ' resets it.
-        Static IsInit As Boolean = False
+        ' IsInit is kept on the instance, so mtInit runs once, and again only after a failed
+        ' attempt or Disconnect resets it.
         If m_Connecting Then Exit Sub
         ' While this runs, m_Connecting makes Connect and Disconnect return WRONGSTATE.
         m_Connecting = True
@@ -217,6 +219,7 @@ ErrorLabel:
         m_Quit = True
         ' The returned result reflects only mtShutdown.
         Result = Mitai.mtShutdown()
+        IsInit = False
         If Result = 0 Then
             Return New dbResult("SUCCESS")
         Else
@@ -394,6 +397,8 @@ ErrorLabel:
                 RetryNo += 1
                 If RetryNo >= 4 Then
                     PostEquipmentInformation("Directory stalled: aborted")
+                    m_Session.Close()
+                    If Not m_SessionOut Is Nothing Then m_SessionOut.Close()
                     Exit Sub
                 End If
                 If RetryNo / 2 = Int(RetryNo / 2) Then
@@ -592,9 +597,9 @@ Case9210:
                     xA = "(type " & lType & ")"
                 End If
                 If Result = 0 Then
-                    PostEquipmentInformation("Monitor success: " & sDevice & ":" & ChrW(64 + i) & " " & xA)
+                    PostEquipmentInformation("Monitor success: " & sDevice & "  " & xA)
                 Else
-                    PostEquipmentInformation("Monitor fail: " & sDevice & ":" & ChrW(64 + i) & " " & xA & " - " & Mitai.mtGetText(2012, Result))
+                    PostEquipmentInformation("Monitor fail: " & sDevice & "  " & xA & " - " & Mitai.mtGetText(2012, Result))
                     PostDeviceEvent("Update", sDevice, New UCClient.dbPacket("Packet", "State=OFFLINE"))
                 End If
                 SyncLock m_Monitors
@@ -652,6 +657,8 @@ ErrorLabel:
             xResult = New UCClient.dbPacket
             xResult.Value("State") = "OFFLINE" : xResult.Value("AgentState") = "LOGGEDOUT"
             PostDeviceEvent("Update", sAgent, xResult)
+            m_Agents.Value("a" & sAgent) = ""
+            sAgent = ""
         End If
         m_Agents.Value("d" & sDevice) = sAgent
         m_Agents.Value("a" & sAgent) = sDevice
@@ -684,6 +691,7 @@ ErrorLabel:
     Public Function Unmonitor(ByVal sDevice As String, ByVal sUserId As String) As UCClient.dbResult Implements UCClient.Interfaces.IEquipment.Unmonitor
         On Error GoTo ErrorLabel
         Dim hDevice As Integer, Result As Integer
+        Dim xData As String = Space(600), lnType As Integer, i As Integer
 
         ' The map entries are cleared before the monitor is stopped, so events still arriving for
         ' the handle no longer resolve to the device. A device never monitored gives handle 0, and
@@ -697,11 +705,33 @@ ErrorLabel:
             Result = Mitai.mtStopMonitorDeviceFeatures(hDevice)
             Result = Mitai.mtStopMonitor(hDevice)
         End If
+        ' Intersect monitors ("device:entry") and group member monitors ("device:index") are
+        ' stopped as well.
+        Result = Mitai.mtTranslateAll(m_hPBX, sDevice, lnType, xData)
+        For i = 1 To lnType
+            StopSubMonitor(sDevice & ":" & Replace(Replace(ZTrim(Left(xData, 32)), "*", "_"), "#", "_"))
+            xData = Mid(xData, 37)
+        Next
+        i = 0
+        While Len(m_Monitors.Value("Dev" & sDevice & ":" & i, "")) > 0
+            StopSubMonitor(sDevice & ":" & i)
+            i += 1
+        End While
         Return New dbResult("SUCCESS")
 ErrorLabel:
         DealError(Err.Description & " @ Unmonitor")
         Resume Next
     End Function
+
+    Private Sub StopSubMonitor(ByVal sKey As String)
+        Dim hMon As Integer
+        SyncLock m_Monitors
+            hMon = m_Monitors.Value("Dev" & sKey, 0)
+            m_Monitors.Value("Dev" & sKey) = ""
+            m_Monitors.Value("Mon" & hMon) = ""
+        End SyncLock
+        If hMon Then Mitai.mtStopMonitor(hMon)
+    End Sub
 
     Public Function AgentCommand(ByVal Packet As dbPacket) As dbResult Implements UCClient.Interfaces.IEquipment.AgentCommand
         On Error GoTo ErrorLabel
@@ -1668,8 +1698,7 @@ ErrorLabel:
             Vars = Vars.Clone("")
         End If
 
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        Vars.Value("EventNo") = NextEventNo()
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "EQUIPMENT"
 
@@ -1689,8 +1718,7 @@ ErrorLabel:
         If Vars Is Nothing Then Vars = New UCClient.dbPacket
         If Len(sDevice) = 0 Then Exit Sub
 
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        Vars.Value("EventNo") = NextEventNo()
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "DEVICE"
         Vars.Value("Device") = sDevice
@@ -1738,6 +1766,7 @@ ErrorLabel:
         ' After this block, i always points at the slot for ConnId, whether that slot was found,
         ' renamed, reused or newly created.
         If Len(ConnId) > 0 Then
+            SyncLock mrConn
             NotFound = 0
             For i = 1 To UBound(Connections)
                 If Connections(i).Id = ConnId Then Exit For
@@ -1825,7 +1854,7 @@ Disqualification:
                 Connections(i).Value("Device") = sDevice
                 Connections(i).Created = Now()
             End If
-
+            End SyncLock
         End If
 
         ' A HIDDEN connection swallows every further event except CLEARED.
@@ -1892,8 +1921,7 @@ Disqualification:
 
         ' EventNo runs from 1 to 100000 and then starts again at 1. The same counter numbers
         ' equipment, device and connection events.
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        Vars.Value("EventNo") = NextEventNo()
         Vars.Value("Entity") = "CONNECTION"
         Vars.Value("Connection") = ConnId
 
@@ -1970,6 +1998,13 @@ ErrorLabel:
         DealError(Err.Description & "  @  RaisePoolEvent")
         Resume Next
     End Sub
+
+    Private Function NextEventNo() As Integer
+        SyncLock mrEventNo
+            EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
+            Return EventNo
+        End SyncLock
+    End Function
 
     Public Sub RaiseDelayEvent(ByVal state As Object)
         On Error GoTo ErrorLabel
