@@ -13,12 +13,14 @@ Public Class Equipment
     Public Event EquipmentEvent(ByVal Packet As UCClient.dbPacket) Implements UCClient.Interfaces.IEquipment.EquipmentEvent
     Public Connections(0) As Connection
     Private EventNo As Integer = 0
+    Private ConnSynch As New Object
     Protected m_Id As String = ""
     Public m_Debug As Integer = 0
     Public m_DebugDir As String = ""
     Friend m_Config As New dbPacket
     Private MonitorWait As Boolean = False
     Private MonitorTodo As String = ""
+    Private MonitorSynch As New Object
     Private SnapshotWait As Boolean = False
     Private SnapshotTodo As String = ""
     Private m_Disconnect As Boolean = False
@@ -64,8 +66,10 @@ N:      Common.DealError(Err.Description & " @ PostEquipmentState")
             Vars = Vars.Clone("")
         End If
         ' The event counter runs 1 to 100000 and then wraps to 1.
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        SyncLock ConnSynch
+            EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
+            Vars.Value("EventNo") = EventNo
+        End SyncLock
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "EQUIPMENT"
         DebugOutput("Event", sEvent & ": " & Vars.OuterXml)
@@ -79,8 +83,10 @@ N:      Common.DealError(Err.Description & " @ PostEquipmentEvent")
         ' Unlike PostEquipmentEvent, the caller's packet itself is stamped and queued.
         If Vars Is Nothing Then Vars = New dbPacket
         If Len(sDevice) = 0 Then Exit Sub
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        SyncLock ConnSynch
+            EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
+            Vars.Value("EventNo") = EventNo
+        End SyncLock
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "DEVICE"
         Vars.Value("Device") = sDevice
@@ -92,6 +98,7 @@ N:      Common.DealError(Err.Description & " @ PostDeviceEvent")
     End Sub
     Public Sub PostConnectionEvent(ByVal sDevice As String, ByVal ConnId As String, ByVal sState As String, Optional ByVal Vars As dbPacket = Nothing)
         On Error GoTo N
+        SyncLock ConnSynch
         If Len(sDevice) = 0 Or Len(ConnId) = 0 Then Exit Sub
         If Vars Is Nothing OrElse Vars.Valid = False Then Vars = New dbPacket Else Vars = Vars.Clone("")
 
@@ -230,6 +237,7 @@ NotUseConnection:
         Vars.Value("EventNo") = EventNo
         Vars.Value("Entity") = "CONNECTION"
         Vars.Value("Connection") = ConnId
+        End SyncLock
         ' Above debug level 4, each connection gets its own trace file. Characters that are not
         ' valid in file names are replaced by "_". The wildcard id "*" is never traced.
         If m_Debug > 4 And ConnId <> "*" Then
@@ -319,6 +327,7 @@ N:      Common.DealError(Err.Description & "  @  RaiseDelayCommand")
         If Len(sDigits) = 0 Then Exit Sub
         Dim wait As New Threading.ManualResetEvent(False)
         wait.WaitOne(3000, False)
+        wait.Close()
         ' The 3 second pause lets more digits arrive. Each digit schedules its own worker.
         ' Example: "12" then "3" within the pause; the first worker sees length 3, not 2, and
         ' leaves, and the last worker posts "123".
@@ -365,6 +374,7 @@ N:      Common.DealError(Err.Description & "  @  basGlobal.AlphaOnly")
         ' proceeds. Later calls are queued as "device,class;" and return True. "#Next" pops the
         ' oldest entry. Example: a queue of "201,DE;202,;" yields "201" with class "DE". An empty
         ' queue clears the flag and returns True.
+        SyncLock MonitorSynch
         If sDevice = "#Next" Then
             sDevice = Left(MonitorTodo, InStr(MonitorTodo & ";", ";") - 1)
             MonitorTodo = Mid(MonitorTodo, InStr(MonitorTodo & ";", ";") + 1)
@@ -380,6 +390,7 @@ N:      Common.DealError(Err.Description & "  @  basGlobal.AlphaOnly")
         End If
         MonitorWait = True
         Return False
+        End SyncLock
 N:      Common.DealError(Err.Description & " @ Equipment.MonitorWaitCheck")
         Resume Next
     End Function
@@ -538,6 +549,7 @@ N:      Common.DealError(Err.Description & " @ Connect")
         Dim rc As Integer
         ' The handle is preset to -1 so that a failed open can be detected by the handle still
         ' being -1. It is reset to 0 afterwards, which lets a later Connect try again.
+        Dim iGeneration As Integer = Interlocked.Increment(m_Generation)
         m_hPbx = -1
         m_Quit = False
         PostEquipmentInformation("Connecting to TSAPI: " & m_Ip)
@@ -559,7 +571,7 @@ N:      Common.DealError(Err.Description & " @ Connect")
         PostEquipmentInformation("Monitor trunks: " & CStr(rc))
         PostEquipmentInformation("Connected to TSAPI server")
         Dim sBuff As String, sPriv As String
-        While Not m_Quit
+        While Not m_Quit AndAlso iGeneration = m_Generation
             ' Poll for an event from TSAPI.
             Array.Clear(Data, 0, 4000)
             ' The private buffer is cleared before each poll. The two preset bytes have to be
@@ -586,7 +598,7 @@ N:      Common.DealError(Err.Description & " @ Connect")
                 For i = 0 To lPrivLen - 1
                     sBuff = sBuff & ChrW(Data(i))
                 Next
-                For i = 0 To lPrivLen - 1
+                For i = 0 To UBound(Priv)
                     sPriv = sPriv & ChrW(Priv(i))
                 Next
                 SyncLock local
@@ -1218,7 +1230,7 @@ N:      Common.DealError(Err.Description & " @ Disconnect")
                     Else
                         ErrCode = Tsapi.cstaSetDoNotDisturb(m_hPbx, NextInvokeId("SetDnd:" & sDevice), Packet.Value("Device"), True, 0)
                     End If
-                    Tsapi.cstaQueryDoNotDisturb(m_hPbx, Val(sDevice), sDevice, 0)
+                    Tsapi.cstaQueryDoNotDisturb(m_hPbx, NextInvokeId("GetDND:" & sDevice), sDevice, 0)
                 End If
             Case "FORWARD"
                 Dim sDevice As String = Packet.Value("Device")
@@ -1230,7 +1242,7 @@ N:      Common.DealError(Err.Description & " @ Disconnect")
                 Else
                     ErrCode = Tsapi.cstaSetForwarding(m_hPbx, NextInvokeId("SetForward:" & sDevice), Packet.Value("Device"), 0, True, Packet.Value("State"), 0)
                 End If
-                ErrCode = Tsapi.cstaQueryForwarding(m_hPbx, Val(sDevice), sDevice, 0)
+                If ErrCode = 0 Then ErrCode = Tsapi.cstaQueryForwarding(m_hPbx, Val(sDevice), sDevice, 0)
             Case Else
                 Return New dbResult("FAILURE", "COMMANDNOTSUPPORTED")
         End Select
@@ -1349,7 +1361,7 @@ N:      Common.DealError(Err.Description & " @ Snapshot")
         If lIndex = -1 Then
             Return New dbResult("FAILURE")
         Else
-            Dim ErrCode As Integer = Tsapi.cstaMonitorStop(m_hPbx, Val(sDevice), lIndex, 0)
+            Dim ErrCode As Integer = Tsapi.cstaMonitorStop(m_hPbx, NextInvokeId("MonitorStop:" & sDevice), lIndex, 0)
         End If
         Return New dbResult("PENDING")
 N:      Common.DealError(Err.Description & " @ Unmonitor")
@@ -1644,7 +1656,7 @@ N:      Common.DealError(Err.Description & "  @  ProcessDirectory")
             ' Each request records "Kind:device". ProcessTsapi removes the entry when the reply
             ' arrives and uses it to route the reply. An empty id reserves a number without
             ' recording it.
-            If Len(sRequestId) > 0 Then Me.Requests.Add(InvokeId, sRequestId)
+            If Len(sRequestId) > 0 Then Me.Requests(InvokeId) = sRequestId
         End SyncLock
         If m_Debug >= 5 Then Common.DiagnosticsOutput("InvokeId:  " & CStr(InvokeId) & " = " & sRequestId)
         Return InvokeId
@@ -1665,6 +1677,7 @@ N:      Common.DealError(Err.Description & "  @  NextInvokeId")
     Private m_Ip As String = ""
     Private m_Sleep As Integer = 1
     Private m_Quit As Boolean = False
+    Private m_Generation As Integer = 0
     ''' <summary>
     ''' The agent and group lists start and end with commas, so ",x," finds whole entries.
     ''' </summary>
