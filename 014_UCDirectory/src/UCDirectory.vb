@@ -9,6 +9,7 @@ Module UCDirectory
     Public Directories As New Generic.Dictionary(Of String, DirectoryHost)
     Public CurrPath As String = ""
     Public WithEvents Timer30 As Threading.Timer
+    Private mTimerBusy As Integer = 0
     Public mrQuit As New Threading.ManualResetEvent(False)
     Sub Main()
         ' The handler logs the error and resumes at the statement after the one that failed. A
@@ -169,8 +170,13 @@ derr:
         Resume Next
 lSkipErr:
 
+        If Interlocked.CompareExchange(mTimerBusy, 1, 0) <> 0 Then Return
         Dim hst As DirectoryHost
-        For Each hst In Directories.Values
+        Dim hosts As Generic.List(Of DirectoryHost)
+        SyncLock Directories
+            hosts = New Generic.List(Of DirectoryHost)(Directories.Values)
+        End SyncLock
+        For Each hst In hosts
             If hst Is Nothing Then
 
             ElseIf hst.Loaded = False Then
@@ -183,6 +189,7 @@ lSkipErr:
                 hst.Load()
             End If
         Next
+        Interlocked.Exchange(mTimerBusy, 0)
     End Sub
 
 
@@ -281,9 +288,17 @@ lSkipErr:
                 End If
 
             Case "DISCONNECTED"
-                ' A fresh dictionary is assigned. The next CONNECTED event rebuilds it from the
-                ' Dirlist rows.
-                Directories = New Generic.Dictionary(Of String, DirectoryHost)
+                ' A fresh dictionary is assigned and the old hosts are unloaded. The next
+                ' CONNECTED event rebuilds it from the Dirlist rows.
+                Dim oldDirs As Generic.Dictionary(Of String, DirectoryHost) = Directories
+                SyncLock oldDirs
+                    Directories = New Generic.Dictionary(Of String, DirectoryHost)
+                End SyncLock
+                For Each oldHst As DirectoryHost In oldDirs.Values
+                    If oldHst IsNot Nothing Then
+                        oldHst.Unload()
+                    End If
+                Next
 
         End Select
     End Sub
@@ -487,7 +502,12 @@ lSkipErr:
         If Directories.ContainsKey(sId) Then
             Dim DirectoryHost As DirectoryHost = Directories(sId)
 
-            Directories.Remove(sId)
+            SyncLock Directories
+                Directories.Remove(sId)
+            End SyncLock
+            If DirectoryHost IsNot Nothing Then
+                DirectoryHost.Unload()
+            End If
 
         End If
 
