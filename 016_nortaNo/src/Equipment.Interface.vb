@@ -53,6 +53,7 @@ ErrorHandler:
         ' frmConfig edits ConfigTemp while the dialog is open, and the edited packet is returned.
         ConfigTemp = Config
         frmTmp.ShowDialog()
+        frmTmp.Dispose()
         Return New dbResult("SUCCESS", ConfigTemp)
 
 ErrorHandler:
@@ -87,6 +88,7 @@ ErrorHandler:
         ' Slot 0 is never used. Every loop over m_Devices starts at index 1.
         ReDim m_Devices(0)
 
+        m_Quit = False
         ThreadPool.QueueUserWorkItem(AddressOf KeepAlive_Worker, Nothing)
 
         PostEquipmentInformation("Connected")
@@ -100,7 +102,8 @@ ErrorHandler:
 ErrorHandler:
         sErr = Err.Description
         DealError(sErr & " @ Connect")
-        Resume Next
+        If m_aTcpListen IsNot Nothing Then m_aTcpListen.Stop()
+        Return New dbResult("FAILURE", sErr)
 
     End Function
 
@@ -139,20 +142,24 @@ ErrorHandler:
         If Not (aUdp Is Nothing) Then
 
             udpreceiveBuf = aUdp.EndReceive(Result, ServerEp)
+            Dim bReadError As Boolean = bError
+            bError = False
+            If bReadError Then DealError("Connection reset  @  ReceiveUdpData")
+            If bReadError AndAlso m_Quit Then Exit Sub
             ' Receiving is re-armed before this datagram is processed, so the next one can arrive
             ' meanwhile.
             m_UDP.BeginReceive(AddressOf asyncReceiveUdpData, m_UDP)
-            ' bError is set by the handler if EndReceive or the re-arm raised. One more re-arm is
+            ' bError is set by the handler if the re-arm raised. One more re-arm is
             ' tried, and RESTARTING is reported only if that also fails.
             If bError Then
                 bError = False
-                DealError("Connection reset  @  ReceiveUdpData")
                 m_UDP.BeginReceive(AddressOf asyncReceiveUdpData, m_UDP)
                 If bError Then
                     DealError("Connection restarted  @  ReceiveUdpData")
                     PostEquipmentState("RESTARTING")
                 End If
             End If
+            If bReadError Then Exit Sub
             sText = Encoding.UTF8.GetString(udpreceiveBuf, 0, udpreceiveBuf.Length)
 
         End If
@@ -274,6 +281,8 @@ ErrorHandler:
 
         ' KeepAlive_Worker notices this only after its current sleep ends.
         m_Quit = True
+        If m_aTcpListen IsNot Nothing Then m_aTcpListen.Stop()
+        If m_UDP IsNot Nothing Then m_UDP.Close()
         Dim i As Integer
         For i = 1 To UBound(m_Devices)
             If m_Devices(i) IsNot Nothing Then
