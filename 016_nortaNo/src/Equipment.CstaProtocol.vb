@@ -8,6 +8,8 @@ Imports System.Net.Sockets
 Partial Public Class Equipment
     Implements IEquipment
 
+    Private m_Nonces As New Dictionary(Of String, String)
+
 #Region "Csta Protocol"
     Public Sub ProcessCsta(ByVal ep As IPEndPoint, ByVal xHeader As UCClient.dbPacket, ByVal xPacket As UCClient.dbPacket)
         On Error GoTo vbError
@@ -36,7 +38,15 @@ Partial Public Class Equipment
                     sStep2 = HashString(String.Format("{0}:{1}", "REGISTER", sUri))
                     sStep3 = HashString(String.Format("{0}:{1}:{2}", sStep1, sNonce, sStep2))
 
-                    If sResponse = sStep3 Then
+                    Dim sIssued As String = Nothing
+                    SyncLock m_Nonces
+                        m_Nonces.TryGetValue(ep.ToString, sIssued)
+                    End SyncLock
+
+                    If sIssued IsNot Nothing AndAlso sNonce = sIssued AndAlso sResponse = sStep3 Then
+                        SyncLock m_Nonces
+                            m_Nonces.Remove(ep.ToString)
+                        End SyncLock
                         SendOK(ep, xHeader)
                     Else
                         SendNotAuth(ep, xHeader)
@@ -218,6 +228,10 @@ vbError:
     Public Sub SendNotAuth(ByVal ep As IPEndPoint, ByVal xHeader As UCClient.dbPacket)
         On Error GoTo vbError
         Dim sb As New Text.StringBuilder
+        Dim sNewNonce As String = Nothing
+        SyncLock m_Nonces
+            If Not m_Nonces.TryGetValue(ep.ToString, sNewNonce) Then sNewNonce = GetGuid(True) : m_Nonces(ep.ToString) = sNewNonce
+        End SyncLock
         sb.AppendLine("SIP/2.0 401 NotAuthorized")
         sb.AppendLine("Via: " & xHeader.Value("Via"))
         sb.AppendLine("From: " & xHeader.Value("From"))
@@ -225,7 +239,7 @@ vbError:
         sb.AppendLine("Call-ID: " & xHeader.Value("Call-ID"))
         sb.AppendLine("CSeq: " & xHeader.Value("Cseq"))
         sb.AppendLine("Contact: " & xHeader.Value("Contact"))
-        sb.AppendLine("WWW-Authenticate: digest realm=" & Chr(34) & "uaCSTAserver" & Chr(34) & ", nonce=" & Chr(34) & GetGuid(True) & Chr(34) & ", opaque=" & Chr(34) & GetGuid(True) & Chr(34) & ", algorithm=md5")
+        sb.AppendLine("WWW-Authenticate: digest realm=" & Chr(34) & "uaCSTAserver" & Chr(34) & ", nonce=" & Chr(34) & sNewNonce & Chr(34) & ", opaque=" & Chr(34) & GetGuid(True) & Chr(34) & ", algorithm=md5")
         sb.AppendLine("Content-Length: 0")
         sb.AppendLine("")
         Send(ep, sb.ToString)
@@ -241,7 +255,7 @@ vbError:
         If gEquipment.m_Debug > 3 Then
             DiagnosticsOutputDev(ep, "Send" & vbTab & "Ep:" & ep.ToString & vbTab & sData)
         End If
-        Send(ep, sHead & "Content-Length: " & Len(sData) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & sData)
+        Send(ep, sHead & "Content-Length: " & Encoding.UTF8.GetByteCount(sData) & Chr(13) & Chr(10) & Chr(13) & Chr(10) & sData)
         Exit Sub
 vbError:
         DealError(Err.Description & "  @  Send")
@@ -254,11 +268,7 @@ vbError:
             DiagnosticsOutputDev(ep, "Send" & vbTab & sData)
         End If
 
-        Dim bData(Len(sData) - 1) As Byte
-        Dim i As Int32
-        For i = 1 To Len(sData)
-            bData(i - 1) = AscW(Mid(sData, i, 1)) Mod 256
-        Next i
+        Dim bData() As Byte = Encoding.UTF8.GetBytes(sData)
 
         If TypeOf ep Is CstaEndpoint Then
             CType(ep, CstaEndpoint).Send(bData)
