@@ -171,7 +171,7 @@ DealError:
 								' pending-monitor entry to the new id.
 								If d.Value("ShortName") = xLine.ShortName AndAlso Left(d.Value("UserId"), 5) = Left(xLine.FullDeviceId, 5) Then
 									sLine = d.Value("UserId")
-									gEquipment.m_MonitorPending = Replace(gEquipment.m_MonitorPending, sLine & ",", "", , , vbTextCompare)
+									gEquipment.m_MonitorPending = Replace(gEquipment.m_MonitorPending, "," & sLine & ",", ",", , , vbTextCompare)
 
 									If IsFalse(d.Value("DontMonitor", "0")) Then
 										gEquipment.m_MonitorPending = gEquipment.m_MonitorPending & xLine.FullDeviceId & ","
