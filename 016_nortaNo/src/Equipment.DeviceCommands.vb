@@ -68,7 +68,7 @@ ErrorHandler:
             ElseIf UCase(Left(sTel, 4)) = "SIP:" Or InStr(sTel, "@") > 0 Then
                 ' "sip:201@pbx" becomes "201", then becomes that line's ShortName if it matches a
                 ' LineId.
-                sTel = Replace(sTel, "sip:", "", 1, 1)
+                sTel = Replace(sTel, "sip:", "", 1, 1, CompareMethod.Text)
                 sTel = Left(sTel, InStr(sTel & "@", "@") - 1)
 
                 sTel = sTel
