@@ -120,8 +120,7 @@ eh:
         If Vars Is Nothing Then Vars = New UCClient.dbPacket
         ' EventNo is shared by equipment, device and connection events. It runs from 1 to 100000
         ' and then wraps back to 1.
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        Vars.Value("EventNo") = NextEventNo()
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "EQUIPMENT"
         DebugOutput("Event", sEvent & ": " & Vars.OuterXml)
@@ -146,8 +145,7 @@ eh:
         If Vars Is Nothing Then Vars = New UCClient.dbPacket
         ' An event with no device is dropped without notice.
         If Len(sDevice) = 0 Then Exit Sub
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        Vars.Value("EventNo") = NextEventNo()
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "DEVICE"
         Vars.Value("Device") = sDevice
@@ -192,6 +190,7 @@ eh:
             If UCase(sState) <> "UPDATE" Then Vars.Value("State") = sState
         End If
         Vars.Value("Device") = sDevice
+        System.Threading.Monitor.Enter(mrSync)
 
         Dim hConnection As Integer
 
@@ -215,14 +214,14 @@ eh:
                 End If
                 If hConnection = 0 AndAlso Len(Connections(p).Id) = 0 Then hConnection = p
             Next
-            If hConnection = -1 Then Exit Sub
+            If hConnection = -1 Then System.Threading.Monitor.Exit(mrSync) : Exit Sub
             ' An unknown id is only created if _NoCreate is not set. An UPDATE for an unknown id
             ' is accepted only with a PreviousConnection, and it is then treated as CREATED.
             If p > UBound(Connections) Then
-                If IsTrue(Vars.Value("_NoCreate")) Then Exit Sub
+                If IsTrue(Vars.Value("_NoCreate")) Then System.Threading.Monitor.Exit(mrSync) : Exit Sub
 
                 If UCase(sState) = "UPDATE" Then
-                    If Len(Vars.Value("PreviousConnection")) = 0 Then Exit Sub
+                    If Len(Vars.Value("PreviousConnection")) = 0 Then System.Threading.Monitor.Exit(mrSync) : Exit Sub
                     sState = "CREATED"
                 End If
 
@@ -248,6 +247,7 @@ eh:
                 Connections(p).Value("_DigitXfer") = "1"
             End If
             System.Threading.ThreadPool.QueueUserWorkItem(AddressOf SendDialedDigit, Connections(p))
+            System.Threading.Monitor.Exit(mrSync)
             Exit Sub
         ElseIf UCase(sState) = "ACTIVE" Then
             sState = "UPDATE"
@@ -288,8 +288,7 @@ eh:
         ' A cleared slot is replaced by an empty Connection so later searches treat it as free.
         ' The event built in Vars is still raised.
         If UCase(sState) = "CLEARED" Then Connections(p) = New Connection
-        EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
-        Vars.Value("EventNo") = EventNo
+        Vars.Value("EventNo") = NextEventNo()
         Vars.Value("Entity") = "CONNECTION"
         Vars.Value("Connection") = ConnId
         If m_Debug > 4 And ConnId <> "*" Then
@@ -306,7 +305,7 @@ eh:
                             True)
         End If
         ' With DontSend, the connection is still updated but no event is raised.
-        If IsTrue(Vars.Value("DontSend")) Then Exit Sub
+        If IsTrue(Vars.Value("DontSend")) Then System.Threading.Monitor.Exit(mrSync) : Exit Sub
 
         ' A Delay greater than 0 is in milliseconds. The event is raised only after a pool thread
         ' has slept for that time.
@@ -315,6 +314,7 @@ eh:
         Else
             System.Threading.ThreadPool.QueueUserWorkItem(AddressOf RaisePoolEvent, Vars)
         End If
+        System.Threading.Monitor.Exit(mrSync)
         Exit Sub
 eh:
         DealError(Err.Description & " @ PostConnectionEvent")
@@ -390,6 +390,7 @@ eh:
         If Len(Digits) = 0 Then Exit Sub
         Dim x As New System.Threading.ManualResetEvent(False)
         x.WaitOne(3000)
+        x.Close()
         ' The wait sends digits only after 3 seconds with no new digit. Every digit queues its own
         ' task, and only a task whose snapshot still matches the full digit string goes on to post
         ' CalledTel.
@@ -458,5 +459,12 @@ eh:
     End Function
 
     Private mrSync As New Object
+
+    Private Function NextEventNo() As Integer
+        SyncLock mrSync
+            EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
+            Return EventNo
+        End SyncLock
+    End Function
 
 End Class
