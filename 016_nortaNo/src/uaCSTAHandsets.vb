@@ -48,6 +48,7 @@ Public Class CstaEndpoint
     Private m_Socket As Socket
     Private m_ByteBlock(8192) As Byte
     Private m_Text As String = ""
+    Private m_Decoder As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
 
     Private mrSync As New Object
 
@@ -105,7 +106,9 @@ PROC_ERR:
 
         Dim sBlock As String
         Dim lLen As Int32
-        sBlock = System.Text.Encoding.UTF8.GetString(m_ByteBlock, 0, iBytesRead)
+        Dim lChars As Int32
+        Dim aChars(m_Decoder.GetCharCount(m_ByteBlock, 0, iBytesRead)) As Char
+        sBlock = New String(aChars, 0, m_Decoder.GetChars(m_ByteBlock, 0, iBytesRead, aChars, 0))
 
         SyncLock mrSync
             m_Text &= sBlock
@@ -118,9 +121,10 @@ PROC_ERR:
                 lLen = CInt(Val(Mid(sBlock, InStr(sBlock, "Content-Length:", CompareMethod.Text) + 16)))
                 m_Text = Mid(m_Text, InStr(m_Text, vbCrLf & vbCrLf) + 4)
 
-                If Len(Left(m_Text, lLen)) = lLen Then
-                    sBlock &= Left(m_Text, lLen)
-                    m_Text = Mid(m_Text, lLen + 1)
+                lChars = CharsForBytes(m_Text, lLen)
+                If lChars >= 0 Then
+                    sBlock &= Left(m_Text, lChars)
+                    m_Text = Mid(m_Text, lChars + 1)
                     gEquipment.ReceiveText(sBlock, Me)
                 Else
                     m_Text = sBlock & vbCrLf & vbCrLf & m_Text
@@ -131,6 +135,7 @@ PROC_ERR:
 
         End SyncLock
 
+PROC_RECEIVE:
         On Error Resume Next
         m_Socket.BeginReceive(m_ByteBlock, 0, 8192, SocketFlags.None, New AsyncCallback(AddressOf DoReceive), m_Socket)
 
@@ -146,8 +151,21 @@ PROC_EXIT:
 
 PROC_ERR:
         Call DealError(Err.Description & "  @  TcpSession.DoReceive")
-        Resume PROC_EXIT
+        Resume PROC_RECEIVE
 
     End Sub
+
+    Private Function CharsForBytes(ByVal sText As String, ByVal lBytes As Int32) As Int32
+        Dim iChars As Int32 = 0
+        Dim iBytes As Int32 = 0
+        Do While iBytes < lBytes
+            If iChars >= sText.Length Then Return -1
+            Dim iStep As Int32 = 1
+            If Char.IsSurrogatePair(sText, iChars) Then iStep = 2
+            iBytes += System.Text.Encoding.UTF8.GetByteCount(sText.Substring(iChars, iStep))
+            iChars += iStep
+        Loop
+        Return iChars
+    End Function
 
 End Class
