@@ -180,6 +180,7 @@ L1:
         End If
         Vars.Value("Device") = sDevice
 
+        SyncLock EventSynch
         PrevConn = Vars.Value("PreviousConnection")
         If Len(ConnId) > 0 Then
 
@@ -337,6 +338,7 @@ SkipThis2:
             Vars.Value("Event") = "Remove"
 
         End If
+        End SyncLock
 
         EventNo = IIf(EventNo = 100000, 1, EventNo + 1)
         Vars.Value("EventNo") = EventNo
@@ -368,6 +370,7 @@ SkipThis2:
 L0:     DealError(Err.Description & " @ GetConnection") : Resume Next
 L1:
         If Len(sDevice) = 0 OrElse Len(ConnId) = 0 Then Exit Function
+        SyncLock EventSynch
         For I = 1 To UBound(Connections)
             If Not Connections(I) Is Nothing Then
                 If Len(Connections(I).Id) <> 0 Then
@@ -383,6 +386,7 @@ L1:
                 End If
             End If
         Next
+        End SyncLock
     End Function
 
     Public Function GetConnection(ByVal sDevice As String, ByVal hDevice As UInt32) As Connection
@@ -390,6 +394,7 @@ L1:
 L0:     DealError(Err.Description & " @ GetConnection") : Resume Next
 L1:
         If Len(sDevice) = 0 OrElse hDevice = 0 Then Exit Function
+        SyncLock EventSynch
         For I = 1 To UBound(Connections)
             If Not Connections(I) Is Nothing Then
                 If Len(Connections(I).Id) <> 0 Then
@@ -400,6 +405,7 @@ L1:
                 End If
             End If
         Next
+        End SyncLock
     End Function
 
 
@@ -1217,6 +1223,7 @@ L1:
                     Return New dbResult("FAILURE", "WRONGSTATE")
                 Else
                     tDev.LastDial = Now
+                    tDev.xferDest = ""
                     t = Now
                     If m_Debug > 1 Then DiagnosticsOutput("MakeCall " & tDev.Address & " enter")
                     meth = lineMakeCall(tDev.hLine, tDev.hMakeCall, sDest, 0, 0)
@@ -1237,7 +1244,7 @@ L1:
                 End If
                 ' meth holds whichever operation ran last, which is the unhold, or the drop on
                 ' Aastra.
-                If meth = &H80000018 Then TestDeleteCall(hConsultation, Packet.Value("Device"), meth)
+                If meth = &H80000018 Then TestDeleteCall(If(gPbxType <> "Aastra", hDevice, hConsultation), Packet.Value("Device"), meth)
             Case "SETUPTRANSFER"
                 ' Put the call on hold and get a consultation call
                 ' on which the transfer destination is dialled
@@ -1323,7 +1330,7 @@ L1:
 L0:     DealError(Err.Description & " @ GetDevice3") : Resume Next
 L1:
 
-        SyncLock Connections.SyncRoot
+        SyncLock EventSynch
             For Each Conn As Connection In Connections
                 If Conn Is Nothing Then
                 ElseIf Val(Conn.Id) = iConnection Then
@@ -1537,7 +1544,7 @@ L1:
                 Vars.Value("dwParam1") = dwParam1
             Case LINE_AGENTSTATUS
                 ' dwParam3 says what the new agent state is
-                tDev = GetDevice(hDevice)
+                tDev = GetDevice(dwInstance)
                 If Not tDev Is Nothing Then Ext = tDev.Address
                 Vars.Value("Event") = "AgentState"
                 Vars.Value("Agent") = "A" & Ext
@@ -1569,7 +1576,7 @@ L1:
                         Vars.Value("State") = "WRAPUP"
                     Case Else
 
-                        Vars.Value("State") = "Unknown" & dwParam1
+                        Vars.Value("State") = "Unknown" & dwParam3
                 End Select
 
 
@@ -1589,7 +1596,7 @@ L1:
             Case LINE_DEVSPECIFIC
                 Dim orig As String
                 Dim DevStr As dbPacket
-                tDev = GetDevice(hDevice)
+                tDev = GetDevice(dwInstance)
                 orig = ""
                 If Not tDev Is Nothing Then orig = tDev.Address
                 If gPbxType = "LG" Then
