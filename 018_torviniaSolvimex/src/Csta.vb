@@ -469,10 +469,9 @@ NoDealError:
                         Case &H76
                         Case &H7E
                             sTag = "Args"
-                        ' The sub-type character is dropped before the value is parsed.
+                        ' The sub-type character was already taken off when the length was read.
                         Case evtSolvimex
                             sTag = ""
-                            sValue = Mid$(sValue, 2)
                         Case &H71
                             sTag = "Private"
                         Case &H30
@@ -572,9 +571,9 @@ NoDealError:
                         Case Else
                             If sName = "Time" And Len(sValue) > 0 Then
                                 ' The value is read as YYMMDDhhmmss and reordered to
-                                ' day/month/year. CDate parses it with the current culture, so the
-                                ' result depends on the machine's date settings.
-                                sData2 = CDate(Mid$(sValue, 5, 2) & "/" & Mid$(sValue, 3, 2) & "/" & Left$(sValue, 2) & " " & Mid$(sValue, 7, 2) & ":" & Mid$(sValue, 9, 2) & ":" & Mid$(sValue, 11, 2))
+                                ' day/month/year. It is parsed with a fixed format, so the
+                                ' result does not depend on the machine's date settings.
+                                sData2 = DateTime.ParseExact(Mid$(sValue, 5, 2) & "/" & Mid$(sValue, 3, 2) & "/" & Left$(sValue, 2) & " " & Mid$(sValue, 7, 2) & ":" & Mid$(sValue, 9, 2) & ":" & Mid$(sValue, 11, 2), "dd/MM/yy HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
                             ElseIf sName = "Tel" Then
                                 sData2 = sValue
                             ElseIf sName = "Data" Then
@@ -648,11 +647,13 @@ NoDealError:
         While Len(sValue) < minsize
             iUpper = Int(iLower / &H100)
             sValue = ChrW(iLower - iUpper * &H100) & sValue
-            ' Int rounds down, so a negative value reaches -1 and stops without further &HFF
-            ' padding. -1 packs as the single byte &HFF and -300 as &HFE &HD4.
-            If iUpper = -1 Then Exit While
+            ' Int rounds down, so a negative value reaches -1 and is padded with &HFF up to the
+            ' size, plus one &HFF more if the top byte would read as positive. -1 packs as the
+            ' single byte &HFF and -300 with a size of 2 as &HFE &HD4.
+            If iUpper = -1 And Len(sValue) >= minsize Then Exit While
             iLower = iUpper
         End While
+        If iValue < 0 And AscW(sValue) < &H80 Then sValue = ChrW(&HFF) & sValue
 
         iLower = Len(sValue)
 
