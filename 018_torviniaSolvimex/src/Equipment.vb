@@ -41,6 +41,7 @@ Public Class Equipment
     Private m_FastDialDevs As String = ""
     Private TrunkAccess As String = ""
     Private EventSynch As New Object
+    Private FastDialSynch As New Object
     ''' <summary>
     ''' Slot 0 is unused and slots start at 1. A cleared slot is reset to a new Connection with an
     ''' empty Id and is reused before the array grows.
@@ -203,7 +204,7 @@ vbErrorHandler:
                 ' An empty State or OFF sends 1, and anything else sends 2.
                 Call Snmp.snmpSetData(m_Ip, m_Community, sOid, Microsoft.VisualBasic.IIf(Len(sState) = 0 Or UCase(sState) = "OFF", 1, 2))
 
-            Case "FORWARD"
+            Case "FORWARD", "FORWARDEXT"
                 sDevice = Packet.Value("Device")
                 sState = Packet.Value("State")
 
@@ -576,7 +577,7 @@ vbErrorHandler:
 
                 Dim X As New dbPacket, sDevice As String
                 sDevice = ""
-                SyncLock m_FastDialDevs
+                SyncLock FastDialSynch
                     ' Takes the first device and moves it to the end. For example "201,202,203"
                     ' gives 201 and leaves "202,203,201".
                     sDevice = Left(m_FastDialDevs, InStr(m_FastDialDevs & ",", ",") - 1)
@@ -957,7 +958,7 @@ vbErrorHandler:
 
                 sScript = Mid$(sScript, InStr(sScript & ":", ":") + 1)
                 sHoldConn = toValidateTel(Microsoft.VisualBasic.Left(sScript, InStr(sScript & ":", ":") - 1))
-                If Len(sHoldConn) > 0 Then sHoldConn = x.Value("CalledTel")
+                If Len(sHoldConn) > 0 Then x.Value("CalledTel") = sHoldConn
 
                 sScript = Mid$(sScript, InStr(sScript & ":", ":") + 1)
                 x.Value("Trunk") = toTrunk(Microsoft.VisualBasic.Left(sScript, InStr(sScript & ":", ":") - 1))
