@@ -263,7 +263,7 @@ PROC_ERR:
         ' An empty packet leaves the grid cleared and raises no PageChanged.
         If Packet.Count = 0 Then Exit Sub
 
-        bRecorded = False
+        bRecorded = True
 
         For Each xConn In Packet.SubPackets
             ' Get the local time for the Connection/Call
@@ -872,7 +872,7 @@ PROC_ERR:
 
         ' Only group rows have Open set to Y or N; detail rows fall through to Exit Sub.
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            If e.ColumnIndex = 0 Then
+            If e.ColumnIndex = 0 AndAlso Not Conn Is Nothing Then
                 If Conn.Value("Open") = "Y" Then
                     m_Grid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = My.Resources.TreeClosedHi
                     Conn.Value("Open") = "N"
@@ -926,7 +926,7 @@ PROC_ERR:
         tsMenu.Font = Me.Font
 
         If Len(xConn.Value("DialTel")) > 0 Then
-            If m_Device.State = "OFFHOOK" Then
+            If Not m_Device Is Nothing AndAlso m_Device.State = "OFFHOOK" Then
                 tsDial = New ToolStripMenuItem(trConsult, Resources.GetPicture("Consult16"), AddressOf ts_Click)
                 tsDial.Tag = "Consult(" & xConn.Value("DialTel")
             Else
