@@ -107,7 +107,7 @@ Partial Public Class CallPage
 
         ' Custom buttons get the tag Custom(name), and ConnectionCommand resolves that name back
         ' to the same settings entry.
-        If xActions.Valid Then
+        If xActions.Valid And i <= UBound(calActions) Then
             For Each xApp In xCombinedSettings.SubPacket("User\Events\Applications").SubPackets
                 Select Case UCase(xApp.Value("Id"))
                     Case "BUTTON"
