@@ -158,6 +158,7 @@ PROC_ERR:
         ElseIf e.KeyCode = Keys.Escape Then
             makTel.Text = ""
             pnlDial.Visible = False
+            m_Page = "ACTIONS"
             If m_CurrConn IsNot Nothing Then RedrawCallActions(m_CurrConn.SubPacket("Actions", True).Clone(""))
         End If
 
@@ -267,6 +268,9 @@ PROC_ERR:
         ts += m_CurrConn.Value("Call\DurationTotal", 0)
         calDuration.Text = gTranslate.TranslateDuration(ts, 2)
 
+        ' Updated for every call, with or without a contact.
+        If LCDPanel IsNot Nothing Then LCDPanel.SetState(conState.Text, calDuration.Text)
+
         ' CONTACT ------------------------------------------------------------------------
         If m_CurrContact Is Nothing Then
             calTime.Visible = False
@@ -283,9 +287,6 @@ PROC_ERR:
         If calTime.Tag <> "CODEC" Then
             calTime.Text = DateAdd(DateInterval.Hour, nDifference, Now).ToLongTimeString & " " & m_CurrContact.Value("Location\TimeZone\Code")
         End If
-
-        ' Reached only when a contact is set, because the method returns earlier without one.
-        If LCDPanel IsNot Nothing Then LCDPanel.SetState(conState.Text, calDuration.Text)
 
         Exit Sub
 
