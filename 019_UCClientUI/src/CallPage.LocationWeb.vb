@@ -10,6 +10,16 @@ Partial Public Class CallPage
     Public Delegate Sub DoActionEventHandler(ByVal sAction As String, ByVal xValues As UCClient.dbPacket)
     Public Delegate Sub conSearch_Results_Delegate(ByVal xRows As UCClient.dbPacketList)
 
+    Private calLocationFont As Font
+    Private calWebFont As Font
+
+    Private Sub setLabelFont(ByVal lbl As Control, ByVal nStyle As FontStyle, ByRef ownFont As Font)
+        Dim oldFont As Font = ownFont
+        ownFont = New Font(lbl.Font, nStyle)
+        lbl.Font = ownFont
+        If oldFont IsNot Nothing Then oldFont.Dispose()
+    End Sub
+
     Private Sub setCallLocation(ByVal sText As String, ByVal nLatitude As Double, ByVal nLongitude As Double)
         ' Errors jump to L0, get reported, then Resume Next continues with the statement after the
         ' one that failed, so one failed step does not stop the rest.
@@ -23,13 +33,13 @@ L1:
         ' MouseEnter from underlining.
         If nLongitude = 0 And nLatitude = 0 Then
             calLocation.ForeColor = Color.Black
-            calLocation.Font = New Font(calLocation.Font, FontStyle.Regular)
+            setLabelFont(calLocation, FontStyle.Regular, calLocationFont)
             calLocation.Tag = ""
         Else
             calLocation.ForeColor = Color.FromArgb(0, 0, 50)
-            ' Example: 51.5 and -0.12 give "51.5,-0.12". The numbers use the current culture's
+            ' Example: 51.5 and -0.12 give "51.5,-0.12". The numbers always use a dot as the
             ' decimal separator.
-            calLocation.Tag = nLatitude & "," & nLongitude
+            calLocation.Tag = nLatitude.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & nLongitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
         End If
     End Sub
 
@@ -40,7 +50,7 @@ L0:     DealError(Err.Description & "  @  CallPage.calLocation_MouseEnter")
         Resume Next
 L1:
         ' An unset or empty Tag has length 0, so only labels with coordinates get underlined.
-        If Len(calLocation.Tag) > 3 Then calLocation.Font = New Font(calLocation.Font, FontStyle.Underline)
+        If Len(calLocation.Tag) > 3 Then setLabelFont(calLocation, FontStyle.Underline, calLocationFont)
     End Sub
     Private Sub calWeb_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles calWeb.MouseEnter
         On Error GoTo L0
@@ -48,7 +58,7 @@ L1:
 L0:     DealError(Err.Description & "  @  CallPage.calWeb_MouseEnter")
         Resume Next
 L1:
-        calWeb.Font = New Font(calWeb.Font, FontStyle.Underline)
+        setLabelFont(calWeb, FontStyle.Underline, calWebFont)
     End Sub
     Private Sub calLocation_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles calLocation.MouseLeave
         On Error GoTo L0
@@ -56,7 +66,7 @@ L1:
 L0:     DealError(Err.Description & "  @  CallPage.calLocation_MouseLeave")
         Resume Next
 L1:
-        calLocation.Font = New Font(calLocation.Font, FontStyle.Regular)
+        setLabelFont(calLocation, FontStyle.Regular, calLocationFont)
     End Sub
     Private Sub calWeb_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles calWeb.MouseLeave
         On Error GoTo L0
@@ -64,7 +74,7 @@ L1:
 L0:     DealError(Err.Description & "  @  CallPage.calWeb_MouseLeave")
         Resume Next
 L1:
-        calWeb.Font = New Font(calWeb.Font, FontStyle.Regular)
+        setLabelFont(calWeb, FontStyle.Regular, calWebFont)
     End Sub
 
     Private Sub calWeb_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles calWeb.Click
