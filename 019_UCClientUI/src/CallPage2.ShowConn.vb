@@ -211,8 +211,8 @@ DirectionOut:
 
         If contact.HasValue("Photo") Then
             If gTranslate.RightToLeft <> False Then
-                Me.pnlPicture.Location = New Point(9, 68)
-                Me.pnlInfo.Location = New Point(102, 60)
+                Me.pnlPicture.Location = New Point(pnlCall.Width - pnlPicture.Width - 9, 68)
+                Me.pnlInfo.Location = New Point(pnlInfo.Left, 60)
             Else
                 Me.pnlPicture.Location = New Point(9, 68)
                 Me.pnlInfo.Location = New Point(102, 60)
@@ -294,7 +294,7 @@ DirectionOut:
 
         Me.pnlPicture.Visible = True
         If gTranslate.RightToLeft <> False Then
-            Me.pnlInfo.Size = New Size(Me.Width - pnlInfo.Left - 2, 100)
+            Me.pnlInfo.Size = New Size(Me.pnlPicture.Left - pnlInfo.Left - 2, 100)
         Else
             Me.pnlInfo.Size = New Size(Me.calActionsPanel.Left - pnlInfo.Left - 2, 100)
         End If
