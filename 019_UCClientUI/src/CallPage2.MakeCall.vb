@@ -88,7 +88,7 @@ PROC_ERR:
             calLocation.ForeColor = Color.FromArgb(0, 0, 50)
             ' The tag holds "latitude,longitude", e.g. 51.5 and -0.12 give "51.5,-0.12", which is
             ' then used as the map query.
-            calLocation.Tag = nLatitude & "," & nLongitude
+            calLocation.Tag = nLatitude.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & nLongitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
         End If
 
 PROC_EXIT:
@@ -345,9 +345,8 @@ PROC_ERR:
     Private Sub makFavDial_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles makFavDial.Click 'Dial From inline Phone
         On Error GoTo PROC_ERR
 
-        ' The typed number is inserted after every "(" in the panel tag, instead of replacing
-        ' "$Tel$".
-        RaiseEvent DoAction(Replace(pnlMakeCall.Tag, "(", "(" & makFavTel.Text), Nothing)
+        ' The typed number replaces "$Tel$" in the panel tag.
+        RaiseEvent DoAction(Replace(pnlMakeCall.Tag, "$Tel$", makFavTel.Text), Nothing)
 
 PROC_EXIT:
         Exit Sub
@@ -437,9 +436,9 @@ PROC_ERR:
         On Error GoTo PROC_ERR
         Dim nRow As Integer
 
-        ' The row index plus one is taken as the favourite slot number, e.g. row 0 opens
-        ' Favorite1.
-        nRow = e.RowIndex + 1
+        ' The row index is mapped to the favourite slot shown on that row, skipping unused
+        ' slots the same way RenderMakeCallFavorites does.
+        nRow = FavoriteSlotForRow(e.RowIndex)
 
         ' Column 3 holds the Edit/New link, and a negative row index is the header row.
         If e.ColumnIndex <> 3 Then Exit Sub
@@ -451,7 +450,7 @@ PROC_ERR:
         makFavNotes.Text = GetSetting("User\Favorites\Favorite" & nRow & "\Notes", "")
         ' The slot is kept on the Save button so the shared Save/Delete/Cancel handler knows which
         ' slot to write.
-        makFavSave.Tag = e.RowIndex + 1
+        makFavSave.Tag = nRow
 
         makPnlFavorite.Visible = True
         makPnlFavorite.BringToFront()
@@ -463,6 +462,27 @@ PROC_ERR:
         DealError(Err.Description & " @ frmPhone.makFavorite_CellContentClick")
         Resume Next
     End Sub
+
+    Private Function FavoriteSlotForRow(ByVal nIndex As Integer) As Integer
+        Dim bAllowAdd As Boolean = False
+        Dim i As Integer
+        Dim nCount As Integer = 0
+        Dim pFav As dbPacket
+
+        For i = 1 To MaxFavorites
+            pFav = GetSettingPacket("User\Favorites\Favorite" & i, False)
+            If Len(pFav.Value("Number") & pFav.Value("Name")) <> 0 Then
+                If nCount = nIndex Then Return i
+                nCount += 1
+            ElseIf Not bAllowAdd Then
+                bAllowAdd = True
+                If nCount = nIndex Then Return i
+                nCount += 1
+            End If
+        Next i
+
+        Return nIndex + 1
+    End Function
 
     Private Sub mak_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles makText.TextChanged
         On Error GoTo PROC_ERR
