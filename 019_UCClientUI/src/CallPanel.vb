@@ -284,7 +284,7 @@ SkipError:
                         xActive = xItem
                     Else
                         Select Case xActive.State
-                            Case "HELD", "HELDXFER"
+                            Case "HELD", "HELDXFER", "DISCONNECTED"
                                 xActive = xItem
                         End Select
                     End If
