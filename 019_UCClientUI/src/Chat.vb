@@ -61,6 +61,7 @@ errorhandler:
         ' Replaces the id set by the overload above with the message's own thread, or a new GUID
         ' if it has none.
         m_ThreadId = xMessage.Value("ThreadMessageId", Common.GetGuid(False))
+        If Len(xMessage.Value("ThreadMessageId")) = 0 Then xMessage.Value("ThreadMessageId") = m_ThreadId
         SyncLock m_ActiveThreads
             m_ActiveThreads &= Strings.Right(m_ThreadId, 36) & ","
         End SyncLock
@@ -95,6 +96,7 @@ errorhandler:
         m_Device = Device
         m_ThreadId = Common.GetGuid(False)
         Me.pnlMessages.Controls.Clear()
+        m_Hashes = ""
         SyncLock m_ActiveThreads
             m_ActiveThreads &= Strings.Right(m_ThreadId, 36) & ","
         End SyncLock
@@ -226,8 +228,8 @@ errorhandler:
 
         Select Case UCase(Packet.Value("Event"))
             Case "MESSAGEUPDATE"
-                ' Raised before the thread check below, so handlers can run on the device thread.
-                RaiseEvent MessageReceived(Packet.Id, Packet)
+                ' Raised only on the UI thread, once the packet has been marshalled below.
+                If Not Me.ParentForm.InvokeRequired Then RaiseEvent MessageReceived(Packet.Id, Packet)
             Case "MESSAGEREMOVE"
             Case Else
                 'this isn't a message, let's get outta here
@@ -334,19 +336,21 @@ errorhandler:
         Dim i As Integer
         Dim sKeep As String
         Dim xResult As UCClient.Interfaces.ValidationResult
+        Dim xDests() As MessageDestination
 
         sKeep = state
         sParts = sKeep.Split(";")
         sKeep = ""
         i = 0
         ' A trailing ';' gives an empty last part, which is kept here as an empty destination.
-        ReDim m_Destinations(sParts.Length - 1)
+        ReDim xDests(sParts.Length - 1)
         For Each sPart In sParts
             sPart = Trim(sPart)
             xResult = m_Device.ValidateDestination(sPart, False)
-            m_Destinations(i) = New MessageDestination
-            m_Destinations(i).ShortName = sPart
+            xDests(i) = New MessageDestination
+            xDests(i).ShortName = sPart
             i += 1
+            If i = sParts.Length Then m_Destinations = xDests
 
             ' Each part is appended on the UI thread in split order; a result above zero is shown
             ' underlined, anything else struck out.
@@ -381,7 +385,7 @@ errorhandler:
         rtbDestination.SelectionStart = Len(rtbDestination.Text)
         rtbDestination.SelectionLength = 0
         rtbDestination.SelectionFont = New Font(rtbDestination.Font.Name, rtbDestination.Font.Size, FontStyle.Regular)
-        ' Raised once per validated part, so listeners see the list grow one entry at a time.
+        ' Raised once per validated part; the list is replaced once every part is validated.
         RaiseEvent DestinationChanged(rtbDestination.Text, m_Destinations)
         Exit Sub
 errorhandler:
@@ -408,7 +412,7 @@ errorhandler:
         On Error GoTo errorhandler
         MyBase.OnPaint(e)
 
-        Using gfx As Graphics = e.Graphics
+        Dim gfx As Graphics = e.Graphics
             gfx.Clear(Color.White)
             Dim penLine As New Pen(Color.SlateBlue)
             gfx.DrawLine(penLine, 0, 0, pnlDestination.Width, 0)
@@ -417,7 +421,6 @@ errorhandler:
             penLine.DashStyle = Drawing2D.DashStyle.Dot
             gfx.DrawLine(penLine, 2, pnlDestination.Height - 2, pnlDestination.Width - 2, pnlDestination.Height - 2)
             penLine.Dispose()
-        End Using
         Exit Sub
 errorhandler:
         DealError(Err.Description & " @ ctlMessage.pnlDestination_Paint")
@@ -426,7 +429,7 @@ errorhandler:
 
     Public Function SetFocus() As Boolean
         On Error GoTo errorhandler
-        If Len(Me.rtbDestination.Text) = 0 And Me.m_Destinations.Length = 0 Then
+        If Len(Me.rtbDestination.Text) = 0 AndAlso (Me.m_Destinations(0) Is Nothing OrElse Len(Me.m_Destinations(0).ShortName) = 0) Then
             Me.rtbDestination.Focus()
         Else
             Me.msgCreate.Focus()
