@@ -59,6 +59,9 @@ SkipHandler:
             tsCustom1.Visible = False
             tsCustom2.Visible = False
 
+            tsSearch.Visible = True
+            tsLabel.Visible = True
+
             Select Case m_EntityType
 
                 Case "USER"
