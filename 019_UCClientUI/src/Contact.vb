@@ -198,6 +198,7 @@ L1:
         Else
             calTime.Visible = True
             calTimeLabel.Visible = True
+            m_TimeDiff = m_CurrContact.Value("Location\TimeZone\Difference", 0)
             m_Timer.Enabled = True
             m_Timer_Tick(Nothing, Nothing)
         End If
@@ -264,9 +265,11 @@ L1:
             calContactTel.Text = """" & sGreet & """"
             calContactTel.ForeColor = Color.Black
             ' The 1×1 bitmap exists only to give a Graphics object for measuring text.
-            Dim gm As Graphics = Graphics.FromImage(New Bitmap(1, 1))
+            Dim bm As New Bitmap(1, 1)
+            Dim gm As Graphics = Graphics.FromImage(bm)
             Dim sz As SizeF = gm.MeasureString(calContactTel.Text, calContactTel.Font, New Size(calContactTel.Width, 200))
             gm.Dispose()
+            bm.Dispose()
             calContactTel.Top = calContactName.Bottom + 3
             calContactTel.Height = sz.Height
             calContactPic.Top = calContactTel.Top + 5
@@ -289,9 +292,11 @@ L1:
         ' Notes make the header taller and push the tab area down to match. The tab area's bottom
         ' stays at the top of the location panel.
         If Len(sNotes) > 0 Then
-            Dim gm As Graphics = Graphics.FromImage(New Bitmap(1, 1))
+            Dim bm As New Bitmap(1, 1)
+            Dim gm As Graphics = Graphics.FromImage(bm)
             Dim sz As SizeF = gm.MeasureString(calNotes.Text, calNotes.Font, New Size(calNotes.Width, 200))
             gm.Dispose()
+            bm.Dispose()
             calNotes.Top = calContactTel.Bottom + 5
             calNotes.Height = sz.Height
             calContact.Height = calNotes.Bottom + 10
@@ -361,7 +366,7 @@ L1:
             calLocation.ForeColor = Color.FromArgb(0, 0, 50)
             ' The Tag holds "latitude,longitude", for example 48.85 and 2.35 give "48.85,2.35". It
             ' is used as the ll value of the map URL.
-            calLocation.Tag = nLatitude & "," & nLongitude
+            calLocation.Tag = nLatitude.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & nLongitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
             calLocation.Cursor = Cursors.Hand
         End If
 
@@ -398,7 +403,7 @@ L0:     DealError(Err.Description & "  @  " & sMod) : Resume Next
 L1:
 
         If Len(calLocation.Tag) > 3 Then
-            calLocation.Font = New Font(calLocation.Font, FontStyle.Underline)
+            SetLocationStyle(FontStyle.Underline)
         End If
 
     End Sub
@@ -408,8 +413,14 @@ GoTo L1
 L0:     DealError(Err.Description & "  @  " & sMod) : Resume Next
 L1:
 
-        calLocation.Font = New Font(calLocation.Font, FontStyle.Regular)
+        SetLocationStyle(FontStyle.Regular)
 
+    End Sub
+    Private Sub SetLocationStyle(ByVal nStyle As FontStyle)
+        Dim fOld As Font = calLocation.Font
+        calLocation.Font = New Font(fOld, nStyle)
+        ' An inherited font belongs to the parent and is kept.
+        If Not (calLocation.Parent Is Nothing) AndAlso Not (fOld Is calLocation.Parent.Font) Then fOld.Dispose()
     End Sub
 
 
@@ -563,6 +574,7 @@ L1:
 
         conBtnShow.Enabled = Len(conResults.SelectedRows(0).Tag) > 0
         conBtnAddTel.Visible = Len(conResults.SelectedRows(0).Cells(2).Tag) > 0
+        conBtnAddTel.Enabled = conBtnAddTel.Visible
 
     End Sub
     Private Sub conBtnCreate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles conBtnCreate.Click
@@ -655,9 +667,9 @@ L1:
         ' direction.
         Dim xFields As New dbFields("Start,Direction,ContactTel,CallHistoryId,CallerContact\Id,CallerContact\Name,CalledContact\Id,CalledContact\Name,CallHistory\DurationTotal,CallHistory\CallerTel,CallHistory\CalledTel,CallHistory\Missed,CallHistory\Recorded")
         Dim xFilTel As New dbFilter
-        If Len(calContactTel.Text) > 0 Then
-            xFilTel.Add("CallHistory.CallerTel", Common.DigitsOnly(calContactTel.Text, False))
-            xFilTel.Add("CallHistory.CalledTel", Common.DigitsOnly(calContactTel.Text, False))
+        If Len(sTel) > 0 Then
+            xFilTel.Add("CallHistory.CallerTel", Common.DigitsOnly(sTel, False))
+            xFilTel.Add("CallHistory.CalledTel", Common.DigitsOnly(sTel, False))
         End If
 
         If xFilTel.Count = 0 Then
@@ -837,7 +849,7 @@ L1:
 
             grdCalls.Rows.Clear()
 
-            System.Threading.ThreadPool.QueueUserWorkItem(AddressOf Async_GetCallHistory, Common.DigitsOnly(calContactTel.Text, False))
+            System.Threading.ThreadPool.QueueUserWorkItem(AddressOf Async_GetCallHistory, Common.DigitsOnly(m_CurrContact.Value("DisplayTel", m_CurrContact.Value("Tel", "")), False))
 
         End If
 
