@@ -47,10 +47,12 @@ Partial Public Class Contacts
         ' one that failed.
         On Error GoTo Error_Handler
 
-        ' Changing the page text here raises NavPage_TextChanged. That handler starts its own
-        ' search with m_Mode and m_Filter as they stand before the lines below run.
+        ' NavPage_TextChanged is detached while the page text is reset here, so it does not start
+        ' its own search with m_Mode and m_Filter as they stand before the lines below run.
         If m_Reset Then
+            RemoveHandler NavPage.TextChanged, AddressOf NavPage_TextChanged
             CType(NavPage, ToolStripTextBox).Text = 1
+            AddHandler NavPage.TextChanged, AddressOf NavPage_TextChanged
             m_Page = 1
         End If
 
@@ -61,7 +63,7 @@ Partial Public Class Contacts
         m_Mode = ModeFilter
         tsDial.Visible = False
         m_Device = Nothing
-        m_DeviceT = Nothing
+        m_DeviceT = UCClientUi.gDevice
 
         'No connection details, show company search
         'Get Location Details
@@ -615,9 +617,11 @@ Error_Handler:
         Dim xDevice As IDeviceContacts = Nothing
 
         If Len(sDeviceId) <> 0 Then
-            ' A contact from the current device uses m_Device. Others are looked up by the
-            ' DeviceId stored on the row.
-            If sDeviceId = m_Device.Id Then
+            ' A contact from the current device uses m_Device, or gDevice in company search. Others
+            ' are looked up by the DeviceId stored on the row.
+            If m_Device Is Nothing Then
+                xDevice = CType(UCClientUi.gDevice, IDeviceContacts)
+            ElseIf sDeviceId = m_Device.Id Then
                 xDevice = m_Device
             Else
                 xDevice = CType(AccountManagementGlobal.GetDevice(sDeviceId), IDeviceContacts)
