@@ -90,7 +90,7 @@ HandleForm:
       Resource = Trim(Mid(sArgs, InStr(sArgs & " ", " ") + 1))
       If Len(Resource) > 0 Then
         If m_Session Is Nothing Then
-          URLReturn = "/Login.htm?return=" & m_Url
+          URLReturn = "/Login.htm?return=" & System.Web.HttpUtility.UrlEncode(m_Url)
         Else
           Application = m_Session.RequestResource(Resource)
           If Not Application.Success Then
@@ -259,7 +259,7 @@ HandleProcess:
       nStart = nBlock + nEnd
       Select Case UCase(Left(sBlock, InStr(sBlock & " ", " ") - 1))
         Case "[[$FOR"
-          sParams = Trim(Mid(sBlock, 7, InStr(1, sBlock & " ", " ", CompareMethod.Text) - 2))
+          sParams = Trim(Mid(sBlock, 8, InStr(8, sBlock & " ", " ", CompareMethod.Text) - 8))
           nEnd = InStr(nStart, sHtml, "[[$next " + sParams, vbTextCompare)
           nEnd = InStr(nEnd, sHtml, "]]", vbTextCompare)
           If nEnd = 0 Then nEnd = nLen
@@ -332,15 +332,7 @@ HandleProcess:
       sValue = Mid(sValue, InStr(sValue & "=", "=") + 1)
       sLabel = Mid(sKey, InStr(sKey & "__", "__") + 2)
       sKey = Left(sKey, InStr(sKey & "__", "__") - 1)
-      sValue = System.Web.HttpUtility.UrlDecode(sValue, System.Text.Encoding.UTF8)
-      sOldValue = ""
-      While Len(sValue) > 0
-        sOldValue = sOldValue + Left(sValue, InStr(sValue & "%", "%") - 1)
-        sValue = Mid(sValue, InStr(sValue & "%", "%") + 1)
-        If Len(sValue) = 0 Then Exit While
-        sOldValue = sOldValue + ChrW(CInt("&h" + Left(sValue, 2)))
-        sValue = Mid(sValue, 3)
-      End While
+      sOldValue = System.Web.HttpUtility.UrlDecode(sValue, System.Text.Encoding.UTF8)
       sKey = Replace(sKey, "%2b", "ADD_", , , CompareMethod.Text)
       sKey = Replace(sKey, "%", "_PERC_")
       NewPacket = PostForm.SubPacket(Replace(sKey, "_", "\"), True)
@@ -491,8 +483,8 @@ HandleGet:
     Dim sResults As Object = ""
     If Len(sExpr) = 0 Then Return sResults
     Select Case Left(sExpr, 1)
-      Case "[["
-        If InStr("$@(%", Mid(sExpr, 2, 1)) > 0 Then
+      Case "["
+        If Left(sExpr, 2) = "[[" AndAlso InStr("$@(%", Mid(sExpr, 3, 1)) > 0 Then
           sResults = ResolveExpression(GetBlock(sExpr))
         Else
           sResults = sExpr
@@ -1219,14 +1211,14 @@ HandleEquation:
         ElseIf UCase(rPacket.Attribute("Command")) = "CREATE" Then
           sResults = "<Filter><Id>" & rPacket.Value("Id") & "</Id></Filter>"
         Else
-          sResults = "<Filter><Id>" & pPacket.Value(sTrans) & "</Id></Filter>"
+          sResults = "<Filter><Id>" & System.Security.SecurityElement.Escape(pPacket.Value(sTrans) & "") & "</Id></Filter>"
         End If
       Case "HTMLCHECKBOX"
         sTrans = ResolveExpression(sTrans)
         Dim pPacket As dbPacket = m_Packet.SubPacket("Params")
         sTrans2 = ResolveExpression(sTrans2)
         sResults = "<nobr>" & _
-        "<input type='hidden' id='Values_" & sTrans & "' name='Values_" & sTrans & "' value='" & sTrans2 & "'>" & _
+        "<input type='hidden' id='Values_" & sTrans & "' name='Values_" & sTrans & "' value='" & System.Web.HttpUtility.HtmlAttributeEncode(sTrans2) & "'>" & _
           "<a href='#' onClick=" + Chr(34) + "chkToggle ('Values_" + sTrans + "');" + Chr(34) + ">" + _
             "<img id='imgValues_" + sTrans + "' name='imgValues_" + sTrans + "'" + _
                 " border=0" + _
