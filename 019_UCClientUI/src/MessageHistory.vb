@@ -28,6 +28,7 @@ Public Class MessageHistory
     Private m_Search As String = ""
     Private m_IsThreads As Boolean = True
     Private m_IsLast As Boolean = True
+    Private m_LoadSeq As Integer = 0
     Private StyleGroup As DataGridViewCellStyle
     Private StyleNew As DataGridViewCellStyle
     Private m_SingleToolbar As Boolean = False
@@ -51,6 +52,7 @@ Public Class MessageHistory
 
         If m_Device Is Nothing Then Exit Sub                                                        'If no device just ignore
 
+        RemoveHandler m_Device.DeviceEvent, AddressOf Device_DeviceEvent
         AddHandler m_Device.DeviceEvent, AddressOf Device_DeviceEvent                               'Listen to device events
         ' Loads page 1 now that m_Device is set; NavPage_TextChanged does nothing while it is
         ' Nothing.
@@ -276,8 +278,8 @@ L0: Call DealError(Err.Description & " @ MessageHistory.Nav_Click") : Resume Nex
         ' this call must stop here.
         If Val(NavPage.Text) < 1 Then NavPage.Text = 1 : Exit Sub
 
-        ' The worker thread reads these fields, not the controls, so they are copied here on the
-        ' UI thread before queueing.
+        ' The worker thread reads copies of these values, not the controls, so they are captured
+        ' here on the UI thread before queueing.
         m_Page = Val(NavPage.Text)                                                                  'Set our currently viewing page
         ' The italic font marks the placeholder text, so a placeholder (in any language) is never
         ' searched for.
@@ -289,7 +291,8 @@ L0: Call DealError(Err.Description & " @ MessageHistory.Nav_Click") : Resume Nex
         ' the grid down to one text row while loading.
         GetMessages_Result(New dbResult("FAILURE", "", QT("Loading", False, "", "") & "..."))       'Show a 'updating' message
 
-        ThreadPool.QueueUserWorkItem(AddressOf GetMessages_Async, New Object() {Val(NavPage.Text), tsSearch.Text})
+        m_LoadSeq = m_LoadSeq + 1
+        ThreadPool.QueueUserWorkItem(AddressOf GetMessages_Async, New Object() {m_Page, m_Search, m_IsThreads, m_IsLast, m_LoadSeq})
         Exit Sub
 L0: Call DealError(Err.Description & " @ MessageHistory.NavPage_TextChanged") : Resume Next
     End Sub
@@ -298,9 +301,12 @@ L0: Call DealError(Err.Description & " @ MessageHistory.NavPage_TextChanged") : 
         On Error GoTo L0
         Dim res As New dbResult
         Dim Filter As New dbFilter
+        Dim Args() As Object = CType(state, Object())
+        Dim Page As Integer = CInt(Args(0))
+        Dim Search As String = CStr(Args(1))
 
-        If Len(m_Search) > 0 Then
-            Filter.Value("Body") = m_Search                                                         'search only the body
+        If Len(Search) > 0 Then
+            Filter.Value("Body") = Search                                                           'search only the body
             Filter.SubPacket("Body").Attribute("Operator") = "LIKE"
         Else
             Filter.Value("All") = "1"
@@ -308,12 +314,16 @@ L0: Call DealError(Err.Description & " @ MessageHistory.NavPage_TextChanged") : 
 
         ' Page size is 50. For threads, the sign picks which message of each thread is returned:
         ' -50 for last, 50 for first. Messages always use -50 for the most recent.
-        If m_IsThreads = True Then res = m_Device.GetThreads(Filter, IIf(m_IsLast = True, -50, 50), m_Page) : GoTo 20     'Get max messages per page
-        res = m_Device.GetMessages(Filter, -50, m_Page)                                             'Get 50 most recent messages
+        If CBool(Args(2)) = True Then res = m_Device.GetThreads(Filter, IIf(CBool(Args(3)) = True, -50, 50), Page) : GoTo 20     'Get max messages per page
+        res = m_Device.GetMessages(Filter, -50, Page)                                               'Get 50 most recent messages
 
-20:     If Me.IsDisposed = False Then Me.BeginInvoke(New Delegate_GetMessages_Result(AddressOf GetMessages_Result), New Object() {res})
+20:     If Me.IsDisposed = False Then Me.BeginInvoke(New Delegate_GetMessages_Apply(AddressOf GetMessages_Apply), New Object() {res, Args(4)})
         Exit Sub
 L0: Call DealError(Err.Description & " @ MessageHistory.GetMessages_Async") : Resume Next
+    End Sub
+    Private Delegate Sub Delegate_GetMessages_Apply(ByVal res As dbResult, ByVal iSeq As Integer)
+    Private Sub GetMessages_Apply(ByVal res As dbResult, ByVal iSeq As Integer)
+        If iSeq = m_LoadSeq Then Call GetMessages_Result(res)
     End Sub
     Private Delegate Sub Delegate_GetMessages_Result(ByVal res As dbResult)
     Private Sub GetMessages_Result(ByVal res As dbResult)
