@@ -17,12 +17,14 @@ Partial Public Class MessageHistory3
     Private m_Search As String = ""
     Private m_IsThreads As Boolean = True
     Private m_IsLast As Boolean = True
+    Private m_LoadId As Integer = 0
     Private StyleGroup, StyleNew As DataGridViewCellStyle
     Private m_SingleToolbar As Boolean = False
     Private RowHeightGroup As Integer = 28
     Private RowHeightLine As Integer = 22
 
     Private Delegate Sub Delegate_GetMessages_Result(ByVal res As dbResult)
+    Private Delegate Sub Delegate_GetMessages_Latest(ByVal iLoad As Integer, ByVal res As dbResult)
     Public Delegate Sub Delegate_Initialize(ByVal Device As Interfaces.IDevice)
     Private Delegate Sub Delegate_RowFadeIn2(ByVal iFade As Integer, ByVal Row As DataGridViewRow)
 
@@ -273,7 +275,8 @@ L1:
 
             ' Shows a "Loading..." row until the worker posts its result.
             GetMessages_Result(New dbResult("FAILURE", "", UCClientUi.QT("Loading", False, "", "") & "..."))
-            ThreadPool.QueueUserWorkItem(AddressOf GetMessages_Async, New Object() {Val(NavPage.Text), tsSearch.Text})
+            m_LoadId = m_LoadId + 1
+            ThreadPool.QueueUserWorkItem(AddressOf GetMessages_Async, New Object() {Val(NavPage.Text), tsSearch.Text, m_LoadId})
         End If
     End Sub
 
@@ -303,7 +306,12 @@ L1:
 
         ' The result is marshalled back to the UI thread and dropped if the control was disposed
         ' meanwhile.
-        If Not Me.IsDisposed Then Me.BeginInvoke(New Delegate_GetMessages_Result(AddressOf GetMessages_Result), xresult)
+        If Not Me.IsDisposed Then Me.BeginInvoke(New Delegate_GetMessages_Latest(AddressOf GetMessages_Latest), CInt(CType(state, Object())(2)), xresult)
+    End Sub
+
+    Private Sub GetMessages_Latest(ByVal iLoad As Integer, ByVal res As dbResult)
+        ' Only the result of the most recently started load is drawn.
+        If iLoad = m_LoadId Then GetMessages_Result(res)
     End Sub
 
     Private Sub GetMessages_Result(ByVal res As dbResult)
@@ -354,6 +362,7 @@ L1:
         If e.RowIndex < 0 Then Return
 
         xPacket = grdDevice.Rows(e.RowIndex).Tag
+        If xPacket Is Nothing Then Return
         If e.Button = MouseButtons.Left Then
             If e.ColumnIndex = 0 Then
                 ' Rows with neither "Y" nor "N" are entries, and clicking their icon does nothing.
@@ -626,6 +635,7 @@ L1:
         Else
             xResult = m_Device.Delete("MESSAGE", xPacket.Id)
         End If
+        If Not xResult.Success Then MsgBox(xResult.ErrorText, MsgBoxStyle.Exclamation)
 
         NavPage_TextChanged(Nothing, Nothing)
         tsDelete.Enabled = False
