@@ -37,12 +37,12 @@ Public Class OfficeIntegration
 
             Dim oRS As New RegistrationServices
 
-            ' With SingleUse, the class object is withdrawn from other clients once one client
+            ' With MultipleUse, the class object stays available to every client that
             ' connects. The cookie is kept for the revoke below.
             ciCookie = oRS.RegisterTypeForComClients( _
               GetType(OfficeIntegration), _
               RegistrationClassContext.LocalServer, _
-              RegistrationConnectionType.SingleUse)
+              RegistrationConnectionType.MultipleUse)
 
             ' Set the default IM Provider.
             My.Computer.Registry.SetValue( _
@@ -137,7 +137,7 @@ PROC_ERR:
 
         Dim iFeatures As OIFeature = CType(207, OIFeature)
 
-        Return CType(65535, OIFeature)
+        Return iFeatures
 PROC_EXIT:
         Exit Function
 
