@@ -6,6 +6,7 @@ Imports System.Runtime.InteropServices.ComTypes
 Class PhotoStream
     Implements IStream
     Private m_Image As Image
+    Private m_Position As Integer
 
     Sub New(ByVal _Image As Image)
         m_Image = _Image
@@ -24,15 +25,17 @@ Class PhotoStream
     End Sub
 
     ''' <summary>
-    ''' Each call re-encodes the whole image and copies it into pv starting at index 0. cb is not
-    ''' used. pv must be at least as long as the encoded image, or Array.Copy throws.
+    ''' Each call re-encodes the whole image and copies up to cb bytes, from the current position,
+    ''' into pv starting at index 0. The position then advances by the number of bytes copied.
     ''' </summary>
     Public Sub Read(ByVal pv() As Byte, ByVal cb As Integer, ByVal pcbRead As System.IntPtr) Implements System.Runtime.InteropServices.ComTypes.IStream.Read
         Dim ic As New ImageConverter
         Dim imBytes() As Byte = CType(ic.ConvertTo(m_Image, GetType(Byte())), Byte())
-        Array.Copy(imBytes, pv, imBytes.Length)
-        ' Reports the full encoded length as the count read.
-        Runtime.InteropServices.Marshal.WriteInt32(pcbRead, imBytes.Length)
+        Dim count As Integer = Math.Min(cb, imBytes.Length - m_Position)
+        Array.Copy(imBytes, m_Position, pv, 0, count)
+        m_Position += count
+        ' Reports the number of bytes copied as the count read.
+        If pcbRead <> System.IntPtr.Zero Then Runtime.InteropServices.Marshal.WriteInt32(pcbRead, count)
     End Sub
 
     Public Sub Revert() Implements System.Runtime.InteropServices.ComTypes.IStream.Revert
