@@ -193,7 +193,7 @@ L1:
         If Me.InvokeRequired Then
             ' Redraw touches controls, so an update arriving off the UI thread is posted back to
             ' the UI thread and this call returns at once.
-            Me.BeginInvoke(New Delegate_ItemUpdated(AddressOf Device_Updated), sEntityId, sChanges)
+            Me.BeginInvoke(New Delegate_ItemUpdated(AddressOf Device_Updated), sEntityId, Packet, sChanges)
             Exit Sub
         End If
         Redraw()
@@ -339,10 +339,10 @@ L1:
         m_Device.Value("ShortName", Nothing) = Packet.Value("ShortName", m_Device.Value("ShortName", Nothing))
         m_Device.Value("Name", Nothing) = Packet.Value("Name", m_Device.Value("Name", Nothing))
         m_Device.Value("State", Nothing) = Packet.Value("State", m_Device.Value("State", Nothing))
-        m_Device.Value("Direction", Nothing) = Packet.Value("DirectionState", m_Device.Value("Direction", Nothing))
+        m_Device.Value("DirectionState", Nothing) = Packet.Value("DirectionState", m_Device.Value("DirectionState", Nothing))
         m_Device.Value("Availability", Nothing) = Packet.Value("Availability", m_Device.Value("Availability", Nothing))
-        m_Device.Value("Direction", Nothing) = Packet.Value("DirectionState", m_Device.Value("Direction", Nothing))
-        m_Device.Value("Contact", Nothing) = Packet.Value("ContactState", m_Device.Value("Contact", Nothing))
+        m_Device.Value("DirectionState", Nothing) = Packet.Value("DirectionState", m_Device.Value("DirectionState", Nothing))
+        m_Device.Value("ContactState", Nothing) = Packet.Value("ContactState", m_Device.Value("ContactState", Nothing))
         m_Device.Value("AbsenceText", Nothing) = Packet.Value("AbsenceText", m_Device.Value("AbsenceText", Nothing))
 
         ' The name is only ever pushed right, to at least 30 px past the short name. With a short
@@ -451,6 +451,7 @@ L1:
 
         ' A new menu is built on every right-click. Because m_Menu is WithEvents, ItemClicked
         ' follows the newest menu.
+        If (m_Menu IsNot Nothing) Then m_Menu.Dispose()
         m_Menu = New ContextMenuStrip
 
         ' Actions are fetched for Entity, which prefers the peer over the device.
