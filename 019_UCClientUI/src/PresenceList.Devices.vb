@@ -473,8 +473,8 @@ EH:
 
         iRow = 1
 
-        For Each drDE In Grid.Rows
-            ' "*" matches the first row only, because the sub exits after the first match.
+        For Each drDE In Grid.Rows.Cast(Of DataGridViewRow)().ToList()
+            ' "*" matches every row; any other id exits after the first match.
             If sEntityId = "*" OrElse drDE.Tag.id = sEntityId Then
                 If IsTrue(EntityOrPeer.value("Hide", Nothing)) Or IsTrue(EntityOrPeer.value("Disabled", Nothing)) Then
                     Grid.Rows.Remove(drDE)
@@ -485,9 +485,10 @@ EH:
 
                 If UCase(EntityOrPeer.attribute("Type", Nothing)) = "DEVICE" Then bCurrentTelChanged = False
                 If RedrawRow(drDE) Or bCurrentTelChanged Then GroupAndSort("", "")
-                Exit Sub
+                If sEntityId <> "*" Then Exit Sub
             End If
         Next
+        If sEntityId = "*" Then Exit Sub
 
         ' An update for an id with no row is treated as an add, so the Hide and Disabled checks
         ' still apply.
