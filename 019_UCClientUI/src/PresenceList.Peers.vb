@@ -16,7 +16,7 @@ Partial Class PresenceList
 
         ' Ids are kept as a comma-terminated list, e.g. "A,B,", so an id already in the list is
         ' never added twice.
-        If InStr(m_CustomIds, sId & ",", CompareMethod.Binary) > 0 Then Exit Sub
+        If InStr("," & m_CustomIds, "," & sId & ",", CompareMethod.Binary) > 0 Then Exit Sub
         ' The id is recorded before the hidden or disabled check, so a hidden or disabled peer
         ' stays recorded and later calls for it exit here.
         m_CustomIds = m_CustomIds & sId & ","
@@ -162,14 +162,14 @@ ErrorHandler:
         ' Change font style based on user state
         If m_FirstParty Then
             ' In first-party mode the font stays regular whatever the user state.
-            Row.DefaultCellStyle.Font = New Font(Grid.Font, FontStyle.Regular)
+            SetRowFont(Row, FontStyle.Regular)
         Else
             If cPacket.Value("UserState") = "ONLINE" Then
-                Row.DefaultCellStyle.Font = New Font(Grid.Font, FontStyle.Bold)
+                SetRowFont(Row, FontStyle.Bold)
             ElseIf cPacket.Value("UserState") = "IDLE" Then
-                Row.DefaultCellStyle.Font = New Font(Grid.Font, FontStyle.Italic)
+                SetRowFont(Row, FontStyle.Italic)
             Else
-                Row.DefaultCellStyle.Font = New Font(Grid.Font, FontStyle.Regular)
+                SetRowFont(Row, FontStyle.Regular)
             End If
         End If
 
@@ -216,8 +216,10 @@ ErrorHandler:
                         cPacket.Value("CurrentTel") = iTim & cPacket.Value("ShortName")
                     Else
                         ' CurrentTel falls back to Tel when it is empty.
-                        cPacket.Value("CurrentTel") = iTim & cPacket.Value("CurrentTel", cPacket.Value("Tel"))
-                        Row.Cells(iColumn).Value = iTim & cPacket.Value("CurrentTel")
+                        Dim sTel As String = cPacket.Value("CurrentTel", cPacket.Value("Tel"))
+                        If Len(iTim) > 0 AndAlso Strings.Left(sTel, Len(iTim)) <> iTim Then sTel = iTim & sTel
+                        cPacket.Value("CurrentTel") = sTel
+                        Row.Cells(iColumn).Value = cPacket.Value("CurrentTel")
                     End If
 
                 Case "DIRECTIONSTATE", "DIRECTION"
@@ -275,6 +277,12 @@ ErrorHandler:
         DealError(Err.Description & " @ PresenceList.RedrawRow")
         Resume Next
     End Function
+
+    Private Sub SetRowFont(Row As DataGridViewRow, eStyle As FontStyle)
+        Dim oOld As Font = Row.DefaultCellStyle.Font
+        Row.DefaultCellStyle.Font = New Font(Grid.Font, eStyle)
+        If oOld IsNot Nothing AndAlso oOld IsNot Grid.Font Then oOld.Dispose()
+    End Sub
 
     Private Sub Peer_Removed(sEntityId As String)
         On Error GoTo ErrorHandler
