@@ -260,7 +260,8 @@ PROC_ERR:
 
         sAll = ","
         If CombineGroups Then
-            For i = 0 To Grid.RowCount - 1
+            i = 0
+            Do While i <= Grid.RowCount - 1
                 Packet = CType(Grid.Rows(i).Tag, UCClient.dbPacket)
                 If Packet.Attribute("Type") = "USER" Then
                     r = Grid.Rows(i)
@@ -318,8 +319,8 @@ PROC_ERR:
                     Packet.Value("OpenUser") = ""
                     RedrawRow(Grid.Rows(i))
                 End If
-
-            Next
+                i += 1
+            Loop
 
         End If
 
@@ -461,10 +462,12 @@ PROC_ERR:
             End If
         Next
 
-        For i = 1 To ToolsL
-            tsActions.Items(i).Width = 20
-            tsActions.Items(i).DisplayStyle = ToolStripItemDisplayStyle.Image
-        Next
+        If gTotal > (tsActions.Width - 10) Then
+            For i = 1 To ToolsL
+                tsActions.Items(i).Width = 20
+                tsActions.Items(i).DisplayStyle = ToolStripItemDisplayStyle.Image
+            Next
+        End If
 
         Grid.Top = Toolbar.Bottom
         pnlPeer.Top = Me.Height - 70
