@@ -274,7 +274,7 @@ Err_:
             Grid.Rows.Remove(Row)
             ' m_CustomIds holds ids each followed by a comma. For example, removing "b" from
             ' "a,b,c," gives "a,c,".
-            m_CustomIds = Replace(m_CustomIds, State.Id & ",", "")
+            m_CustomIds = Mid(Replace("," & m_CustomIds, "," & State.Id & ",", ","), 2)
         Next
 
         If m_NoRescan = False Then
