@@ -175,9 +175,8 @@ Partial Public Class PresenceList
                 Col.Width = Math.Max(Val(arr(2)), 10)
             End If
             lIdx = Val(arr(1))
-            ' Index 0 and indexes outside the grid are ignored, so a saved position 0 is never
-            ' restored.
-            If lIdx > 0 And lIdx < Grid.ColumnCount Then Col.DisplayIndex = lIdx
+            ' Indexes outside the grid are ignored.
+            If lIdx >= 0 And lIdx < Grid.ColumnCount Then Col.DisplayIndex = lIdx
         Next
 
         ' The photo column always follows m_v3, overriding the saved layout.
