@@ -859,11 +859,14 @@ Failed:
         End If
 
         If e.Item.Selected Then
+            drbBack.Dispose()
+            drbFore.Dispose()
             drbBack = New SolidBrush(SystemColors.Highlight)
             drbFore = New SolidBrush(SystemColors.HighlightText)
             drbDark = Brushes.LightGray
             e.Graphics.FillRectangle(drbBack, e.Bounds)
         Else
+            drbBack.Dispose()
             drbBack = New SolidBrush(Color.FromArgb(&HFFEDF2F9))
             e.Graphics.DrawImage(My.Resources.PresenceOps, e.Bounds)
             e.Graphics.DrawRectangle(Pens.LightBlue, e.Bounds)
@@ -896,6 +899,7 @@ Failed:
 
         ' Second-line priority is direction state, then active forward, then DND, then
         ' availability. A SecondLine field overrides all of them.
+        bmp2.Dispose()
         If Len(xItem.Value("DirectionState")) > 0 Then
             bmp2 = EntityPicture("Direction", xItem.Value("DirectionState"), 0)
             sText = xItem.Value("ContactState")
@@ -911,6 +915,7 @@ Failed:
         End If
 
         If xItem.HasValue("SecondLine") Then
+            If bmp2 IsNot Nothing Then bmp2.Dispose()
             bmp2 = Resources.GetPicture(CStr(xItem.Value("SecondPicture")))
             If bmp2 Is Nothing Then bmp2 = CType(Resources.resBlank.Clone, Image)
             sText = CStr(xItem.Value("SecondLine"))
@@ -1237,7 +1242,7 @@ Failed:
         End If
         ' Each id is recorded before the empty and hidden checks, e.g. m_CustomIds "201,202,". So
         ' a hidden id is not tried again.
-        If InStr(m_CustomIds, sId & ",") > 0 Then Exit Sub
+        If InStr("," & m_CustomIds, "," & sId & ",") > 0 Then Exit Sub
         m_CustomIds &= sId & ","
         Dim dgv As New DataGridViewRow
         If Len(sId) = 0 Then Exit Sub
@@ -1383,6 +1388,7 @@ Failed:
         SuspendLayout()
         If UCase(m_EntityType) = "CUSTOM" Then
             Dim sData As String = m_CustomIds
+            m_CustomIds = ""
             Dim sId As String
             For Each sId In sData.Split(",")
                 If Len(sId) Then AddPeer(sId)
@@ -1549,6 +1555,7 @@ Failed:
             Devices_Added(pack.Id, pack)
         Next
         m_NoRedraw = False
+        GroupAndSort(m_Group, m_Sort)
         Exit Sub
 
 Failed:
@@ -1587,7 +1594,7 @@ Failed:
         ' Rebuilds the menu tags first, then runs whichever primary action the menu would offer.
         ' This does not depend on ShowActions.
         RedrawActions(CType(m_Device, Interfaces.IDevice).State, CType(SelectedItems(0).Tag, dbPacket))
-        tsAction_Click(mnuMakeCall, Nothing)
+        If mnuMakeCall.Enabled AndAlso mnuMakeCall.Available Then tsAction_Click(mnuMakeCall, Nothing)
         Exit Sub
 
 Failed:
