@@ -289,7 +289,7 @@ hExit:
         End If
 
         If Len(m_SearchText) > 0 Then
-            If InStr(Entity.Value("CurrentTel") & "  " & Entity.Value("Name"), m_SearchText, vbTextCompare) = 0 Then Exit Sub
+            If InStr(Entity.Value("ShortName") & "  " & Entity.Value("Name"), m_SearchText, vbTextCompare) = 0 Then Exit Sub
         End If
 
         ' During a bulk load every item is accepted. Afterwards, live additions are listed only
