@@ -181,13 +181,13 @@ Done:
 
         If Len(sState) = 0 Then sState = xItem.Value(m_PictureSimple, Nothing)
 
-        ' With m_PictureType "DEVICE" and an empty state, the key is "DEVICE:(blank)".
-        Dim key As String = m_PictureType & ":" & IIf(Len(sState) = 0, "(blank)", sState)
-        If m_ImageList1.Images.ContainsKey(key) Then Return m_ImageList1.Images.IndexOfKey(key)
-
         ' In STATE mode the folder comes from the item's own Type, so different kinds of entity
-        ' can show different images under one key.
+        ' can show different images; the folder is part of the key.
         Dim folder As String = IIf(m_PictureSimple = "STATE", xItem.Value("Type", Nothing), m_PictureType)
+
+        ' With folder "DEVICE" and an empty state, the key is "DEVICE:(blank)".
+        Dim key As String = folder & ":" & IIf(Len(sState) = 0, "(blank)", sState)
+        If m_ImageList1.Images.ContainsKey(key) Then Return m_ImageList1.Images.IndexOfKey(key)
 
         If CustomImages Then
             ' A folder "PHONE" and state "BUSY" look for "PHONE-BUSY16.png". The relative path
@@ -231,17 +231,11 @@ Done:
         m_Users = Nothing
 
         If m_ImageList1.Images.Count = 0 OrElse m_ImageList1.Tag & "" = "CUSTOM" Then
-            m_ImageList1 = New ImageList
-            m_ImageList1.Tag = "CUSTOM"
-            m_ImageList1.ImageSize = New Size(16, 16)
-            m_ImageList1.ColorDepth = ColorDepth.Depth32Bit
+            m_ImageList1.Dispose()
         End If
 
         If m_ImageList2.Images.Count = 0 OrElse m_ImageList2.Tag & "" = "CUSTOM" Then
-            m_ImageList2 = New ImageList
-            m_ImageList2.Tag = "CUSTOM"
-            m_ImageList2.ImageSize = New Size(32, 32)
-            m_ImageList2.ColorDepth = ColorDepth.Depth32Bit
+            m_ImageList2.Dispose()
         End If
 
         Exit Sub
@@ -434,8 +428,7 @@ Done:
         mnuSendMsg.Tag = "SendMsg"
         mnuSendEmail.Visible = Len(xOther.Value("Email", Nothing)) > 0
         mnuShowMap.Visible = mnuHistory.Enabled And Len(xOther.Value("Location\LatLong", Nothing)) > 0
-        mnuCalendar.Visible = gSession.HasPolicy("OtherAvailability")
-        mnuCalendar.Visible = InStr(Command(), "-beta", CompareMethod.Text) > 0
+        mnuCalendar.Visible = gSession.HasPolicy("OtherAvailability") And InStr(Command(), "-beta", CompareMethod.Text) > 0
 
 
         mnuCalendar.Enabled = Len(xOther.Value("Email", Nothing)) > 0
