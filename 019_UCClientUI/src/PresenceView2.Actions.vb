@@ -25,8 +25,7 @@ Partial Public Class PresenceView2
                                                                                             mnuMakeCall.Click, _
                                                                                             mnuCalendar.Click
 
-        ' After dealerror reports a failure, Resume Next carries on with the following statement
-        ' rather than leaving the handler.
+        ' After dealerror reports a failure, the handler is left through PROC_EXIT.
         On Error GoTo PROC_ERR
         Dim cb As dbPacket
         Dim cb1 As New dbPacket
@@ -194,7 +193,7 @@ PROC_EXIT:
 
 PROC_ERR:
         dealerror(Err.Description & "  @  PresenceView.tsAction_Click")
-        Resume Next
+        Resume PROC_EXIT
 
     End Sub
 
