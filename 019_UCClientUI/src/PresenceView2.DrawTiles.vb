@@ -23,7 +23,9 @@ Partial Public Class PresenceView2
 
         Dim row As dbPacket = CType(e.Item.Tag, dbPacket)
         If e.Item.Selected Then
+            brush.Dispose()
             brush = New System.Drawing.SolidBrush(System.Drawing.SystemColors.Highlight)
+            textBrush.Dispose()
             textBrush = New System.Drawing.SolidBrush(System.Drawing.SystemColors.HighlightText)
             grayBrush = Brushes.LightGray
             e.Graphics.FillRectangle(brush, e.Bounds)
@@ -31,6 +33,7 @@ Partial Public Class PresenceView2
         Else
             ' The brush is reassigned here so the duration box matches the tile background.
             If Not Me.AlternateDraw Then
+                brush.Dispose()
                 brush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(&HFFEDF2F9))
                 e.Graphics.DrawImage(My.Resources.PresenceOps, e.Bounds)
                 e.Graphics.DrawRectangle(Pens.LightBlue, e.Bounds)
@@ -57,6 +60,7 @@ Partial Public Class PresenceView2
 
         If Me.AlternateDraw Then
             If Not e.Item.Selected Then
+                brush.Dispose()
                 ' AltState, when present, overrides State for the tile colour.
                 Select Case row.Value("AltState", State)
                     Case "OFFHOOK"
