@@ -53,7 +53,7 @@ PROC_ERR:
 
         ' A peer whose id is already listed in m_CustomIds is skipped. The id is recorded before
         ' the empty, Hide and Valid checks, so a rejected id is also recorded.
-        If InStr(m_CustomIds, sId & ",") > 0 Then Exit Sub
+        If InStr("," & m_CustomIds, "," & sId & ",") > 0 Then Exit Sub
 
         m_CustomIds = m_CustomIds & sId & ","
         oRow = New DataGridViewRow
@@ -227,7 +227,8 @@ PROC_ERR:
         m_OperatorMode = (m_PictureType = "OPERATOR") Or (m_PictureType = "ALL")
         If m_OperatorMode Then m_PictureSimple = "STATE"
 
-        Me.ListView1.OwnerDraw = m_OperatorMode
+        Me.ListView1.OwnerDraw = (Me.ListView1.View = View.Tile) And m_OperatorMode
+        SetDoubleBuffered(Me.ListView1.OwnerDraw)
 
         Redraw()
 
@@ -323,6 +324,7 @@ PROC_ERR:
         If UCase(m_EntityType) = "CUSTOM" Then
 
             aIds = m_CustomIds.Split(",")
+            m_CustomIds = ""
             For Each sId In aIds
                 If Len(sId) <> 0 Then AddPeer(sId)
             Next
