@@ -237,7 +237,7 @@ Body:
         For Each oItem As ListViewItem In ListView1.SelectedItems
             ' The device list is kept as ids each followed by a comma, e.g. "12,57,", and an id
             ' already present is not added twice.
-            If InStr(sIds, oItem.Tag.id, CompareMethod.Binary) = 0 Then
+            If InStr("," & sIds, "," & oItem.Tag.id & ",", CompareMethod.Binary) = 0 Then
                 sIds &= oItem.Tag.id & ","
             End If
         Next
@@ -258,7 +258,7 @@ Body:
         sIds = xPage.Value("Devices", Nothing)
         For Each oItem As ListViewItem In ListView1.SelectedItems
             ' Removal strips the id together with its trailing comma, keeping the list format.
-            sIds = Replace(sIds, oItem.Tag.id & ",", "")
+            sIds = Mid(Replace("," & sIds, "," & oItem.Tag.id & ",", ","), 2)
             ListView1.Items.Remove(oItem)
         Next
         xPage.Value("Devices", Nothing) = sIds
