@@ -8,6 +8,7 @@ Public Class RingTimerClass
 	Private RingTimer As New Threading.Timer(AddressOf RingTimer_Tick, 0, 250, If(InStr(Command(), "-LongTimer", CompareMethod.Text) <> 0, 2000, 250))
 	Friend Quarter As Integer = 0
 	Private inTick As Boolean
+	Private tickBusy As Integer
 
 	Public Event Tick(Quarter As Integer)
 
@@ -15,7 +16,7 @@ Public Class RingTimerClass
 		On Error GoTo LocalError
 
 		' Skips a tick while the previous one is still running on another thread-pool thread.
-		If inTick Then Return
+		If Interlocked.CompareExchange(tickBusy, 1, 0) <> 0 Then Return
 		inTick = True
 
 		Quarter = Quarter + 1
@@ -31,6 +32,7 @@ Public Class RingTimerClass
 			RaiseEvent Tick(Quarter)
 		End If
 		inTick = False
+		Interlocked.Exchange(tickBusy, 0)
 		Return
 LocalError:
 		DealError(Err.Description & "  @  UCClientUi.RingTimer_Tick")
@@ -90,7 +92,8 @@ Public Class safeConfig
 		Return ConfigForm.AttemptConfigure(sCaption, xConfig)
 LocalError:
 		DealError(Err.Description & "  @  safeConfig.AttemptConfigure")
-		Resume Next
+		ConfigForm = Nothing
+		Return Nothing
 	End Function
 
 	Public Sub Activate()
