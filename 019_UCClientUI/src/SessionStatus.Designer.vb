@@ -94,7 +94,7 @@ Partial Class SessionStatus
         '
         'tsProfileAvailable
         '
-        Me.tsProfileAvailable.Image = My.Resources.Resources.MailOff32
+        Me.tsProfileAvailable.Image = My.Resources.Resources.AvailabilityAvailable16
         Me.tsProfileAvailable.Name = "tsProfileAvailable"
         Me.tsProfileAvailable.Size = New System.Drawing.Size(141, 22)
         Me.tsProfileAvailable.Text = "&Available"
