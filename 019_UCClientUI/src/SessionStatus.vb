@@ -19,7 +19,7 @@ Public Partial Class SessionStatus
     ''' </summary>
     Private m_State As String = ""
     Private m_FirstParty As Boolean = False
-    Private m_ProfileEx As Boolean = True
+    Private m_ProfileEx As Boolean = False
     ''' <summary>
     ''' Raised before the built-in menu handling, with the item name minus its "ts" prefix.
     ''' </summary>
