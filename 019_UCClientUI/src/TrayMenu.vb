@@ -1456,6 +1456,7 @@ L1:
 				' Locking changes availability only when the user is AVAILABLE, and sMidWay
 				' remembers that state for the unlock. An empty LockedState leaves sMidWay empty,
 				' so unlock then sets nothing.
+				sMidWay = ""
 				If sOld = "AVAILABLE" Then
 					sToSet = UCase(xUserSettings.Value("Availability\LockedState"))
 					sMidWay = IIf(Len(sToSet) > 0, sOld, "")
