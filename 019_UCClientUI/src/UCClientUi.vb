@@ -702,7 +702,7 @@ HandleError:
                     frmLoginDlg.txtPassword.Text = sPassword
                 End If
 
-                xResult = gSession.AutoConnect(sServer, sApplication, sUser, sPassword, "ADMINISTRATOR")
+                xResult = gSession.AutoConnect(sServer, sApplication, sUser, sPassword, IIf(Len(sResource) > 0, sResource, "ADMINISTRATOR"))
 
                 If xResult.Success Then
                     Return xResult
@@ -1858,6 +1858,7 @@ HandleError:
             g.DrawImage(biAvailability, 16, 0, 16, 16)
             g.DrawImage(biForward, 6, 10)
         End If
+        g.Dispose()
 
         PeerPics.Add(sKey, bPic)
 
@@ -2153,6 +2154,7 @@ HandleError:
 
                 ContactCacheGet = xContact
             End If
+            dbRead.Close()
         End SyncLock
 
         dbCmd.Dispose()
@@ -2229,6 +2231,7 @@ HandleError:
         End If
 
         Dim i As Integer = dbCmd.ExecuteNonQuery
+        dbCmd.Dispose()
 
         Exit Sub
 HandleError:
@@ -2355,7 +2358,7 @@ HandleError:
             ' ---------------------------------------------------------------------------------------
             chunksRead = sourceStream.Read(bInfo, 0, (bInfo.Length - 100))
 
-            ReDim Preserve bInfo(chunksRead)
+            ReDim Preserve bInfo(chunksRead - 1)
 
             My.Computer.FileSystem.WriteAllBytes(sPackageFile & ".tmp", bInfo, True)
         Loop
