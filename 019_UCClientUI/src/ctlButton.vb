@@ -98,7 +98,9 @@ errorhandler:
                 ' The background is painted first so a Transparent BackColor shows the parent
                 ' behind the custom drawing.
                 Me.OnPaintBackground(e)
-                gfx.FillRectangle(New SolidBrush(BackColor), New Rectangle(0, 0, Width, Height))
+                Dim backBrush As New SolidBrush(BackColor)
+                gfx.FillRectangle(backBrush, New Rectangle(0, 0, Width, Height))
+                backBrush.Dispose()
                 ' Heights up to 35 px use a compact row with a 24x24 icon at (3,3) and text at x
                 ' 32. Taller buttons get a 32x32 icon, the title, a separator at y 30 and the
                 ' Description below it.
@@ -113,7 +115,9 @@ errorhandler:
                     gfx.DrawLine(Pens.LightGray, 46, 30, Width - 6, 30)
                     ' The Description box starts at y 34 and is Width-50 wide. For example, a
                     ' 200x60 button gives a 150x26 area.
-                    gfx.DrawString(Description, New Font(Font.FontFamily, 7, FontStyle.Regular), Brushes.DimGray, New Rectangle(44, 34, Width - 50, Height - 34))
+                    Dim descFont As New Font(Font.FontFamily, 7, FontStyle.Regular)
+                    gfx.DrawString(Description, descFont, Brushes.DimGray, New Rectangle(44, 34, Width - 50, Height - 34))
+                    descFont.Dispose()
                 End If
             Case ButtonStyles.BannerLeft, ButtonStyles.BannerCenter, ButtonStyles.BannerRight
                 MyBase.OnPaint(e)
