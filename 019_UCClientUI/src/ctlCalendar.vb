@@ -17,6 +17,11 @@ Public Class ctlCalendar
     ''' The default range is today plus four days. Selecting a date changes it to seven days.
     ''' </summary>
     Dim m_Date2 As Date = DateAdd(DateInterval.Day, 4, Now)
+    ' Each Redraw takes a new number, and only the latest one may update the view.
+    Private m_RedrawGen As Integer = 0
+    Private ReadOnly m_RedrawLock As New Object
+    ' The sentinel "#" never matches built text, so the first run always calls SetText.
+    Private m_LastHash As String = "#"
 #Region "Fix to solve redraw issues"
     ''' <summary>
     ''' Stays True until the first Redraw, which restarts the range from the current time.
@@ -67,7 +72,7 @@ errorhandler:
         lnkCreate.Visible = Mgr.Count > 0
 
         ' The device queries run on a pool thread, and the results come back through SetText.
-        ThreadPool.QueueUserWorkItem(AddressOf Redraw_Async)
+        ThreadPool.QueueUserWorkItem(AddressOf Redraw_Async, Interlocked.Increment(m_RedrawGen))
 
         Exit Sub
 errorhandler:
@@ -94,8 +99,6 @@ errorhandler:
         ' first real date always differs from it.
         Dim ds(0) As Date
         Static sLastText As String = ""
-        ' The sentinel "#" never matches built text, so the first run always calls SetText.
-        Static sLastHash As String = "#"
 
 
 
@@ -129,7 +132,7 @@ errorhandler:
                             ' day groups.
                             If dMon <> dDate And sb.Length > 0 Then sb.AppendLine()  'Empty line before date
                             dDate = dMon
-                            sb.AppendLine(xRec.Value("Title"))
+                            sb.AppendLine(RtfEscape(xRec.Value("Title")))
                         End If
                     Next
                 Else
@@ -154,7 +157,7 @@ errorhandler:
                 If xRes.Entities.Count > 0 Then
                     For Each xRec In xRes.Entities
                         dDate = CDate(xRec.Value("Date")).Date
-                        sb.AppendLine(xRec.Value("Title"))
+                        sb.AppendLine(RtfEscape(xRec.Value("Title")))
                     Next
                 Else
                     sb.AppendLine(QT("(None)"))
@@ -164,10 +167,7 @@ errorhandler:
         End If
 
         'Only redraw contents if changed
-        If Not sLastHash = sb.ToString Then
-            sLastHash = sb.ToString
-            SetText(ds, sb.ToString)
-        End If
+        PostText(CInt(state), ds, sb.ToString)
 
         Exit Sub
 errorhandler:
@@ -194,6 +194,20 @@ errorhandler:
         DealError(Err.Description & "  @  ctlCalendar.SetText")
         Resume Next
     End Sub
+
+    Private Sub PostText(gen As Integer, ds() As Date, sText As String)
+        SyncLock m_RedrawLock
+            If gen = m_RedrawGen AndAlso Not m_LastHash = sText Then
+                m_LastHash = sText
+                SetText(ds, sText)
+            End If
+        End SyncLock
+    End Sub
+
+    Private Shared Function RtfEscape(o As Object) As String
+        If o Is Nothing Then Return ""
+        Return o.ToString().Replace("\", "\\").Replace("{", "\{").Replace("}", "\}")
+    End Function
 
 #End Region
 
