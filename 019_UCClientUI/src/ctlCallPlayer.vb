@@ -76,6 +76,8 @@ Public Class ctlCallPlayer
                     If IO.File.Exists(IO.Path.Combine(sPath, sFile)) = False Then Return New dbResult("FAILURE", "NOTAVAILABLE", "File '" & sFile & "' cannot be found in '" & sPath & "'")
                     sPath = IO.Path.Combine(sPath, sFile)
             End Select
+        Else
+            sPath = IO.Path.Combine(sPath, sFile)
         End If
         If sPath.EndsWith(".vaw", StringComparison.CurrentCultureIgnoreCase) Then
             If sLastFile <> "" AndAlso sLastFile <> sPath AndAlso IO.File.Exists(sLastFile) Then IO.File.Delete(sLastFile)
@@ -97,7 +99,7 @@ Public Class ctlCallPlayer
 
 ErrHandler:
         DealError(Err.Description & " @ ctlCallPlayer.Play")
-        Resume Next
+        Return New dbResult("FAILURE", "UNDERLYING", Err.Description)
     End Function
 
     ''' <summary>
@@ -199,6 +201,9 @@ ErrHandler:
             Return -98
         Catch dnfe As IO.DirectoryNotFoundException
             Return -98
+        Finally
+            If Not binWriter Is Nothing Then binWriter.Close()
+            If Not binReader Is Nothing Then binReader.Close()
         End Try
         Return 0
     End Function
