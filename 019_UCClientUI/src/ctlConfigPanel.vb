@@ -8,6 +8,9 @@ Imports System.Windows.Forms
 Public Class ctlConfigPanel
     Public Expanded As Boolean = True
     Public Event ExpandCollapse()
+    Private bLtrSaved As Boolean = False
+    Private iLabelLeft As Integer
+    Private iPicRight As Integer
 
     ''' <summary>
     ''' The setting control is re-parented at (7, 38) and sized to fill the width; the panel grows
@@ -164,10 +167,19 @@ DealError:
         End Get
         Set(ByVal value As System.Windows.Forms.RightToLeft)
             If value = System.Windows.Forms.RightToLeft.Yes Then
+                If Not bLtrSaved Then
+                    iLabelLeft = Label.Left
+                    iPicRight = Me.Width - Pic.Left
+                    bLtrSaved = True
+                End If
                 ' With the designer sizes, the caption moves to 546 - 515 - 5 = 26.
                 Label.Left = Me.Width - Label.Width - 5
                 Label.RightToLeft = value
                 Pic.Left = 4
+            ElseIf bLtrSaved Then
+                Label.Left = iLabelLeft
+                Label.RightToLeft = value
+                Pic.Left = Me.Width - iPicRight
             End If
 
             MyBase.RightToLeft = value
