@@ -140,7 +140,7 @@ L1:
                     pnlData.Controls.Add(ctlInput)
                     ctlInput.BringToFront()
                     m_Height += ctlInput.Height
-                Case "WEB"
+                Case "WEB", "WEBSITE"
                     ctlInput = New ctlInput()
                     ctlInput.Height = 20
                     s = CStr(xData.Value(s, Nothing))
