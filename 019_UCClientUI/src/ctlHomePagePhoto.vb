@@ -49,8 +49,10 @@ L1:
             MyPic.Image = Nothing
         Else
             MyPic.Load(pFilename)
-            pPicture = CType(MyPic.Image, Bitmap)
+            pPicture = New Bitmap(MyPic.Image)
+            MyPic.Image.Dispose()
         End If
+        MyPic.Dispose()
 
         bShowDiary = IsTrue(CStr(GetSetting("User\HomePage\Appointments", "")))
         bShowTasks = IsTrue(CStr(GetSetting("User\HomePage\Tasks", "")))
@@ -79,6 +81,7 @@ L1:
 
         If pPicture IsNot Nothing Then
 
+            Dim oldBg As Drawing.Image = BackgroundImage
             Dim ratio As Double = pPicture.Width / pPicture.Height
             ' 450/220 is the control's designed size, about 2.045, so photos narrower than that
             ' lose top and bottom and wider ones lose sides.
@@ -92,6 +95,7 @@ L1:
                 ' third of the way down. For example, a 1000x1000 photo gives HH 489, so rows 163
                 ' to 651 are kept.
                 g.DrawImage(CType(pPicture, Drawing.Image), 0, -CInt(HH / 3), pPicture.Width, pPicture.Height)
+                g.Dispose()
                 BackgroundImage = bmp
 
             Else
@@ -102,9 +106,12 @@ L1:
                 ' Drawn at the origin, so only the left WW columns survive. For example, a
                 ' 3000x1000 photo keeps its left 2045 columns.
                 g.DrawImage(CType(pPicture, Drawing.Image), 0, 0, pPicture.Width, pPicture.Height)
+                g.Dispose()
                 BackgroundImage = bmp
 
             End If
+            If oldBg IsNot Nothing AndAlso oldBg IsNot BackgroundImage Then oldBg.Dispose()
+            pPicture.Dispose()
 
         End If
 
