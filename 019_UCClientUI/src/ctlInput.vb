@@ -8,6 +8,7 @@ Public Class ctlInput
     Private m_HasFocus As Boolean = False, m_HasMouse As Boolean = False
     Private m_Name As String = ""
     Private m_Type As String = "TEXTBOX"
+    Private m_LinkFont As System.Drawing.Font = Nothing
     Public Event Changed(ByVal sender As Object, ByVal e As System.EventArgs)
     Public Property LabelText() As String
         Get
@@ -97,6 +98,8 @@ L1:
                 txtValue.Text = sValue
             Case "LABEL"
                 txtValue.Text = sValue
+                txtValue.ReadOnly = True
+                txtValue.BackColor = SystemColors.Window
             Case "LINKLABEL"
                 lnkValue.Text = sValue
                 txtValue.Visible = False
@@ -181,7 +184,7 @@ L1:
 L0:     DealError(Err.Description & "  @  ctlInput.lnkValue_MouseEnter") : Resume Next
 L1:
         If Len(Me.Tag) > 0 Then
-            lnkValue.Font = New System.Drawing.Font(lnkValue.Font, FontStyle.Underline)
+            SetLinkFont(FontStyle.Underline)
         End If
     End Sub
 
@@ -189,6 +192,13 @@ L1:
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & "  @  ctlInput.lnkValue_MouseLeave") : Resume Next
 L1:
-        lnkValue.Font = New System.Drawing.Font(lnkValue.Font, FontStyle.Regular)
+        SetLinkFont(FontStyle.Regular)
+    End Sub
+
+    Private Sub SetLinkFont(ByVal style As FontStyle)
+        Dim fOld As System.Drawing.Font = m_LinkFont
+        m_LinkFont = New System.Drawing.Font(lnkValue.Font, style)
+        lnkValue.Font = m_LinkFont
+        If fOld IsNot Nothing Then fOld.Dispose()
     End Sub
 End Class
