@@ -53,12 +53,23 @@ L1:     If Mid(Me.Tag, 1, 4) = "CRM:" AndAlso My.Computer.Keyboard.CtrlKeyDown T
     End Sub
     Private m_Hover As Boolean = False
     Private Sub Item_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave, Label.MouseLeave, Pic.MouseLeave
+        Dim oldBack As System.Drawing.Image = Nothing
+        Dim oldL As System.Drawing.Image = Nothing
+        Dim oldR As System.Drawing.Image = Nothing
         On Error GoTo L0 : GoTo L1
 L0:     Common.DealError(Err.Description & "  @  ctlItem.Item_MouseLeave") : Resume Next
-L1:     Me.BackgroundImage = Nothing
+L1:     If m_Hover Then
+            oldBack = Me.BackgroundImage
+            oldL = picL.Image
+            oldR = picR.Image
+        End If
+        Me.BackgroundImage = Nothing
         picL.Image = Nothing
         picR.Image = Nothing
         m_Hover = False
+        If oldBack IsNot Nothing Then oldBack.Dispose()
+        If oldL IsNot Nothing Then oldL.Dispose()
+        If oldR IsNot Nothing Then oldR.Dispose()
     End Sub
     Private Sub Item_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove, Label.MouseMove, Pic.MouseMove
         On Error GoTo L0 : GoTo L1
