@@ -34,9 +34,9 @@ L1:     Navigate(m_host & "?output=embed&z=15&g=" & sPostCode)
 
     Private Sub ctlMap_Navigating(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserNavigatingEventArgs) Handles MyBase.Navigating
         On Error GoTo L0
-        Exit Sub
+        GoTo L1
 L0:     Common.DealError(Err.Description & "  @  ctlMap.ctlMap_Navigating") : Resume Next
-        If 0 = InStr(e.Url.Host, "maps.google", CompareMethod.Text) Then
+L1:     If 0 = InStr(e.Url.Host, "maps.google", CompareMethod.Text) Then
             e.Cancel = True
         End If
     End Sub
