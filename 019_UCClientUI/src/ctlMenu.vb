@@ -172,8 +172,9 @@ L0:     DealError(Err.Description & "  @  ctlMenu.menuButton_Click")
                     Else
                         sFirst = xphone.GetProperty("Name")
                     End If
+                    sKeep = sKeep & "Device(" & sFirst & "),"
                 Next
-                sKeep = "DeviceAdd"
+                sKeep = sKeep & "DeviceAdd"
 
             Case "ADDDEVICE"
                 RenderBanner("Add device", MenuItem("Services"))
@@ -244,7 +245,7 @@ L0:     DealError(Err.Description & "  @  ctlMenu.menuButton_Click")
                 ' from 1. MenuButtons ends at 6, so only six buttons are available for calls and
                 ' the MakeCall entry added after them. m_Device must already be set through
                 ' Initialize.
-                For i = 1 To m_Device.ConnectionsCount
+                For i = 1 To Math.Min(m_Device.ConnectionsCount, 5)
                     xConnection = m_Device.GetConnection(i)
                     With MenuButtons(j)
                         .Description = Proper(xConnection.State, False)
