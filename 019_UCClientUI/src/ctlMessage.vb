@@ -73,10 +73,12 @@ ErrorHandler:
         ' The dotted rule separating recipients from body is drawn only while the composer is
         ' shown.
         If txtDest.Visible = True Then
+            P.Dispose()
             P = New System.Drawing.Pen(Drawing.Color.FromArgb(&HFF7B9EBD))
             P.DashStyle = Drawing2D.DashStyle.Dot
             e.Graphics.DrawLine(P, txtBody.Left, txtBody.Top - 3, txtBody.Right, txtBody.Top - 3)
         End If
+        P.Dispose()
 
         Exit Sub
 
@@ -132,9 +134,9 @@ ShowAsFrom:
             ToLabel.Visible = False
 
             ' The sender column is at least 30 pixels wide. With From 50 and DateTime 40 wide,
-            ' From.Left is 1 and DateTime.Left is 10, so both end at the same right edge.
+            ' From.Left is 0 and DateTime.Left is 10, so both end at the same right edge.
             iMaxWidth = Math.Max(30, Math.Max(From.Width, DateTime.Width))
-            From.Left = iMaxWidth - From.Width + 1
+            From.Left = iMaxWidth - From.Width
             DateTime.Left = iMaxWidth - DateTime.Width
             ' A maximum height of 0 means no height limit. Body wraps at this width, so
             ' Quote.Width is read only after it is set.
