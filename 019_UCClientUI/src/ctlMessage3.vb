@@ -366,11 +366,16 @@ ResumeNext:
         Text = xMessage("Body", Nothing)
         rtb.SelectionStart = 0
         rtb.SelectionLength = 0
-        rtb.SelectedRtf = "{\rtf1 \b1 " & xMessage("CreateUser\Name", Nothing) & " \b0 (" & tDate & "): }"
+        rtb.SelectedRtf = "{\rtf1 \b1 " & RtfEscape(CStr(xMessage("CreateUser\Name", Nothing))) & " \b0 (" & tDate & "): }"
 
         Me.Visible = True
         SizeToFit()
     End Sub
+
+    Private Function RtfEscape(ByVal s As String) As String
+        If s Is Nothing Then Return ""
+        Return s.Replace("\", "\\").Replace("{", "\{").Replace("}", "\}")
+    End Function
 
     Private Sub rtb_LinkClicked(sender As Object, e As LinkClickedEventArgs) Handles rtb.LinkClicked
         On Error GoTo Err
