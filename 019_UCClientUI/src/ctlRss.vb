@@ -14,6 +14,7 @@ Public Class ctlRss
     Private m_Url As String = ""
     Private m_Filename As String = ""
     Private m_Page As Integer = 0
+    Private m_Generation As Integer = 0
 
     Public Delegate Sub InitializeDev_Delegate(ByVal _Device As IDevice, ByVal xConfig As dbPacket)
     Public Sub Initialize(ByVal _Device As IDevice, ByVal xConfig As dbPacket)
@@ -176,6 +177,7 @@ Err_Handler:
         Dim intI As Integer = 1
         Dim bAdd As Boolean = True
 
+        Dim intGen As Integer = System.Threading.Interlocked.Increment(m_Generation)
         Dim sUrls As String = m_Url
         Dim xAll As New dbPacket
         Do Until Len(sUrls) = 0
@@ -213,7 +215,7 @@ Err_Handler:
 
                 xItem.Value("ItemNo") = intI
                 If Not bAdd Then
-                    xAll.Append(xItem)
+                    xAll.SubPacket("Channel", True).Append(xItem)
                 End If
                 intI = intI + 1
             Next
@@ -232,6 +234,7 @@ Err_Handler:
         xAll.SubPacket("Channel", False).Sort("ItemNo", True)
 
 
+        If intGen <> System.Threading.Thread.VolatileRead(m_Generation) Then Exit Sub
         If sLastXml = xAll.OuterXml Then Exit Sub
         sLastXml = xAll.OuterXml
 
