@@ -93,7 +93,7 @@ PROC_ERR:
 
 
         ' With no tabs only the background is painted; GetTabRect(0) below needs at least one tab.
-        If TabCount = 0 Then Return
+        If TabCount = 0 Then oSF.Dispose() : Return
 
         iLeft = 0
         g.FillRectangle(m_TabBack, New Drawing.Rectangle(iLeft, GetTabRect(0).Top - 2, Width, GetTabRect(0).Bottom + 2))
@@ -145,7 +145,9 @@ PROC_ERR:
                             g.DrawLine(Pens.White, rTab.X + 1, rTab.Height + 2, rTab.X + rTab.Width - 1, rTab.Height + 2)
                         End If
                     Else
-                        g.DrawImage(My.Resources.TabBackground, rTab)
+                        Dim oBack As Image = My.Resources.TabBackground
+                        g.DrawImage(oBack, rTab)
+                        oBack.Dispose()
                         g.DrawRectangle(Pens.LightBlue, rTab)
                     End If
                 End If
@@ -156,16 +158,14 @@ PROC_ERR:
                     g.DrawImage(obmp, rTab.Left + 4, rTab.Top + 6, 16, 16)
                 End If
 
-                ' The text starts at a fixed x of 22, which clears the 16-pixel icon drawn at Left
-                ' + 4.
-                rTab = New Drawing.Rectangle(22, rTab.Y + 7, rTab.Width - 8, rTab.Height - 8)
+                ' The text starts 22 pixels from the tab's left edge, which clears the 16-pixel icon
+                ' drawn at Left + 4.
+                rTab = New Drawing.Rectangle(rTab.Left + 22, rTab.Y + 7, rTab.Width - 8, rTab.Height - 8)
                 g.DrawString((Me.TabPages(lIndex)).Text, Me.Font, Brushes.Black, rTab, oSF)
             End If
         Next
 
         oSF.Dispose()
-
-        g.Dispose()
 
 PROC_EXIT:
         Exit Sub
