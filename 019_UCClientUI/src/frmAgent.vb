@@ -30,7 +30,8 @@ Finish:
         GoTo Finish
 Failed:
         DealError(Err.Description & "  @  frmAgent.AttemptLoginOut")
-        Resume Next
+        AttemptLoginOut = New dbResult("FAILURE", Err.Description)
+        Exit Function
 Finish:
 
         Dim _Capabilities As dbPacket = CType(_Device.GetProperty("Capabilities"), dbPacket)
