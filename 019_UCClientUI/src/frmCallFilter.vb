@@ -181,7 +181,7 @@ Failed:
 Exit Sub
 Failed:
     Common.DealError(Err.Description & "  @  frmCallFilter.OK_Click")
-    Resume Next
+    Exit Sub
 
     End Sub
 
