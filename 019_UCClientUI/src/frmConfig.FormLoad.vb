@@ -23,7 +23,13 @@ L1:
 
         Dim oPic As Bitmap = Resources.GetPicture("Settings32")
         ' The icon is set only when the picture resource exists.
-        If oPic IsNot Nothing Then Me.Icon = Icon.FromHandle(oPic.GetHicon)
+        If oPic IsNot Nothing Then
+            Dim hIcon As IntPtr = oPic.GetHicon
+            Using oIcon As Icon = Icon.FromHandle(hIcon)
+                Me.Icon = CType(oIcon.Clone, Icon)
+            End Using
+            Win32.DestroyIcon(hIcon)
+        End If
 
         Me.picCalendar.Image = Resources.GetPicture("Calendar24")
         Me.picInactivity.Image = Resources.GetPicture("Inactivity24")
