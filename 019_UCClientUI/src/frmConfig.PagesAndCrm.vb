@@ -420,7 +420,8 @@ SkipErrorHandler:
 ErrorHandler: DealError(Err.Description & " @ " & "frmConfig.setServerDetect_Click") : Resume Next
 SkipErrorHandler:
 
-        ' Each click replaces the client that Udp_Async reads from.
+        ' Each click closes and replaces the client that Udp_Async reads from.
+        If Not udp Is Nothing Then udp.Close()
         udp = New Net.Sockets.UdpClient
 
         ' The packet is UTF-16, and replies are decoded the same way.
@@ -428,7 +429,7 @@ SkipErrorHandler:
 
         udp.Send(data, data.Length, "255.255.255.255", 21059)
 
-        System.Threading.ThreadPool.QueueUserWorkItem(AddressOf Udp_Async, Nothing)
+        System.Threading.ThreadPool.QueueUserWorkItem(AddressOf Udp_Async, udp)
 
     End Sub
 
@@ -437,15 +438,33 @@ SkipErrorHandler:
 ErrorHandler: DealError(Err.Description & " @ " & "frmConfig.Udp_Async") : Resume Next
 SkipErrorHandler:
 
+        Dim client As Net.Sockets.UdpClient = TryCast(state, Net.Sockets.UdpClient)
         Dim recv_data() As Byte
         Dim whoIsThere As Net.IPEndPoint = Nothing
-        ' Blocks this pool thread until the first reply. Only the sender's address is used.
-        recv_data = udp.Receive(whoIsThere)
+        ' Blocks this pool thread until the first reply or until the client is closed. Only the
+        ' sender's address is used.
+        recv_data = UdpReceive(client, whoIsThere)
+        If recv_data Is Nothing Then Exit Sub
+        client.Close()
         Dim returnData As String = System.Text.Encoding.Unicode.GetString(recv_data)
 
         ' Controls may only be changed on the UI thread, so the address is marshalled there.
         Me.BeginInvoke(New Udp_Set_Delegate(AddressOf Udp_Set), whoIsThere.Address.ToString)
 
+    End Sub
+
+    Private Function UdpReceive(ByVal client As Net.Sockets.UdpClient, ByRef remote As Net.IPEndPoint) As Byte()
+        Try
+            Return client.Receive(remote)
+        Catch ex As ObjectDisposedException
+            Return Nothing
+        Catch ex As Net.Sockets.SocketException When client.Client Is Nothing
+            Return Nothing
+        End Try
+    End Function
+
+    Private Sub udp_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        If Not udp Is Nothing Then udp.Close()
     End Sub
 
     Delegate Sub Udp_Set_Delegate(ByVal sAddress As String)
