@@ -178,7 +178,7 @@ PROC_ERR:
 
         ' The lists are wrapped in commas so that a search for ",Name," matches whole names only.
         ' For example, ",A,BC," does not match ",B,".
-        xAddins = "," & GetBrandingText("AddinInclude", "*") & "," & GetBrandingText("CrmPartners", "") & ","
+        xAddins = Replace("," & GetBrandingText("AddinInclude", "*") & "," & GetBrandingText("CrmPartners", "") & ",", ",,", ",")
         xExclude = "," & GetBrandingText("AddinExclude", "*") & ","
         Dim xAppName As String                 'Extracted name of the file (from reg key) to see if it has already been set up.
         Dim xTerm As String = ""
@@ -245,7 +245,7 @@ PROC_ERR:
                             If UCase(assType.Name) = "CONTACTSBASE" Then Continue For
                             If Strings.Left(assType.Name, 1) = "_" Then Continue For
 
-                            If InStr(xExclude, "," & assType.Name & ",") > 0 Then
+                            If InStr(xExclude, "," & assType.Name & ",", CompareMethod.Text) > 0 Then
                                 Continue For
                             Else
                                 'add join string to the list..
