@@ -50,9 +50,9 @@ Partial Public Class frmConfig
         setSoftphone.Checked = (UCase(m_Config.Value(m_DevMode & "\Devices\MainDevice\ShortName")) = "DEVSIP.DEVICE")
         mobSoftphone.Checked = (UCase(m_Config.Value(m_DevMode & "\Devices\Second\ShortName")) = "DEVSIP.DEVICE")
 
-        If IsFalse(libBranding.GetBrandingText("Softphone", "0")) Then
-            setSoftphone.Checked = setSoftphone.Checked
-            mobSoftphone.Checked = mobSoftphone.Checked
+        If IsFalse(libBranding.GetBrandingText("Softphone", IIf(Exist("sip32.dll"), "1", "0"))) Then
+            setSoftphone.Checked = False
+            mobSoftphone.Checked = False
         End If
 
         mobDevice.Text = CStr(m_Config.Value(m_DevMode & "\Devices\Second\Device"))
