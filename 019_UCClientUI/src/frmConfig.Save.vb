@@ -417,6 +417,7 @@ eventstart:
                 sType = "OUTLOOK"
 
                 Dim sShortName As String = Mid(CrmDevice.Value("ShortName"), InStr(CrmDevice.Value("ShortName") & ".", ".") + 1)
+                If Len(sShortName) = 0 Then sShortName = "XXX"
 
                 For Each sApp In allLics.Split(",")
                     If InStr(libBranding.GetBrandingText(sApp & "-CRM"), sShortName, CompareMethod.Text) > 0 Then
