@@ -166,12 +166,17 @@ errorhandler:
             sTest = selPacket.Value("Name") & ":" & defPacket.DebugOutput
             devTest = CreateNetObjectFrom(My.Application.Info.DirectoryPath & "\" & selPacket.Value("Filename"), selPacket.Value("Name"))
             setAppTestSearch.Enabled = False
-            If devTest Is Nothing Then Exit Sub
-            devTest.SetProperty("Translation", gTranslate)
-            devTest.SetProperty("Branding", libBranding.Branding)
-            result = devTest.Initialize(defPacket)
-            setAppTestResult.Text = QT("Loading") & "..."
-            result = devTest.Load()
+            If devTest Is Nothing Then
+                result = New dbResult("FAILURE", "ABORTED")
+            Else
+                devTest.SetProperty("Translation", gTranslate)
+                devTest.SetProperty("Branding", libBranding.Branding)
+                result = devTest.Initialize(defPacket)
+                If result.Success Then
+                    setAppTestResult.Text = QT("Loading") & "..."
+                    result = devTest.Load()
+                End If
+            End If
         End If
         If result.Success Then
             Dim splipPacket As New dbPacket
