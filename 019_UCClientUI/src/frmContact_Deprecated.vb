@@ -14,7 +14,7 @@ Public Class frmContact_Deprecated
         Translate(Me)
 
         'Hide unneeded tabs
-        Me.tabs.TabPages.Item(1).Hide()
+        Me.tabs.TabPages.RemoveAt(1)
 
         'Retrieve contact data
         If Len(Id) > 0 Then
@@ -233,8 +233,12 @@ ehSaveClose:
             res = gSession.dbSet("COMPANY", New UCClient.dbFilter("Id", Me.Id), xVal, New UCClient.dbOptions("CanCreate"))
         End If
 
-        ' Because of Resume Next, a failing create or set is reported and the form still closes.
-        Me.Close()
+        ' The form closes only when the create or set succeeds, so a failed save keeps the edits.
+        If res IsNot Nothing AndAlso res.Success Then
+            Me.Close()
+        Else
+            MsgBox(QT("Could not save"), MsgBoxStyle.Exclamation, gAppDisplayName)
+        End If
 
 ExitSub:
         Exit Sub
