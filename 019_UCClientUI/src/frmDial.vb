@@ -223,6 +223,7 @@ PROC_EXIT:
         RegisterHotkey(hkDial, xConfig.Value("Dial", Nothing))
         RegisterHotkey(hkAnswer, xConfig.Value("Answer", Nothing))
         RegisterHotkey(hkHangup, xConfig.Value("Hangup", Nothing))
+        RegisterHotkey(hkHold, xConfig.Value("Hold", Nothing))
         HotKeyDialing = Len(xConfig.Value("Dial", Nothing)) > 0
 
     End Sub
