@@ -212,6 +212,7 @@ CheckErrorHandler:
             If Len(Trim(grdDialing.Rows(y).Cells(1).Value)) <> 0 Then
                 ' Match errors are suppressed only around this call so that a bad pattern in one
                 ' row does not reach the general handler.
+                b = False
                 On Error Resume Next
                 b = Regex.Match(txtTest.Text, grdDialing.Rows(y).Cells(1).Value).Success
                 On Error GoTo ErrorHandler
