@@ -37,7 +37,8 @@ Partial Public Class frmEdit
                 reg = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry64).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Ext\Settings\{D40C654D-7C51-4EB3-95B2-1E23905C2A2D}", True)
                 If reg Is Nothing Then
                     reg = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry64).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Ext\Settings", True)
-                    reg.CreateSubKey("{D40C654D-7C51-4EB3-95B2-1E23905C2A2D}")
+                    reg.CreateSubKey("{D40C654D-7C51-4EB3-95B2-1E23905C2A2D}").Close()
+                    reg.Close()
                     reg = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry64).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Ext\Settings\{D40C654D-7C51-4EB3-95B2-1E23905C2A2D}", True)
                 End If
 
@@ -253,10 +254,10 @@ ErrorHandler:
             btnTapiDriver.Tag = "0"
         End If
 
-        ' If this key is missing, GetValue throws. Resume Next then leaves this button unchanged
-        ' and goes on, so the later checks and the requeue still run.
+        ' If this key is missing, the button reads Enable and the later checks and the requeue
+        ' still run.
         reg = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry64).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Telephony\HandoffPriorities")
-        If UCase(reg.GetValue("RequestMakeCall", "")) = "PHONEHELPER.EXE" Then
+        If Not reg Is Nothing AndAlso UCase(reg.GetValue("RequestMakeCall", "")) = "PHONEHELPER.EXE" Then
 
             btnTapiRequest.Text = QT("Disable", False, "", "")
             btnTapiRequest.Tag = "1"
@@ -264,7 +265,7 @@ ErrorHandler:
             btnTapiRequest.Text = QT("Enable", False, "", "")
             btnTapiRequest.Tag = "0"
         End If
-        reg.Close()
+        If Not reg Is Nothing Then reg.Close()
 
         reg = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry64).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Ext\Settings\{D40C654D-7C51-4EB3-95B2-1E23905C2A2D}", False)
         ' Tests the &H400 bit, and Tag is never set for this button. The click handler reads Flags
