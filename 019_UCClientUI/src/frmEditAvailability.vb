@@ -168,11 +168,13 @@ ErrorHandler:
             port = New dbPacket
             port.Value("Name") = QT("Softphone")
             port.Value("Id") = "SOFTPHONE"
-            ' A missing Device setting defaults to "Deskphone". If nothing matches, the first
-            ' entry is selected.
-            SetComboId(cmbDevice, m_Config.Value("Device", "Deskphone"))
-            If cmbDevice.SelectedIndex = -1 Then cmbDevice.SelectedIndex = 0
+            port.ToStringName = "Name"
+            cmbDevice.Items.Add(port)
         End If
+        ' A missing Device setting defaults to "Deskphone". If nothing matches, the first
+        ' entry is selected.
+        SetComboId(cmbDevice, m_Config.Value("Device", "Deskphone"))
+        If cmbDevice.SelectedIndex = -1 Then cmbDevice.SelectedIndex = 0
 
         SetComboId(cmbAvailAction, xConfig.Value("Action"))
         ' An empty or unknown Action falls back to the first listed action.
