@@ -42,8 +42,9 @@ errorexit:
 		
 		GoTo errorexit
 oops: 
+		AttemptLogin = New UCClient.dbResult("FAILURE", Err.Description)
 		Common.DealError(Err.Description & "  @  frmLogin.AttemptLogin")
-		Resume Next
+		Exit Function
 		
 errorexit: 
 		Dim dr As UCClient.dbResult
