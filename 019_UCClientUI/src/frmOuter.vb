@@ -5,6 +5,8 @@ Public Class frmOuter
     Private m_mainPanel As Panel = Nothing
     Private m_Name As String = "Slider"
     Private m_Bitmap As System.Drawing.Bitmap = Nothing
+    Private m_Flipped As System.Drawing.Bitmap = Nothing
+    Private m_Prepared As Image = Nothing
     Private m_Maximized As Boolean = False
     Private picTL, picT, picTR As Bitmap
     Private picRT, picR, picBR As Bitmap
@@ -103,7 +105,6 @@ ErrorHandler:
     ''' </summary>
     Public Sub Initialize(ByVal _ChildForm As Form, ByVal iImage As Bitmap, ByVal bResizeable As Boolean)
         On Error GoTo ErrorHandler
-        Dim SideBR As New Label
         ChildForm = _ChildForm
         Me.Resizeable = bResizeable
         TopPanel.Visible = bResizeable
@@ -112,11 +113,13 @@ ErrorHandler:
         Me.MinimumSize = _ChildForm.MinimumSize
         Me.MaximumSize = _ChildForm.MaximumSize
         Me.Location = _ChildForm.Location
+        m_mainPanel = Me.ChildForm.Controls("MainPanel")
 
         SetBitmap()
 
         ' Create the window side grip
         SideBR.AutoSize = False
+        SideBR.Image = libBranding.GetBrandingImage(m_Name & "Grip")
         If SideBR.Image IsNot Nothing Then
             SideBR.Size = SideBR.Image.Size
             SideBR.Parent = Me.ChildForm
@@ -266,7 +269,10 @@ ErrorHandler:
             ' Nothing to draw
         Else
             If gTranslate IsNot Nothing Then
-                If gTranslate.RightToLeft <> 0 Then m_Bitmap.RotateFlip(RotateFlipType.RotateNoneFlipX)
+                If gTranslate.RightToLeft <> 0 AndAlso m_Bitmap IsNot m_Flipped Then
+                    m_Bitmap.RotateFlip(RotateFlipType.RotateNoneFlipX)
+                    m_Flipped = m_Bitmap
+                End If
             End If
             ' hBitmap is a GDI handle created here. It is deselected from memDC and deleted below.
             hBitmap = m_Bitmap.GetHbitmap(Color.FromArgb(0))
@@ -288,7 +294,6 @@ ErrorHandler:
             blend.AlphaFormat = AC_SRC_ALPHA
 
             Win32.UpdateLayeredWindow(Me.Handle, screenDC, topPos, bitMapSize, memDC, sourcePoint, 0, blend, ULW_ALPHA)
-            Win32.ReleaseDC(IntPtr.Zero, screenDC)
 
             If (hBitmap <> IntPtr.Zero) Then
                 ' The previous bitmap is reselected before deletion so hBitmap is no longer
@@ -296,8 +301,9 @@ ErrorHandler:
                 Win32.SelectObject(memDC, hOldBmp)
                 Win32.DeleteObject(hBitmap)
             End If
-            Win32.DeleteDC(memDC)
         End If
+        Win32.ReleaseDC(IntPtr.Zero, screenDC)
+        Win32.DeleteDC(memDC)
         bSetting = False
 
         Exit Sub
@@ -343,10 +349,14 @@ ErrorHandler:
             gr.DrawImageUnscaledAndClipped(picRT, New Rectangle(Me.Width - picRT.Width, picTR.Height, picRT.Width, picRT.Height))
             gr.DrawImageUnscaledAndClipped(picBL, New Rectangle(0, Me.Height - picBL.Height, picBL.Width, picBL.Height))
 
-            gr.FillRectangle(New TextureBrush(picT), picTL.Width, 0, Me.Width - picTR.Width - picTL.Width + 1, picT.Height)
+            Dim brT As New TextureBrush(picT)
+            gr.FillRectangle(brT, picTL.Width, 0, Me.Width - picTR.Width - picTL.Width + 1, picT.Height)
+            brT.Dispose()
 
             ' Left side
-            gr.FillRectangle(New TextureBrush(picL), 0, picTL.Height + picLT.Height, picL.Width, Me.Height - picTL.Height - picLT.Height - picBL.Height + 1)
+            Dim brL As New TextureBrush(picL)
+            gr.FillRectangle(brL, 0, picTL.Height + picLT.Height, picL.Width, Me.Height - picTL.Height - picLT.Height - picBL.Height + 1)
+            brL.Dispose()
 
             ' The left and right sides need start and end bits
 
@@ -355,17 +365,24 @@ ErrorHandler:
             ' starts the bottom tile at its own left edge. The inverse translate restores the
             ' origin before the right strip is drawn.
             gr.TranslateTransform(picBL.Width, Me.Height - picB.Height)
-            gr.FillRectangle(New TextureBrush(picB), 0, 0, Me.Width - picBR.Width - picBL.Width, picB.Height)
+            Dim brB As New TextureBrush(picB)
+            gr.FillRectangle(brB, 0, 0, Me.Width - picBR.Width - picBL.Width, picB.Height)
+            brB.Dispose()
             gr.TranslateTransform(-picBL.Width, -(Me.Height - picB.Height))
 
             gr.TranslateTransform(Me.Width - picR.Width, picTR.Height + picRT.Height)
-            gr.FillRectangle(New TextureBrush(picR), 0, 0, picR.Width, Me.Height - picTR.Height - picRT.Height - picBR.Height)
+            Dim brR As New TextureBrush(picR)
+            gr.FillRectangle(brR, 0, 0, picR.Width, Me.Height - picTR.Height - picRT.Height - picBR.Height)
+            brR.Dispose()
 
             ' The minimum size is taken from the corner tiles. For example, 20-pixel TL and TR
             ' tiles give a minimum width of 40.
             Me.MinimumSize = New Size(picTL.Width + picTR.Width, picTL.Height + picLT.Height + picBL.Height)
         End If
 
+        gr.Dispose()
+        If m_Prepared IsNot Nothing Then m_Prepared.Dispose()
+        m_Prepared = newBmp
         m_Bitmap = newBmp
 
         Exit Sub
