@@ -141,6 +141,11 @@ L1:
                 Case Else
                     m_Fields = New dbFields("Id,Name,State")
             End Select
+        ElseIf m_EntityType = "EXTENSION" Then
+            m_EntityType = "DEVICE"
+            m_Filter = New dbFilter("ClassType", "DE")
+            m_Filter.Add("ClassType", "DA")
+            m_Filter.Add("ClassType", "DV")
         End If
 
         ' Passes the keep-updated flag on. m_Entities is WithEvents, so its Removed and Updated
@@ -310,7 +315,11 @@ L1:
                             Case "ID"
                             Case "STATE"
                                 ' A State change also refreshes the picture in column 0.
-                                row.Cells(0).Value = EntityPicture(m_EntityType, NewEntity.Value("State"), 0)
+                                If m_EntityType = "CONNECTION" Or m_EntityType = "CALL" Then
+                                    row.Cells(0).Value = EntityPicture("Direction", NewEntity.Value("Direction"), 0)
+                                Else
+                                    row.Cells(0).Value = EntityPicture(m_EntityType, NewEntity.Value("State"), 0)
+                                End If
                                 row.Cells(sField).Value = Translate(Proper(NewEntity.Value(sField).ToString, False), False, "", "")
                             Case Else
                                 row.Cells(sField).Value = NewEntity.Value(sField).ToString
@@ -428,9 +437,9 @@ L1:
             If bBlankSearch Then
                 Grid.Rows(index).Visible = True
             Else
-                ' Starts at 1 to skip the picture column. When nothing matches, iColumn ends equal
-                ' to Columns.Count.
-                For iColumn = 1 To Grid.Columns.Count - 1
+                ' Starts after the picture column, when there is one. When nothing matches, iColumn
+                ' ends equal to Columns.Count.
+                For iColumn = If(Grid.Columns.Contains("imgState"), 1, 0) To Grid.Columns.Count - 1
                     If InStr(Grid.Rows(index).Cells(iColumn).Value, sSearch, CompareMethod.Text) > 0 Then Exit For
                 Next
                 ' Only the first matching row is selected; every other row is deselected, whether
