@@ -81,8 +81,8 @@ L1:
                 ' txtUser carries the ShortName and txtPassword carries the Name.
                 oForm.txtUser.Text = ""
                 oForm.txtPassword.Text = ""
-                If (gTranslate Is Nothing = False) Then Me.RightToLeft = gTranslate.RightToLeft
-                If (gTranslate Is Nothing = False) Then Me.RightToLeftLayout = gTranslate.RightToLeft
+                If (gTranslate Is Nothing = False) Then oForm.RightToLeft = gTranslate.RightToLeft
+                If (gTranslate Is Nothing = False) Then oForm.RightToLeftLayout = gTranslate.RightToLeft
                 nResult = oForm.ShowDialog()
                 If (nResult = Windows.Forms.DialogResult.OK) Then
                     oEntry = New dbPacket("Entry")
@@ -228,7 +228,7 @@ L1:
         ' Val returns 0 for a missing or non-numeric count, and then no rows are added.
         For I = 1 To Val(oGroup.Value("Entries"))
             oEntry = oGroup.SubPacket("Entry" & I, False)
-            Me.Grid.Rows.Add(Resources.resBlank, oEntry.Value("ShortName"), oEntry.Value("Name"))
+            Me.Grid.Rows(Me.Grid.Rows.Add(Resources.resBlank, oEntry.Value("ShortName"), oEntry.Value("Name"))).Tag = oEntry
         Next
     End Sub
 
