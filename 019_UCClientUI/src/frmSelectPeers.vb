@@ -14,7 +14,7 @@ Friend Class frmSelectPeers
     Dim pckPeer As dbPacket
     Dim bStates As Boolean
 
-    pckRequest = New dbPacket("Filter")
+    pckRequest = m_Filter
     ' --- PROFILE FILTER ---
     bStates = False
     ' The same search text is matched with Like against either the short name or the name.
@@ -94,6 +94,9 @@ ErrorHandler:
       cmbType.Items.Add(pckType)
     Next pckType
     cmbType.SelectedIndex = 0
+    For Each pckType In cmbType.Items
+      If pckType.Value("ShortName") = m_Filter.Value("PeerType") Then cmbType.SelectedItem = pckType
+    Next pckType
 
     Exit Sub
 ErrorHandler:
