@@ -69,8 +69,8 @@ EH:     DealError(Err.Description & " @ frmTray.lblPic_MouseClick") : Resume Nex
         End If
 
 
-        ' The match ignores case, but m_State keeps sState as given. RingTimer_Tick compares it
-        ' case-sensitively, so blinking only happens for upper-case "RINGING" or "HELD".
+        ' The match ignores case, and m_State keeps sState upper-cased, so RingTimer_Tick
+        ' blinks for "RINGING" or "HELD" given in any case.
         Select Case UCase(sState)
             Case "HELD"
                 lblPic.Image = GetBrandingImage("CircleYellow16")
@@ -87,7 +87,7 @@ EH:     DealError(Err.Description & " @ frmTray.lblPic_MouseClick") : Resume Nex
                 lblPic.Image = GetBrandingImage("CircleGrey16")
         End Select
 
-        m_State = sState
+        m_State = UCase(sState)
 
         ' With no caption the tooltip is never set. A caption ending in "+" gets a space before
         ' the colon, so "Line+" gives "Line+ : ..." and "Line1" gives "Line1: ...".
@@ -159,8 +159,8 @@ EH:     DealError(Err.Description & "  @  TrayMenu.lblPic_MouseMove") : Resume N
 
         ' Each correction raises LocationChanged again. This stops once the form lies inside the
         ' primary work area.
-        If Me.Left < 0 Then Me.Left = 0
-        If Me.Top < 0 Then Me.Top = 0
+        If Me.Left < Screen.PrimaryScreen.WorkingArea.Left Then Me.Left = Screen.PrimaryScreen.WorkingArea.Left
+        If Me.Top < Screen.PrimaryScreen.WorkingArea.Top Then Me.Top = Screen.PrimaryScreen.WorkingArea.Top
         If Me.Right > Screen.PrimaryScreen.WorkingArea.Right Then Me.Left = Screen.PrimaryScreen.WorkingArea.Right - Me.Width
         If Me.Bottom > Screen.PrimaryScreen.WorkingArea.Bottom Then Me.Top = Screen.PrimaryScreen.WorkingArea.Bottom - Me.Height
 
