@@ -29,6 +29,7 @@ Module modBusyLight
                     bBusyLight = False
                     Exit Sub
                 Else
+                    bBusyLight = False
                     bBusyLight = oBusyLight.Connect()
                     If bBusyLight = False Then
                         Exit Sub
