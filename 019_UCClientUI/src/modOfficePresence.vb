@@ -28,8 +28,9 @@ Module modOfficePresence
         ' The list is reloaded when nothing is cached or the session was replaced. A session
         ' change always discards the old list.
         If entUsers Is Nothing Or m_sessionId <> gSession.Id Then
-            m_sessionId = gSession.Id
+            entUsers = Nothing
             entUsers = gSession.dbGetEntities("USER",,, True)
+            m_sessionId = gSession.Id
         End If
 
         If entUsers Is Nothing Then
