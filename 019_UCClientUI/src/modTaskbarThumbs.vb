@@ -13,6 +13,11 @@ Partial Public Module modTaskbarThumbs
     Dim WithEvents frmMaster As System.Windows.Forms.Form = Nothing
 
     ''' <summary>
+    ''' Keeps the image list given to the taskbar alive, so its native handle stays valid.
+    ''' </summary>
+    Dim m_imLst As ImageList = Nothing
+
+    ''' <summary>
     ''' Adds up to six thumbnail buttons to the form's taskbar preview, one for each enabled
     ''' availability menu item. The first call only records the form. The buttons are added when
     ''' that form's Shown event calls back in.
@@ -66,6 +71,8 @@ ErrorHand2:
             ' Stops after six buttons, even if more items are enabled.
             If idx >= 6 Then Exit For
         Next
+        If idx = 0 Then Exit Sub
+        m_imLst = imLst
         ' The buttons choose their image by index into this list.
         m_taskbar.ThumbBarSetImageList(frm.Handle, imLst.Handle)
         m_taskbar.ThumbBarAddButtons(frm.Handle, CUInt(thbButtons.Length), thbButtons)
