@@ -63,9 +63,13 @@ eh:
     ' This is set before the thread starts so ListAdd output is accepted straight away.
     bDebug = True
     thShowDebug.Start()
+    Do Until gfrmDebug.IsHandleCreated
+      Thread.Sleep(10)
+    Loop
   End Sub
 
   Public Sub ShowDebugThread()
+    Dim hWnd As IntPtr = gfrmDebug.Handle
     gfrmDebug.ShowDialog()
   End Sub
 
@@ -485,9 +489,11 @@ eh:
          (Len(sCertificateId) = 0 And LCase(y.SubjectName.Name).Contains(LCase(System.Net.Dns.GetHostEntry("localhost").HostName)) And y.HasPrivateKey) Then
         SendText("Using certificate: " & y.SubjectName.Name)
         ListAdd("Certificate: " & y.SubjectName.Name)
+        x509Store.Close()
         Return y
       End If
     Next
+    x509Store.Close()
     Return x509Certificate
     Exit Function
 eh:
