@@ -76,7 +76,7 @@ ErrorHandler:
         ' Devices starts with "," so Mid from 2 drops that leading separator.
         frm.Label1.Text = Mid(Devices, 2)
         frm.list.Items.Add(Now & "  " & sText)
-        If Disconnected Then
+        If Disconnected AndAlso InStr(frm.Text, " (Disconnected)") = 0 Then
             SendText("Client disconnected: " & Mid(Devices, 2))
             ' Strips any earlier suffix before adding it, so repeated calls show it only once.
             frm.Text = Replace(frm.Text, " (Disconnected)", "") & " (Disconnected)"
@@ -129,7 +129,7 @@ Process:
             ' From here a send failure jumps to SendError, which stores the error text in sErr and
             ' resumes at the check below, so the session ends.
             On Error GoTo SendError
-            SignalSess.SendMessage(MessageType.Info, New System.Net.Mime.ContentType("application/csta+xml"), System.Text.Encoding.ASCII.GetBytes(sText))
+            SignalSess.SendMessage(MessageType.Info, New System.Net.Mime.ContentType("application/csta+xml"), System.Text.Encoding.UTF8.GetBytes(sText))
 
             'If the resuest cannot be sent
             If Len(sErr) > 0 Then Terminate()
