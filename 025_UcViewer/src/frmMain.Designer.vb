@@ -116,7 +116,7 @@ Partial Class frmMain
         'NewStatistic
         '
         Me.NewStatistic.Name = "NewStatistic"
-        Me.NewStatistic.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.S), System.Windows.Forms.Keys)
+        Me.NewStatistic.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.T), System.Windows.Forms.Keys)
         Me.NewStatistic.Size = New System.Drawing.Size(241, 22)
         Me.NewStatistic.Text = "New &statistic window..."
         '
