@@ -112,7 +112,7 @@ ErrorHandler:
          WaitNew = False
          SessionId = xPacket.Id
 
-         Me.lblApplication.Text = xPacket.Value("Application")
+         Me.lblApplication.Text = xPacket.Value("Values\Application")
          Me.lblId.Text = xPacket.Value("Values\Id")
          Me.lblStart.Text = xPacket.Value("Values\Start")
          Me.lblUser.Text = xPacket.Value("Values\UserId")
