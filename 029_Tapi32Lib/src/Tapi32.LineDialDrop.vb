@@ -79,10 +79,11 @@ ErrHandler:
 
             Dim controller As New ServiceController("UCServer")
 
-            ' StopPending also leads to Start. After Start, the code waits a fixed 5 seconds
-            ' instead of polling the status, so the service may not be running yet when the tool
-            ' launches.
+            ' StopPending waits for the stop, then also leads to Start. After Start, the code waits a
+            ' fixed 5 seconds instead of polling the status, so the service may not be running yet
+            ' when the tool launches.
             If controller.Status = ServiceControllerStatus.Stopped OrElse controller.Status = ServiceControllerStatus.StopPending Then
+                If controller.Status = ServiceControllerStatus.StopPending Then controller.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30))
                 controller.Start()
                 Thread.Sleep(5000)
             End If
@@ -152,11 +153,11 @@ ErrHandler:
         ' When this line holds a call, dialing sets up a transfer from the held call to the
         ' destination, reusing this connection and call id. Otherwise, the digits are sent as DTMF
         ' on the existing call.
-        If Len(cParty) > 0 Then
+        If dwRequestId = -1 Then
+            dwRequestId = GetNextRequestId()
+        End If
 
-            If dwRequestId = -1 Then
-                dwRequestId = GetNextRequestId()
-            End If
+        If Len(cParty) > 0 Then
 
             rdp.Value("Entity", Nothing) = "CONNECTION"
             rdp.Value("Command", Nothing) = "SetupTransfer"
