@@ -201,6 +201,7 @@ ErrorHandler:
         Runtime.InteropServices.Marshal.StructureToPtr(tmpStruct, lpLineDevCapsbuf2, False)
         Dim buffer As IntPtr = New IntPtr(lpLineDevCaps)
         CopyMemory(buffer, lpLineDevCapsbuf2, Math.Min(tmpStruct.dwUsedSize, dwTotalSize))
+        Runtime.InteropServices.Marshal.FreeHGlobal(lpLineDevCapsbuf2)
         DebugOutput(1, "Structure too small: lineGetDevCaps - Given: {0}, Needed: {1}", dwTotalSize, tmpStruct.dwUsedSize)
         Runtime.InteropServices.Marshal.WriteInt32(New IntPtr(lpLineDevCaps + 4), tmpStruct.dwUsedSize + 1000)
 
@@ -235,7 +236,7 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         ' Nothing is assigned to the return value, so the function returns the default 0.
-        Runtime.InteropServices.Marshal.WriteInt32(New IntPtr(lphIcon), My.Resources.telephone.Handle)
+        Runtime.InteropServices.Marshal.WriteIntPtr(New IntPtr(lphIcon), My.Resources.telephone.Handle)
         Exit Function
 
 ErrorHandler:
@@ -537,6 +538,7 @@ ErrorHandler:
         Runtime.InteropServices.Marshal.StructureToPtr(tmpStruct, lpProviderListbuf2, False)
         Dim buffer As IntPtr = New IntPtr(lpProviderList)
         CopyMemory(buffer, lpProviderListbuf2, Math.Min(tmpStruct.dwUsedSize, dwTotalSize))
+        Runtime.InteropServices.Marshal.FreeHGlobal(lpProviderListbuf2)
         DebugOutput(1, "Structure too small: lineGetProviderList - Given: {0}, Needed: {1}", dwTotalSize, tmpStruct.dwUsedSize)
         Runtime.InteropServices.Marshal.WriteInt32(New IntPtr(lpProviderList + 4), tmpStruct.dwUsedSize + 1000)
         Return lineErr.LINEERR_NONE
