@@ -381,7 +381,7 @@ HandleError:
 
 HandleError:
         HandleError("Tapi32.lineMakeCall", Err)
-        Resume Next
+        Return &H80000048
     End Function
 
     Public Sub lineMakeCall2(ByVal state As Object)
