@@ -250,8 +250,11 @@ Err_Handler:
         DebugOutput(1, "lineSetupConference: {0}", hCall & "," & HLine & "," & lphConfCall.ToString & "," & lphConsultCall.ToString & "," & dwNumParties & "," & lpCallParams.ToString & IIf(bwide, ",Wide", ",Ansi"))
 
         ' The consultation call is set up as for a transfer, with 0 as the TSP handle.
-        lineSetupTransfer(dwRequestId, bWide, hCall, 0, lphConsultCall, lpCallParams)
-        Exit Function
+        Dim lResult As Integer = lineSetupTransfer(dwRequestId, bWide, hCall, 0, lphConsultCall, lpCallParams)
+        If lResult >= 0 Then
+            Marshal.WriteInt32(lphConfCall, hCall)
+        End If
+        Return lResult
 
 Err_Handler:
         Handleerror("Tapi32.lineSetupConference", Err)
