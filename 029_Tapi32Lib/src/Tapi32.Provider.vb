@@ -45,6 +45,7 @@ Partial Public Class Tapi32
 	Private mrSync As Object = New Object
 	Private gNextCallId As Long = &H10000001L
 	Private gCallIds(0) As CallId
+	Private m_TapiObjectsLock As New Object
 
 	Public Function lineNegotiateTSPIVersion(ByVal dwDeviceID As Integer, ByVal dwLowVersion As Integer, ByVal dwHighVersion As Integer, ByVal lpdwTSPIVersion As Long) As Integer
 		On Error GoTo ErrorHandler
@@ -134,12 +135,12 @@ ErrorHandler:
 			sCityCode = "999"
 		End If
 		If bWide Then
-			' Copies two bytes per character and writes no terminating null.
-			Marshal.Copy(Encoding.Unicode.GetBytes(sCountryCode), 0, CType(lpszCountryCode, IntPtr), Len(sCountryCode) * 2)
-			Marshal.Copy(Encoding.Unicode.GetBytes(sCityCode), 0, CType(lpszCityCode, IntPtr), Len(sCityCode) * 2)
+			' Copies two bytes per character, followed by a terminating null.
+			Marshal.Copy(Encoding.Unicode.GetBytes(sCountryCode & vbNullChar), 0, CType(lpszCountryCode, IntPtr), (Len(sCountryCode) + 1) * 2)
+			Marshal.Copy(Encoding.Unicode.GetBytes(sCityCode & vbNullChar), 0, CType(lpszCityCode, IntPtr), (Len(sCityCode) + 1) * 2)
 		Else
-			Marshal.Copy(Encoding.ASCII.GetBytes(sCountryCode), 0, CType(lpszCountryCode, IntPtr), Len(sCountryCode))
-			Marshal.Copy(Encoding.ASCII.GetBytes(sCityCode), 0, CType(lpszCityCode, IntPtr), Len(sCityCode))
+			Marshal.Copy(Encoding.ASCII.GetBytes(sCountryCode & vbNullChar), 0, CType(lpszCountryCode, IntPtr), Len(sCountryCode) + 1)
+			Marshal.Copy(Encoding.ASCII.GetBytes(sCityCode & vbNullChar), 0, CType(lpszCityCode, IntPtr), Len(sCityCode) + 1)
 		End If
 		Return 0
 
@@ -212,7 +213,7 @@ ErrorHandler:
 		m_RegKeyW.SetValue("NextCallId", gNextCallId, RegistryValueKind.DWord)
 		On Error GoTo ErrorHandler
 		If m_RegKeyW Is Nothing Then
-			m_RegKeyW = My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony", True)
+			m_RegKeyW = My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony")
 		End If
 		' Reads again, because the key may now be the current-user fallback.
 		gNextCallId = CLng(m_RegKeyW.GetValue("NextCallId", &H10000001))
@@ -234,6 +235,7 @@ ErrorHandler:
 				sc.Start()
 				System.Threading.Thread.Sleep(5000)
 			End If
+			sc.Dispose()
 		End If
 
 		DebugOutput(1, "a5:" + gUcPath)
@@ -332,7 +334,7 @@ NoWriteAccess:
 					Dim objEntity As dbPacket
 					' Each tracked object is monitored again under a name built from its handle.
 					' AM skips initial values. Oak also monitors device State.
-					SyncLock Me.TapiObjects.SyncRoot
+					SyncLock m_TapiObjectsLock
 						For iTapiObject = 0 To UBound(Me.TapiObjects) - 1
 							If Me.TapiObjects(iTapiObject) Is Nothing Then
 								Continue For
@@ -376,7 +378,7 @@ ErrorHandler:
 
 		sId = xPacket.Id
 		iOverwrite = -1
-		SyncLock Me.TapiObjects.SyncRoot
+		SyncLock m_TapiObjectsLock
 			' Check if already in list
 			If sType <> "Line" Then
 				' Only non-line objects are merged. An entry with the same Id that is not yet
@@ -443,7 +445,7 @@ ErrorHandler:
 
 		Dim iEntity As Integer
 
-		SyncLock Me.TapiObjects.SyncRoot
+		SyncLock m_TapiObjectsLock
 			For iEntity = 0 To UBound(Me.TapiObjects) - 1
 				If Me.TapiObjects(iEntity) Is Nothing Then
 					Continue For
@@ -466,7 +468,7 @@ ErrorHandler:
 
 		Dim iEntity As Integer
 
-		SyncLock Me.TapiObjects.SyncRoot
+		SyncLock m_TapiObjectsLock
 			For iEntity = 0 To UBound(Me.TapiObjects) - 1
 				If Me.TapiObjects(iEntity) Is Nothing Then
 					Continue For
@@ -488,7 +490,7 @@ ErrorHandler:
 		On Error GoTo ErrorHandler
 
 		Dim iEntity As Integer
-		SyncLock Me.TapiObjects.SyncRoot
+		SyncLock m_TapiObjectsLock
 			For iEntity = 0 To UBound(Me.TapiObjects) - 1
 				If Me.TapiObjects(iEntity) Is Nothing Then
 					Continue For
@@ -511,7 +513,7 @@ ErrorHandler:
 		On Error GoTo ErrorHandler
 
 		Dim iEntity As Integer
-		SyncLock Me.TapiObjects.SyncRoot
+		SyncLock m_TapiObjectsLock
 			For iEntity = 0 To UBound(Me.TapiObjects) - 1
 				If Me.TapiObjects(iEntity) Is Nothing Then
 					Continue For
