@@ -21,6 +21,9 @@ Partial Public Class Tapi32
 
             If Left(sMonitorId, 6) = "UC-DEV" Then
                 Dim oDev As Tapi32.TapiObject = FetchObject(xPacket.Value("Id").ToString())
+                If oDev Is Nothing Then
+                    Exit Sub
+                End If
                 ' An empty packet lets the State read below work on a device's first event.
                 If oDev.oObject Is Nothing Then
                     oDev.oObject = New UCClient.dbPacket
