@@ -34,6 +34,7 @@ Partial Public Class Tapi32
     End Structure
 #End Region
 #Region "Private Properties"
+    Private Shared ReadOnly s_CallIdsLock As New Object
 #End Region
 #Region "Props"
 
@@ -184,7 +185,7 @@ Err_Handler:
         On Error GoTo Err_Handler
 
         Dim H As Integer
-        SyncLock gCallIds.SyncRoot
+        SyncLock s_CallIdsLock
             For H = 0 To UBound(gCallIds)
                 ' A call id already seen keeps its number, so repeated lookups for one call return
                 ' the same value.
@@ -292,7 +293,7 @@ Err_Handler:
         If res.Success Then
             ' Expects the new device to occupy the slot at the old list length by the time
             ' dbCreate returns; otherwise -5 is returned although the row was created.
-            If m_DeviceList(result).ShortName = sShortName Then
+            If result <= UBound(m_DeviceList) AndAlso m_DeviceList(result).ShortName = sShortName Then
                 Return result
             End If
             Return -5
