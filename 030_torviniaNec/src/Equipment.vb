@@ -49,7 +49,7 @@ Public Class Equipment
     ''' <summary>
     ''' mrMonitor serialises device opens, and mrSync serialises LineEvent processing.
     ''' </summary>
-    Private mrMonitor As New Object, mrSync As New Object
+    Private mrMonitor As New Object, mrSync As New Object, mrConnections As New Object
     ''' <summary>
     ''' Only slots 1 to UBound hold connections. A cleared slot gets an empty Connection and is
     ''' reused.
@@ -1188,6 +1188,7 @@ Err_Handler:
                 ' stay contiguous.
                 lngInd = m_NumLines
                 m_NumLines = m_NumLines + 1
+                strAddr = ""
                 ltApX = New LINEADDRESSCAPS
                 lngRet = TSPI_providerCreateLineDevice(dwParam2, lngInd)
                 DiagnosticsOutput("MasterCreate: " & lngInd)
@@ -1637,7 +1638,7 @@ Err_Handler:
                 ' NoConnectedCorrection is set in the configuration.
                 If Not gEquipment.gNoConnectedCorrection Then
                     oUcCall.Value("CallerTel") = strNumber
-                    oUcCall.Value("CallerName") = oUcCall.Value("ConnectedName")
+                    If Len(oUcCall.Value("ConnectedName")) > 0 Then oUcCall.Value("CallerName") = oUcCall.Value("ConnectedName")
                 End If
             End If
         End If
@@ -1745,8 +1746,7 @@ Err_Handler:
         If Vars Is Nothing Then Vars = New UCClient.dbPacket Else Vars = Vars.Clone
 
         ' Event numbers run from 1 to 100000 and then start again at 1.
-        EventNo = CType(IIf(EventNo = 100000, 1, EventNo + 1), Integer)
-        Vars.Value("EventNo") = EventNo
+        Vars.Value("EventNo") = NextEventNo()
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "EQUIPMENT"
         DebugOutput("Event", sEvent & ": " & Vars.OuterXml)
@@ -1759,6 +1759,15 @@ Err_Handler:
         Resume Next
     End Sub
 
+    Private Function NextEventNo() As Integer
+        Dim lngOld As Integer, lngNew As Integer
+        Do
+            lngOld = EventNo
+            lngNew = CType(IIf(lngOld = 100000, 1, lngOld + 1), Integer)
+        Loop While Threading.Interlocked.CompareExchange(EventNo, lngNew, lngOld) <> lngOld
+        Return lngNew
+    End Function
+
     Public Sub PostDeviceEvent(ByVal sEvent As String, ByVal sDevice As String, Optional ByVal Vars As UCClient.dbPacket = Nothing)
         On Error GoTo Err_Handler
 
@@ -1766,8 +1775,7 @@ Err_Handler:
         ' An empty device address posts nothing.
         If Len(sDevice) = 0 Then Exit Sub
 
-        EventNo = CType(IIf(EventNo = 100000, 1, EventNo + 1), Integer)
-        Vars.Value("EventNo") = EventNo
+        Vars.Value("EventNo") = NextEventNo()
         Vars.Value("Event") = sEvent
         Vars.Value("Entity") = "DEVICE"
         Vars.Value("Device") = sDevice
@@ -1811,6 +1819,7 @@ Err_Handler:
         End If
         Vars.Value("Device") = sDevice
         Dim strPrevious As String, lngNew As Integer, oTemp As Connection
+        SyncLock mrConnections
         strPrevious = Vars.Value("PreviousConnection")
         If Len(ConnId) > 0 Then
             lngNew = 0
@@ -1942,10 +1951,10 @@ SkipID:
         ElseIf UCase(sState) = "HIDDEN" Then
             Vars.Value("Event") = "Remove"
         End If
+        End SyncLock
 
         'Post Connection Event
-        EventNo = CType(IIf(EventNo = 100000, 1, EventNo + 1), Integer)
-        Vars.Value("EventNo") = EventNo
+        Vars.Value("EventNo") = NextEventNo()
         Vars.Value("Entity") = "CONNECTION"
         Vars.Value("Connection") = ConnId
         If m_Debug > 4 And ConnId <> "*" Then
