@@ -373,6 +373,7 @@ DO_ANSWER:
 			' consult was calling.
 			Case "TRANSFERCOMPLETESH"
 				sCall = Packet.Value("Consultation", "")
+				nRes = &H80000018
 				Dim nConn As Integer
 				For nConn = 1 To UBound(gEquipment.Connections)
 					If gEquipment.Connections(nConn).Id = sCall Then
@@ -382,8 +383,8 @@ DO_ANSWER:
 							sDest = gEquipment.Connections(nConn).Value("CalledTel")
 							If Len(sDest) > 0 Then
 								nRes = TSPI_lineDrop(RequestId, nConsult, "", 0)
-								nRes = TSPI_lineUnhold(RequestId, nCall)
-								nRes = TSPI_lineBlindTransfer(RequestId, nCall, sDest, 0)
+								If nRes >= 0 Then nRes = TSPI_lineUnhold(RequestId, nCall)
+								If nRes >= 0 Then Threading.ThreadPool.QueueUserWorkItem(AddressOf ConnectionCommandDelay, New dbPacket("Packet", "Command=TransferBlind,Delay=500,Connection=" & Packet.Value("Connection", "") & ",Destination=" & sDest))
 							End If
 						End If
 						Exit For
@@ -521,8 +522,11 @@ PROC_ERR:
 	''' </summary>
 	Public Function RequestId() As Integer
 		Static lOldId As Integer = 0
-		lOldId += 1
-		If (lOldId >= 1000) Then lOldId = 1
-		Return lOldId
+		Static lSync As New Object
+		SyncLock lSync
+			lOldId += 1
+			If (lOldId >= 1000) Then lOldId = 1
+			Return lOldId
+		End SyncLock
 	End Function
 End Class
