@@ -9,6 +9,7 @@ Public Class Equipment
     Implements UCClient.Interfaces.IEquipment
 
     Dim m_Quit As Boolean = False
+    Dim m_TimerGen As Integer = 0
 
     Dim gDev As New TapiDevice
     Dim Devices As New Dictionary(Of String, TapiDevice)
@@ -93,7 +94,7 @@ alles_fout:
     End Function
 
     ''' <summary>
-    ''' Each call queues another FailedTimer loop; all of them end when m_Quit is set. The failure
+    ''' Each call queues another FailedTimer loop and ends the earlier one; all end when m_Quit is set. The failure
     ''' result makes Connect_Worker negotiate and initialise the provider.
     ''' </summary>
     Public Function TapiConnect() As UCClient.dbResult
@@ -105,7 +106,7 @@ alles_fout:
             BuildDirectoryCustom()
         End If
 
-        System.Threading.ThreadPool.QueueUserWorkItem(AddressOf FailedTimer)
+        System.Threading.ThreadPool.QueueUserWorkItem(AddressOf FailedTimer, Interlocked.Increment(m_TimerGen))
         Return New UCClient.dbResult("FAILURE", "COMMANDNOTSUPPORTED")
         Exit Function
 alles_fout:
@@ -217,8 +218,9 @@ alles_fout:
     ''' to 30 s after TapiDisconnect.
     ''' </summary>
     Public Sub FailedTimer(ByVal state As Object)
+        Dim iGen As Integer = CInt(state)
 
-        While m_Quit = False
+        While m_Quit = False AndAlso iGen = Thread.VolatileRead(m_TimerGen)
             System.Threading.Thread.Sleep(30000)
             If m_EntDevices Is Nothing Then Continue While
 
@@ -1198,6 +1200,7 @@ alles_fout:
                 ret = TSPI_providerCreateLineDevice(dwParam2, NewIndex)
                 Common.DiagnosticsOutput("MasterCreate: " & NewIndex, "", "", "")
                 addrStatus1.dwTotalSize = 4176
+                Dev = ""
                 ret = TSPI_lineGetAddressCaps(NewIndex, 0, &H10003, 0, addrStatus1)
                 If ret = 0 And addrStatus1.dwAddressSize > 0 Then
                     Dim J As Integer
@@ -1838,6 +1841,7 @@ alles_fout:
         Dim I As Integer
         On Error GoTo alles_fout
         If Len(sDevice) = 0 Or Len(ConnId) = 0 Then Exit Sub
+        SyncLock mrSync
 
         If Vars Is Nothing OrElse Not Vars.Valid Then
             Vars = New UCClient.dbPacket
@@ -1992,9 +1996,10 @@ alles_fout:
             Exit Sub
         End If
 
-        ' When m_EventPool is False the event is raised on the calling thread, inside LineEvent's
-        ' lock when called from there.
+        ' When m_EventPool is False the event is raised on the calling thread, inside the mrSync
+        ' lock.
         RaisePoolEvent(Vars)
+        End SyncLock
         Exit Sub
 alles_fout:
         Common.DealError(Err.Description & " @ PostConnectionEvent")
@@ -2090,6 +2095,7 @@ alles_fout:
 
         evWait = New ManualResetEvent(False)
         evWait.WaitOne(3000, False)
+        evWait.Close()
 
         If UCase(Conn.Value("Values\State")) = "CONNECTED" Then Exit Sub
         If Len(sDigits) <> Len(Conn.Value("DialedDigits")) Then Exit Sub
