@@ -139,6 +139,9 @@ l1:
                     ' home area code.
                     If Country.Value("Code") = "86" AndAlso Left(sNewTel, 1) = "1" Then
                         sNewTel = "86" & sNewTel
+                        If oRS IsNot Nothing Then
+                            oRS.Close()
+                        End If
                         oRS = GetLocationRes(sNewTel)
                     Else
                         If Area.Value("Digits", 0) = 0 Then
@@ -370,6 +373,7 @@ l11:
                     Mid(sTel, Len(s) + 1, Len(sStdAccess)) = sStdAccess Then
                     sTel = s & Mid(sTel, Len(s) + Len(sStdAccess) + 1)
                     rCountryChange = True
+                    oRS.Close()
                     GoTo l11
                 End If
                 Return oRS
@@ -399,6 +403,7 @@ l11:
                     Mid(sTel, Len(s) + 1, Len(sStdAccess)) = sStdAccess Then
                     sTel = s & Mid(sTel, Len(s) + Len(sStdAccess) + 1)
                     rCountryChange = True
+                    oRS.Close()
                     GoTo l11
                 End If
                 sTel = Mid(sTel, Len(s) + 1)
@@ -438,6 +443,7 @@ Err_:
                 Return oRS
             End If
             s = Left(s, Len(s) - 1)
+            oRS.Close()
         Loop
 
         Return Nothing
@@ -608,6 +614,7 @@ Err_:
                 sTel = "+" & sTel
             End If
         End If
+        oRS.Close()
 
         Return sTel
 
