@@ -88,6 +88,7 @@ L1:
                 dbCmd.Connection = OpenConnection("Master")
                 dbCmd.CommandText = "Drop Database " & dbName
                 dbCmd.ExecuteNonQuery()
+                If dbCmd.Connection IsNot Nothing Then dbCmd.Connection.Close()
                 DbError = ""
 
             End If
@@ -106,6 +107,8 @@ L1:
             Dim sDbFiles As String = Common.GetSetting("Machine\DbFilePath", "")
             If Len(sDbFiles) = 0 Then sDbFiles = System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData) & "\" & gAppName
 
+            If DBRd IsNot Nothing Then DBRd.Close()
+            dbCmd.Connection.Close()
             dbCmd.Connection = OpenConnection("Master")
             If Len(sDbFiles) = 0 Then
                 'local database only - create new
@@ -185,8 +188,9 @@ L4:
 
         ServerDiagnostics("RESPONSE", "InitDB complete")
 L5:
-        dbCmd.Dispose()
         If DBRd IsNot Nothing Then DBRd.Close()
+        If dbCmd.Connection IsNot Nothing Then dbCmd.Connection.Close()
+        dbCmd.Dispose()
 
     End Sub
 
@@ -481,13 +485,14 @@ L1:
                     sEnt2 = UCase(Left(sWord, InStr(sWord & ".", ".") - 1))
                     If sEnt <> sEnt2 Then
                         If sEnt2 = "USER" Or sEnt2 = "GROUP" Then sEnt2 = "[" & sEnt2 & "]"
-                        If sEnt = "USER" Or sEnt = "GROUP" Then sEnt = "[" & sEnt & "]"
-                        If InStr("CALLHISTORY-DEVICE,CALLHISTORY-[USER]", sEnt & "-" & sEnt2) > 0 Then
+                        Dim sEnt1 As String = sEnt
+                        If sEnt1 = "USER" Or sEnt1 = "GROUP" Then sEnt1 = "[" & sEnt1 & "]"
+                        If InStr("CALLHISTORY-DEVICE,CALLHISTORY-[USER]", sEnt1 & "-" & sEnt2) > 0 Then
                             'agent-types have direct device, group
-                        ElseIf InStr("CALLHISTORY-CONNECTIONHISTORY,QUESTIONNAIRE-SURVEY,CALLHISTORY-SURVEYRECORD", sEnt & "-" & sEnt2) > 0 Then  'ID-normal join
-                            sEnt2 = "LEFT OUTER JOIN " & sEnt2 & " ON " & sEnt & ".ID = " & sEnt2 & "." & sEnt & "ID"
+                        ElseIf InStr("CALLHISTORY-CONNECTIONHISTORY,QUESTIONNAIRE-SURVEY,CALLHISTORY-SURVEYRECORD", sEnt1 & "-" & sEnt2) > 0 Then  'ID-normal join
+                            sEnt2 = "LEFT OUTER JOIN " & sEnt2 & " ON " & sEnt1 & ".ID = " & sEnt2 & "." & sEnt1 & "ID"
                         Else
-                            sEnt2 = "LEFT OUTER JOIN " & sEnt2 & " ON " & sEnt & "." & sEnt2 & "ID = " & sEnt2 & ".ID"
+                            sEnt2 = "LEFT OUTER JOIN " & sEnt2 & " ON " & sEnt1 & "." & sEnt2 & "ID = " & sEnt2 & ".ID"
                         End If
                         If Len(sEnt2) > 0 And InStr(1, sOutJoins, sEnt2, vbTextCompare) = 0 Then sOutJoins = sEnt2 & " " & sOutJoins
                     End If
