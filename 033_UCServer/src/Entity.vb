@@ -37,7 +37,7 @@ Friend Class dbEntity
 
         If Len(Me("Id", "")) = 0 Then Me("Id") = GetGuid(False)
 
-        State = Me("State", "UNKNOWN")
+        State = MyBase.Value("State", "UNKNOWN")
         ' The stored State is blanked after being read into the field, so the XML never carries a
         ' second copy of it.
         MyBase.Value("State") = ""
@@ -306,6 +306,7 @@ ErrorHandler:
         retval.PriorityHostId = PriorityHostId
         retval.PriorityHostSession = PriorityHostSession
         retval.HostSession = HostSession
+        retval.HostId = HostId
         ' State is set after construction because the constructor reads it from the XML, where it
         ' is blank.
         retval.State = State
