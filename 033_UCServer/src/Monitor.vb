@@ -41,7 +41,7 @@ Body:
                         For Each sMatch In bMatches
                             ' A monitor whose Events include Settings takes every changed field.
                             ' Events "State,Settings" with changes "Name,Tel" give "Name,Tel,".
-                            If Len(sMatch) > 0 AndAlso (InStr("," & Monitor.Events & ",", sMatch, CompareMethod.Text) Or InStr("," & Monitor.Events & ",", ",Settings,", CompareMethod.Text)) Then
+                            If Len(sMatch) > 0 AndAlso (InStr("," & Monitor.Events & ",", "," & sMatch & ",", CompareMethod.Text) Or InStr("," & Monitor.Events & ",", ",Settings,", CompareMethod.Text)) Then
                                 sDefaultFields = sDefaultFields & sMatch & ","
                             End If
                         Next
