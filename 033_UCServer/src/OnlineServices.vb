@@ -106,9 +106,11 @@ Body:
     ''' before any session work below.
     ''' </summary>
     Public Sub ClientOnMessage(message As BrokeredMessage)
+        Dim bCompleted As Boolean = False
         Try
             Dim sData As Object = message.GetBody(Of String)(New Runtime.Serialization.Json.DataContractJsonSerializer(GetType(String)))
             message.Complete()
+            bCompleted = True
 
             Dim sReplyToSessionId As String = message.ReplyToSessionId
             ' Without a reply queue there is nowhere to answer, so the message is dropped.
@@ -143,7 +145,10 @@ Body:
             End If
 
         Catch ex As Exception
-            message.Abandon()
+            DealErrorSvr(ex.Message & "  @  CloudConnect.ClientOnMessage")
+            If Not bCompleted Then
+                message.Abandon()
+            End If
         End Try
     End Sub
 
@@ -182,6 +187,7 @@ ErrorHandler:
 Body:
             ' Path is the reply id the client was created with, which is the key used in Remotes.
             Remotes.Remove(m_QueueClient.Path)
+            m_QueueClient.Close()
         End Sub
     End Class
 
