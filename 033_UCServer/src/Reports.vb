@@ -14,6 +14,7 @@ derror:
         Resume Next
 Continue1:
 
+        If gRepConn IsNot Nothing Then gRepConn.Close()
         gRepConn = New OleDbConnection
         If gRepConn Is Nothing Then Exit Sub
 
@@ -82,11 +83,13 @@ Continue1:
                     Report.Attribute("Title") = Rr("Title") & ""
                     Section.Append(Report)
                 Loop
+                Rr.Close()
                 Tab.Append(Section)
             Loop
-            Tab.Append(Section)
+            Rs.Close()
             Tabs.Append(Tab)
         Loop
+        Rp.Close()
         Results.Append(Tabs)
         Return New Response("SUCCESS", Results)
     End Function
