@@ -113,7 +113,7 @@ L_ERR:
                             ReDim m_EnBuffer(0)
                             Exit Sub
                         Else
-                            h = 0 : t = 0
+                            h = t + 4 : t = 0
                         End If
                     End If
                 Next
@@ -149,7 +149,7 @@ L_ERR:
                         sPart = Mid$(sPart, InStr(sPart & "?>", "?>") + 2)
                     End If
                     If Left$(sPart & "x", 1) <> "<" Then Exit Do
-                    s = Mid$(sPart, 2, InStr(sPart & " ", " ") - 2)
+                    s = Mid$(sPart, 2, (sPart & " ").IndexOfAny({" "c, ">"c}) - 1)
                     lLen = sPart.IndexOf("</" & s & ">", StringComparison.CurrentCultureIgnoreCase)
                     If lLen = -1 Then Exit Do
                     sPacket = sPart.Substring(0, lLen + Len(s) + 3)
@@ -343,7 +343,7 @@ L_ERR:
             [uInteger] = lLen
             bLen = BitConverter.GetBytes([uInteger])
             Array.Reverse(bLen)
-            sData = ChrW(&H81) & ChrW(&H7F) & ChrW(BitConverter.ToInt32(bLen, 0)) & ChrW(lLen) & sData
+            sData = ChrW(&H81) & ChrW(&H7F) & ChrW(0) & ChrW(0) & ChrW(0) & ChrW(0) & ChrW(bLen(0)) & ChrW(bLen(1)) & ChrW(bLen(2)) & ChrW(bLen(3)) & sData
         ElseIf lLen > 125 Then
             [uShort] = lLen
             bLen = BitConverter.GetBytes([uShort])
@@ -420,8 +420,8 @@ L_ERR:
             key = Slice(m_ByteBuffer, 4, 4)
             bytes = Slice(m_ByteBuffer, 8, datalength)
         ElseIf datalength = 127 Then
-            If m_ByteLength < 6 Then Return ""
-            datalength = (m_ByteBuffer(4) * 256) + m_ByteBuffer(5)
+            If m_ByteLength < 10 Then Return ""
+            datalength = (CInt(m_ByteBuffer(6)) << 24) Or (CInt(m_ByteBuffer(7)) << 16) Or (CInt(m_ByteBuffer(8)) << 8) Or CInt(m_ByteBuffer(9))
             If datalength > m_ByteLength - 14 Then Return ""
             key = Slice(m_ByteBuffer, 10, 4)
             bytes = Slice(m_ByteBuffer, 14, datalength)
@@ -431,19 +431,19 @@ L_ERR:
             bytes = Slice(m_ByteBuffer, 6, datalength)
         End If
 
-        m_ByteLength = 0
+        Dim iUsed As Integer = datalength + If((m_ByteBuffer(1) And 127) = 127, 14, If((m_ByteBuffer(1) And 127) = 126, 8, 6))
+        m_ByteLength -= iUsed
+        If m_ByteLength > 0 Then Array.Copy(m_ByteBuffer, iUsed, m_ByteBuffer, 0, m_ByteLength)
 
         Dim i As Integer = 0
         Dim sb As StringBuilder = New StringBuilder()
         If bIsMasked Then
             For i = 0 To bytes.Length - 1
-                sb.Append(ChrW(bytes(i) Xor key(i Mod 4)))
-            Next
-        Else
-            For i = 0 To bytes.Length - 1
-                sb.Append(ChrW(bytes(i)))
+                bytes(i) = bytes(i) Xor key(i Mod 4)
             Next
         End If
+        sb.Append(System.Text.Encoding.UTF8.GetString(bytes))
+        If m_ByteLength > 0 Then sb.Append(DecodeWS(encodedData, 0))
 
         Return sb.ToString()
 
@@ -480,7 +480,12 @@ L_ERR:
         gZip = New System.IO.Compression.GZipStream(ms, System.IO.Compression.CompressionMode.Decompress)
 
         ReDim b(1000000)
-        l = gZip.Read(b, 0, b.Length)
+        l = 0
+        Do
+            Dim n As Integer = gZip.Read(b, l, b.Length - l)
+            If n <= 0 Then Exit Do
+            l += n
+        Loop
         ReDim Preserve b(l - 1)
         gZip.Close()
         ms.Close()
