@@ -127,7 +127,7 @@ Partial Module TextCommands
             Case "_SP" 'Set Presence - TransId,_SP,UserId,Presence
                 SendOAI(Session, "CF,_SP," & sParam0 & ",0,0")
             Case "_SD" 'Presence Defaults - TrackingId,_SD,device,presence,name
-                SendOAI(Session, "CF,_SP," & sParam0 & ",0")
+                SendOAI(Session, "CF,_SD," & sParam0 & ",0")
             Case "_NO" 'Presence Defaults - TrackingId,_SD,device
                 SendOAI(Session, "CF,_NO," & sParam0 & ",0")
             Case "RR"
@@ -208,7 +208,7 @@ Partial Module TextCommands
                 Dim sDevice As String = itParam(sText, 3, False)
                 Dim eDevice As dbEntity = gDefDevice.Cache.GetItem(New dbFilter("ShortName=" & sDevice))
                 If eDevice Is Nothing Then
-                    SendOAI(Session, "CF,_MC," & sParam0 & ",0") 'Invalid appearance
+                    SendOAI(Session, "CF,_MC," & sParam0 & ",9") 'Invalid appearance
                     Return
                 End If
                 Dim sNewConnectionId As String = Common.GetGuid(False)
