@@ -37,7 +37,7 @@ Partial Module TextCommands
                 SendAPI(Session, "RESP{[9]}" & sToken & "{[9]}" & "SUCCESS", "")
 
             Case "TIM"
-                SendAPI(Session, "RESP{[9]}" & sToken & "{[9]}" & Format(Now, "yyyy/MM/dd hh:mm:ss"), "")
+                SendAPI(Session, "RESP{[9]}" & sToken & "{[9]}" & Format(Now, "yyyy/MM/dd HH:mm:ss"), "")
 
             Case "DIR"
                 sType = sSource
@@ -394,6 +394,10 @@ alabel:
         Exit Sub
 eh:
         DealErrorSvr(Err.Description & "  @  TextCommands.ProcessAPI")
+        If Left(Trim(sSource), 3) = "SET" Then
+            SendAPI(Session, "FAIL{[9]}" & sToken & "{[9]}Failed", "")
+            Exit Sub
+        End If
         Resume Next
     End Sub
 
