@@ -48,7 +48,7 @@ ignore:
 
 
         sText = Format(Now, "yy-MM-dd-HH:mm:ss.fff") & " - " & sSequence & gApiSeparator & Replace(Replace(sText, "{[9]}", gApiSeparator), "{[-]}", gApiBlank) & vbCrLf
-        sText = Replace(Replace(sText, "{[9]}", gApiSeparator), "{[-]}", gApiBlank) & vbCrLf
+        sText = Replace(Replace(sText, "{[9]}", gApiSeparator), "{[-]}", gApiBlank)
 
         Session.Send(sText)
 
