@@ -1466,7 +1466,9 @@ L1:
                         End If
                     Case Else : Exit Sub
                 End Select
+                Dim sCause As String = Vars.Value("Cause")
                 Vars = GetCallInfo(hDevice, Ext)
+                If Len(sCause) > 0 Then Vars.Value("Cause") = sCause
                 If gPbxType = "NEC" Then ' We use the address id to screen out outgoing NEC calls
                     If Vars.Value("AddressId", 0) > 1 AndAlso Vars.Value("AddressId", 0) <= 128 Then
                         sState = "CLEARED"
