@@ -203,6 +203,7 @@ Proc_Err:
         ElseIf e.KeyCode = Keys.Escape Then
             makTel.Text = ""
             pnlMakeCall.Visible = False
+            m_Page = "ACTIONS"
             If m_CurrConn IsNot Nothing Then
                 ' Escape restores the action buttons from a clone of the current connection's
                 ' Actions.
