@@ -240,8 +240,8 @@ again:
         If xContact.HasValue("Photo") Then
             Select Case gTranslate.RightToLeft
                 Case Is <> RightToLeft.No
-                    pnlPicture.Location = New Point(9, 68)
-                    pnlInfo.Location = New Point(102, 60)
+                    pnlPicture.Location = New Point(pnlCall.Width - pnlPicture.Width - 9, 68)
+                    pnlInfo.Location = New Point(pnlInfo.Left, 60)
                 Case Else
                     pnlPicture.Location = New Point(9, 68)
                     pnlInfo.Location = New Point(102, 60)
@@ -327,9 +327,9 @@ again:
 
         Select Case gTranslate.RightToLeft
             Case Is <> RightToLeft.No
-                ' In right-to-left layouts pnlInfo reaches the control's right edge. Otherwise it
+                ' In right-to-left layouts pnlInfo stops 2 pixels short of the picture. Otherwise it
                 ' stops 2 pixels short of the action panel.
-                pnlInfo.Size = New Size(Width - pnlInfo.Left - 2, 100)
+                pnlInfo.Size = New Size(pnlPicture.Left - pnlInfo.Left - 2, 100)
             Case Else
                 pnlInfo.Size = New Size(calActionsPanel.Left - pnlInfo.Left - 2, 100)
         End Select
