@@ -603,6 +603,7 @@ L0: Call DealError(Err.Description & "  @  PresenceList.tsSearchOrGrid_KeyPress"
         Else
             res = m_Device.Delete("MESSAGE", Values.Id)
         End If
+        If Not res.Success Then MsgBox(res.ErrorText, MsgBoxStyle.Exclamation)
         Call NavPage_TextChanged(Nothing, Nothing)
         tsDelete.Enabled = False
         Exit Sub
