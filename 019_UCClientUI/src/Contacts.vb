@@ -103,7 +103,9 @@ Error_Handler:
 
         tsDial.Visible = True
         If m_Reset Then
+            RemoveHandler NavPage.TextChanged, AddressOf NavPage_TextChanged
             CType(NavPage, ToolStripTextBox).Text = 1
+            AddHandler NavPage.TextChanged, AddressOf NavPage_TextChanged
             m_Page = 1
         End If
         Toolbar.Width = tsNew.Width + 4
