@@ -74,6 +74,15 @@ PROC_ERR:
         DealError(Err.Description & "  @  CallPage2.calLocation_Click")
         Resume Next
     End Sub
+    Private calLocationFont As Font
+    Private calWebFont As Font
+
+    Private Sub setLabelFont(ByVal lbl As Control, ByVal nStyle As FontStyle, ByRef ownFont As Font)
+        Dim oldFont As Font = ownFont
+        ownFont = New Font(lbl.Font, nStyle)
+        lbl.Font = ownFont
+        If oldFont IsNot Nothing Then oldFont.Dispose()
+    End Sub
     Private Sub setCallLocation(ByVal sText As String, ByVal nLatitude As Double, ByVal nLongitude As Double)
         On Error GoTo PROC_ERR
 
@@ -82,7 +91,7 @@ PROC_ERR:
         ' neither underlines nor opens a map.
         If nLongitude = 0 And nLatitude = 0 Then
             calLocation.ForeColor = Color.Black
-            calLocation.Font = New Font(calLocation.Font, FontStyle.Regular)
+            setLabelFont(calLocation, FontStyle.Regular, calLocationFont)
             calLocation.Tag = ""
         Else
             calLocation.ForeColor = Color.FromArgb(0, 0, 50)
@@ -102,7 +111,7 @@ PROC_ERR:
         On Error GoTo PROC_ERR
 
         If Len(calLocation.Tag) > 3 Then
-            calLocation.Font = New Font(calLocation.Font, FontStyle.Underline)
+            setLabelFont(calLocation, FontStyle.Underline, calLocationFont)
         End If
 
 PROC_EXIT:
@@ -115,7 +124,7 @@ PROC_ERR:
     Private Sub calWeb_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles calWeb.MouseEnter
         On Error GoTo PROC_ERR
 
-        calWeb.Font = New Font(calWeb.Font, FontStyle.Underline)
+        setLabelFont(calWeb, FontStyle.Underline, calWebFont)
 
 PROC_EXIT:
         Exit Sub
@@ -127,7 +136,7 @@ PROC_ERR:
     Private Sub calLocation_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles calLocation.MouseLeave
         On Error GoTo PROC_ERR
 
-        calLocation.Font = New Font(calLocation.Font, FontStyle.Regular)
+        setLabelFont(calLocation, FontStyle.Regular, calLocationFont)
 
 PROC_EXIT:
         Exit Sub
@@ -139,7 +148,7 @@ PROC_ERR:
     Private Sub calWeb_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles calWeb.MouseLeave
         On Error GoTo PROC_ERR
 
-        calWeb.Font = New Font(calWeb.Font, FontStyle.Regular)
+        setLabelFont(calWeb, FontStyle.Regular, calWebFont)
 
 PROC_EXIT:
         Exit Sub
