@@ -1,0 +1,14 @@
+Imports Xunit
+
+''' <summary>The call panel: which of its calls is the active one.</summary>
+Public Class CallPanelTests
+  <Fact> Public Sub ARingingCallTakesOverFromAnEndedOne()
+    Dim panel As New CallPanel
+    panel.Initialize(CType(Nothing, UCClient.Interfaces.IDeviceTelephony), New dbFilter("All"))
+    Dim calls As Entities = ServerFixture.Member(panel, "Connections")
+    calls.Add(New dbPacket("Connection", "Id=C1,State=DISCONNECTED,Start=2026-12-01 10:00:00"))
+    calls.Add(New dbPacket("Connection", "Id=C2,State=RINGING,Start=2026-12-01 10:01:00"))
+    panel.Redraw()
+    Assert.Equal("C2", panel.ActiveConnection.Id)
+  End Sub
+End Class
