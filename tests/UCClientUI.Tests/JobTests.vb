@@ -99,6 +99,19 @@ Public Class JobTests
     frm.Close()
   End Sub
 
+  <Fact> Public Sub ConnectionHistoryShowsTheRecordingIcon()
+    AdminLogIn()
+    Dim sCall As String = f.Admin.dbCreate("CALLHISTORY", New dbValues("CallerTel=0611000006,CalledTel=201,Direction=I,DurationTotal=9,Missed=0,Recorded=1")).Value("Id")
+    f.Admin.dbCreate("CONNECTIONHISTORY", New dbValues("CallHistoryId=" & sCall & ",ContactTel=0611000006,Direction=I,Start=" & Format(Now.ToUniversalTime, "yyyy-MM-dd HH:mm:ss") & ",DurationTotal=9,ClassType=XC"))
+    Dim frm As New Form, history As New CallHistory With {.Dock = DockStyle.Fill}
+    frm.Controls.Add(history)
+    frm.Show()
+    history.Initialize("CONNECTION", New dbFilter("All"))
+    Dim grid As DataGridView = ServerFixture.Member(history, "m_Grid")
+    Assert.True(ServerFixture.WaitUntil(Function() grid.Columns(1).Visible))
+    frm.Close()
+  End Sub
+
   <Fact> Public Sub PickersReturnTheSelection()
     AdminLogIn()
     ServerFixture.OnForm("frmSelectEntity", Sub(dlg)
