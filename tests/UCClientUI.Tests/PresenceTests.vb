@@ -57,4 +57,13 @@ Public Class PresenceTests
     search.Text = "ali"
     Assert.Equal("Alice;", Shown(lst))
   End Sub
+
+  <Fact> Public Sub PresenceItemShowsTheNewestContactState()
+    Dim item As New Presence
+    Dim style As PropertyInfo = GetType(Presence).GetProperty("Style", BindingFlags.Instance Or BindingFlags.NonPublic)
+    style.SetValue(item, [Enum].Parse(style.PropertyType, "ContactName"))
+    item.Redraw(New dbPacket("Device", "Id=7,ShortName=207,ContactState=Anna Berg"))
+    item.Redraw(New dbPacket("Device", "Id=7,ContactState=Ben Carter"))
+    Assert.Equal("Ben Carter", CType(Member(item, "txtSecondLine"), Label).Text)
+  End Sub
 End Class
