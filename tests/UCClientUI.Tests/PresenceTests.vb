@@ -66,4 +66,16 @@ Public Class PresenceTests
     item.Redraw(New dbPacket("Device", "Id=7,ContactState=Ben Carter"))
     Assert.Equal("Ben Carter", CType(Member(item, "txtSecondLine"), Label).Text)
   End Sub
+
+  <Fact> Public Sub CustomViewKeepsAPeerWhoseIdEndsAnotherAndItsRowsOnRebuild()
+    Dim view As New PresenceView2
+    Dim f As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+    GetType(PresenceView2).GetField("m_EntityType", f).SetValue(view, "CUSTOM")
+    view.AddPeer("12")
+    view.AddPeer("2")
+    Dim list As ListView = Member(view, "ListView1")
+    Assert.Equal(2, list.Items.Count)
+    view.RebuildRows()
+    Assert.Equal(2, list.Items.Count)
+  End Sub
 End Class
