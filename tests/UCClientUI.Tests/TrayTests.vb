@@ -35,4 +35,23 @@ Public Class TrayTests
     TypeInBox(items(0), "smith")
     Assert.Equal({"Dial(Destination=202)", "Contacts(smith)"}, actions.ToArray)
   End Sub
+
+  <Fact> Public Sub UnlockRestoresNoStaleAvailability()
+    Dim actions As New List(Of String)
+    Dim tray As TrayMenu = NewTray("MAKECALL", actions)
+    Dim dev As New Device, old As Interfaces.IDevice = UCClientUi.gDevice
+    UCClientUi.gDevice = dev
+    xUserSettings.Value("Availability\LockedState") = "AWAY"
+    ' Locked and unlocked while available, later set away by hand, then locked and unlocked again.
+    For Each s As String In {"AVAILABLE", "L", "AWAY", "U", "AVAILABLE", "AWAY", "L", "U"}
+      If Len(s) > 1 Then
+        dev.SetProperty("Availability", s)
+      Else
+        tray.DisplaySessionOrPowerChanged(Nothing, New Microsoft.Win32.SessionSwitchEventArgs(If(s = "L", Microsoft.Win32.SessionSwitchReason.SessionLock, Microsoft.Win32.SessionSwitchReason.SessionUnlock)))
+      End If
+    Next
+    xUserSettings.Value("Availability\LockedState") = ""
+    UCClientUi.gDevice = old
+    Assert.Equal({"SetProfile(AWAY", "SetProfile(AVAILABLE"}, actions.ToArray)
+  End Sub
 End Class
