@@ -162,7 +162,7 @@ L1:
                             If Strings.Left(t.Name, 1) = "_" Then Continue For
 
                             '// Exclude addins set to exclude
-                            If InStr(xExc, "," & t.Name & ",") > 0 Then Continue For
+                            If InStr(xExc, "," & t.Name & ",", CompareMethod.Text) > 0 Then Continue For
                             '// Include addins set to include
                             If Len(xInc) > 3 AndAlso InStr(xInc, "," & t.Name & ",", CompareMethod.Text) = 0 Then Continue For
 
@@ -350,7 +350,7 @@ L1:
                             If Strings.Left(t.Name, 1) = "_" Then Continue For
 
                             '// Exclude addins set to exclude
-                            If InStr(xExc, "," & t.Name & ",") > 0 Then Continue For
+                            If InStr(xExc, "," & t.Name & ",", CompareMethod.Text) > 0 Then Continue For
 
                             '// Mark it as available
                             allTypes &= t.Name & ","
