@@ -25,4 +25,10 @@ Public Class SettingsTests
     Assert.Equal("http://crm.test/?tel=%Call\CallerContact\Tel%", xEvent.Value("Parameters"))
     Assert.Equal("uc.example.test", r.Packet.Value("Machine\Server"))
   End Sub
+
+  <Fact> Public Sub AvailabilityActionKeepsItsSoftphone()
+    ServerFixture.OnForm("frmEdit", Sub(dlg) ServerFixture.Click(dlg, "OK_Button"))
+    Dim xAction As dbPacket = New frmEdit().ShowAvailabilityAction(New dbPacket("Action1", "Action=FORWARD,Device=SOFTPHONE,Destination=0611000001"))
+    Assert.Equal("SOFTPHONE", xAction.Value("Device"))
+  End Sub
 End Class
