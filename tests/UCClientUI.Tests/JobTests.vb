@@ -140,6 +140,24 @@ Public Class JobTests
     Assert.Equal("DEVICE", xPeer.Value("Type"))
   End Sub
 
+  <Fact> Public Sub PeersPickerListsThePeerTypeAskedFor()
+    AdminLogIn()
+    Dim sTypes As String = ""
+    ServerFixture.OnForm("frmSelectPeers", Sub(dlg)
+                                             ServerFixture.Click(dlg, "Search")
+                                             Dim iType As Integer = CType(ServerFixture.Member(dlg, "colType"), DataGridViewColumn).Index
+                                             Dim grid As DataGridView = ServerFixture.Member(dlg, "Grid")
+                                             sTypes = String.Join(",", grid.Rows.Cast(Of DataGridViewRow).Select(Function(x) CStr(x.Cells(iType).Tag)).Distinct())
+                                             ServerFixture.Click(dlg, "Cancel")
+                                           End Sub)
+    UCClientUi.SelectPeers("DEVICE", Nothing, False)
+    Assert.Equal("DEVICE", sTypes)
+  End Sub
+)
+    UCClientUi.SelectEntity("DEVICE", "", Nothing, New dbFields("Id,Name"), False, False)
+    Assert.Equal(1, iShown)
+  End Sub
+
   <Fact> Public Sub GroupPickerSavesTheMembersAdded()
     AdminLogIn()
     f.Admin.dbCreate("EXTRADATA", New dbValues("Name=Sales,Type=Group,EntityType=US,EntityId=" & UCClientUi.Session.User.Id))
@@ -159,5 +177,17 @@ Public Class JobTests
     Assert.Equal("1", xGroup.Value("Entries"))
     Assert.Equal("202", xGroup.Value("Entry1\ShortName"))
     Assert.Equal("Ben Carter", xGroup.Value("Entry1\Name"))
+  End Sub
+)
+                                             ServerFixture.Click(dlg, "btnMemberEdit")
+                                             bEditing = False
+                                             ServerFixture.Click(dlg, "OK")
+                                           End Sub)
+    UCClientUi.SelectGroup("")
+    Dim xGroup As dbPacket = f.Admin.dbGet("EXTRADATA", New dbFilter("Id", sId)).FirstEntity
+    ' The group goes again, as the other group test picks the first group.
+    f.Admin.dbDelete("EXTRADATA", New dbFilter("Id", sId))
+    Assert.Equal("1", xGroup.Value("Entries"))
+    Assert.Equal("Anna Berg", xGroup.Value("Entry1\Name"))
   End Sub
 End Class
