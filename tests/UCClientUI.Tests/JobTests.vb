@@ -153,7 +153,18 @@ Public Class JobTests
     UCClientUi.SelectPeers("DEVICE", Nothing, False)
     Assert.Equal("DEVICE", sTypes)
   End Sub
-)
+
+  <Fact> Public Sub EntityPickerWithoutStateSearchesItsFirstColumn()
+    AdminLogIn()
+    Dim iShown As Integer = -1
+    ServerFixture.OnForm("frmSelectEntity", Sub(dlg)
+                                              Dim search As TextBox = ServerFixture.Member(dlg, "tsSearch")
+                                              search.ForeColor = Drawing.Color.Black
+                                              search.Text = "carter"
+                                              Dim grid As DataGridView = ServerFixture.Member(dlg, "Grid")
+                                              iShown = grid.Rows.Cast(Of DataGridViewRow).Count(Function(x) x.Visible)
+                                              ServerFixture.Click(dlg, "Cancel")
+                                            End Sub)
     UCClientUi.SelectEntity("DEVICE", "", Nothing, New dbFields("Id,Name"), False, False)
     Assert.Equal(1, iShown)
   End Sub
