@@ -189,7 +189,21 @@ Public Class JobTests
     Assert.Equal("202", xGroup.Value("Entry1\ShortName"))
     Assert.Equal("Ben Carter", xGroup.Value("Entry1\Name"))
   End Sub
-)
+
+  <Fact> Public Sub GroupPickerEditsAMemberItLoaded()
+    AdminLogIn()
+    Dim sId As String = f.Admin.dbCreate("EXTRADATA", New dbValues("Name=Support,Type=Group,EntityType=US,EntityId=" & UCClientUi.Session.User.Id & ",Entries=1,Entry1.ShortName=201,Entry1.Name=Anna")).Value("Id")
+    ServerFixture.OnForm("frmSelectGroup", Sub(dlg)
+                                             Dim cmb As ComboBox = ServerFixture.Member(dlg, "cmbGroup")
+                                             cmb.SelectedItem = cmb.Items.Cast(Of dbPacket).First(Function(x) x.Id = sId)
+                                             CType(ServerFixture.Member(dlg, "Grid"), DataGridView).Rows(0).Selected = True
+                                             ' Should the entry not show, the handler left waiting does nothing in a later test.
+                                             Dim bEditing As Boolean = True
+                                             ServerFixture.OnForm("frmGroupEntry", Sub(entry)
+                                                                                     If Not bEditing Then Exit Sub
+                                                                                     CType(ServerFixture.Member(entry, "txtPassword"), TextBox).Text = "Anna Berg"
+                                                                                     ServerFixture.Click(entry, "OK")
+                                                                                   End Sub)
                                              ServerFixture.Click(dlg, "btnMemberEdit")
                                              bEditing = False
                                              ServerFixture.Click(dlg, "OK")
