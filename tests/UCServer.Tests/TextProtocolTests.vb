@@ -121,6 +121,51 @@ Public Class TextProtocolTests
     End Using
   End Sub
 
+  ''' <summary>A masked text frame as a browser sends it: 7-, 16- or 64-bit length.</summary>
+  Private Shared Function WsFrame(sText As String) As Byte()
+    Dim b() As Byte = Encoding.UTF8.GetBytes(sText)
+    Dim aFrame As New List(Of Byte) From {&H81}
+    If b.Length > 65535 Then
+      aFrame.AddRange(New Byte() {&HFF, 0, 0, 0, 0, CByte(b.Length >> 24), CByte((b.Length >> 16) And 255), CByte((b.Length >> 8) And 255), CByte(b.Length And 255)})
+    ElseIf b.Length > 125 Then
+      aFrame.AddRange(New Byte() {&HFE, CByte(b.Length \ 256), CByte(b.Length Mod 256)})
+    Else
+      aFrame.Add(CByte(&H80 Or b.Length))
+    End If
+    aFrame.AddRange(New Byte() {1, 2, 3, 4})
+    For i As Integer = 0 To b.Length - 1
+      aFrame.Add(b(i) Xor CByte(i Mod 4 + 1))
+    Next
+    Return aFrame.ToArray
+  End Function
+
+  <Fact> Public Sub WebSocketFramesComeTogetherLongAndInUtf8()
+    Using c As New Client(TextServerFixture.Port), t As New TcpClient("127.0.0.1", 22155)
+      Dim sSession As String = Client.Value(c.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER"), "SessionId")
+      Dim s As NetworkStream = t.GetStream
+      Say(s, "GET / HTTP/1.1" & vbCrLf & "Upgrade: websocket" & vbCrLf & "Sec-WebSocket-Key: x" & vbCrLf & "Cookie: SessionId=" & sSession & vbCrLf, vbCrLf & vbCrLf)
+      ' Two frames in one write, the first naming a device in UTF-8: each is answered and the name kept
+      Dim sName As String = "Zo" & ChrW(&HEB) & " " & ChrW(&HC5) & "berg"
+      Dim aTwo As New List(Of Byte)(WsFrame("<Packet><RequestId>W2</RequestId><Command>Create</Command><Entity>Device</Entity><Values><ShortName>632</ShortName><Name>" & sName & "</Name><ClassType>DE</ClassType></Values></Packet>"))
+      aTwo.AddRange(WsFrame("<Packet><RequestId>W3</RequestId><Command>Count</Command><Entity>Device</Entity></Packet>"))
+      s.Write(aTwo.ToArray, 0, aTwo.Count)
+      Assert.Contains("<RequestId>W3</RequestId>", ReadUntil(s, "<RequestId>W3</RequestId>"))
+      Assert.Contains("<Name>" & sName & "</Name>", c.Request("<Command>Get</Command><Entity>Device</Entity><Filter><ShortName>632</ShortName></Filter><Fields><Name/></Fields>"))
+      ' A frame longer than 65535 bytes, answered by one as long (its 64-bit length in bytes 2 to 9)
+      Dim sNote As New String("x"c, 70000)
+      Dim aBig() As Byte = WsFrame("<Packet><RequestId>W4</RequestId><Command>Create</Command><Entity>Device</Entity><Values><ShortName>633</ShortName><Note>" & sNote & "</Note></Values></Packet>")
+      s.Write(aBig, 0, aBig.Length)
+      Dim b(199999) As Byte, n As Integer = 0
+      Do While n < 10 OrElse n < 10 + ((CInt(b(6)) << 24) Or (CInt(b(7)) << 16) Or (CInt(b(8)) << 8) Or b(9))
+        Dim k As Integer = s.Read(b, n, b.Length - n)
+        If k = 0 Then Exit Do
+        n += k
+      Loop
+      Assert.Equal(New Byte() {&H81, &H7F, 0, 0, 0, 0}, b.Take(6).ToArray)
+      Assert.Contains("<Note>" & sNote & "</Note>", Encoding.UTF8.GetString(b, 10, n - 10))
+    End Using
+  End Sub
+
   <Fact> Public Sub SecureWebSocketAndTlsTakeTheConfiguredCertificate()
     Using t As New TcpClient("127.0.0.1", 22157), w As New TcpClient("127.0.0.1", 22156)
       Dim s As New Net.Security.SslStream(t.GetStream, False, Function() True)
