@@ -34,6 +34,18 @@ Public Class EntityTests
     End Using
   End Sub
 
+  <Fact> Public Sub AMonitorOfSomeEventsTakesChangesOfThoseFieldsOnly()
+    Using a As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sDev As String = Client.Value(a.Request("<Command>Create</Command><Entity>Device</Entity><Values><ShortName>311</ShortName><ClassType>DE</ClassType></Values>"), "Id")
+      a.Request("<Command>Monitor</Command><Entity>Device</Entity><MonitorId>E311</MonitorId><Filter><Id>" & sDev & "</Id></Filter><Events><ShortName/></Events>")
+      ' Name is a part of ShortName, not one of the events
+      a.Request("<Command>Set</Command><Entity>Device</Entity><Id>" & sDev & "</Id><Values><Name>Lobby</Name></Values>")
+      a.Request("<Command>Set</Command><Entity>Device</Entity><Id>" & sDev & "</Id><Values><ShortName>312</ShortName></Values>")
+      Assert.Contains("<Changes>ShortName</Changes>", a.Receive("<MonitorId>E311</MonitorId>"))
+    End Using
+  End Sub
+
   <Fact> Public Sub StoredEntitiesAreReadAndWrittenBySql()
     Using a As New Client
       a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
