@@ -33,7 +33,7 @@ derr:
 lSkipErr:
         lstCalls.BeginUpdate()
         lstCalls.Items.Clear()
-        SyncLock Calls
+        SyncLock CallsLock
             For Each c As clsCall In Calls
                 If c Is Nothing Then Continue For
                 Dim li As ListViewItem = lstCalls.Items.Add(c.Id)
