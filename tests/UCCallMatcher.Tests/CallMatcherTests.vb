@@ -52,4 +52,10 @@ Public Class CallMatcherTests
         Assert.True(Calls(0).Matched AndAlso Calls(2).Matched)
         Assert.False(Calls(1).Matched)
     End Sub
+
+    <Fact> Public Sub ACallerNumberThatEndsTheLongOneScoresAboveSixEqualDigits()
+        Dim c1 As clsCall = NewCall("c1", "EquipmentId=E1,Direction=I,CallerContact.Tel=0031612345678,CalledContact.Tel=201")
+        Dim iEnds As Integer = CompareCallsFuzzy(c1, NewCall("c2", "EquipmentId=R1,Direction=I,CallerContact.Tel=612345678,CalledContact.Tel=201"))
+        Assert.True(iEnds > CompareCallsFuzzy(c1, NewCall("c3", "EquipmentId=R1,Direction=I,CallerContact.Tel=0044612345678,CalledContact.Tel=201")))
+    End Sub
 End Class
