@@ -34,4 +34,11 @@ Public Class PostTests
     p = Post("text/xml", "<Packet><Entity>Device</Entity></Packet>")
     Assert.Equal("Device", p.Value("FormData\Packet\Entity"))
   End Sub
+
+  <Fact> Public Sub JsonKeepsTheNumbersOfAnArrayAndTheCommasOfAString()
+    Dim p As dbPacket = Post("application/json", "{""Ids"":[1,2],""Name"":""Berg, Anna"",""Tel"":""201""}")
+    Assert.Equal("2", p.Value("FormData\Ids2"))
+    Assert.Equal("Berg, Anna", p.Value("FormData\Name"))
+    Assert.Equal("201", p.Value("FormData\Tel"))
+  End Sub
 End Class
