@@ -56,6 +56,20 @@ Public Class NecTests
         Probe.WaitFor("CONNECTION", "Remove", "Device=202", "Connection=" & sRing)
     End Sub
 
+    <Fact> Public Sub AnsweredCallKeepsTheCallerName()
+        For Each s As String In {"202", "203"}
+            Probe.Equipment.Monitor(s, "DE", "")
+            Probe.WaitFor("DEVICE", "Update", "Device=" & s, "State=ONHOOK")
+        Next
+        Assert.True(Probe.Command("Command=MakeCall", "Device=203", "Destination=202").Success)
+        Dim sRing As String = Probe.WaitFor("CONNECTION", "Update", "Device=202", "State=RINGING", "CallerTel=203").Value("Connection")
+        Probe.Command("Command=Answer", "Device=202", "Connection=" & sRing)
+        Probe.WaitFor("CONNECTION", "Update", "Device=202", "State=CONNECTED", "Connection=" & sRing, "CallerName=Cleo Dunn")
+        Probe.Command("Command=Hangup", "Device=202", "Connection=" & sRing)
+        Probe.WaitFor("CONNECTION", "Remove", "Device=202", "Connection=" & sRing)
+        Probe.WaitFor("CONNECTION", "Remove", "Device=203")
+    End Sub
+
     <Fact> Public Sub DndAndForwardGoThroughLineForward()
         Probe.Equipment.Monitor("203", "DE", "")
         Probe.WaitFor("DEVICE", "Update", "Device=203", "State=ONHOOK")
