@@ -130,7 +130,7 @@ Err_Handler:
         Dim H As Integer
         Dim CallState As String
 
-        SyncLock TapiObjects.SyncRoot
+        SyncLock m_TapiObjectsLock
             For H = 0 To UBound(TapiObjects) - 1
                 If TapiObjects(H) Is Nothing Then Continue For
                 If TapiObjects(H).oObject.Value("DeviceId") _
@@ -157,7 +157,7 @@ Err_Handler:
         Dim H As Integer
         Dim CallState As String
 
-        SyncLock TapiObjects.SyncRoot
+        SyncLock m_TapiObjectsLock
             For H = 0 To UBound(TapiObjects) - 1
                 If TapiObjects(H) Is Nothing Then Continue For
                 If TapiObjects(H).oObject.Value("DeviceId") _
