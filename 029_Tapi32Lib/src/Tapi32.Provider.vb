@@ -232,6 +232,7 @@ ErrorHandler:
 			If Right(gUcPath, 1) <> "\" Then gUcPath += "\"
 			Dim sc As New ServiceController("UCServer")
 			If sc.Status = ServiceControllerStatus.Stopped OrElse sc.Status = ServiceControllerStatus.StopPending Then
+				If sc.Status = ServiceControllerStatus.StopPending Then sc.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30))
 				sc.Start()
 				System.Threading.Thread.Sleep(5000)
 			End If
