@@ -87,6 +87,7 @@ ErrHandler:
                 controller.Start()
                 Thread.Sleep(5000)
             End If
+            controller.Dispose()
 
             ' The tool is always pointed at the local machine, because the service it may have
             ' just started is local.
