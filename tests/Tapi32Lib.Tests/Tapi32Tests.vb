@@ -42,6 +42,21 @@ Public Class Tapi32Tests
         Tapi.lineShutdown(Marshal.ReadInt32(hApp))
     End Sub
 
+    <Fact> Public Sub DialWithoutARequestIdRepliesToTheCallbackUnderANewOne()
+        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony", "Server", "127.0.0.1:21559")
+        Dim Replies As New System.Collections.Concurrent.BlockingCollection(Of ULong)
+        Dim Callback As New Interfaces.LineEvent_Delegate64(Sub(hDevice, dwMsg, dwInstance, dwParam1, dwParam2, dwParam3) If dwMsg = 12 Then Replies.Add(dwParam1.ToUInt64)) ' LINE_REPLY
+        Dim Tapi As New Tapi32Lib.Tapi32
+        Dim hApp As IntPtr = Buffer(4), iDevs As IntPtr = Buffer(4)
+        Tapi.lineInitialize(hApp.ToInt64, 0, Marshal.GetFunctionPointerForDelegate(Callback).ToInt64, "Example", iDevs.ToInt64, False)
+        Dim iRequest As Integer = Tapi.lineDial(-1, False, Tapi.AddObject("Connection", New dbPacket("Connection", "Id=c1,State=CONNECTED"), 0, 0, 0), "12", 0)
+        Dim iReply As ULong
+        Assert.True(iRequest > 0 AndAlso Replies.TryTake(iReply, 5000))
+        Assert.Equal(CULng(iRequest), iReply)
+        Tapi.lineShutdown(Marshal.ReadInt32(hApp))
+        GC.KeepAlive(Callback)
+    End Sub
+
     <Fact> Public Sub ConfigDialogSavesTheServerItShows()
         ' In the program that loads 029, as the README's example does: Mono's csharp, whose own folder is not bin/.
         IO.File.WriteAllText("configdialog.cs", "using System.Windows.Forms;
