@@ -85,7 +85,7 @@
 		Me.txtTrunk.RightToLeft = System.Windows.Forms.RightToLeft.No
 		Me.txtTrunk.Size = New System.Drawing.Size(105, 20)
 		Me.txtTrunk.TabIndex = 8
-		Me.txtTrunk.UseSystemPasswordChar = True
+		Me.txtTrunk.UseSystemPasswordChar = False
 		Me.Label1.AutoSize = True
 		Me.Label1.BackColor = System.Drawing.Color.Transparent
 		Me.Label1.Cursor = System.Windows.Forms.Cursors.Default
