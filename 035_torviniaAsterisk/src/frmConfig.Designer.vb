@@ -110,7 +110,7 @@
         Me.txtTrunk.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.txtTrunk.Size = New System.Drawing.Size(105, 20)
         Me.txtTrunk.TabIndex = 14
-        Me.txtTrunk.UseSystemPasswordChar = True
+        Me.txtTrunk.UseSystemPasswordChar = False
         '
         'Label4
         '
