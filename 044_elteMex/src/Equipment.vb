@@ -45,6 +45,7 @@ Public Class Equipment
     Private m_Monitors2 As New dbPacket
     Private m_Quit As Boolean = False
     Private m_Connecting As Boolean = False
+    Private Initialized As Boolean = False
 
     Private ReadOnly EventSynch As New ManualResetEvent(False)
 
@@ -146,8 +147,7 @@ HandleError:
     ''' </summary>
     Public Sub Connect_Worker(state As Object)
         On Error GoTo HandleError
-        ' mtInit runs once, until a failed connect resets Initialized.
-        Static Initialized As Boolean = False
+        ' mtInit runs once, until a failed connect or Disconnect resets Initialized.
         If m_Connecting Then Exit Sub
         Dim gResult As Integer
         Dim hResult As New dbPacket
@@ -499,6 +499,7 @@ HandleError:
             m_hPBX2 = 0
             m_Quit = True
             iResult = Mitai.mtShutdown()
+            Initialized = False
             If iResult = 0 Then
                 Disconnect = New dbResult("SUCCESS")
             Else
