@@ -736,9 +736,9 @@ L1:
                         Case Else
                             If sName = "Time" And Len(sChunk) > 0 Then
                                 ' Content is the characters YYMMDDhhmmss, rearranged to DD/MM/YY
-                                ' hh:mm:ss. CDate reads this by the current culture's date order.
-                                sValue = CDate(Mid(sChunk, 5, 2) & "/" & Mid(sChunk, 3, 2) & "/" & Left(sChunk, 2) _
-                                & " " & Mid(sChunk, 7, 2) & ":" & Mid(sChunk, 9, 2) & ":" & Mid(sChunk, 11, 2))
+                                ' hh:mm:ss, and read in that fixed order whatever the culture.
+                                sValue = DateTime.ParseExact(Mid(sChunk, 5, 2) & "/" & Mid(sChunk, 3, 2) & "/" & Left(sChunk, 2) _
+                                & " " & Mid(sChunk, 7, 2) & ":" & Mid(sChunk, 9, 2) & ":" & Mid(sChunk, 11, 2), "dd/MM/yy HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
                             ElseIf sName = "Id" Then
                                 lValue = 0
                                 ' Ids longer than 4 bytes are kept as hex text; shorter ones
@@ -827,15 +827,16 @@ L1:
         ' Example: 300 gives 01 2C. With minsize 3 it gives 00 01 2C, and 0 gives a single 00.
         Do Until Len(sValue) >= minsize And iTemp <= 0
             ' Int rounds down, so each byte stays in 0..255 even for negative input. For -1 the
-            ' first quotient is -1, so the result is the single byte FF.
+            ' first quotient is -1, so the result is FF, padded with FF up to minsize.
             iNext = Int(iTemp / &H100)
             sValue = ChrW(iTemp - iNext * &H100) & sValue
-            If iNext = -1 Then Exit Do 'Error - keep iTemp
+            If iNext = -1 And Len(sValue) >= minsize Then Exit Do 'Error - keep iTemp
             iTemp = iNext
             ' With minsize -1 and a value of 0 the loop never runs, so the content is empty with
             ' length 0.
             If iTemp = 0 And minsize = -1 Then Exit Do
         Loop
+        If iValue < 0 AndAlso AscW(sValue) < &H80 Then sValue = ChrW(&HFF) & sValue
 
         iLength = Len(sValue)
         csPack = ChrW(iType) & ChrW(iLength) & sValue
