@@ -510,9 +510,8 @@ NumericValue:
                       Case Else
                         If sParam = "Time" And Len(sVal) > 0 Then
                             ' The value is read as YYMMDDhhmmss and rebuilt as DD/MM/YY hh:mm:ss;
-                            ' CDate parses that with the current culture, so day and month order
-                            ' depend on it.
-                            vValue = CDate(Mid(sVal, 5, 2) & "/" & Mid(sVal, 3, 2) & "/" & Left(sVal, 2) & " " & Mid(sVal, 7, 2) & ":" & Mid(sVal, 9, 2) & ":" & Mid(sVal, 11, 2))
+                            ' it is parsed in that fixed order, whatever the current culture.
+                            vValue = DateTime.ParseExact(Mid(sVal, 5, 2) & "/" & Mid(sVal, 3, 2) & "/" & Left(sVal, 2) & " " & Mid(sVal, 7, 2) & ":" & Mid(sVal, 9, 2) & ":" & Mid(sVal, 11, 2), "dd/MM/yy HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
                         ElseIf sParam = "Tel" Then
                             ' The added space keeps AscW working on an empty value; a first
                             ' character below &H20 marks binary digits, which are shown as hex.
@@ -586,11 +585,12 @@ DealError:
             i = Int(j / 256)
             sValue = ChrW(j - i * 256) & sValue
             ' Int rounds down, so a negative value reaches -1 and stops with two's-complement
-            ' bytes: -1 packs as FF and -300 as FE D4, never padded to minsize.
-            If i = -1 Then Exit While
+            ' bytes: -1 packs as FF and -300 as FE D4, padded with FF to minsize.
+            If i = -1 And Len(sValue) >= minsize Then Exit While
             j = i
             If j = 0 And minsize = -1 Then Exit While
         End While
+        If iValue < 0 And AscW(sValue) < &H80 Then sValue = ChrW(&HFF) & sValue
         iLen = Len(sValue)
         csPack = ChrW(iType) & ChrW(iLen) & sValue
         Exit Function
