@@ -251,7 +251,7 @@ Partial Public Class Equipment
 
                 FwdDevice = ""
 
-                SyncLock m_FastDialDevs
+                SyncLock FastDialSynch
                     ' Round robin over the comma-separated pool: the first device is taken and
                     ' moved to the end. For example, "101,102,103" yields 101 and leaves
                     ' "102,103,101". The Replace collapses doubled commas left by the join.

@@ -49,6 +49,7 @@ Partial Public Class Equipment
     Private m_Trunks As String = ","
     Private EventSynch As New Object
     Private m_FastDialDevs As String = ""
+    Private FastDialSynch As New Object
     Private m_PjSip As Boolean = False
     Private iInvokedId As Integer = 1
     Private mrSend As New Object
