@@ -126,6 +126,12 @@ Public Class SamsungTests
     Assert.Equal("Robert", m_Log.Device("202", "Name").Value("Name"))
   End Sub
 
+  <Fact> Public Sub ChangeNameKeepsTheFirstTwelveCharactersOfALongName()
+    Connect(5090)
+    m_Eq.FeatureCommand(New dbPacket("Command", "Feature=ChangeName,Device=203,Name=MAIN RECEPTION FRONT DESK"))
+    Assert.True(Eventually(Function() m_Pbx.Find("203").Name = "MAIN RECEPTI"))
+  End Sub
+
   <Fact> Public Sub FramesAreCutByTheirLengthAcrossReads()
     Dim l As New TcpListener(IPAddress.Loopback, 0)
     l.Start()
