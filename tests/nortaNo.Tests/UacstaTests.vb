@@ -149,6 +149,29 @@ Public Class UacstaTests
     c.Close()
   End Sub
 
+  <Fact> Public Sub TcpMessagesWithAccentedTextAreCutByTheirByteLength()
+    Listen(21416)
+    Dim c As New TcpClient("127.0.0.1", m_Port)
+    Dim s As NetworkStream = c.GetStream
+    Dim sHead As String = "{0} sip:127.0.0.1 SIP/2.0" & vbCrLf & "Via: SIP/2.0/TCP 127.0.0.1:5062" & vbCrLf & "From: <sip:205@127.0.0.1>;tag=1" & vbCrLf &
+      "To: <sip:205@127.0.0.1>" & vbCrLf & "Call-ID: c1" & vbCrLf & "CSeq: {1} {0}" & vbCrLf & "Content-Length: {2}" & vbCrLf & vbCrLf
+    Dim sBody As String = "<?xml version=""1.0"" encoding=""UTF-8""?><DisplayName>Jürgen Müller</DisplayName>"
+    Dim sInfo As String = String.Format(sHead, "INFO", 1, Text.Encoding.UTF8.GetByteCount(sBody)) & sBody
+    Dim b() As Byte = Text.Encoding.UTF8.GetBytes(sInfo & String.Format(sHead, "REGISTER", 2, 0))
+    ' The first read ends inside the "ü" of Jürgen.
+    Dim iCut As Integer = Text.Encoding.UTF8.GetByteCount(Left(sInfo, InStr(sInfo, "ü"))) - 1
+    s.Write(b, 0, iCut)
+    Threading.Thread.Sleep(100)
+    s.Write(b, iCut, b.Length - iCut)
+    Dim sReply As String = Read(s)
+    Do While InStr(sReply, "CSeq: 2") = 0
+      sReply &= Read(s)
+    Loop
+    Assert.StartsWith("SIP/2.0 200", sReply)
+    Assert.StartsWith("SIP/2.0 401", Mid(sReply, InStrRev(sReply, "SIP/2.0 ", InStr(sReply, "CSeq: 2"))))
+    c.Close()
+  End Sub
+
   Private Shared Sub Write(s As NetworkStream, sText As String)
     Dim b() As Byte = Text.Encoding.UTF8.GetBytes(sText)
     s.Write(b, 0, b.Length)
