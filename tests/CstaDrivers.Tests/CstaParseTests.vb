@@ -20,4 +20,17 @@ Public Class CstaParseTests
         Assert.Equal(LongName, p.Value("CallerTel"))
         Assert.Equal("202", p.Value("SubjectDevice"))
     End Sub
+
+    <Fact> Public Sub SolvimexReadsTheTimeAsDayMonthYearOnAMonthFirstMachine()
+        Dim xCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            ' A Delivered event report sent on 17 January 2025 at 10:30 (YYMMDDhhmmss).
+            Dim s18 As String = Tlv(&HA1, Num(2, 1) & Num(2, 21) & Tlv(&H30, Num(&H55, 7, 2) & Tlv(&HA0, Tlv(&HA3, Tlv(&H63, Tlv(&H80, "202")) & Tlv(&H17, "250117103000")))))
+            Dim p As dbPacket = torviniaSolvimex.Csta.ParseCsta(s18)
+            Assert.Equal(New Date(2025, 1, 17, 10, 30, 0), CDate(p.Value("Time")))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = xCulture
+        End Try
+    End Sub
 End Class
