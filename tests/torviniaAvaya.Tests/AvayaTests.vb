@@ -36,6 +36,17 @@ Public Class AvayaTests
         p.Equipment.Disconnect()
     End Sub
 
+    <Fact> Public Sub UnmonitorReportsTheDeviceOffline()
+        Dim p As EquipmentProbe = Connected()
+        p.Equipment.Monitor("203", "DE", "")
+        p.WaitFor("DEVICE", "Update", "Device=203", "State=ONLINE")
+        ' ONLINE is posted just before the driver records the monitor id.
+        Threading.Thread.Sleep(300)
+        Assert.True(p.Equipment.Unmonitor("203", "").Pending)
+        p.WaitFor("DEVICE", "Update", "Device=203", "State=OFFLINE")
+        p.Equipment.Disconnect()
+    End Sub
+
     <Fact> Public Sub CallIsMadeAnsweredHeldTransferredConferencedAndCleared()
         Dim p As EquipmentProbe = Connected()
         For Each s As String In {"201", "202", "203"}
