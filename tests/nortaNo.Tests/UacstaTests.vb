@@ -59,6 +59,19 @@ Public Class UacstaTests
     Assert.Null(m_Log.WaitFor(Function(p) p.Value("Values\Text") = "Registered: 202", 300))
   End Sub
 
+  <Fact> Public Sub ConnectFailsWhileItsPortIsTaken()
+    Dim l As New TcpListener(Net.IPAddress.Any, 21417)
+    l.Start()
+    Try
+      m_Eq.Initialize(New dbPacket("Config", "Port=21417,Password=secret"))
+      m_Eq.SetProperty("Devices", New Entities)
+      Assert.Equal("FAILURE", m_Eq.Connect().Value("Result"))
+      Assert.Null(m_Log.Equipment("CONNECTED", 300))
+    Finally
+      l.Stop()
+    End Try
+  End Sub
+
   <Fact> Public Sub DirectoryHoldsTheRegisteredLines()
     Listen(21411)
     Phones("secret", "201=Alice", "202=Bob")
