@@ -18,7 +18,7 @@ Public Class UacstaTests
     m_Eq.Disconnect()
   End Sub
 
-  ' The driver keeps its port bound after Disconnect, so each test listens on a port of its own.
+  ' Each test listens on a port of its own.
   Private Sub Listen(iPort As Integer)
     m_Port = iPort
     m_Eq.Initialize(New dbPacket("Config", "Port=" & iPort & ",Password=secret"))
