@@ -532,17 +532,11 @@ Failed:
         m_Devices = Nothing
         If m_ImageList1.Images.Count = 0 _
                     OrElse m_ImageList1.Tag & "" = "CUSTOM" Then
-            m_ImageList1 = New ImageList
-            m_ImageList1.Tag = "CUSTOM"
-            m_ImageList1.ImageSize = New Size(16, 16)
-            m_ImageList1.ColorDepth = ColorDepth.Depth32Bit
+            m_ImageList1.Dispose()
         End If
         If m_ImageList2.Images.Count = 0 _
                     OrElse m_ImageList2.Tag & "" = "CUSTOM" Then
-            m_ImageList2 = New ImageList
-            m_ImageList2.Tag = "CUSTOM"
-            m_ImageList2.ImageSize = New Size(32, 32)
-            m_ImageList2.ColorDepth = ColorDepth.Depth32Bit
+            m_ImageList2.Dispose()
         End If
         Exit Sub
 
@@ -1342,7 +1336,8 @@ Failed:
 
         m_PictureType = sPictureType
         m_OperatorMode = (m_PictureType = "OPERATOR" Or m_PictureType = "ALL")
-        OwnerDraw = m_OperatorMode
+        OwnerDraw = ((View = View.Tile) And m_OperatorMode)
+        DoubleBuffered = OwnerDraw
         Redraw()
         Exit Sub
 
