@@ -13,13 +13,6 @@ Partial Public Class CallPage
     Private calLocationFont As Font
     Private calWebFont As Font
 
-    Private Sub setLabelFont(ByVal lbl As Control, ByVal nStyle As FontStyle, ByRef ownFont As Font)
-        Dim oldFont As Font = ownFont
-        ownFont = New Font(lbl.Font, nStyle)
-        lbl.Font = ownFont
-        If oldFont IsNot Nothing Then oldFont.Dispose()
-    End Sub
-
     Private Sub setCallLocation(ByVal sText As String, ByVal nLatitude As Double, ByVal nLongitude As Double)
         ' Errors jump to L0, get reported, then Resume Next continues with the statement after the
         ' one that failed, so one failed step does not stop the rest.

@@ -77,12 +77,6 @@ PROC_ERR:
     Private calLocationFont As Font
     Private calWebFont As Font
 
-    Private Sub setLabelFont(ByVal lbl As Control, ByVal nStyle As FontStyle, ByRef ownFont As Font)
-        Dim oldFont As Font = ownFont
-        ownFont = New Font(lbl.Font, nStyle)
-        lbl.Font = ownFont
-        If oldFont IsNot Nothing Then oldFont.Dispose()
-    End Sub
     Private Sub setCallLocation(ByVal sText As String, ByVal nLatitude As Double, ByVal nLongitude As Double)
         On Error GoTo PROC_ERR
 

@@ -131,6 +131,17 @@ LocalError:
 		Resume Next
 	End Function
 
+	''' <summary>
+	''' Gives the control a new font in the given style. ownFont holds the font made last time for
+	''' this control, which is disposed once replaced.
+	''' </summary>
+	Public Sub SetLabelFont(ByVal lbl As Control, ByVal nStyle As FontStyle, ByRef ownFont As Font)
+		Dim oldFont As Font = ownFont
+		ownFont = New Font(lbl.Font, nStyle)
+		lbl.Font = ownFont
+		If oldFont IsNot Nothing Then oldFont.Dispose()
+	End Sub
+
 	Public Function GetImageIndex(ByVal sPicture As String) As Integer
 		On Error GoTo LocalError
 

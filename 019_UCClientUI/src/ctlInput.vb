@@ -184,7 +184,7 @@ L1:
 L0:     DealError(Err.Description & "  @  ctlInput.lnkValue_MouseEnter") : Resume Next
 L1:
         If Len(Me.Tag) > 0 Then
-            SetLinkFont(FontStyle.Underline)
+            SetLabelFont(lnkValue, FontStyle.Underline, m_LinkFont)
         End If
     End Sub
 
@@ -192,13 +192,6 @@ L1:
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & "  @  ctlInput.lnkValue_MouseLeave") : Resume Next
 L1:
-        SetLinkFont(FontStyle.Regular)
-    End Sub
-
-    Private Sub SetLinkFont(ByVal style As FontStyle)
-        Dim fOld As System.Drawing.Font = m_LinkFont
-        m_LinkFont = New System.Drawing.Font(lnkValue.Font, style)
-        lnkValue.Font = m_LinkFont
-        If fOld IsNot Nothing Then fOld.Dispose()
+        SetLabelFont(lnkValue, FontStyle.Regular, m_LinkFont)
     End Sub
 End Class
