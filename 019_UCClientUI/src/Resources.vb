@@ -142,6 +142,14 @@ LocalError:
 		If oldFont IsNot Nothing Then oldFont.Dispose()
 	End Sub
 
+	''' <summary>
+	''' Escapes text for rich text markup, e.g. "a{b}\c" gives "a\{b\}\\c".
+	''' </summary>
+	Public Function RtfEscape(o As Object) As String
+		If o Is Nothing Then Return ""
+		Return o.ToString().Replace("\", "\\").Replace("{", "\{").Replace("}", "\}")
+	End Function
+
 	Public Function GetImageIndex(ByVal sPicture As String) As Integer
 		On Error GoTo LocalError
 

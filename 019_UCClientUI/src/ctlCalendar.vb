@@ -204,11 +204,6 @@ errorhandler:
         End SyncLock
     End Sub
 
-    Private Shared Function RtfEscape(o As Object) As String
-        If o Is Nothing Then Return ""
-        Return o.ToString().Replace("\", "\\").Replace("{", "\{").Replace("}", "\}")
-    End Function
-
 #End Region
 
     'Event handlers

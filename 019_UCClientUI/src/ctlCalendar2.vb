@@ -99,7 +99,7 @@ Cleanup:
                         End If
 
                         m_LastDate = m_curDate
-                        m_List.AppendLine(Replace(Replace(Replace(Convert.ToString(m_CalApp.Value("Title")), "\", "\\"), "{", "\{"), "}", "\}"))
+                        m_List.AppendLine(RtfEscape(m_CalApp.Value("Title")))
                     End If
                 Next
             Else

@@ -372,11 +372,6 @@ ResumeNext:
         SizeToFit()
     End Sub
 
-    Private Function RtfEscape(ByVal s As String) As String
-        If s Is Nothing Then Return ""
-        Return s.Replace("\", "\\").Replace("{", "\{").Replace("}", "\}")
-    End Function
-
     Private Sub rtb_LinkClicked(sender As Object, e As LinkClickedEventArgs) Handles rtb.LinkClicked
         On Error GoTo Err
         GoTo ResumeNext
