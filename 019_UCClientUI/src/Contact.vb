@@ -13,6 +13,7 @@ Public Class Contact
     Private WithEvents m_Timer As New Timer
     Private m_CurrContact As dbPacket = Nothing
     Private m_TimeDiff As Integer
+    Private m_LocationFont As Font
 
     Private m_ctlData(7) As ctlDataItem
     Private m_TabSelected As Integer = 1
@@ -403,7 +404,7 @@ L0:     DealError(Err.Description & "  @  " & sMod) : Resume Next
 L1:
 
         If Len(calLocation.Tag) > 3 Then
-            SetLocationStyle(FontStyle.Underline)
+            SetLabelFont(calLocation, FontStyle.Underline, m_LocationFont)
         End If
 
     End Sub
@@ -413,14 +414,8 @@ GoTo L1
 L0:     DealError(Err.Description & "  @  " & sMod) : Resume Next
 L1:
 
-        SetLocationStyle(FontStyle.Regular)
+        SetLabelFont(calLocation, FontStyle.Regular, m_LocationFont)
 
-    End Sub
-    Private Sub SetLocationStyle(ByVal nStyle As FontStyle)
-        Dim fOld As Font = calLocation.Font
-        calLocation.Font = New Font(fOld, nStyle)
-        ' An inherited font belongs to the parent and is kept.
-        If Not (calLocation.Parent Is Nothing) AndAlso Not (fOld Is calLocation.Parent.Font) Then fOld.Dispose()
     End Sub
 
 
