@@ -7,8 +7,7 @@ Public Class RingTimerClass
 	''' </summary>
 	Private RingTimer As New Threading.Timer(AddressOf RingTimer_Tick, 0, 250, If(InStr(Command(), "-LongTimer", CompareMethod.Text) <> 0, 2000, 250))
 	Friend Quarter As Integer = 0
-	Private inTick As Boolean
-	Private tickBusy As Integer
+	Private inTick As Integer
 
 	Public Event Tick(Quarter As Integer)
 
@@ -16,8 +15,7 @@ Public Class RingTimerClass
 		On Error GoTo LocalError
 
 		' Skips a tick while the previous one is still running on another thread-pool thread.
-		If Interlocked.CompareExchange(tickBusy, 1, 0) <> 0 Then Return
-		inTick = True
+		If Interlocked.CompareExchange(inTick, 1, 0) <> 0 Then Return
 
 		Quarter = Quarter + 1
 		' Quarter runs 1, 2, 3, 0 and repeats.
@@ -31,8 +29,7 @@ Public Class RingTimerClass
 			' With no dial form, handlers run on the thread-pool thread.
 			RaiseEvent Tick(Quarter)
 		End If
-		inTick = False
-		Interlocked.Exchange(tickBusy, 0)
+		Interlocked.Exchange(inTick, 0)
 		Return
 LocalError:
 		DealError(Err.Description & "  @  UCClientUi.RingTimer_Tick")
