@@ -69,8 +69,8 @@ Partial Module TextCommands
                 Else
                     SendAPI(Session, sFullCall, "")
                 End If
-                Exit Sub
             End If
+            Exit Sub
             
         ElseIf Left(Packet.Value("MonitorId"), 12) = "$#APIDEV-ACD" Then
             
@@ -180,7 +180,7 @@ Partial Module TextCommands
             End If
             If Len(sFullCall) = 0 Then
                 bAPIvm = gDefDevice.GetEntity(Packet.Value("Values\DeviceId"))
-                oTenant = QuickValue("TENANT", bAPIvm("TenantId"), "ShortName")
+                If Not (bAPIvm Is Nothing) Then oTenant = QuickValue("TENANT", bAPIvm("TenantId"), "ShortName")
                 If Len(oTenant) = 0 Then oTenant = "{[-]}"
                 
                 sFullCall = sState & "{[9]}" & sExtension & "{[9]}" & bKey & "{[9]}" & Packet.Value("Values\CallId") & "{[9]}" & Packet.Value("Values\Direction", "{[-]}") & "{[9]}" & sPrevCall & "{[9]}" & _
