@@ -75,6 +75,7 @@ Partial Module TextCommands
                 End Select
                 oDef = GetEntityDef(sEntity)
                 Msg.Packet.Value("RequestId", Nothing) = "Console"
+                x.Packet.Value("RequestId", Nothing) = "Console"
                 x.m_TcpSession = Msg.m_TcpSession
                 x.Packet.Value("Entity", Nothing) = sEntity
                 Return oDef.ProcessMessage(x)
