@@ -262,9 +262,8 @@ PROC_ERR:
         If Right$("xxx" & Translate, 3) = "..." Then
             'Clip off, save it off
             Translate = Left$(Translate, Len(Translate) - 3)
-            ' This assignment replaces a colon or number saved above instead of appending to it,
-            ' so only "..." is restored.
-            sSuffix = "..."
+            ' The "..." is placed before any colon or number saved above, so both are restored.
+            sSuffix = "..." & sSuffix
         End If
 
         'See if there are parenthesis around the word
@@ -522,9 +521,9 @@ PROC_ERR:
                 ' anything else day, month abbreviation and year.
                 If oValue.Date = Date.Today Then
                     oValue = "{{Today}}"
-                ElseIf oValue = (DateAdd(DateInterval.Day, -1, Date.Today)) Then
+                ElseIf oValue.Date = (DateAdd(DateInterval.Day, -1, Date.Today)) Then
                     oValue = "{{Yesterday}}"
-                ElseIf oValue >= (DateAdd(DateInterval.Day, -7, Date.Today)) And oValue <= (DateAdd(DateInterval.Day, -2, Date.Today)) Then
+                ElseIf oValue.Date >= (DateAdd(DateInterval.Day, -7, Date.Today)) And oValue.Date <= (DateAdd(DateInterval.Day, -2, Date.Today)) Then
                     oValue = Choose(Weekday(oValue, FirstDayOfWeek.Sunday), "{{Sunday}}", "{{Monday}}", "{{Tuesday}}", "{{Wednesday}}", "{{Thursday}}", "{{Friday}}", "{{Saturday}}")
                 Else
                     oValue = DateAndTime.Day(oValue) & " {{" & Choose(Month(oValue), "Jan", "Feb", "Mar", "Apr", "May", "Jun", "Jul", "Aug", "Sep", "Oct", "Nov", "Dec") & "}} " & Year(oValue)
@@ -1001,10 +1000,10 @@ PROC_ERR:
         ElseIf dDateValue.Date = (DateAdd(DateInterval.Day, 1, Date.Today)) Then
             Return Translate("Tomorrow")
 
-        ElseIf dDateValue >= (DateAdd(DateInterval.Day, -7, Date.Today)) And dDateValue <= (DateAdd(DateInterval.Day, -2, Date.Today)) Then
+        ElseIf dDateValue.Date >= (DateAdd(DateInterval.Day, -7, Date.Today)) And dDateValue.Date <= (DateAdd(DateInterval.Day, -2, Date.Today)) Then
             Return Translate(Choose(Weekday(dDateValue, FirstDayOfWeek.Sunday), "Sunday", "Monday", "Tuesday", "Wednesday", "Thursday", "Friday", "Saturday"))
 
-        ElseIf dDateValue >= (DateAdd(DateInterval.Day, 2, Date.Today)) And dDateValue <= (DateAdd(DateInterval.Day, 7, Date.Today)) Then
+        ElseIf dDateValue.Date >= (DateAdd(DateInterval.Day, 2, Date.Today)) And dDateValue.Date <= (DateAdd(DateInterval.Day, 7, Date.Today)) Then
             Return Translate(Choose(Weekday(dDateValue, FirstDayOfWeek.Sunday), "Sunday", "Monday", "Tuesday", "Wednesday", "Thursday", "Friday", "Saturday"))
 
         End If
@@ -1146,6 +1145,7 @@ PROC_ERR:
             xTypedText.Value("Usage", Nothing) = reader.Item("Usage")
             xTypedText.Value("Notes", Nothing) = reader.Item("Notes")
         End If
+        reader.Close()
         cmd.Dispose()
 
         Return xTypedText
