@@ -51,7 +51,7 @@ PROC_ERR:
       If (nCld.NodeType = XmlNodeType.Element) Then
         nDest.AppendChild(gxDoc.ImportNode(nCld, True))
       ElseIf (nCld.NodeType = XmlNodeType.Text) Then
-        nDest.InnerText = nSource.InnerText
+        nDest.AppendChild(gxDoc.ImportNode(nCld, True))
       End If
     Next
     For Each aAttr In nSource.Attributes
@@ -100,8 +100,11 @@ PROC_ERR:
         nNode = (xNode.ChildNodes(lng - 1))
         GoTo FoundThis
       End If
+      bArray = True
+      sParent = Mid(sParent, 2)
       GoTo NotFound
     ElseIf Left(sParent, 1) = "!" Then
+      bArray = True
       sParent = Mid(sParent, 2)
       For Each nNode In xNode.ChildNodes
 
@@ -127,7 +130,7 @@ NotFound:
     If Not bCanCreate Then Return Nothing
     If bArray Then
       nNode = CreateElement("item")
-      CType(nNode, XmlElement).SetAttribute("id", Mid(sParent, 2))
+      CType(nNode, XmlElement).SetAttribute("id", sParent)
     Else
       nNode = CreateElement(sParent)
     End If
