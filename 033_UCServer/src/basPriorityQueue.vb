@@ -94,8 +94,8 @@ Continue1:
 
     End Sub
     ''' <summary>
-    ''' Runs as a single pool thread for the life of the server. Each pass takes 100 ms off every
-    ''' delayed message and then sleeps 100 ms, so delays are counted in 100 ms steps and take at
+    ''' Runs as a single pool thread for the life of the server. Each pass sleeps 100 ms and then
+    ''' takes 100 ms off every delayed message, so delays are counted in 100 ms steps and take at
     ''' least that long. For example, Delay=250 goes 250, 150, 50, -50 and fires on the third pass,
     ''' after about 300 ms or more.
     ''' </summary>
@@ -113,6 +113,7 @@ Continue1:
         Do Until bQuit
             ' Blocks while qDelay is empty, so an idle delay list costs no polling.
             qmDelay.WaitOne()
+            Threading.Thread.Sleep(100)
 
             SyncLock qDelay
                 Dim i As Integer = 0
@@ -171,7 +172,6 @@ Continue1:
 
             End If
 
-            Threading.Thread.Sleep(100)
         Loop
 
     End Sub
@@ -613,8 +613,8 @@ Continue1:
 
         ' Diagnostics
         '------------
-        If Not Msg.m_TcpSession Is Nothing Then
-            Msg.m_TcpSession.m_Session("_Queue") = Msg("_Queue")
+        If Not Msg.m_TcpSession Is Nothing AndAlso Msg.m_TcpSession.m_Session IsNot Nothing Then
+            Msg.m_TcpSession.m_Session("_Queue") = Msg.m_TcpSession.m_qiCommand.qQueue.Count
             Msg.m_TcpSession.m_Session("_Speed") = Int(Math.Max(Now.Subtract(Msg.Start).TotalMilliseconds, 0.001)) & "ms"
             Msg.m_TcpSession.m_Session("_Delay") = Int(Math.Max(Msg.Start.Subtract(Msg.Queued).TotalMilliseconds, 0.001)) & "ms"
         End If
