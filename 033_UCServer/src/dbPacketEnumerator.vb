@@ -59,8 +59,7 @@ ErrorHandler:  ' ===============================================================
     Get
       On Error GoTo ErrorHandler
 
-      ' The throw is caught by the handler below, so it is logged through DealError rather than
-      ' reaching the caller.
+      ' The handler below passes these throws on to the caller rather than logging them.
       If m_TotCount <> m_xList.Count Then Throw New InvalidOperationException("Collection has changed during enumeration.") : Exit Property
       If m_Position >= m_TotCount Then Throw New InvalidOperationException("Enumeration value is invalid.") : Exit Property
 
@@ -72,6 +71,7 @@ ErrorHandler:  ' ===============================================================
 
 ErrorHandler:  ' ========================================================================================
 
+      If TypeOf Err.GetException() Is InvalidOperationException Then Throw Err.GetException()
       DealError(Err.Description & "  @  dbPacketEnumerator.Current")
       Resume Next
 
@@ -104,6 +104,7 @@ ErrorHandler:  ' ===============================================================
 
 ErrorHandler:  ' ========================================================================================
 
+    If TypeOf Err.GetException() Is InvalidOperationException Then Throw Err.GetException()
     DealError(Err.Description & "  @  dbPacketEnumerator.MoveNext")
     Resume Next
 
