@@ -85,6 +85,7 @@ ErrorHandler:  ' ===============================================================
       ' Children with Ids A1 and B2 give "A1,B2,", so any non-empty result ends with a comma.
       ' Children without an Id element are skipped and add nothing.
       Dim sList = ""
+      If m_xNode Is Nothing Then Return sList
       For i As Integer = 0 To m_xNode.ChildNodes.Count - 1
         If m_xNode.ChildNodes(i).NodeType = XmlNodeType.Element Then
           Dim xNode = XmlHelper.GetElement(m_xNode.ChildNodes(i), "Id", False)
@@ -139,7 +140,7 @@ ErrorHandler:  ' ===============================================================
       SyncLock m_xNode
         Dim xNode As XmlElement
         Dim xRet As XmlElement
-        For Each xRet In m_xNode.ChildNodes
+        For Each xRet In m_xNode.ChildNodes.OfType(Of XmlElement)()
           xNode = XmlHelper.GetElement(xRet, "Id", False)
           If Not xNode Is Nothing Then
             If UCase(xNode.InnerText) = sId Then
@@ -172,7 +173,7 @@ ErrorHandler:  ' ===============================================================
       SyncLock m_xNode
         Dim xNode As XmlElement
         Dim xRet As XmlElement
-        For Each xRet In m_xNode.ChildNodes
+        For Each xRet In m_xNode.ChildNodes.OfType(Of XmlElement)()
           xNode = XmlHelper.GetElement(xRet, sKey, False)
           If Not xNode Is Nothing Then
             If UCase(xNode.InnerText) = sValue Then
@@ -231,13 +232,13 @@ ErrorHandler:  ' ===============================================================
     SyncLock m_xNode
       Dim xNode As XmlElement
       Dim xRet As XmlElement
-      For Each xRet In m_xNode.ChildNodes
+      For Each xRet In m_xNode.ChildNodes.OfType(Of XmlElement)()
         xNode = XmlHelper.GetElement(xRet, "Id", False)
         If Not xNode Is Nothing Then
           If UCase(xNode.InnerText) = sId Then
             ' Only the first record with the same Id is replaced, and it keeps its position in the
             ' list.
-            m_xNode.ReplaceChild(Packet.XmlElement, xRet)
+            m_xNode.ReplaceChild(Packet.XmlElement.Clone(), xRet)
             Exit Sub
           End If
         End If
@@ -265,7 +266,7 @@ ErrorHandler:  ' ===============================================================
     SyncLock m_xNode
       Dim xNode As XmlElement
       Dim xRet As XmlElement
-      For Each xRet In m_xNode.ChildNodes
+      For Each xRet In m_xNode.ChildNodes.OfType(Of XmlElement)()
         xNode = XmlHelper.GetElement(xRet, "Id", False)
         If Not xNode Is Nothing Then
           If UCase(xNode.InnerText) = sId Then
