@@ -205,6 +205,7 @@ Class defLive
                 com.Append(sCom1)
                 Filter.Append(com)
                 Filter.Remove(sCom)
+                I = I - 1
             ElseIf UCase(sCom.Name) = "CONDITION.OR" Then
                 J = 1
                 While J <= sCom.Count
@@ -212,7 +213,7 @@ Class defLive
                     If UCase(sCom1.Name) = "CONNECTION.USERID" Then
                         ' A value already in the list is not added again. Each entry ends with ",
                         ' ", e.g. "'u1', 'u2', ".
-                        If InStr(com3, "'" & SqlText(sCom1.InnerText)) = 0 Then com3 = com3 & "'" & SqlText(sCom1.InnerText) & "', "
+                        If InStr(com3, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then com3 = com3 & "'" & SqlText(sCom1.InnerText) & "', "
                         sCom.Remove(sCom1)
                     ElseIf UCase(sCom1.Name) = "CONNECTION.DEVICEID" Then
                         If InStr(com4, "'" & SqlText(sCom1.InnerText)) = 0 Then com4 = com4 & "'" & SqlText(sCom1.InnerText) & "', "
@@ -234,10 +235,11 @@ Class defLive
                         ' A comma list becomes quoted items, e.g. "100,200" gives "'100','200', ".
                         Case "CONTACTTEL" : ContactTel = "'" & Replace(SqlText(sCom1.InnerText), ",", "','") & "', "
                             sCom.Remove(sCom1)
+                        Case Else : J = J + 1
                     End Select
-                    J = J + 1
                 End While
                 Filter.Remove(sCom)
+                I = I - 1
             End If
             I = I + 1
         End While
