@@ -213,7 +213,7 @@ SkipError:
 			Else
 				entCall.Value("_UsedConn") = "1"
 
-				If entDevice.ClassType = "DT" AndAlso entCall.Value("Trunk") = entDevice("ShortName") Then
+				If Not entDevice Is Nothing AndAlso entDevice.ClassType = "DT" AndAlso entCall.Value("Trunk") = entDevice("ShortName") Then
 					Dim sConnection As String
 					Dim xMsg As QueueMessage
 					xMsg = New QueueMessage
