@@ -63,6 +63,9 @@ Class defMessage
                 ProcessSet(Msg2)
 
                 Dim existingItem As dbEntity = gDefMessage.GetEntity(Id)
+                If existingItem Is Nothing Then
+                    Return New Response("FAILURE", "NOENTITY")
+                End If
                 Dim item As dbEntity = existingItem.Clone()
                 sDestination = CStr(item.Value("Destination", "")).Split(";"c)
                 For Each sOneDestination In sDestination
