@@ -161,9 +161,9 @@ Err_:
             Dim lCount As Integer
 
             If sCommand = "REMOVE" Then
-                m_Ids = Replace(m_Ids, sId & ",", "")
+                m_Ids = Mid(Replace("," & m_Ids, "," & sId & ",", ","), 2)
             Else
-                If InStr(m_Ids, sId & ",", CompareMethod.Text) = 0 Then
+                If InStr("," & m_Ids, "," & sId & ",", CompareMethod.Text) = 0 Then
                     m_Ids = m_Ids & sId & ","
                 End If
             End If
@@ -198,6 +198,7 @@ Err_:
 
             For Each xMonitor In Me.SessionMonitors.SubPackets
                 sSessionId = Mid(xMonitor.Name, 4)
+                Sess = Nothing
                 Sess = gDefSession.GetEntity(sSessionId).HostSession
                 If Not Sess Is Nothing Then
                     xResult.Value("MonitorId") = xMonitor.ToString
