@@ -55,7 +55,7 @@ Err_:
                 ' If Socket or Session already registered with a device then logout that device.
                 If Len(Msg.m_TcpSession.m_Session("DeviceId")) > 0 Then
                     gDefUser.ProcessOther(New QueueMessage(UCDatabase.StringToPacket("<Packet><Command>DeviceLogout</Command>" _
-                        & "<Id>" & XmlText(ent("UserId")) & "</Id>" _
+                        & "<Id>" & XmlText(Msg.m_TcpSession.m_Session("UserId")) & "</Id>" _
                         & "<DeviceId>" & XmlText(Msg.m_TcpSession.m_Session("DeviceId")) & "</DeviceId>" _
                         & "</Packet>"), Msg.m_TcpSession))
                 End If
