@@ -80,6 +80,7 @@ Error_Renamed:
     Public Sub TapiDisconnect()
         On Error GoTo Error_Renamed
 
+        If m_DevLinkState <> 0 Then DLClose(1)
         m_DevLinkState = 0
 
         Exit Sub
