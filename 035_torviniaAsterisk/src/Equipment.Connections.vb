@@ -16,6 +16,14 @@ Partial Public Class Equipment
     ''' at 1.
     ''' </summary>
     Public Sub PostConnectionEvent(ByVal sDevice As String, ByVal ConnId As String, ByVal sState As String, Optional ByVal Vars As dbPacket = Nothing)
+        SyncLock ConnectionsLock
+            PostConnectionEventLocked(sDevice, ConnId, sState, Vars)
+        End SyncLock
+    End Sub
+
+    Private ReadOnly ConnectionsLock As New Object
+
+    Private Sub PostConnectionEventLocked(ByVal sDevice As String, ByVal ConnId As String, ByVal sState As String, ByVal Vars As dbPacket)
         On Error GoTo DealError
 
         Dim i, WantConn As Integer
@@ -317,6 +325,7 @@ DealError:
 
         Dim waitEvent = New ManualResetEvent(False)
         waitEvent.WaitOne(3000, False)
+        waitEvent.Close()
 
         Dim state1 = UCase(Packet.Value("Values\State"))
 
