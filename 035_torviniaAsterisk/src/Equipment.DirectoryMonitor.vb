@@ -56,6 +56,7 @@ Start:
 			dataStream.Close()
 
 			Dim response As System.Net.HttpWebResponse = DirectCast(request.GetResponse(), System.Net.HttpWebResponse)
+			If response Is Nothing Then Return New UCClient.dbResult("FAILURE", "UNDERLYING")
 			Dim reader As New System.IO.StreamReader(response.GetResponseStream())
 			Dim responseFromServer As String = reader.ReadToEnd()
 			response.Close()
@@ -80,16 +81,16 @@ Start:
 			For i As Integer = 1 To 2
 				sData = Mid(sData, InStr(sData & ":", ":") + 1)
 				sTmp = Left(sData, InStr(sData & "&", "&") - 1)
+				sData = Mid(sData, Len(sTmp) + 1)
 
 				Do While Len(sTmp) > 0
-					sExtension = Left(sData, InStr(sData & ";", ";") - 1)
-					sData = Mid(sData, InStr(sData & ";", ";") + 1)
+					sExtension = Left(sTmp, InStr(sTmp & ";", ";") - 1)
 					sName = Mid(sExtension, InStr(sExtension & ",", ",") + 1)
 					sName = Mid(sName, InStr(sName & ",", ",") + 1)
 					sExtension = Left(sExtension, InStr(sExtension & ",", ",") - 1)
 					sName = Left(sName, InStr(sName & ",", ",") - 1)
 
-					sTmp = Mid(sData, InStr(sData & ";", ";") + 1)
+					sTmp = Mid(sTmp, InStr(sTmp & ";", ";") + 1)
 					Dim pExtension As UCClient.dbPacket
 					pExtension = New UCClient.dbPacket("Extension")
 					' Keeps only extensions that DigitsOnly returns unchanged.
