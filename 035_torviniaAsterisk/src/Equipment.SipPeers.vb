@@ -52,7 +52,7 @@ Partial Public Class Equipment
                         Else
                             LastTrunk = sExt
                         End If
-                        If Begin >= 0 Then
+                        If Begin > 0 Or m_IsLCC Then
                             ' The context filter applies only when a non-default context is
                             ' configured, and it compares case-insensitively. Trunk-context rows
                             ' never reach it.
