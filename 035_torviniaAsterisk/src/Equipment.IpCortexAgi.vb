@@ -116,11 +116,14 @@ PROC_EXIT:
         Exit Function
 PROC_ERR:
         DealError(Err.Description & "  @  GetIPCortexData")
-        Resume Next
+        Resume PROC_EXIT
     End Function
 
     Function CheckCertificate(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
-        Return True
+        If sslPolicyErrors = System.Net.Security.SslPolicyErrors.None Then Return True
+        ' the phone system's own certificate is only accepted for its configured address
+        Dim request As System.Net.HttpWebRequest = TryCast(sender, System.Net.HttpWebRequest)
+        Return request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, m_Ip, StringComparison.OrdinalIgnoreCase)
     End Function
 
 
