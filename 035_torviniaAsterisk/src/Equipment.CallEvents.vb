@@ -125,17 +125,19 @@ Partial Public Class Equipment
                                             RedirectPacket.Value("Name") = "Ext " & sDevice
                                         End If
 
+                                        Dim sCreateDevice As String = sDevice
+
                                         If m_IsLCC Then
                                             If InStr(sDevice, "-") > 0 Then
                                                 ' "12-201" gives tenant "12" and device "201". Only
-                                                ' the part after the first "-" is added to
-                                                ' m_AutoDevices.
+                                                ' the part after the first "-" is created, and the
+                                                ' full name is added to m_AutoDevices.
                                                 RedirectPacket.Value("Tenant") = Left$(sDevice, InStr(sDevice, "-") - 1)
-                                                sDevice = Mid$(sDevice, InStr(sDevice, "-") + 1)
+                                                sCreateDevice = Mid$(sDevice, InStr(sDevice, "-") + 1)
                                             End If
                                         End If
 
-                                        PostDeviceEvent("CREATE", sDevice, RedirectPacket)
+                                        PostDeviceEvent("CREATE", sCreateDevice, RedirectPacket)
 
                                         m_AutoDevices = m_AutoDevices & sDevice & ","
                                     End If
