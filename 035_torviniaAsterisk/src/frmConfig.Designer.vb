@@ -194,7 +194,7 @@
         Me.txtPort.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.txtPort.Size = New System.Drawing.Size(106, 20)
         Me.txtPort.TabIndex = 8
-        Me.txtPort.UseSystemPasswordChar = True
+        Me.txtPort.UseSystemPasswordChar = False
         '
         'Label1
         '
