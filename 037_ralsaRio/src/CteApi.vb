@@ -2275,6 +2275,7 @@ Module CteApi
 
     End Structure
 
+    <StructLayout(LayoutKind.Sequential, Pack:=1, CharSet:=CharSet.Ansi)> _
     Public Structure tDnCallInfoItem
         <MarshalAs(UnmanagedType.ByValArray, SizeConst:=INTERNAL_DN_SIZE)> _
         <VBFixedString(8)> _
@@ -2335,6 +2336,7 @@ Module CteApi
         Dim deviceId As Short
     End Structure
 
+    <StructLayout(LayoutKind.Sequential, Pack:=1, CharSet:=CharSet.Ansi)> _
     Public Structure tMwiInfo
         Dim action As Short
         Dim featureId As Integer
