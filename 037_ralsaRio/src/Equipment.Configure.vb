@@ -13,6 +13,7 @@ L1:
         Dim frm As New frmConfig
         ConfigTemp = Config
         frm.ShowDialog()
+        frm.Dispose()
         Configure = New dbResult("SUCCESS", ConfigTemp)
     End Function
 
