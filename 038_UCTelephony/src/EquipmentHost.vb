@@ -65,6 +65,7 @@ Public Class EquipmentHost
     TrunkAccess = Config.Value("TrunkAccess") ' Outgoing Trunks are forwarded to this Trunk
 
     Dim lLocalAreas As String = Config.Value("LocalAreas")
+    LocalAreas = ""
     ' Only digits and commas are kept. For example, "0161, 0151x" becomes "0161,0151".
     While Len(lLocalAreas) > 0
       If InStr("1234567890,", Left(lLocalAreas, 1)) Then LocalAreas &= Left(lLocalAreas, 1)
@@ -179,6 +180,7 @@ CheckExclusive:
       My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\UC\Exclusive", "Time", Now.ToString)
       Thread.Sleep(500) ' Wait 1/2 a second
       lExclusiveId = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\UC\Exclusive", "Id", "")
+      lExclusiveTime = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\UC\Exclusive", "Time", "")
       If Len(lExclusiveId) > 0 And lExclusiveId <> sEquipmentId Then GoTo CheckExclusive
     End If
 
@@ -448,12 +450,14 @@ derror:
                   If dDevice2 IsNot Nothing Then
                     xValues.Value("TenantId") = dDevice2.Value("Id")
                   Else
+                    xValues2 = New UCClient.dbValues
                     xValues2.Value("ShortName") = sGroups
                     xValues2.Value("Name") = sWaiting
                     xResult = scSession.dbCreate("TENANT", xValues2)
                     xValues.Value("TenantId") = xResult.Value("Id")
                   End If
                   xFilter.Add("TenantId", xValues.Value("TenantId"))
+                  dDevice = Devices(xFilter)
                 End If
               End If
 
@@ -1248,7 +1252,7 @@ derror:
        xValues.Value("Called\Name") = xConnection.Value("CalledName")
     If IgnoreName Then
       xValues.Value("Caller\Name") = ""
-      xValues.Value("Caller\Name") = ""
+      xValues.Value("Called\Name") = ""
     End If
     xValues.Value("AcdGroup\Tel") = xConnection.Value("AcdGroupTel")
     xValues.Value("AcdGroup\Name") = xConnection.Value("AcdGroupName")
@@ -1360,7 +1364,7 @@ derror:
       ' connections are cleared too.
       sAgent = Agents.Value("Agent" & dDevice.Value("ShortName"))
       If Len(sAgent) > 0 Then
-        xDevice2 = Devices(sAgent)
+        xDevice2 = Devices("ShortName", sAgent)
         If xDevice2 IsNot Nothing Then
           If Not RemoveConnections(xDevice2) Then Exit Function
         End If
@@ -1412,7 +1416,12 @@ derror:
     Dim i As Integer
     Dim sDevice As String
 
-    If NoSnapshot Then Exit Sub
+    If NoSnapshot Then
+      SyncLock DeviceSnapshot
+        DeviceSnapshot.Clear()
+      End SyncLock
+      Exit Sub
+    End If
 
     SyncLock DeviceSnapshot
       sDevice = DeviceSnapshot.Dequeue()
