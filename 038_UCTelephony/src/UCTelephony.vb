@@ -215,6 +215,8 @@ ErrorHandler:
         On Error GoTo ErrorHandler
         Static Busy As Boolean = False
         Dim xEq As EquipmentHost
+        Dim xList As List(Of EquipmentHost)
+        Dim bDir As Boolean
 
         ' Busy makes a tick that overlaps a running one return at once. Each reconnect sleeps 3
         ' seconds.
@@ -224,7 +226,11 @@ ErrorHandler:
             Busy = True
         End If
 
-        For Each xEq In Equipments.Values
+        SyncLock Equipments
+            xList = New List(Of EquipmentHost)(Equipments.Values)
+        End SyncLock
+        bDir = DateDiff(DateInterval.Hour, LastDirTime, Now) >= 24
+        For Each xEq In xList
             ' Equipment with no config or an invalid config is never reconnected.
             If xEq Is Nothing Then
             ElseIf xEq.Config Is Nothing Then
@@ -233,17 +239,17 @@ ErrorHandler:
                 xEq.Disconnect()
                 Threading.Thread.Sleep(3000)
                 xEq.Connect()
-            ElseIf DateDiff(DateInterval.Hour, LastDirTime, Now) >= 24 Then
+            ElseIf bDir Then
 
                 ' Directory refresh runs only for connected equipment. LastDirTime is one value
-                ' shared by all equipment and is reset here.
+                ' shared by all equipment and is reset after the loop.
                 If IsTrue(xEq.Config.Value("AutoCreate")) Then
                     xEq.GetDirectory()
                 End If
-                LastDirTime = Now
 
             End If
         Next
+        If bDir Then LastDirTime = Now
 
         Busy = False
         Exit Sub
@@ -293,6 +299,7 @@ ErrorHandler:
 
         Dim xFilter As dbFilter
         Dim sName, sId As String
+        Dim xEq As EquipmentHost
         Select Case sCmd
 
             Case "READY"
@@ -325,8 +332,11 @@ ErrorHandler:
                     gACD = xRes.Success
                 End If
             Case "DISCONNECTED"
-                ' The dictionaries are replaced with new ones, not cleared. Equipment is not
-                ' disconnected here.
+                ' The dictionaries are replaced with new ones, not cleared. Equipment is
+                ' disconnected first.
+                For Each xEq In Equipments.Values
+                    xEq.Disconnect()
+                Next
                 Equipments = New Dictionary(Of String, EquipmentHost)
                 Connections = New Dictionary(Of String, Connection)
         End Select
@@ -357,7 +367,7 @@ ErrorHandler:
                         End If
                         xDest = New dbResult("SUCCESS")
                     Case "VALIDATEDESTINATION"
-                        xEq = Equipments(xPacket.Value("Id"))
+                        If Not Equipments.TryGetValue(xPacket.Value("Id"), xEq) Then Return New dbResult("FAILURE", "NOENTITY")
                         xPack.Value("OldDestination") = xPacket.Value("Destination")
                         xPack.Value("NewDestination") = ExternalNo(Trim(xPacket.Value("Destination")), xEq)
                         xPack.Value("LocationUsed") = xEq.AreaCode
@@ -676,10 +686,10 @@ Pickup:
                     ' Blind Transfer
                     Dim xDevice As Entity = Nothing
                     ' Blind transfer: the new ids are stored on the device that owns the
-                    ' connection. This loop reassigns xEq, so the command below goes through the
-                    ' equipment the loop stopped on.
-                    For Each xEq In Equipments.Values
-                        xDevice = xEq.Devices.Item(xP.Value("DeviceId"))
+                    ' connection. The loop uses its own variable, so the command below still goes
+                    ' through the equipment that owns the connection.
+                    For Each xHost As EquipmentHost In Equipments.Values
+                        xDevice = xHost.Devices.Item(xP.Value("DeviceId"))
                         If Not xDevice Is Nothing Then
                             xDevice.Value("_NextConnectionId") = xPacket.Value("NewConnectionId")
                             xDevice.Value("_NextCallId") = xPacket.Value("NewCallId")
@@ -718,7 +728,7 @@ ErrorHandler:
             ' becomes "0114420...".
             If Left(sDest, 1) = "+" Then
                 If IgnorePlus Then
-                    Return sDest
+                    Return sDest & sVar
                 Else
                     ' Idiot proofing to handle various ways the with-Plus format is stored.
                     sDest = eq.InternationalAccess & Mid(sDest, 2)
@@ -871,7 +881,7 @@ ErrorHandler:
             ' The offsets TAPI reports count from the start of the structure, 40-byte fixed part
             ' included. Subtracting LINETRANSLATEOUTPUT_FIXEDSIZE maps an offset into mem, and the
             ' +1 makes it 1-based for Mid. Example: an offset of 52 reads from mem position 13.
-            Return Trim(Mid(CType(xRes.mem, String), xRes.dwDisplayableStringOffset - LINETRANSLATEOUTPUT_FIXEDSIZE + 1, xRes.dwDisplayableStringSize))
+            Return Trim(Mid(CType(xRes.mem, String), xRes.dwDialableStringOffset - LINETRANSLATEOUTPUT_FIXEDSIZE + 1, Math.Max(xRes.dwDialableStringSize - 1, 0)))
         Else
             Return sDest
         End If
@@ -988,14 +998,17 @@ ErrorHandler:
         If Equipments.ContainsKey(sId) Then
             Dim xEq As EquipmentHost
             xEq = Equipments.Item(sId)
+            xEq.Disconnect()
             If xEq.Devices Is Nothing Then
             Else
-                ' The device list is disposed and cleared before removal. The equipment's link is
-                ' not disconnected here.
+                ' The equipment's link is disconnected first, then the device list is disposed and
+                ' cleared before removal.
                 xEq.Devices.Dispose()
                 xEq.Devices = Nothing
             End If
-            Equipments.Remove(sId)
+            SyncLock Equipments
+                Equipments.Remove(sId)
+            End SyncLock
         End If
         Exit Sub
 ErrorHandler:
