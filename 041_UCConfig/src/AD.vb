@@ -150,6 +150,7 @@ L1: adSearch = New System.DirectoryServices.DirectorySearcher("(&(objectclass=us
       adPerson.Properties(sField)(0) = sValue
     End If
     adPerson.CommitChanges()
+    adPerson.Dispose()
 
     Return sError
 
@@ -169,16 +170,18 @@ L1: Dim sName As String
     Dim xPeople = xResult.subpacket("ADUsers", True)
     
     'gets the names and tel numbers from AD
-    Dim retList() As String = {"cn", "givenname", "initials", "sn", "displayname", "msrtcsip-PrimaryUserAddress", "msrtcsip-line", "telephoneNumber", "description"}
+    Dim retList() As String = {"cn", "givenname", "initials", "sn", "displayname", "msrtcsip-PrimaryUserAddress", "msrtcsip-line", "telephoneNumber", "description", "department"}
 
     adDirSearch = New DirectorySearcher("(&(objectclass=user)(objectcategory=person))", retList)
     adDirSearch.SearchRoot = New DirectoryEntry("LDAP://" & sServer, sUsername, sPassword)
     
+    adDirRes = Nothing
     adDirRes = adDirSearch.FindAll
     
     If adDirRes Is Nothing Then
       ' If FindAll failed, the results stay Nothing. With no error text, this is reported as a
       ' permission failure.
+      adDirSearch.SearchRoot.Dispose()
       If Len(sError) = 0 Then Return New dbResult("FAILURE", "NOPERMISSION") Else Return New dbResult("FAILURE", "UNDERLYING", "Error: " & sError)
     Else
 
@@ -206,6 +209,8 @@ L1: Dim sName As String
         
       Next
 
+      adDirRes.Dispose()
+      adDirSearch.SearchRoot.Dispose()
       Return New dbResult("SUCCESS", xResult)
 
     End If
