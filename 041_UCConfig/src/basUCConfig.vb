@@ -216,7 +216,7 @@ ErrHandler:
 #Region "Overriding functions"
         Public Overrides Function ToString() As String
             If Len(LocalName) > 0 AndAlso LocalName <> m_Name Then
-                Return Code & " - " & m_Name
+                Return Code & " - " & m_Name & " (" & LocalName & ")"
             Else
                 Return Code & " - " & m_Name
             End If
