@@ -36,8 +36,11 @@ ErrHandler:
     ''' </summary>
     Private Sub Item_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Pic.MouseLeave, Label.MouseLeave, Me.MouseLeave
         On Error GoTo ErrHandler
+        If BackgroundImage IsNot Nothing Then BackgroundImage.Dispose()
         BackgroundImage = Nothing
+        If picL.Image IsNot Nothing Then picL.Image.Dispose()
         picL.Image = Nothing
+        If picR.Image IsNot Nothing Then picR.Image.Dispose()
         picR.Image = Nothing
         m_Hover = False
         Exit Sub
