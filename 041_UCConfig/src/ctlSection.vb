@@ -45,6 +45,9 @@ Public Class ctlSection
     Public Sub Clear()
         ' The gap panel is kept and re-added so cleared sections still keep the two-pixel spacing.
         Dim oGapPanel As Control = GapPanel
+        For i As Integer = ItemPanel.Controls.Count - 1 To 0 Step -1
+            If TypeOf ItemPanel.Controls(i) Is ctlItem Then ItemPanel.Controls(i).Dispose()
+        Next
         ItemPanel.Controls.Clear()
         ItemPanel.Controls.Add(oGapPanel)
         RedrawSize()
@@ -58,7 +61,7 @@ Public Class ctlSection
             Dim xId As String = Strings.Left(sId, InStr(sId & ":", ":") - 1)
             ' With a tenant id set, entries whose prefix is not in this list are dropped without
             ' adding anything.
-            If InStr(",Calls,CallHistory,Availability,Sessions,User,Policy,DevicesDE,DevicesDA,DevicesDT,DevicesDG,DevicesDS,DevicesDV,Computers,Mobiles,", xId, CompareMethod.Text) = 0 Then Return
+            If InStr(",Calls,CallHistory,Availability,Sessions,User,Policy,DevicesDE,DevicesDA,DevicesDT,DevicesDG,DevicesDS,DevicesDV,Computers,Mobiles,", "," & xId & ",", CompareMethod.Text) = 0 Then Return
         End If
 
         oItem.Dock = DockStyle.Top
@@ -159,7 +162,7 @@ L1:
                     iH = iH + oC.Height
                 End If
             Next
-            iH = iH + Panel.Height + GapPanel.Height
+            iH = iH + Panel.Height
             If m_SubSection Then Pic.Image = My.Resources.minus
             For iC = iTo To iH
                 fDelta = DateTime.Now.Subtract(tStart)
