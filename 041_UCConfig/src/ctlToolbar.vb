@@ -28,6 +28,8 @@ Public Class ctlToolbar
             tsTask4.Visible = False
             tsCustom1.Visible = False
             tsCustom2.Visible = False
+            tsSearch.Visible = True
+            tsLabel.Visible = True
 
             Select Case m_EntityType
                 Case "USER"
@@ -39,6 +41,7 @@ Public Class ctlToolbar
                     tsShowDisabled_Click(Nothing, Nothing)
 
                 Case "TENANT"
+                    tsTasks.Visible = False
                     tsShowDisabled.Visible = True
                     tsShowDisabled_Click(Nothing, Nothing)
 
