@@ -190,7 +190,7 @@ chk_Err:
         ' A blank or whitespace-only number cancels the save.
         m_Cancel = Len(Trim(txtShortName.Text)) = 0
 
-        If gUseServiceRelease And chkDontMonitor.CheckState = CheckState.Checked Then
+        If Not m_Cancel And gUseServiceRelease And chkDontMonitor.CheckState = CheckState.Checked Then
             gfrmMain.ServiceRelease(txtUserId.Text)
         End If
 
