@@ -70,6 +70,7 @@ L0:     Call DealError(Err.Description & "  @  editFederation.cmbMode_SelectedIn
 ' Reset to the defaults first so that each mode below re-enables only the field it uses and only
 ' Direct ends as trusted.
 L1:     txtDomain.Enabled = False
+        txtServer.Enabled = False
         m_NewValues.Value("Trusted", True) = "No"
 
         ' With nothing selected, Mode is left unchanged and Trusted stays "No".
