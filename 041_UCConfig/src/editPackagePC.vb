@@ -72,10 +72,6 @@ L_ERR:
         ' Size is whole kilobytes rounded down, e.g. 5000 bytes / 1024 = 4.88, shown as "4Kb".
         Me.txtSize.Text = Int((FileLen(dlg.FileName) / 1024)) & QT("Kb", False, "", "")
 
-        ' The record is saved here, before the size check and the upload, so it stays saved even
-        ' when the file is refused or the upload fails.
-        Call OK_Button_Click(Nothing, Nothing)
-
         ' The limit is in bytes, about 9.5 MB.
         If FileLen(dlg.FileName) > 10000000 Then
             MsgBox(QT("The file is too large to upload", False, gAppDisplayName, ""), MsgBoxStyle.Exclamation)
@@ -84,6 +80,8 @@ L_ERR:
         oResult = gSession.UploadFile(dlg.FileName)
 
         If oResult.Success Then
+            ' The record is saved only once the file has been accepted and uploaded.
+            Call OK_Button_Click(Nothing, Nothing)
             MsgBox(QT("File uploaded successfully", False, "", ""), MsgBoxStyle.Information)
         Else
             MsgBox(QT("Upload unsuccessful", False, "", "") & ": " & oResult.ErrorText, MsgBoxStyle.Exclamation)
@@ -94,7 +92,7 @@ L_EXT:
         Exit Sub
 L_ERR:
         DealError(Err.Description & "  @  editPackage.btnUpload_Click")
-        Resume Next
+        Resume L_EXT
     End Sub
 
 
