@@ -144,8 +144,10 @@ Public Class editUser
                     On Error GoTo eh
                     gSession.DownloadFile(m_Entity.Value("Photo", Nothing), sFN)
                 End If
-                ' Image.FromFile keeps the file open while the image is in use.
-                picImage.Image = Image.FromFile(sFN)
+                ' A copy of the image is shown, so the file is not kept open.
+                Dim oldImg As Image = picImage.Image
+                picImage.Image = LoadImageCopy(sFN)
+                If oldImg IsNot Nothing Then oldImg.Dispose()
             End If
         End If
 
@@ -166,6 +168,12 @@ eh:
         Catch
             Return False
         End Try
+    End Function
+
+    Private Function LoadImageCopy(sPath As String) As Image
+        Using img As Image = Image.FromFile(sPath)
+            Return New Bitmap(img)
+        End Using
     End Function
 
     Private Sub cmb_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbTenantId.SelectedIndexChanged
@@ -204,9 +212,9 @@ eh:
 
         Dim sF As String = Mid(sender.name, 4)
         m_NewValues.Value(sF, True) = CType(sender, ComboBox).SelectedItem.id
-        ' Index 1 is "Fetch data from Active Directory" only when no "*" entry was added first.
+        ' The "FromAD" item is "Fetch data from Active Directory".
         ' While it is selected, the phone number fields are read-only.
-        txtDeskDevice.Enabled = (cmbADSync.SelectedIndex <> 1)
+        txtDeskDevice.Enabled = Not (cmbADSync.SelectedIndex >= 0 AndAlso cmbADSync.SelectedItem.Id = "FromAD")
         txtSecondDevice.Enabled = txtDeskDevice.Enabled
         txtMobileDevice.Enabled = txtDeskDevice.Enabled
         txtDDI.Enabled = txtDeskDevice.Enabled
@@ -278,7 +286,9 @@ eh:
         ' Stores the file name returned by the server, not the local path.
         m_NewValues.Value("Photo", Nothing) = res.Value("Filename", Nothing)
 
-        picImage.Image = Image.FromFile(dlg.FileName)
+        Dim prevImg As Image = picImage.Image
+        picImage.Image = LoadImageCopy(dlg.FileName)
+        If prevImg IsNot Nothing Then prevImg.Dispose()
         OK_Button_Click(Nothing, Nothing)
 
         Exit Sub
