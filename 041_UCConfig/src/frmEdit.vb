@@ -61,7 +61,7 @@ Dim xValues As String
                     If InStr(xRange, "A", vbTextCompare) > 0 Then KeyWord = "A"
                     If InStr(xRange, "L", vbTextCompare) > 0 Then KeyWord = "L"
                     If InStr(xRange, "##", vbTextCompare) > 0 Then KeyWord = "##"
-                    xRange = Replace(Replace(Replace(xRange, "L", ""), "A", ""), "##", "")
+                    xRange = Replace(Replace(Replace(xRange, "L", "", , , vbTextCompare), "A", "", , , vbTextCompare), "##", "")
                     ' Appending "-" ensures the search always finds a dash. "100-102" gives 100
                     ' and 102, while "205" gives 205 and Val("") = 0, which the next line turns
                     ' into 205.
@@ -74,7 +74,7 @@ Dim xValues As String
                         OK_Button.Enabled = True
                         Cancel_Button.Enabled = True
                         Exit Sub
-                    ElseIf (xValue2 - xValue1) > 500 Then
+                    ElseIf (xValue2 - xValue1) >= 500 Then
                         MsgBox(basUCConfig.QT("The range <1>-<2> is to large. Please limit the range to a maximum of 500 devices.", , xValue1, xValue2), MsgBoxStyle.Exclamation)
                         Tabs.Enabled = True
                         OK_Button.Enabled = True
