@@ -19,9 +19,6 @@ Public Class frmLoad
         gfrmLoad = Me
 
         gDefaultLanguage = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\Language", "UC", "")
-        ' Registry first, then DefaultLanguage branding, then ConfigLanguage, then the translator
-        ' default.
-        If Len(gDefaultLanguage) = 0 Then gDefaultLanguage = libBranding.GetBrandingText("DefaultLanguage", libBranding.GetBrandingText("ConfigLanguage", UCClientUI.UCClientUi.gTranslate.GetDefaultLanguage))
 
         gMdiCommand = gMdiCommand & " " & Command()
         If InStr(gMdiCommand, "-Language=", CompareMethod.Text) > 0 Then
@@ -35,6 +32,9 @@ Public Class frmLoad
         AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf CurrentDomain_AssemblyResolve
 
         libBranding.LoadBranding()
+        ' Registry first, then DefaultLanguage branding, then ConfigLanguage, then the translator
+        ' default.
+        If Len(gDefaultLanguage) = 0 Then gDefaultLanguage = libBranding.GetBrandingText("DefaultLanguage", libBranding.GetBrandingText("ConfigLanguage", UCClientUI.UCClientUi.gTranslate.GetDefaultLanguage))
         ' gfrmMain must exist before the icon and Translate calls below. In MDI mode it is not
         ' created here.
         If gRunAsMdi = False Then gfrmMain = New frmMain
