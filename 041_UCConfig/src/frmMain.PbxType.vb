@@ -493,10 +493,10 @@ step_2:
                 pnlPbxDirectory.Visible = True
                 pbxExplanation.Text = ""
                 lblIP.Text = "&XSP " & QT("Server:")
-                ' This assignment runs on every selection of this model. It writes whatever
-                ' GetBrandingText returns, including an empty value, over anything typed into
-                ' pbxIP.
-                pbxIP.Text = GetBrandingText("Xsi")
+                ' This assignment runs on every selection of this model. When GetBrandingText
+                ' returns a value, it is written over anything typed into pbxIP. An empty value
+                ' leaves pbxIP as it is.
+                If Len(GetBrandingText("Xsi")) > 0 Then pbxIP.Text = GetBrandingText("Xsi")
 
                 ' Use different driver
                 pbxType.Tag = "Broadsoft2"
@@ -513,7 +513,7 @@ step_2:
                 ' Same rule as above: branding "Xsi" hides the field and fills pbxIP with its
                 ' value.
                 pnlPbxIp.Visible = Len(GetBrandingText("Xsi")) = 0
-                pbxIP.Text = GetBrandingText("Xsi")
+                If Len(GetBrandingText("Xsi")) > 0 Then pbxIP.Text = GetBrandingText("Xsi")
                 pnlPbxDirectory.Visible = True
                 pbxExplanation.Text = ""
 
