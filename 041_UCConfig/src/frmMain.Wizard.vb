@@ -73,6 +73,8 @@ Partial Public Class frmMain
             ' the user cannot change the country while the load is still running.
             If L Mod 1000 = 0 Then System.Windows.Forms.Application.DoEvents()
         Loop
+        co1.Close()
+        cmd.Dispose()
         ' If no rows came back, L is 0 and this gives an empty array, so the area list is left
         ' empty.
         ReDim Preserve ll(L - 1)
