@@ -429,8 +429,8 @@ eh:
                 v = New dbValues
                 v.Value(sField) = xAction.Value("NewValue")
                 ' Writes the single named field of the DEVICE record with that Id.
-                gSession.dbSet("DEVICE", New dbFilter("Id", sId), v)
-                DoAction = ""
+                If Not gSession.dbSet("DEVICE", New dbFilter("Id", sId), v).Success Then DoAction = QT("Error")
+                If DoAction Is Nothing Then DoAction = ""
 
             Case Else
                 DoAction = QT("Error")
@@ -440,6 +440,7 @@ eh:
         Exit Function
 
 eh:
+        DoAction = QT("Error")
         Common.DealError(Err.Description & "  @  DoAction")
         Resume Next
 
