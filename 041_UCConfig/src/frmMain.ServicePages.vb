@@ -29,7 +29,7 @@ Partial Public Class frmMain
             Case "DEVICE_DV" : Grid = grdDevice_DV
             Case "COMPUTER_PC" : Grid = grdComputer_PC
             Case "COMPUTER_PM" : Grid = grdComputer_PM
-            Case "PACKAGE" : Grid = grdPackage_PC
+            Case "PACKAGE", "PACKAGE_PC" : Grid = grdPackage_PC
             Case "USERPROFILE" : Grid = grdUserProfile
             Case "CALL" : Grid = lstCalls.Grid
             Case "CALLHISTORY" : Grid = lstCallHistory.Grid
@@ -97,8 +97,8 @@ ErrorHandler:
         Result = gSession.dbDelete("EQUIPMENT", New dbFilter("Id", siteSave.Tag))
 
         For Each xControl In gEquipPanel.ItemPanel.Controls
-            If xControl.Tag = "Site:" & siteSave.Tag Then
-                ' The site's panel entry is removed even when the delete failed. The view resets
+            If Result.Success AndAlso xControl.Tag = "Site:" & siteSave.Tag Then
+                ' The site's panel entry is removed only when the delete succeeded. The view resets
                 ' only on success.
                 gEquipPanel.ItemPanel.Controls.Remove(xControl)
                 ' Leaving the loop right after Remove avoids continuing to enumerate a collection
@@ -406,7 +406,9 @@ ErrorHandler:
                     xPacket.ToStringName = "Name"
                     licCountry.Items.Add(xPacket)
                 End While
+                LocRead.Close()
             End If
+            LocCom.Dispose()
         End If
         Exit Sub
 ErrorHandler:
