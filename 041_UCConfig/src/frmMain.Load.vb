@@ -108,9 +108,9 @@ Succeeded:
     Next
     mainLanguage.Visible = mainLanguage.Items.Count > 1
 
-    ' siteLanguage holds only dictionary files. With two or fewer found, ENGLISHUS is added to it
+    ' siteLanguage holds only dictionary files. With none found, ENGLISHUS is added to it
     ' and the main picker is hidden; otherwise the caption entry is selected.
-    If siteLanguage.Items.Count <= 2 Then
+    If siteLanguage.Items.Count = 0 Then
       PacketLanguage = New dbPacket("Language", "Id=ENGLISHUS,Name=" & UCDatabase.GetText("Language", "ENGLISHUS"))
       PacketLanguage.ToStringName = "Name"
       siteLanguage.Items.Add(PacketLanguage)
