@@ -25,8 +25,8 @@ Partial Public Class frmMain
         secSave.Click, _
         recSave.Click, _
         licNext.Click, tapSave.Click, parSave.Click
-    ' Any failing statement is reported through DealError and then execution resumes at the next
-    ' line. A failed write therefore still disables buttons, redraws the page and advances the
+    ' Any failing statement is reported through DealError and the rest of the handler is skipped.
+    ' A failed write therefore neither clears the dirty flag, redraws the page nor advances the
     ' wizard.
     On Error GoTo EH
     Dim oRes As dbResult
@@ -311,7 +311,7 @@ Partial Public Class frmMain
             ' When service release is in use, each user in the device grid is also released.
             If libBranding.GetBrandingText("ConfigSections", "") = "TAPI" Then
                 oPacket.Value("Restart", vbNullString) = "1"
-                If UCase(pbxDirMode.SelectedItem.Id) <> pbxDirMode.Tag Or pbxUser.Text <> pbxUser.Tag Then
+                If (pbxDirMode.SelectedItem IsNot Nothing AndAlso UCase(pbxDirMode.SelectedItem.Id) <> pbxDirMode.Tag) Or pbxUser.Text <> pbxUser.Tag Then
                     gSession.dbDelete("DEVICE", New dbFilter("All"))
                     If gUseServiceRelease Then
                         For Each oRow In grdDevice_DE.Rows
@@ -455,6 +455,8 @@ Partial Public Class frmMain
         ' Only the first equipment created sets the wizard Id, and later creates leave it alone.
         If Len(gWizardEquipId) = 0 Then gWizardEquipId = sTag
     End If
+    ' A failed write is shown and leaves the page unsaved. LIC writes no table.
+    If Len(sTable) > 0 AndAlso Not oRes.Success Then MsgBox(oRes.ErrorText, MsgBoxStyle.Exclamation, gAppDisplayName) : Exit Sub
 
 SkipSave:
     ' In the wizard, the first PBX click (button not yet labelled Next) starts the service for the
@@ -498,8 +500,8 @@ SkipSave:
     Exit Sub
 EH:
     DealError(Err.Description & "  @  frmMain.Save_Click")
-    ' Resume Next returns to the statement after the one that failed.
-    Resume Next
+    ' The handler ends here and leaves the page in its unsaved state.
+    Exit Sub
 End Sub
 
 
