@@ -59,6 +59,9 @@ Partial Public Class frmMain
                     parButtons.Enabled = False
                 Case "SEC"
                     ItemClick("SECURITY")
+                Case "ADV"
+                    ItemClick(m_CurrentPage & ":" & m_CurrentPageId)
+                    advButtons.Enabled = False
                 Case "ADS"
                     ItemClick("AD")
                     adButtons.Enabled = False
