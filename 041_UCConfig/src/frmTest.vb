@@ -65,7 +65,7 @@ PROC_EXIT:
 
 PROC_ERR:
         DealError(Err.Description + "  @  " + "frmMain.siteTestCheck_Click")
-        Resume Next
+        Resume PROC_EXIT
 
     End Sub
 
