@@ -415,6 +415,7 @@ MyError:
 		If Len(Digits) = 0 Then Exit Sub
 		wait = New Threading.ManualResetEvent(False)
 		wait.WaitOne(3000, False)
+		wait.Close()
 		If UCase(Conn.value("State")) = "CONNECTED" Then Exit Sub
 		If Len(Digits) <> Len(Conn.value("DialedDigits")) Then Exit Sub
 		PostConnectionEvent(Conn.value("Device"), Conn.Id, Conn.value("State"), New dbValues("CalledTel=" & Digits))
@@ -619,6 +620,7 @@ myError:
 		Else
 			m_Numbers = {"01234556677", "02044445555", "0033122334455", "0049223334440"}
 		End If
+		gTimer.Change(1000, 1000)
 
 		Return New dbResult("SUCCESS")
 
@@ -633,6 +635,8 @@ MyError:
 		Dim PACKET As New dbPacket
 
 
+		m_Auto = False
+		gTimer.Change(Timeout.Infinite, Timeout.Infinite)
 		PostEquipmentInformation("Disconnected")
 		PostEquipmentState("DISCONNECTED")
 
@@ -945,6 +949,7 @@ MyError:
 					CallNo += 1 : Vars.value("Call") = "C" & Right("000000" & CallNo, 6)
 					' Numbers of six or more digits count as external and get a trunk.
 					If Len(sDest) >= 6 Then bTrunk = True
+					If bTrunk Then Vars.value("Trunk") = "1" & Right("000000" & CallNo, 2)
 					Vars.value("CalledTel") = sACallDevice
 					Vars.value("CallerTel") = sDest
 					ConnectionEvent(sACallDevice, ACallConn, "RINGING", Vars)
@@ -1247,9 +1252,9 @@ MyError:
 			Else
 				sExt = Replace(Replace(Monitors, "(", ""), ")", ",")
 			End If
-			' Y counts commas. The list built from Monitors ends in a comma, so there Y equals the
+			' Y counts commas, with one added when the list does not end in a comma, so Y equals the
 			' number of devices and the index runs from 0 to Y-1.
-			Dim Y As Integer = Occur(sExt, ",")
+			Dim Y As Integer = Occur(If(Right(sExt, 1) = ",", sExt, sExt & ","), ",")
 			sExt = sExt.Split(",")(Int(Rnd() * Y))
 			' Devices starting with "L" never place generated calls.
 			If Left(sExt, 1) = "L" Then sExt = ""
