@@ -50,7 +50,7 @@ Public Module Mitai
 		''' </summary>
 		Public State As Integer
 		Public Cause As Short
-		<MarshalAs(UnmanagedType.ByValArray, SizeConst:=7)> Public PrivateData2() As Integer
+		<MarshalAs(UnmanagedType.ByValArray, SizeConst:=3)> Public PrivateData2() As Integer
 		Public WorkTimerActive As Integer
 	End Structure
 
@@ -74,7 +74,7 @@ Public Module Mitai
 	End Structure
 
 	Public Structure mtDevice
-		<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=30)> Public Number As String
+		<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=30)> Public Number As String
 		Public DataType As UInteger
 		Public TrunkNumber As UInteger
 		Public NumberType As UInteger
@@ -82,7 +82,7 @@ Public Module Mitai
 		Public EoMainDn As Short
 		Public SoSubDn As Short
 		Public EoSubDn As Short
-		<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=30)> Public NetworkNumber As String
+		<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=30)> Public NetworkNumber As String
 	End Structure
 
 #End Region
