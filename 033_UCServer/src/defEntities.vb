@@ -216,19 +216,20 @@ Class defLive
                         If InStr(com3, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then com3 = com3 & "'" & SqlText(sCom1.InnerText) & "', "
                         sCom.Remove(sCom1)
                     ElseIf UCase(sCom1.Name) = "CONNECTION.DEVICEID" Then
-                        If InStr(com4, "'" & SqlText(sCom1.InnerText)) = 0 Then com4 = com4 & "'" & SqlText(sCom1.InnerText) & "', "
+                        If InStr(com4, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then com4 = com4 & "'" & SqlText(sCom1.InnerText) & "', "
                         sCom.Remove(sCom1)
+                    Else
+                        J = J + 1
                     End If
-                    J = J + 1
                 End While
             ElseIf UCase(sCom.Name) = "CONNECTION" Then
                 J = 1
                 While J <= sCom.Count
                     sCom1 = sCom(J)
                     Select Case UCase(sCom1.Name)
-                        Case "USERID" : If InStr(com3, "'" & SqlText(sCom1.InnerText)) = 0 Then com3 = com3 & "'" & SqlText(sCom1.InnerText) & "', "
+                        Case "USERID" : If InStr(com3, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then com3 = com3 & "'" & SqlText(sCom1.InnerText) & "', "
                             sCom.Remove(sCom1)
-                        Case "DEVICEID" : If InStr(com4, "'" & SqlText(sCom1.InnerText)) = 0 Then com4 = com4 & "'" & SqlText(sCom1.InnerText) & "', "
+                        Case "DEVICEID" : If InStr(com4, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then com4 = com4 & "'" & SqlText(sCom1.InnerText) & "', "
                             sCom.Remove(sCom1)
                         Case "CLASSTYPE" : ClassType = SqlText(sCom1.InnerText)
                             sCom.Remove(sCom1)
