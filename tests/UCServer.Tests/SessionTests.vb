@@ -110,4 +110,17 @@ Public Class SessionTests
       Assert.Contains("<ErrorCode>NOTAVAILABLE</ErrorCode>", a.Request("<Command>StopService</Command><Entity>Session</Entity><Service>" & sEquip & "</Service>"))
     End Using
   End Sub
+
+  <Fact> Public Sub DeviceLoginToAnotherDeviceLogsTheSessionOutOfTheFirst()
+    CreateUser("ivan", "pw4", "10000000-1000-1000-1000-100000000c01")
+    Using a As New Client, u As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sDev1 As String = Client.Value(a.Request("<Command>Create</Command><Entity>Device</Entity><Values><ShortName>731</ShortName><ClassType>DE</ClassType></Values>"), "Id")
+      Dim sDev2 As String = Client.Value(a.Request("<Command>Create</Command><Entity>Device</Entity><Values><ShortName>732</ShortName><ClassType>DE</ClassType></Values>"), "Id")
+      Dim sUser As String = Client.Value(u.Login("ivan", "pw4"), "UserId")
+      u.Request("<Command>DeviceLogin</Command><Entity>User</Entity><Id>" & sUser & "</Id><DeviceId>" & sDev1 & "</DeviceId>")
+      Assert.Contains("<Result>SUCCESS</Result>", u.Request("<Command>DeviceLogin</Command><Entity>User</Entity><Id>" & sUser & "</Id><DeviceId>" & sDev2 & "</DeviceId>"))
+      Assert.Equal("732", Client.Value(u.Request("<Command>Get</Command><Entity>User</Entity><Id>" & sUser & "</Id>"), "RegisteredDevices"))
+    End Using
+  End Sub
 End Class
