@@ -13,4 +13,11 @@ Public Class TranslationTests
                                                             i.SubItems(2).Text = ".desnecil ton si <1> noisrev revreS#")
     f.Close()
   End Sub
+
+  <Fact> Public Sub ADateAndTimeOfTwoDaysAgoShowsItsWeekday()
+    Dim t As New UCClient.Translation("UCServer", "TEST")
+    Dim d As Date = Date.Today.AddDays(-2).AddHours(10)
+    Assert.Equal(t.Translate(d.DayOfWeek.ToString), t.TranslateDateTime(d, False))
+  End Sub
+
 End Class
