@@ -20,4 +20,8 @@ Public Class TranslationTests
     Assert.Equal(t.Translate(d.DayOfWeek.ToString), t.TranslateDateTime(d, False))
   End Sub
 
+  <Fact> Public Sub AnEllipsisBeforeAColonKeepsBoth()
+    Dim t As New UCClient.Translation("UCServer", "TEST")
+    Assert.Equal(t.Translate("Name") & "...:", t.Translate("Name...:"))
+  End Sub
 End Class
