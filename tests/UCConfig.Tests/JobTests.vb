@@ -484,4 +484,23 @@ Public Class JobTests
       Assert.True(P.WaitFor(Function() gfrmMain.lstCalls.Grid.Rows.Count = 0))
     End Using
   End Sub
+
+  <Fact> Public Sub RangeWithALowercasePrefixAndRangeOf501AreTakenAsTyped()
+    Dim sEq As String = Site()
+    P.Run(Sub()
+            gfrmMain.ItemClick("DEVICESDT:" & sEq)
+            gfrmMain.tsDevice_DT.tsAdd.PerformClick()
+          End Sub)
+    Dim d As editDeviceDT = P.OpenForm(Of editDeviceDT)()
+    Assert.Contains("The range 1000-1500 is to large", P.Shown(Sub()
+                                                                 d.txtShortName.Text = "1000-1500"
+                                                                 d.OK_Button.PerformClick()
+                                                               End Sub))
+    P.Run(Sub()
+            d.txtShortName.Text = "l411-412"
+            d.OK_Button.PerformClick()
+          End Sub)
+    Assert.NotNull(Find("DEVICE", "EquipmentId=" & sEq & ",ShortName=L412"))
+    Assert.Equal(0, Len(gSession.dbGet("DEVICE", New dbFilter("EquipmentId=" & sEq & ",ShortName=L410")).FirstEntity.Id))
+  End Sub
 End Class
