@@ -503,4 +503,15 @@ Public Class JobTests
     Assert.NotNull(Find("DEVICE", "EquipmentId=" & sEq & ",ShortName=L412"))
     Assert.Equal(0, Len(gSession.dbGet("DEVICE", New dbFilter("EquipmentId=" & sEq & ",ShortName=L410")).FirstEntity.Id))
   End Sub
+
+  <Fact> Public Sub CancelOnTheAdvancedPageReloadsIt()
+    Dim sId As String = Site()
+    P.Run(Sub()
+            gfrmMain.ItemClick("ADVANCED:" & sId)
+            gfrmMain.advDISA.Text = "0123"
+            gfrmMain.advCancel.PerformClick()
+            Assert.Equal("", gfrmMain.advDISA.Text)
+            Assert.False(gfrmMain.advButtons.Enabled)
+          End Sub)
+  End Sub
 End Class
