@@ -514,4 +514,18 @@ Public Class JobTests
             Assert.False(gfrmMain.advButtons.Enabled)
           End Sub)
   End Sub
+
+  <Fact> Public Sub StoredServerAddressShowsOnThePbxPage()
+    Dim sId As String = Site()
+    Dim x As dbPacket = Find("EQUIPMENT", "Id=" & sId)
+    gSession.dbSet("EQUIPMENT", New dbFilter("Id", sId), New dbValues("PbxName=Horizon,IP=xsp.example"))
+    Try
+      P.Run(Sub()
+              gfrmMain.ItemClick("PBX:" & sId)
+              Assert.Equal("xsp.example", gfrmMain.pbxIP.Text)
+            End Sub)
+    Finally
+      gSession.dbSet("EQUIPMENT", New dbFilter("Id", sId), New dbValues("PbxName=" & x.Value("PbxName", "") & ",IP=" & x.Value("IP", "")))
+    End Try
+  End Sub
 End Class
