@@ -146,7 +146,8 @@ L1:
                 If aT Is Nothing Then
                     ' For "addinFoo.dll" this gives "Foo.dll", and the next line cuts it at the
                     ' first dot to "Foo".
-                    xName = Mid$(xFile, InStr(xFile, "addin", CompareMethod.Text) + 5)
+                    xName = Path.GetFileName(xFile)
+                    If StrComp(Strings.Left(xName, 5), "addin", CompareMethod.Text) = 0 Then xName = Mid$(xName, 6)
                     xName = Strings.Left(xName, InStr(xName & ".", ".") - 1)
                     Dim xx As New dbPacket("App", "Name=" & xName & ",Filename=" & Replace(xFile, My.Application.Info.DirectoryPath & "\", ""))
                     xx.Value("Description") = xName & " - not installed"
@@ -334,7 +335,8 @@ L1:
                 aT = Nothing
                 aT = Ass.GetExportedTypes()
                 If aT Is Nothing Then
-                    xName = Mid$(xFile, InStr(xFile, "addin", CompareMethod.Text) + 5)
+                    xName = Path.GetFileName(xFile)
+                    If StrComp(Strings.Left(xName, 5), "addin", CompareMethod.Text) = 0 Then xName = Mid$(xName, 6)
                     xName = Strings.Left(xName, InStr(xName & ".", ".") - 1)
                     Dim xx As New dbPacket("App", "Name=" & xName & ",Filename=" & Replace(xFile, My.Application.Info.DirectoryPath & "\", ""))
                     xx.Value("Description") = xName & " - not installed"
