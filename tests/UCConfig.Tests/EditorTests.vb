@@ -1,0 +1,61 @@
+Imports Xunit
+
+''' <summary>The editors' own steps, each in the editor as the user works it, against the server.</summary>
+<Collection("Config")>
+Public Class EditorTests
+  Private ReadOnly P As ConfigFixture
+
+  Public Sub New(oFixture As ConfigFixture)
+    P = oFixture
+  End Sub
+
+  ''' <summary>The editor as the main window opens it: for the entity with the id, or for a new one.</summary>
+  Private Function Open(Of T As {frmEdit, New})(sType As String, Optional sId As String = "") As T
+    Dim d As T = Nothing
+    P.Run(Sub()
+            d = New T
+            If Len(sId) = 0 Then d.ShowAdd(sType, Nothing) Else d.ShowEdit(sType, New dbFilter("Id", sId))
+          End Sub)
+    Return d
+  End Function
+
+  ''' <summary>Runs the step, answering the file dialog that it opens with the file and Open; gives the messages shown.</summary>
+  Private Function Choose(dlg As FileDialog, sFile As String, a As Action) As String
+    dlg.InitialDirectory = IO.Path.GetDirectoryName(sFile)
+    Dim dShown As Date = Date.MaxValue
+    P.Dialog = Sub(f)
+                 If f.GetType.Name <> "DialogForm" OrElse Not f.Visible Then Return
+                 If dShown = Date.MaxValue Then dShown = Now
+                 If Now < dShown.AddSeconds(2) Then Return
+                 P.Dialog = Nothing
+                 Dim oField = Function(s As String) GetType(FileDialog).GetField(s, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dlg)
+                 CType(oField("fileNameComboBox"), ComboBox).Text = IO.Path.GetFileName(sFile)
+                 CType(oField("openSaveButton"), Button).PerformClick()
+               End Sub
+    Try
+      Return P.Shown(a)
+    Finally
+      P.Dialog = Nothing
+    End Try
+  End Function
+
+  <Fact> Public Sub RefusedPackageFileSavesNoPackage()
+    Dim sDir As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "uc_config_pkg")).FullName
+    Dim sBad As String = IO.Path.Combine(sDir, "broken.pkg"), sBig As String = IO.Path.Combine(sDir, "big.pkg")
+    IO.File.WriteAllText(sBad, "not a package")
+    ' A package over the size limit (10,000,000 bytes)
+    Using z As New IO.Compression.GZipStream(IO.File.Create(sBig), IO.Compression.CompressionMode.Compress), w As New IO.StreamWriter(z)
+      Dim b(10500000) As Byte
+      Call New Random(1).NextBytes(b)
+      w.Write("<Package><ShortName>bigpkg</ShortName><Name>Big package</Name><Version>1.0</Version><Notes>" & Convert.ToBase64String(b) & "</Notes></Package>")
+    End Using
+    Dim nBefore As Integer = gSession.dbGet("PACKAGE", Nothing, New dbFields("Id")).Entities.Count
+    Dim d As editPackagePC = Open(Of editPackagePC)("PACKAGE")
+    Choose(d.dlg, sBad, Sub() d.btnUpload.PerformClick())
+    Assert.Contains("too large", Choose(d.dlg, sBig, Sub() d.btnUpload.PerformClick()))
+    P.Run(Sub() d.Close())
+    IO.File.Delete(sBig)
+    Assert.Equal(nBefore, gSession.dbGet("PACKAGE", Nothing, New dbFields("Id")).Entities.Count)
+  End Sub
+
+End Class
