@@ -58,4 +58,19 @@ Public Class EditorTests
     Assert.Equal(nBefore, gSession.dbGet("PACKAGE", Nothing, New dbFields("Id")).Entities.Count)
   End Sub
 
+  <Fact> Public Sub NoDirectoryIntegrationLeavesTheNumbersEditable()
+    ' A user of the wildcard policy: the sync list starts with a blank item.
+    Dim sUser As String = gSession.dbCreate("USER", New dbValues("ShortName=wild1,Name=Wendy Wild,PolicyId=*")).Value("Id")
+    Dim d As editUser = Open(Of editUser)("USER", sUser)
+    P.Run(Sub()
+            d.cmbADSync.SelectedIndex = 1
+            Assert.Equal("", d.cmbADSync.SelectedItem.Id)
+            Assert.True(d.txtDeskDevice.Enabled)
+            d.cmbADSync.SelectedIndex = 2
+            Assert.Equal("FromAD", d.cmbADSync.SelectedItem.Id)
+            Assert.False(d.txtDeskDevice.Enabled)
+            d.Close()
+          End Sub)
+  End Sub
+
 End Class
