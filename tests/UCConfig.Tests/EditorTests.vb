@@ -73,4 +73,22 @@ Public Class EditorTests
           End Sub)
   End Sub
 
+  <Fact> Public Sub BlockedDomainKeepsNoServer()
+    Dim d As editFederation = Open(Of editFederation)("FEDERATION")
+    P.Run(Sub()
+            SetComboId(d.cmbMode, "Direct")
+            d.txtServer.Text = "peer.test:5061"
+            SetComboId(d.cmbMode, "Block")
+            d.txtDomain.Text = "blocked.test"
+            d.OK_Button.PerformClick()
+          End Sub)
+    Dim x As dbPacket = Nothing
+    Assert.True(P.WaitFor(Function()
+                            x = gSession.dbGet("FEDERATION", Nothing, New dbFields("All")).Entities.Cast(Of dbPacket).FirstOrDefault(Function(e) CStr(e.Value("Domain")) = "blocked.test")
+                            Return x IsNot Nothing
+                          End Function, 5))
+    gSession.dbDelete("FEDERATION", New dbFilter("Id", x.Id))
+    Assert.Equal("Block", x.Value("Mode"))
+    Assert.Equal("", x.Value("Server"))
+  End Sub
 End Class
