@@ -50,7 +50,7 @@ Partial Public Class Equipment
                     If m_PjSip Then
                         SendCommand("Redirect", "", {"Channel: " & rConsult, "Exten: *5" & sDevice, "Context: page_an_extension", "Priority: 1"})
                     Else
-                        SendCommand("Redirect", "", {"Channel: " & Channel.ChannelId, "Event: talk"})
+                        SendCommand("SIPnotifyChan", "", {"Channel: " & Channel.ChannelId, "Event: talk"})
                     End If
                 ElseIf m_UseNotify Then
                     SendCommand("SIPnotifyChan", "", {"Channel: " & Channel.ChannelId, "Event: talk"})
