@@ -257,6 +257,7 @@ Partial Public Class Equipment
                     ' "102,103,101". The Replace collapses doubled commas left by the join.
                     FwdDevice = Left(m_FastDialDevs, InStr(m_FastDialDevs & ",", ",") - 1)
                     m_FastDialDevs = Replace(Mid(m_FastDialDevs, InStr(m_FastDialDevs & ",", ",") + 1) & "," & FwdDevice, ",,", ",")
+                    If Left(m_FastDialDevs, 1) = "," Then m_FastDialDevs = Mid(m_FastDialDevs, 2)
                 End SyncLock
 
                 Pack = New dbPacket
