@@ -375,9 +375,8 @@ Partial Public Class Equipment
 
 ErrorHandler:
         DealError(Err.Description & " @ ConnectionCommand")
-        ' Every failing statement is logged and skipped, so a command can still reach the final
-        ' PENDING result after one of its steps failed.
-        Resume Next
+        ' A failing statement is logged and the command ends with a FAILURE result.
+        Return New dbResult("FAILURE", "ABORTED")
     End Function
 
     Private Sub CancelForward(state As Object)
