@@ -128,4 +128,12 @@ Public Class AsteriskTests
     m_Eq.m_Session_AsyncText("ent: DelDND" & vbCrLf & "Exten: 201" & vbCrLf & vbCrLf)
     Assert.Equal("OFF", m_Log.Device("201", "DndState").Value("DndState"))
   End Sub
+
+  <Fact> Public Sub FastCallWithOneDeviceHandsOutThatDeviceEveryTime()
+    Start(m_Eq, m_Pbx.Port, "Password=secret,TrunkAccess=9,FastCallDevices=203")
+    m_Log.Equipment("CONNECTED")
+    For i As Integer = 1 To 3
+      Assert.Equal(",,203", Command("Command=FastCall,Device=201,Destination=90612345").Packet.Value("NewDestination"))
+    Next
+  End Sub
 End Class
