@@ -136,4 +136,11 @@ Public Class AsteriskTests
       Assert.Equal(",,203", Command("Command=FastCall,Device=201,Destination=90612345").Packet.Value("NewDestination"))
     Next
   End Sub
+
+  <Fact> Public Sub ACommandThatCannotBeSentFails()
+    Start(m_Eq, m_Pbx.Port, "Password=secret")
+    m_Log.Equipment("CONNECTED")
+    m_Eq.Monitor("202", "DE", "")
+    Assert.Equal("FAILURE", Command("Command=Answer,Device=202").Value("Result"))
+  End Sub
 End Class
