@@ -143,4 +143,13 @@ Public Class AsteriskTests
     m_Eq.Monitor("202", "DE", "")
     Assert.Equal("FAILURE", Command("Command=Answer,Device=202").Value("Result"))
   End Sub
+
+  <Fact> Public Sub AConfiguredContextStillListsTheTrunks()
+    Start(m_Eq, m_Pbx.Port, "Password=secret,Ip2=from-internal")
+    m_Log.Equipment("CONNECTED")
+    m_Eq.GetDirectory()
+    Dim d As dbPacket = m_Log.WaitFor(Function(p) p.Value("Event") = "Directory" AndAlso p.HasSubPacket("Trunks\Device"))
+    Assert.NotNull(d)
+    Assert.Equal("provider", d.Value("Trunks\Device\ShortName"))
+  End Sub
 End Class
