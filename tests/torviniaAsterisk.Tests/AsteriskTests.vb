@@ -152,4 +152,10 @@ Public Class AsteriskTests
     Assert.NotNull(d)
     Assert.Equal("provider", d.Value("Trunks\Device\ShortName"))
   End Sub
+
+  <Fact> Public Sub AnUnreachableWebDirectoryFails()
+    ' The web directory is read from the address's port 80, where nothing listens here.
+    Start(m_Eq, m_Pbx.Port, "Password=secret,PbxFullType=IQPBX")
+    Assert.Equal("FAILURE", m_Eq.GetDirectory().Value("Result"))
+  End Sub
 End Class
