@@ -136,4 +136,18 @@ Public Class DriverJobTests
         Assert.True(f.WaitUntil(Function() f.Get("EQUIPMENT").Single(Function(e) e.Id = sId).Value("Capabilities\BlindTransfer") = "Yes"))
         f.Client.dbDelete("EQUIPMENT", New dbFilter("Id", sId))
     End Sub
+
+    ''' <summary>A removed equipment's link to its PBX is closed by the host.</summary>
+    <Fact> Public Sub RemovedEquipmentClosesItsPbxLink()
+        Dim x As New CstaPbx.Pbx("csta2", "411:Ada Moss") With {.Password = "secret"}
+        x.Start("127.0.0.1", ServiceFixture.CstaPort + 1)
+        Try
+            Dim sEquipment As String = Equipment("Name=Intelbras 2,PbxType=CSTA2,Ip=127.0.0.1,CstaPort=" & (ServiceFixture.CstaPort + 1) & ",PbxFullType=Intelbras Impacta,User=cti,Password=secret")
+            Assert.True(f.WaitUntil(Function() Devices(sEquipment).Any(Function(d) d.Value("ShortName") = "411" AndAlso d.Value("State") = "ONHOOK"), 30))
+            Remove(sEquipment, {"411"})
+            Assert.True(f.WaitUntil(Function() x.Switch.Links.Count = 0))
+        Finally
+            x.Stop()
+        End Try
+    End Sub
 End Class
