@@ -30,6 +30,16 @@ Public Class HostRuleTests
         Assert.Equal("97946000", ExternalNo("0207946000", eq))
     End Sub
 
+    <Fact> Public Sub IgnorePlusKeepsThePostDialDigits()
+        Dim eq As EquipmentHost = Host("44", "020", "00", "0", "")
+        IgnorePlus = True
+        Try
+            Assert.Equal("+442079460000;12", ExternalNo("+442079460000;12", eq))
+        Finally
+            IgnorePlus = False
+        End Try
+    End Sub
+
     <Fact> Public Sub NorthAmericanNumbersFollowTheLocalAreas()
         Dim eq As EquipmentHost = Host("1", "212", "011", "", "7", "212, 646x")
         Assert.Equal("95550100", ExternalNo("6465550100", eq))
