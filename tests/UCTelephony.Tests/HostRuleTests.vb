@@ -61,4 +61,26 @@ Public Class HostRuleTests
             If eq.Equipment IsNot Nothing Then eq.Equipment.Disconnect()
         Next
     End Sub
+
+    <Fact> Public Sub DemoGeneratorStopsAtDisconnect()
+        Dim d As Interfaces.IEquipment = CType(Activator.CreateInstanceFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "torviniaDemo.dll"), "torviniaDemo.Equipment").Unwrap(), Interfaces.IEquipment)
+        Dim n As Integer = 0
+        AddHandler d.EquipmentEvent, Sub(p) If UCase(p.Value("Entity")) = "CONNECTION" Then Threading.Interlocked.Increment(n)
+        d.Initialize(New dbPacket("Equipment", "Id=E2,PbxType=Demo,UseGenerator=1,Step=1000"))
+        d.Connect()
+        For Each s As String In {"201", "202", "203", "204"}
+            d.Monitor(s, "DE", "")
+        Next
+        For i As Integer = 1 To 100
+            If n > 0 Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.True(n > 0)
+        d.Disconnect()
+        Threading.Thread.Sleep(500)
+        Dim iAfter As Integer = n
+        ' A running generator would answer or clear the call it made within 10 s, and make others.
+        Threading.Thread.Sleep(11000)
+        Assert.Equal(iAfter, n)
+    End Sub
 End Class
