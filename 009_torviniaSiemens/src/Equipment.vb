@@ -600,6 +600,7 @@ ErrorHandler:
         EquipmentGlobal.ConfigTemp = Config
 
         Conf.ShowDialog()
+        Conf.Dispose()
 
         Return New UCClient.dbResult("SUCCESS", EquipmentGlobal.ConfigTemp)
 
