@@ -57,6 +57,7 @@ Public Class Equipment
         ' Returns ConfigTemp as it stands after the modal dialog closes; the dialog's own result
         ' is not checked.
         frm.ShowDialog()
+        frm.Dispose()
 ExitProc:
         Return New dbResult("SUCCESS", ConfigTemp)
 ErrorLabel:
