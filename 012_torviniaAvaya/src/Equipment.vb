@@ -444,6 +444,7 @@ N:      Common.DealError(Err.Description & " @ Equipment.DebugOutput")
         Dim f As New frmConfig
         ConfigTemp = Config
         f.ShowDialog()
+        f.Dispose()
         Return New dbResult("SUCCESS", ConfigTemp)
 N:      Common.DealError(Err.Description & " @ Configure")
         Resume Next
