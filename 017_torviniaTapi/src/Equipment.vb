@@ -611,6 +611,7 @@ L1:
             Dim Form As New frmConfig
             EquipmentGlobal.ConfigTemp = Config
             Form.ShowDialog()
+            Form.Dispose()
             Return New dbResult("SUCCESS", EquipmentGlobal.ConfigTemp)
         End If
     End Function
