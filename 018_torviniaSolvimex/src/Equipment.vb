@@ -71,6 +71,7 @@ Public Class Equipment
         Dim ConfigFrm As New frmConfig
         ConfigTemp = Config
         ConfigFrm.ShowDialog()
+        ConfigFrm.Dispose()
         Return New dbResult("SUCCESS", ConfigTemp)
 
 vbErrorHandler:
