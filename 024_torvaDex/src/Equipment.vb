@@ -502,6 +502,7 @@ DealError:
 
         EquipmentGlobal.ConfigTemp = Config
         frmConfig.ShowDialog()
+        frmConfig.Dispose()
 
         Return New dbResult("SUCCESS", EquipmentGlobal.ConfigTemp)
 DealError:
