@@ -63,6 +63,7 @@ Public Class Equipment
 		Dim frmConfig As New frmConfig
 		ConfigTemp = Config
 		frmConfig.ShowDialog()
+		frmConfig.Dispose()
 		Return New dbResult("SUCCESS", ConfigTemp)
 		Exit Function
 ErrorHandler:
