@@ -576,6 +576,7 @@ Err_Handler:
 
         ConfigTemp = Config
         oWin.ShowDialog()
+        oWin.Dispose()
         Return New dbResult("SUCCESS", ConfigTemp)
         Exit Function
 
