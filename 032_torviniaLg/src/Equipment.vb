@@ -515,6 +515,7 @@ alles_fout:
         Dim t As New frmConfig
         ConfigTemp = Config
         t.ShowDialog()
+        t.Dispose()
         Return New UCClient.dbResult("SUCCESS", ConfigTemp)
         Exit Function
 alles_fout:
