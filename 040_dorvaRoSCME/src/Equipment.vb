@@ -63,6 +63,7 @@ Public Class Equipment
         ConfigTemp = Config
 
         Form.ShowDialog()
+        Form.Dispose()
 
         Return New UCClient.dbResult("SUCCESS", ConfigTemp)
 
