@@ -111,6 +111,7 @@ Public Class Equipment
         Dim ConfigForm As New frmConfig()
         ConfigTemp = Config
         ConfigForm.ShowDialog()
+        ConfigForm.Dispose()
 
         Configure = New dbResult("SUCCESS", ConfigTemp)
 
