@@ -85,6 +85,7 @@ Partial Public Class Equipment
         ' ShowDialog blocks until the form closes. The result is whatever ConfigTemp holds at that
         ' point.
         ConfForm.ShowDialog()
+        ConfForm.Dispose()
         Return New dbResult("SUCCESS", ConfigTemp)
 
 Exit_Function:
