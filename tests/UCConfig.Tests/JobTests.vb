@@ -195,6 +195,10 @@ Public Class JobTests
                                                                d.txtShortName.Text = "100-700"
                                                                d.OK_Button.PerformClick()
                                                              End Sub))
+    Assert.Contains("The range 1000-1500 is to large", P.Shown(Sub()
+                                                                 d.txtShortName.Text = "1000-1500"
+                                                                 d.OK_Button.PerformClick()
+                                                               End Sub))
     ' A prefix letter stays on each short name; a single number is a range of one.
     P.Run(Sub()
             d.txtShortName.Text = "L301-302,305"
@@ -485,17 +489,13 @@ Public Class JobTests
     End Using
   End Sub
 
-  <Fact> Public Sub RangeWithALowercasePrefixAndRangeOf501AreTakenAsTyped()
+  <Fact> Public Sub RangeWithALowercasePrefixIsTakenAsTyped()
     Dim sEq As String = Site()
     P.Run(Sub()
             gfrmMain.ItemClick("DEVICESDT:" & sEq)
             gfrmMain.tsDevice_DT.tsAdd.PerformClick()
           End Sub)
     Dim d As editDeviceDT = P.OpenForm(Of editDeviceDT)()
-    Assert.Contains("The range 1000-1500 is to large", P.Shown(Sub()
-                                                                 d.txtShortName.Text = "1000-1500"
-                                                                 d.OK_Button.PerformClick()
-                                                               End Sub))
     P.Run(Sub()
             d.txtShortName.Text = "l411-412"
             d.OK_Button.PerformClick()
