@@ -78,7 +78,6 @@ Partial Public Class frmMain
                 gSection = New ctlSection
                 gSection.Dock = DockStyle.Top
                 gSection.SubSection = True
-                gSection.StartExpanded = True
                 gSection.StartExpanded = GetBrandingInteger("CONFIGSECTIONSOPEN", 0) <> 0
                 gSection.BackColor = Me.NavPanel.BackColor
                 gSection.ForeColor = GetBrandingColor("ConfigSectionTextColor", gSection.ForeColor)
