@@ -48,10 +48,10 @@ Public Class ctlRollover
     ''' control is hidden.
     ''' </summary>
     Private Sub ctlRollover_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.EnabledChanged, Me.VisibleChanged
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         GoTo EndRoutine
 
-Err_Renamed:
+ErrorHandler:
         Common.DealError(Err.Description & " @ ctlRollover_EnabledChanged")
         Resume Next
 
@@ -60,10 +60,10 @@ EndRoutine:
     End Sub
 
     Private Sub ctlRollover_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         GoTo EndRoutine
 
-Err_Renamed:
+ErrorHandler:
         Common.DealError(Err.Description & " @ ctlRollover_MouseDown")
         Resume Next
 
@@ -75,10 +75,10 @@ EndRoutine:
     End Sub
 
     Private Sub ctlRollover_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseEnter
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         GoTo EndRoutine
 
-Err_Renamed:
+ErrorHandler:
         Common.DealError(Err.Description & " @ ctlRollover_MouseEnter")
         Resume Next
 
@@ -89,10 +89,10 @@ EndRoutine:
     End Sub
 
     Private Sub ctlRollover_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         GoTo EndRoutine
 
-Err_Renamed:
+ErrorHandler:
         Common.DealError(Err.Description & " @ ctlRollover_MouseLeave")
         Resume Next
 
@@ -101,10 +101,10 @@ EndRoutine:
     End Sub
 
     Private Sub ctlRollover_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         GoTo EndRoutine
 
-Err_Renamed:
+ErrorHandler:
         Common.DealError(Err.Description & " @ ctlRollover_MouseUp")
         Resume Next
 
@@ -120,10 +120,10 @@ EndRoutine:
     Private Sub SetPicture(ByVal sText As String)
         ' An error below jumps to the handler, is reported, and Resume Next carries on with the
         ' following statement.
-        On Error GoTo Err_Renamed
+        On Error GoTo ErrorHandler
         GoTo EndRoutine
 
-Err_Renamed:
+ErrorHandler:
         Common.DealError(Err.Description & " @ SetPicture")
         Resume Next
 
