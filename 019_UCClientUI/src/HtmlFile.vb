@@ -1337,9 +1337,9 @@ HandleText:
     Resume Next
   End Function
   Private Function Aggregate(ByVal sType As String, ByVal xNode As dbPacket, ByVal sNode As String) As Double
-    On Error GoTo HandleAggreate
+    On Error GoTo HandleAggregate
     Exit Function
-HandleAggreate:
+HandleAggregate:
     Common.DealError(Err.Description + "  @  HtmlFile.Aggregate")
     Resume Next
   End Function
