@@ -1128,10 +1128,10 @@ Error_Handler:
         On Error GoTo Error_Handler
 
         Dim dWord As Integer = 0
-        ' &H100 and &H101 are WM_KEYDOWN and WM_KEYUP. The &HC0000000 in the key-up lParam sets
-        ' the previous-state and transition bits that a key release carries.
-        Win32.SendMessage(CType(GridHandle, Integer), &H100, CType(kUpDown, UShort), dWord)
-        Win32.SendMessage(CType(GridHandle, Integer), &H101, CType(kUpDown, UShort), dWord + &HC0000000)
+        ' The &HC0000000 in the key-up lParam sets the previous-state and transition bits that a
+        ' key release carries.
+        Win32.SendMessage(CType(GridHandle, Integer), WM_KEYDOWN, CType(kUpDown, UShort), dWord)
+        Win32.SendMessage(CType(GridHandle, Integer), WM_KEYUP, CType(kUpDown, UShort), dWord + &HC0000000)
 
         Exit Sub
 
