@@ -1312,8 +1312,8 @@ PROC_ERR:
         ' Sends WM_KEYDOWN and then WM_KEYUP for the key code to the grid. The key-up lParam is 0
         ' - &H40000000, which is &HC0000000, setting the previous-state and transition bits a
         ' key-up message carries.
-        Win32.SendMessage(CInt(GridHandle), &H100, CType(kUpDown, UInt16), uiKeyData)
-        Win32.SendMessage(CInt(GridHandle), &H101, CType(kUpDown, UInt16), uiKeyData - &H40000000)
+        Win32.SendMessage(CInt(GridHandle), WM_KEYDOWN, CType(kUpDown, UInt16), uiKeyData)
+        Win32.SendMessage(CInt(GridHandle), WM_KEYUP, CType(kUpDown, UInt16), uiKeyData - &H40000000)
         Exit Sub
 
 PROC_ERR:
