@@ -773,10 +773,10 @@ L0: Call DealError(Err.Description & " @ MessageHistory.GetSuggestionTel") : Res
         Dim lParam As Integer = 0
         ' Sends WM_KEYDOWN for kUpDown straight to the grid window, so the grid moves its
         ' selection as if the key were pressed.
-        Win32.SendMessage(GridHandle, &H100, kUpDown, lParam)
+        Win32.SendMessage(GridHandle, WM_KEYDOWN, kUpDown, lParam)
         ' The same key is sent as a WM_KEYUP, with lParam bits 30 and 31 set. These are the
         ' previous-state and transition bits a key-up message carries.
-        Win32.SendMessage(GridHandle, &H101, kUpDown, lParam + &HC0000000)   'Set the 2 top bits to make interface lose focus
+        Win32.SendMessage(GridHandle, WM_KEYUP, kUpDown, lParam + &HC0000000)   'Set the 2 top bits to make interface lose focus
         Exit Sub
 L0: Call DealError(Err.Description & " @ MessageHistory.MoveUpDown") : Resume Next
     End Sub
