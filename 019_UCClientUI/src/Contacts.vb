@@ -51,7 +51,7 @@ Partial Public Class Contacts
         ' its own search with m_Mode and m_Filter as they stand before the lines below run.
         If m_Reset Then
             RemoveHandler NavPage.TextChanged, AddressOf NavPage_TextChanged
-            CType(NavPage, ToolStripTextBox).Text = 1
+            NavPage.Text = 1
             AddHandler NavPage.TextChanged, AddressOf NavPage_TextChanged
             m_Page = 1
         End If
@@ -104,7 +104,7 @@ Error_Handler:
         tsDial.Visible = True
         If m_Reset Then
             RemoveHandler NavPage.TextChanged, AddressOf NavPage_TextChanged
-            CType(NavPage, ToolStripTextBox).Text = 1
+            NavPage.Text = 1
             AddHandler NavPage.TextChanged, AddressOf NavPage_TextChanged
             m_Page = 1
         End If
@@ -197,7 +197,7 @@ Error_Handler:
                 iRow = grdResults.Rows.Add(Resources.resBlank, Resources.resBlank, QT("Searching") & "...")
 
                 'Dispatch the search
-                Threading.ThreadPool.QueueUserWorkItem(AddressOf SearchContacts_Async, CType(vDevice, IDeviceContacts))
+                Threading.ThreadPool.QueueUserWorkItem(AddressOf SearchContacts_Async, vDevice)
 
             Next
 
@@ -549,9 +549,9 @@ Error_Handler:
         On Error GoTo Error_Handler
 
         If sender.name = "NavLeft" Then
-            CType(NavPage, ToolStripTextBox).Text = Val(CType(NavPage, ToolStripTextBox).Text) - 1
+            NavPage.Text = Val(NavPage.Text) - 1
         Else
-            CType(NavPage, ToolStripTextBox).Text = Val(CType(NavPage, ToolStripTextBox).Text) + 1
+            NavPage.Text = Val(NavPage.Text) + 1
         End If
 
         Exit Sub
@@ -572,13 +572,13 @@ Error_Handler:
 
         Dim xResults As New dbResult
 
-        If Val(CType(NavPage, ToolStripTextBox).Text) < 1 Then
+        If Val(NavPage.Text) < 1 Then
 
-            CType(NavPage, ToolStripTextBox).Text = 1
+            NavPage.Text = 1
 
         Else
 
-            m_Page = Val(CType(NavPage, ToolStripTextBox).Text)
+            m_Page = Val(NavPage.Text)
 
             ' m_Reset stays False during the call, so Initialize keeps m_Page and does not write
             ' NavPage back.
