@@ -54,8 +54,8 @@ L1:
         End If
         MyPic.Dispose()
 
-        bShowDiary = IsTrue(CStr(GetSetting("User\HomePage\Appointments", "")))
-        bShowTasks = IsTrue(CStr(GetSetting("User\HomePage\Tasks", "")))
+        bShowDiary = IsTrue(GetSetting("User\HomePage\Appointments", ""))
+        bShowTasks = IsTrue(GetSetting("User\HomePage\Tasks", ""))
 
         Dim resAppoints As dbResult = Nothing
         Dim resTasks As dbResult = Nothing
@@ -94,7 +94,7 @@ L1:
                 ' Shifting the image up by a third of the output height shows a band starting one
                 ' third of the way down. For example, a 1000x1000 photo gives HH 489, so rows 163
                 ' to 651 are kept.
-                g.DrawImage(CType(pPicture, Drawing.Image), 0, -CInt(HH / 3), pPicture.Width, pPicture.Height)
+                g.DrawImage(pPicture, 0, -CInt(HH / 3), pPicture.Width, pPicture.Height)
                 g.Dispose()
                 BackgroundImage = bmp
 
@@ -105,7 +105,7 @@ L1:
                 Dim g As Graphics = Graphics.FromImage(bmp)
                 ' Drawn at the origin, so only the left WW columns survive. For example, a
                 ' 3000x1000 photo keeps its left 2045 columns.
-                g.DrawImage(CType(pPicture, Drawing.Image), 0, 0, pPicture.Width, pPicture.Height)
+                g.DrawImage(pPicture, 0, 0, pPicture.Width, pPicture.Height)
                 g.Dispose()
                 BackgroundImage = bmp
 
@@ -129,7 +129,7 @@ L1:
 L0:     Call DealError(Err.Description & "  @  ctlHomePagePhoto.ScreensaverFile") : Resume Next
 L1:
 
-        ScreensaverFile = CStr(GetSetting("\User\HomePage\Directory", ""))
+        ScreensaverFile = GetSetting("\User\HomePage\Directory", "")
         If Len(ScreensaverFile) = 0 Then ScreensaverFile = Environment.GetFolderPath(System.Environment.SpecialFolder.MyPictures)
         Dim Files = My.Computer.FileSystem.GetFiles(ScreensaverFile, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, "*.png", "*.bmp", "*.jpg", "*.gif")
         If Files.Count = 0 Then
