@@ -143,7 +143,7 @@ vbErrorHandler:
 
                 myAction = calActions(myCount)
                 myAction.Text = QT(xInfo.Value("Text"), False, "", "")
-                myAction.Image = CType(Resources.GetPicture(xInfo.Value("Picture")), Image)
+                myAction.Image = Resources.GetPicture(xInfo.Value("Picture"))
                 myAction.Tag = xInfo.Value("Action")
                 If UCase(Strings.Left(myAction.Tag, 16)) = "MAKECALL(DEFLECT" Then
                     ' Continue For leaves myCount unchanged, so the next action is written into
@@ -193,7 +193,7 @@ vbErrorHandler:
                     Case "BUTTON"
                         myAction = calActions(myCount)
                         myAction.Text = xcustom.Value("Text")
-                        myAction.Image = CType(Resources.GetPicture("CustomEvent16"), Image)
+                        myAction.Image = Resources.GetPicture("CustomEvent16")
                         myAction.Tag = "Custom(" & xcustom.Name & ")"
                         myAction.Visible = True
                         myAction = Nothing
@@ -221,14 +221,14 @@ vbErrorHandler:
             ' If there are no actions and we have control - add make call options
             myAction = calActions(1)
             myAction.Text = QT("Make call", False, "", "")
-            myAction.Image = CType(Resources.GetPicture("MakeCall16"), Image)
+            myAction.Image = Resources.GetPicture("MakeCall16")
             myAction.Tag = "MakeCall"
             myAction.Visible = True
             myAction = Nothing
 
             myAction = calActions(2)
             myAction.Text = QT("Pickup", False, "", "")
-            myAction.Image = CType(Resources.GetPicture("Pickup16"), Image)
+            myAction.Image = Resources.GetPicture("Pickup16")
             myAction.Tag = "Pickup"
             myAction.Visible = IsTrue(m_Caps("Pickup", "1"))
             myAction = Nothing
