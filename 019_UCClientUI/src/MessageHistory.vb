@@ -763,8 +763,7 @@ L0: Call DealError(Err.Description & " @ MessageHistory.GetSuggestionText") : Re
 
         If grdDevice.SelectedRows.Count = 0 Then Return ""
 
-        Dim sTemp As String = ""
-        Return sTemp
+        Return ""
 L0: Call DealError(Err.Description & " @ MessageHistory.GetSuggestionTel") : Resume Next
     End Function
 
