@@ -156,8 +156,7 @@ L1:
                     Return sValue
             End Select
 
-            Dim sValue2 As String = txtValue.Text
-            Return sValue2
+            Return txtValue.Text
         End Get
     End Property
     Private Sub lnkValue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkValue.Click
