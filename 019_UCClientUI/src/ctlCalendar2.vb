@@ -47,7 +47,7 @@ Cleanup:
     Public Sub Redraw_Async(ByVal state As Object)
         On Error GoTo Cleanup
 
-        Dim Do1() As Date
+        Dim dBoldDates() As Date
         Dim bFirstTry As Boolean
 
         Dim m_List As New Text.StringBuilder("")
@@ -60,7 +60,7 @@ Cleanup:
 
         Dim m_CalApp As dbPacket
         Dim m_LastDate As Date
-        ReDim Do1(0)
+        ReDim dBoldDates(0)
         bFirstTry = True
 
         m_curDate = New Date(calMon.SelectionStart.Year, calMon.SelectionStart.Month, 1)
@@ -85,9 +85,9 @@ Cleanup:
 
                     ' Only consecutive repeats are dropped, so dates collapse to one entry each
                     ' only if appointments arrive grouped by date.
-                    If m_curDate <> Do1(UBound(Do1)) Then
-                        ReDim Preserve Do1(UBound(Do1) + 1)
-                        Do1(UBound(Do1)) = m_curDate
+                    If m_curDate <> dBoldDates(UBound(dBoldDates)) Then
+                        ReDim Preserve dBoldDates(UBound(dBoldDates) + 1)
+                        dBoldDates(UBound(dBoldDates)) = m_curDate
                     End If
 
                     ' The range includes m_Date1 and excludes m_Date2: today plus 4 days covers
@@ -112,7 +112,7 @@ Cleanup:
         ' identical text skips the UI update.
         If m_CurText2 <> m_List.ToString Then
             m_CurText2 = m_List.ToString
-            SetText(Do1, m_List.ToString)
+            SetText(dBoldDates, m_List.ToString)
         End If
         Exit Sub
 Cleanup:
