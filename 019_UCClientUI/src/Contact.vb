@@ -708,7 +708,7 @@ L1:
         Dim xRow As dbPacket
         Dim sDuration As String
 
-        Dim sTextNEw As String
+        Dim sDirectionText As String
         Dim sSideText As String
         Dim sSideTel As String
 
@@ -765,19 +765,19 @@ L1:
 
             Select Case UCase(Mid(xRow.Value("Direction"), 1, 1))
                 Case "I"
-                    sTextNEw = IIf(bMissed, "Missed", "In")
+                    sDirectionText = IIf(bMissed, "Missed", "In")
                     sSideText = "Caller"
                     sSideTel = "Called"
                 Case "O"
-                    sTextNEw = IIf(bMissed, "No ans", "Out")
+                    sDirectionText = IIf(bMissed, "No ans", "Out")
                     sSideText = "Called"
                     sSideTel = "Caller"
                 Case Else
-                    sTextNEw = IIf(bMissed, "No ans", "Int")
+                    sDirectionText = IIf(bMissed, "No ans", "Int")
             End Select
 
             nCount = 0
-            sText = gTranslate.Translate(sTextNEw)
+            sText = gTranslate.Translate(sDirectionText)
 
             nDuration = Val(xRow.Value("DurationTotal"))
             nDurationOriginal = Val(xRow.Value("CallHistory\DurationTotal"))
@@ -798,7 +798,7 @@ L1:
 
             ' The icon resource name is the status text without spaces, so "No ans" looks up
             ' "DirectionNoans".
-            Dim bResult As System.Drawing.Bitmap = My.Resources.ResourceManager.GetObject("Direction" & Replace(sTextNEw, " ", ""))
+            Dim bResult As System.Drawing.Bitmap = My.Resources.ResourceManager.GetObject("Direction" & Replace(sDirectionText, " ", ""))
             If sTetherMatch = xRow.Value("CallHistoryId") Then
                 grdCalls.Rows(nRowIndex).Cells(3).Value &= ", " & xRow.Value("ContactTel")
             Else
