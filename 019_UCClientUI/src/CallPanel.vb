@@ -432,8 +432,8 @@ SkipError:
         ' numbers the items. The second selects the first item. Each later press selects the item
         ' after the last one selected, and nothing is selected after the last item. New items are
         ' brought to the front, so this backwards walk starts at the oldest-added item.
-        For qq As Integer = pnlCalls.Controls.Count - 1 To 0 Step -1
-            Dim xCtrl As Control = pnlCalls.Controls(qq)
+        For i As Integer = pnlCalls.Controls.Count - 1 To 0 Step -1
+            Dim xCtrl As Control = pnlCalls.Controls(i)
             If TypeOf xCtrl IsNot CallItem Then Continue For
             If bFirst Then
                 DirectCast(xCtrl, CallItem).ShowLabel(iKey, True) : m_HoldId = DirectCast(xCtrl, CallItem).Id : bFirst = False
