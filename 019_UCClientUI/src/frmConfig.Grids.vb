@@ -179,15 +179,15 @@ errorhandler:
             End If
         End If
         If result.Success Then
-            Dim splipPacket As New dbPacket
-            splipPacket.Value("Telephone") = Trim(setAppTestTel.Text)
+            Dim searchPacket As New dbPacket
+            searchPacket.Value("Telephone") = Trim(setAppTestTel.Text)
             Dim locPacket As dbPacket = CType(gDevice.GetProperty("Location"), dbPacket)
-            splipPacket.Value("CountryCallingCode") = locPacket.Value("Country\Code")
-            splipPacket.Value("CountryCode") = locPacket.Value("Country\CountryCode")
-            splipPacket.Value("LanguageCode") = locPacket.Value("Country\LanguageCode")
+            searchPacket.Value("CountryCallingCode") = locPacket.Value("Country\Code")
+            searchPacket.Value("CountryCode") = locPacket.Value("Country\CountryCode")
+            searchPacket.Value("LanguageCode") = locPacket.Value("Country\LanguageCode")
             ' Two rows are requested from the connector. Only the first entity is shown.
-            splipPacket.Value("MaxRows") = 2
-            result = devTest.Search("CONTACT", splipPacket)
+            searchPacket.Value("MaxRows") = 2
+            result = devTest.Search("CONTACT", searchPacket)
         Else
             ' Dropping the instance after a failed initialize or load makes the next click build a
             ' new one.
