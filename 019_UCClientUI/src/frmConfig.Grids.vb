@@ -10,7 +10,7 @@ Partial Public Class frmConfig
         On Error GoTo errorhandler
         Dim i As Integer
         Dim pkt As dbPacket
-        Dim botPacket As New dbPacket("ApplicationTextboxes")
+        Dim textboxesPacket As New dbPacket("ApplicationTextboxes")
         i = 1
         For Each bRow As DataGridViewRow In grdDialing.Rows
             pkt = Nothing
@@ -19,10 +19,10 @@ Partial Public Class frmConfig
             ' Application. For example "notepad" is cleared and "notepad.exe" is kept.
             If UCase(pkt.Value("Type")) = "WINDOWS" And InStr(pkt.Value("Application"), ".") = 0 Then pkt.Value("Application") = ""
             ' Sub-packets are numbered from 1 in grid row order: Textbox1, Textbox2, and so on.
-            botPacket.SubPacket("Textbox" & i) = pkt
+            textboxesPacket.SubPacket("Textbox" & i) = pkt
             i = i + 1
         Next
-        Return botPacket
+        Return textboxesPacket
 
 errorhandler:
         DealError(Err.Description & " @ frmConfig.GetDialingBoxes")
