@@ -70,7 +70,7 @@ Partial Public Class PresenceView2
 
         Dim dbItem As dbPacket = CType(itm.Tag, dbPacket)
 
-        Dim grep As ListViewGroup = Nothing
+        Dim lvGroup As ListViewGroup = Nothing
         Dim i As Integer
         Dim s As String
 
@@ -78,7 +78,7 @@ Partial Public Class PresenceView2
         Dim grpname As String = ""
         Dim bNameGroup As Boolean = False
 
-        ' With no grouping field, grep stays Nothing and the item's group is cleared at the end.
+        ' With no grouping field, lvGroup stays Nothing and the item's group is cleared at the end.
         If Len(m_Group) > 0 Then
             sGroup = dbItem.Value(m_Group, Nothing)
             grpname = sGroup
@@ -108,16 +108,16 @@ Partial Public Class PresenceView2
                     End Select
             End Select
 
-            ' A group is created only while groups are shown; otherwise grep is Nothing and the
+            ' A group is created only while groups are shown; otherwise lvGroup is Nothing and the
             ' item gets no group.
-            grep = ListView1.Groups(grpname)
-            If grep Is Nothing And ListView1.ShowGroups Then
+            lvGroup = ListView1.Groups(grpname)
+            If lvGroup Is Nothing And ListView1.ShowGroups Then
                 If bNameGroup Then
-                    grep = New System.Windows.Forms.ListViewGroup(grpname, QT(Common.Proper(sGroup, False), False, "", ""))
+                    lvGroup = New System.Windows.Forms.ListViewGroup(grpname, QT(Common.Proper(sGroup, False), False, "", ""))
                 Else
-                    grep = New System.Windows.Forms.ListViewGroup(grpname, sGroup)
+                    lvGroup = New System.Windows.Forms.ListViewGroup(grpname, sGroup)
                 End If
-                ListView1.Groups.Add(grep)
+                ListView1.Groups.Add(lvGroup)
             End If
         End If
 
@@ -160,7 +160,7 @@ Partial Public Class PresenceView2
 
         itm.ToolTipText = dbItem.Value("Notes", Nothing)
 
-        itm.Group = grep
+        itm.Group = lvGroup
 
         Exit Sub
 
