@@ -202,22 +202,22 @@ ErrorHandler:
 
                 Case "CURRENTTEL"
                     Dim sType As String = UCase$(cPacket.Attribute("Type"))
-                    Dim iTim As String = cPacket.Value("Equipment\Intersite")
+                    Dim sIntersite As String = cPacket.Value("Equipment\Intersite")
                     ' With Intersite "2" and ShortName "100", the number shown and stored is
                     ' "2-100".
-                    If Len(iTim) > 0 Then iTim = iTim & "-"
+                    If Len(sIntersite) > 0 Then sIntersite = sIntersite & "-"
 
                     If Mid$(sType, 1, 6) = "DEVUC." Then sType = Mid$(sType, 7)
 
                     If sType = "DEVICE" Then
-                        Row.Cells(iColumn).Value = iTim & cPacket.Value("ShortName")
+                        Row.Cells(iColumn).Value = sIntersite & cPacket.Value("ShortName")
                         ' The prefixed number is written back into the packet because double-click
                         ' dials CurrentTel.
-                        cPacket.Value("CurrentTel") = iTim & cPacket.Value("ShortName")
+                        cPacket.Value("CurrentTel") = sIntersite & cPacket.Value("ShortName")
                     Else
                         ' CurrentTel falls back to Tel when it is empty.
                         Dim sTel As String = cPacket.Value("CurrentTel", cPacket.Value("Tel"))
-                        If Len(iTim) > 0 AndAlso Strings.Left(sTel, Len(iTim)) <> iTim Then sTel = iTim & sTel
+                        If Len(sIntersite) > 0 AndAlso Strings.Left(sTel, Len(sIntersite)) <> sIntersite Then sTel = sIntersite & sTel
                         cPacket.Value("CurrentTel") = sTel
                         Row.Cells(iColumn).Value = cPacket.Value("CurrentTel")
                     End If
