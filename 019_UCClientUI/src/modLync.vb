@@ -238,7 +238,7 @@ ErrHandler:
         ' so ONHOOK can restore them. A saved value of 0 means nothing has been saved.
         Static iPhoneStateTimestamp As Integer = 0
         Static bUserDND As Boolean = False
-        Static sLlyncAct As String = ""
+        Static sLyncActivity As String = ""
 
         Dim sState As String = state(0)
         Dim sDnd As String = state(1)
@@ -262,13 +262,13 @@ ErrHandler:
                     If oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Activity) = "on-the-phone" Then
                         If Not iPhoneStateTimestamp = 0 Then
                             Avail = iPhoneStateTimestamp
-                            Activ = sLlyncAct
+                            Activ = sLyncActivity
                         End If
 
                     ElseIf oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Activity) = "DoNotDisturb" Then
                         If Not iPhoneStateTimestamp = 0 Then
                             Avail = iPhoneStateTimestamp
-                            Activ = sLlyncAct
+                            Activ = sLyncActivity
                         End If
                     End If
                     ' A saved on-the-phone activity is never republished after hanging up; it
@@ -282,18 +282,18 @@ ErrHandler:
                     If oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Activity) <> "on-the-phone" Then
                         iPhoneStateTimestamp = oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Availability)
                         'in case of the user hangup the phone from the Lync main window, will set them back to Avaiable instead of DND if they have changed in past
-                        sLlyncAct = oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Activity)
+                        sLyncActivity = oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Activity)
 
                         ' A saved 5000, or a saved 15500 while inactive, is stored as 3500 with
                         ' Available, so hanging up restores that instead.
                         If iPhoneStateTimestamp = "5000" Then
                             iPhoneStateTimestamp = "3500"
-                            sLlyncAct = "Available"
+                            sLyncActivity = "Available"
                         Else
                             If bLyncInactive Then
                                 If iPhoneStateTimestamp = "15500" Then
                                     iPhoneStateTimestamp = "3500"
-                                    sLlyncAct = "Available"
+                                    sLyncActivity = "Available"
                                 End If
                             End If
                         End If
@@ -310,7 +310,7 @@ ErrHandler:
                 'Phone is hooked set user to Do Not Disturb - Unless we disable this functionality
                 If sState = "ONHOOK" Then
                     iPhoneStateTimestamp = oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Availability)
-                    sLlyncAct = oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Activity)
+                    sLyncActivity = oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Activity)
                 End If
                 ' 9500 is forced only while bUserDND is still False. After that, Avail keeps
                 ' whatever the hook state chose.
@@ -323,7 +323,7 @@ ErrHandler:
                     bUserDND = False
                     Avail = 3500
                     iPhoneStateTimestamp = oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Availability)
-                    sLlyncAct = oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Activity)
+                    sLyncActivity = oLyncClient.Self.Contact.GetContactInformation(ContactInformationType.Activity)
                 End If
             End If
 
