@@ -1097,13 +1097,13 @@ L1:
 			' right; odd values use the bottom, even the top. Example: 3 is bottom-right, 0 is
 			' top-left.
 			k = My.Settings.PreviewLoc
-			Dim bExtX As Integer
+			Dim iLeft As Integer
 
 
 			If k < 2 Then
-				bExtX = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Left + 30
+				iLeft = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Left + 30
 			Else
-				bExtX = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Right - frm.Width - 30
+				iLeft = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Right - frm.Width - 30
 			End If
 			If k Mod 2 = 1 Then
 				' From here i holds the y coordinate; the free slot index it held was already
@@ -1120,7 +1120,7 @@ L1:
 					If f is nothing then Continue For
 					If f.Disposing then Continue For
 					If f Is frm Then Continue For
-					If CheckOverlap(New System.Drawing.Rectangle(f.Left, f.Top, f.Width, f.Height), New System.Drawing.Rectangle(bExtX, i, frm.Width, frm.Height)) Then GoTo Overlap1
+					If CheckOverlap(New System.Drawing.Rectangle(f.Left, f.Top, f.Width, f.Height), New System.Drawing.Rectangle(iLeft, i, frm.Width, frm.Height)) Then GoTo Overlap1
 				Next
 				Exit Do
 Overlap1:
@@ -1135,7 +1135,7 @@ Overlap1:
 			frm.Hash = sHash
 
 			frm.oTrayMenu = Me
-			Dim bLoc2 As New Point(bExtX, i)
+			Dim bLoc2 As New Point(iLeft, i)
 			frm.Initialize(bLoc2)
 		End If
 		' Marks the packet so the form renders it as a preview.
