@@ -1135,8 +1135,8 @@ Overlap1:
 			frm.Hash = sHash
 
 			frm.oTrayMenu = Me
-			Dim bLoc2 As New Point(iLeft, i)
-			frm.Initialize(bLoc2)
+			Dim ptLocation As New Point(iLeft, i)
+			frm.Initialize(ptLocation)
 		End If
 		' Marks the packet so the form renders it as a preview.
 		Packet.Value("Preview") = "1"
