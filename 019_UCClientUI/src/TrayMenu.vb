@@ -1441,11 +1441,11 @@ L1:
 
 		If TypeOf e Is Microsoft.Win32.SessionSwitchEventArgs Then
 			Dim sToSet As String
-			Dim ssToSet As String
+			Dim sDndState As String
 
 			Static sMidWay As String = ""
 			sToSet = ""
-			ssToSet = "ON"
+			sDndState = "ON"
 			sOld = gDevice.GetProperty("Availability")
 
 			' An empty availability from the device is treated as AVAILABLE, so locking still
@@ -1477,11 +1477,11 @@ L1:
 					End If
 				End If
 
-				ssToSet = "OFF"
+				sDndState = "OFF"
 			End If
 
 			If UCase(sToSet) = "DND" Then
-				CType(gDevice, IDeviceTelephony).Feature("Dnd", ssToSet)
+				CType(gDevice, IDeviceTelephony).Feature("Dnd", sDndState)
 			ElseIf Len(sToSet) > 0 Then
 				SetAvailability(sToSet)
 			End If
