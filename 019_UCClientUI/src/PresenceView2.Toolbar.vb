@@ -446,8 +446,8 @@ ErrHandler:
         Resume Next
 Body:
         ' Placeholder text is treated as empty so it never filters the list.
-        Dim bMt As Boolean = tsSearch.ForeColor = Color.LightGray Or Len(tsSearch.Text) = 0
-        If bMt Then
+        Dim bEmpty As Boolean = tsSearch.ForeColor = Color.LightGray Or Len(tsSearch.Text) = 0
+        If bEmpty Then
             TextFilter("")
         Else
             TextFilter(tsSearch.Text)
