@@ -595,14 +595,14 @@ Failed:
 
         Private m_Col As ColumnHeader
         Private m_Sort As String
-        Private m_BAE As Boolean
+        Private m_BlankAtEnd As Boolean
         Private m_Date As Boolean
 
         Public Sub New(ByVal col As ColumnHeader, ByVal bBlankAtEnd As Boolean)
             On Error GoTo Failed
 
             m_Col = col
-            m_BAE = bBlankAtEnd
+            m_BlankAtEnd = bBlankAtEnd
             m_Sort = CStr(m_Col.Tag)
             If UCase(m_Sort) = "TEL" Then m_Sort = "SHORTNAME"
             m_Date = (UCase(Strings.Left(CStr(col.Tag), 4)) = "LAST")
@@ -628,7 +628,7 @@ Failed:
 
             Dim xValue As String = CStr(CType(Xitm.Tag, dbPacket).Value(m_Sort, ""))
             Dim yValue As String = CStr(CType(Yitm.Tag, dbPacket).Value(m_Sort, ""))
-            If m_BAE Then
+            If m_BlankAtEnd Then
                 ' With blanks at end, an empty value becomes "ZZZZZZZ", so it sorts after values
                 ' that compare lower than that.
                 If Len(xValue) = 0 Then xValue = "ZZZZZZZ"

@@ -491,7 +491,7 @@ Body:
 
         Private m_Group As String = ""
         Private m_Sort As String = ""
-        Private m_BAE As Boolean = False
+        Private m_BlankAtEnd As Boolean = False
         Private m_Date As Boolean = False
 
         Public Sub New(sGroup As String, sSort As String)
@@ -501,13 +501,13 @@ ErrHandler:
             dealerror(Err.Description & "  @  PresenceComparer.New")
             Resume Next
 Body:
-            m_BAE = False
+            m_BlankAtEnd = False
             m_Group = sGroup
             m_Sort = sSort
             ' "TEL" sorts on the current telephone field, with blanks pushed to the end.
             If UCase(m_Sort) = "TEL" Then m_Sort = "CURRENTTEL"
             If UCase(m_Sort) = "LASTSPOKE" Then m_Date = True
-            If m_Sort = "CURRENTTEL" Then m_BAE = True
+            If m_Sort = "CURRENTTEL" Then m_BlankAtEnd = True
         End Sub
 
         Public Function Compare(x As Object, y As Object) As Integer Implements IComparer.Compare
@@ -540,7 +540,7 @@ Body:
             End If
             sX = CType(oItemX.Tag, dbPacket).Value(m_Sort, "")
             sY = CType(oItemY.Tag, dbPacket).Value(m_Sort, "")
-            If m_BAE Then
+            If m_BlankAtEnd Then
                 If Len(sX) = 0 Then sX = "ZZZZZZZ"
                 If Len(sY) = 0 Then sY = "ZZZZZZZ"
             End If
