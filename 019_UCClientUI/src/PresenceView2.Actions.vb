@@ -29,7 +29,7 @@ Partial Public Class PresenceView2
         On Error GoTo PROC_ERR
         Dim cb As dbPacket
         Dim cb1 As New dbPacket
-        Dim __tel As String
+        Dim sTel As String
         Dim s As String
         Dim ex As String
 
@@ -39,27 +39,27 @@ Partial Public Class PresenceView2
         If cb Is Nothing Then Exit Sub
         If m_DeviceT Is Nothing Then Exit Sub
 
-        __tel = cb.Value("CurrentTel")
+        sTel = cb.Value("CurrentTel")
         ' The clicked item's Tag picks the action, compared without regard to case. A tag that
         ' matches no case does nothing.
         Select Case UCase(sender.tag)
             Case "MAKECALL"
-                m_DeviceT.MakeCall(__tel, "")
+                m_DeviceT.MakeCall(sTel, "")
 
             Case "PICKUP"
-                m_DeviceT.Pickup(__tel)
+                m_DeviceT.Pickup(sTel)
 
             Case "DEFLECT"
-                m_DeviceT.Deflect("*", __tel)
+                m_DeviceT.Deflect("*", sTel)
 
             Case "CONSULT"
-                m_DeviceT.SetupTransfer("*", __tel)
+                m_DeviceT.SetupTransfer("*", sTel)
 
             Case "TRANSFER"
-                m_DeviceT.TransferBlind("*", __tel)
+                m_DeviceT.TransferBlind("*", sTel)
 
             Case "VM"
-                m_DeviceT.TransferVM("*", __tel)
+                m_DeviceT.TransferVM("*", sTel)
 
             Case "HISTORY"
                 s = cb.Value("Id")
