@@ -163,10 +163,10 @@ Partial Public Class PresenceView2
                 ' Without coordinates no map is opened.
                 If Len(s) > 0 Then
                     ex = "com"
-                    Dim __location As dbPacket = m_Device.GetProperty("Location")
-                    If Not __location Is Nothing Then
+                    Dim xLocation As dbPacket = m_Device.GetProperty("Location")
+                    If Not xLocation Is Nothing Then
                         ' The country code defaults to "com" when none is set.
-                        ex = LCase(__location.Value("Country\CountryCode", "com"))
+                        ex = LCase(xLocation.Value("Country\CountryCode", "com"))
                         Select Case ex
                             Case "us"
                                 ex = "com"
