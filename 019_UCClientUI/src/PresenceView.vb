@@ -1515,11 +1515,11 @@ Failed:
         Dim MyPtr As Integer = 0
         ' Sends a key down and key up to the list so the native selection moves. With several
         ' items selected, it is sent twice and only the first selected item is kept.
-        Win32.SendMessage(CInt(Handle), &H100, CUShort(kUpDown), MyPtr)
-        Win32.SendMessage(CInt(Handle), &H101, CUShort(kUpDown), MyPtr + &HC0000000)
+        Win32.SendMessage(CInt(Handle), WM_KEYDOWN, CUShort(kUpDown), MyPtr)
+        Win32.SendMessage(CInt(Handle), WM_KEYUP, CUShort(kUpDown), MyPtr + &HC0000000)
         If SelectedItems.Count > 1 Then
-            Win32.SendMessage(CInt(Handle), &H100, CUShort(kUpDown), MyPtr)
-            Win32.SendMessage(CInt(Handle), &H101, CUShort(kUpDown), MyPtr + &HC0000000)
+            Win32.SendMessage(CInt(Handle), WM_KEYDOWN, CUShort(kUpDown), MyPtr)
+            Win32.SendMessage(CInt(Handle), WM_KEYUP, CUShort(kUpDown), MyPtr + &HC0000000)
         End If
         If SelectedItems.Count > 1 Then
             Dim bFirst As Boolean = True
