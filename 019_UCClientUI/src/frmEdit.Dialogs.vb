@@ -449,13 +449,13 @@ ErrorHandler:
         ' paint over the native look.
         If Not principal.IsInRole(System.Security.Principal.WindowsBuiltInRole.Administrator) Then
             btnTapiDriver.FlatStyle = FlatStyle.System
-            Win32.SendMessage(btnTapiDriver.Handle, &H160C, 0, -1)
+            Win32.SendMessage(btnTapiDriver.Handle, Win32.BCM_SETSHIELD, 0, -1)
             btnTapiRequest.FlatStyle = FlatStyle.System
-            Win32.SendMessage(btnTapiRequest.Handle, &H160C, 0, -1)
+            Win32.SendMessage(btnTapiRequest.Handle, Win32.BCM_SETSHIELD, 0, -1)
             btnCallTo.FlatStyle = FlatStyle.System
-            Win32.SendMessage(btnCallTo.Handle, &H160C, 0, -1)
+            Win32.SendMessage(btnCallTo.Handle, Win32.BCM_SETSHIELD, 0, -1)
             btnLync.FlatStyle = FlatStyle.System
-            Win32.SendMessage(btnLync.Handle, &H160C, 0, -1)
+            Win32.SendMessage(btnLync.Handle, Win32.BCM_SETSHIELD, 0, -1)
         End If
 
         If IsTrue(xConfig.Value("InternetOn")) Then
