@@ -132,9 +132,9 @@ HandleError:
             Else
                 OfficeIntegration.RegisterForPresence(False)
 
-                UnregisterHotKey(gfrmDial.Handle, 121)
-                UnregisterHotKey(gfrmDial.Handle, 122)
-                UnregisterHotKey(gfrmDial.Handle, 123)
+                UnregisterHotKey(gfrmDial.Handle, frmDial.hkDial)
+                UnregisterHotKey(gfrmDial.Handle, frmDial.hkAnswer)
+                UnregisterHotKey(gfrmDial.Handle, frmDial.hkHangup)
 
                 gfrmDial.Close()
                 gfrmDial = Nothing
