@@ -1372,7 +1372,7 @@ L1:
 		' once. Returns whether the balloon was shown.
 		If Len(sHint) = 0 OrElse Common.IsFalse(Common.GetSetting("User\Hint\" & sHint)) Then
 			TrayIcon.Tag = "#" & sHint
-			TrayIcon.ShowBalloonTip(5000, m_Caption, sText, ToolTipIcon.Info)
+			TrayIcon.ShowBalloonTip(BalloonTimeOut, m_Caption, sText, ToolTipIcon.Info)
 			Return True
 		End If
 		Return False
