@@ -163,7 +163,7 @@ ErrorHandler:
         sProd = Process.GetCurrentProcess.MainModule.ModuleName.ToString
 
         On Error Resume Next
-        wDoc.Load(state & "?product=" & Microsoft.VisualBasic.Left(sProd, InStr(sProd & ".", ".") - 1) & "&major=" & "2.6" & "&minor=" & 12 & "&revision=" & 17148 & "&brandnumber=" & m_Brandnumber)
+        wDoc.Load(state & "?product=" & Microsoft.VisualBasic.Left(sProd, InStr(sProd & ".", ".") - 1) & "&major=" & Major & "&minor=" & Minor & "&revision=" & Revision & "&brandnumber=" & m_Brandnumber)
         On Error GoTo ErrorHandler
         If Me.IsDisposed Then Exit Sub
         xVersion = StringToPacket(wDoc.OuterXml)
@@ -193,16 +193,16 @@ ErrorHandler:
             Exit Sub
         End If
 
-        If fRev > 17148 Or (fRev = 17148 And fBrand > m_Brandnumber) Then
+        If fRev > Revision Or (fRev = Revision And fBrand > m_Brandnumber) Then
             lUpdate.Text = QT("A new version (<1>) is available for download.", False, CStr(sMajor & "." & CStr(fMinor) & "." & CStr(fRev) & IIf(fBrand > 0, "." & CStr(fBrand), "")), "")
             Exit Sub
         End If
 
         btnVerUpdate.Visible = InStr(Command(), "-ForceUpdate", vbTextCompare) > 0
-        If fRev = 17148 And (m_Brandnumber = 0 Or fBrand = m_Brandnumber) Then
+        If fRev = Revision And (m_Brandnumber = 0 Or fBrand = m_Brandnumber) Then
             lUpdate.Text = QT("This version is up to date.", False, "", "")
 
-        ElseIf 12 > fMinor Or 17148 > fRev Or m_Brandnumber > fBrand Then
+        ElseIf Minor > fMinor Or Revision > fRev Or m_Brandnumber > fBrand Then
             lUpdate.Text = QT("This version is newer than the official released version.", False, "", "") & _
                 " (" & sMajor & "." & CStr(fMinor) & "." & CStr(fRev) & IIf(fBrand > 0, "." & CStr(fBrand), "") & ")"
             If IsTrue(xVersion.Value("ForceDowngrade", Nothing)) Then
