@@ -150,13 +150,13 @@ Partial Public Class PresenceView2
             e.Graphics.DrawImage(img, y + 1, x + SecondPicOffset + 1, img.Width, img.Height)
         End If
 
-        e.Graphics.DrawString(displayName, font3, textBrush, New Rectangle(y + m_AddressOffset, x + 3, CType(Me.ListView1.TileSize.Width, Integer) - 23, m_SecondOffset - 3))
+        e.Graphics.DrawString(displayName, font3, textBrush, New Rectangle(y + m_AddressOffset, x + 3, Me.ListView1.TileSize.Width - 23, m_SecondOffset - 3))
 
         ' The name column is drawn only on tiles at least 80 wide.
-        If CType(Me.ListView1.TileSize.Width, Integer) >= 80 Then
-            e.Graphics.DrawString(CStr(row.Value("Name")), font3, textBrush, New Rectangle(y + m_AddressOffset + m_NameOffset, x + 3, CType(Me.ListView1.TileSize.Width, Integer) - 23 - m_NameOffset, m_SecondOffset - 3))
+        If Me.ListView1.TileSize.Width >= 80 Then
+            e.Graphics.DrawString(CStr(row.Value("Name")), font3, textBrush, New Rectangle(y + m_AddressOffset + m_NameOffset, x + 3, Me.ListView1.TileSize.Width - 23 - m_NameOffset, m_SecondOffset - 3))
         End If
-        e.Graphics.DrawString(notation, m_Font2, textBrush, New Rectangle(y + 22, x + m_SecondOffset, CType(Me.ListView1.TileSize.Width, Integer) - 30, CType(Me.ListView1.TileSize.Height, Integer) - m_SecondOffset - 5))
+        e.Graphics.DrawString(notation, m_Font2, textBrush, New Rectangle(y + 22, x + m_SecondOffset, Me.ListView1.TileSize.Width - 30, Me.ListView1.TileSize.Height - m_SecondOffset - 5))
 
         If Not (img2 Is Nothing) Then
             e.Graphics.DrawImage(img2, y + 4, x + m_SecondOffset + SecondPicOffset, 16, 16)
@@ -197,7 +197,7 @@ Partial Public Class PresenceView2
 
             If Len(notation) > 0 Then
                 Dim tmpWid As Integer = CInt(e.Graphics.MeasureString(notation, m_Font2, 1000).Width + 2)
-                Dim tmpRect As New Rectangle(y + CType(Me.ListView1.TileSize.Width, Integer) - tmpWid - 6, x + m_SecondOffset, tmpWid, CType(Me.ListView1.TileSize.Height, Integer) - m_SecondOffset - 5)
+                Dim tmpRect As New Rectangle(y + Me.ListView1.TileSize.Width - tmpWid - 6, x + m_SecondOffset, tmpWid, Me.ListView1.TileSize.Height - m_SecondOffset - 5)
 
                 ' The box is filled with the tile brush so the duration covers the notation text
                 ' beneath it.
@@ -443,7 +443,7 @@ tsForward_LostFocus_Error:
             ' In the remaining mode the column count is the client width over m_TileWidth,
             ' rounded. Each tile gets the width per column less one pixel per column. For a width
             ' of 600 and m_TileWidth 140: 4 columns, 150 - 4 = 146.
-            wid = Int(CType(Me.ListView1.ClientSize.Width, Integer) / Me.m_TileWidth + 0.5)
+            wid = Int(Me.ListView1.ClientSize.Width / Me.m_TileWidth + 0.5)
             wid = Int(Me.ListView1.ClientSize.Width / wid) - wid
             wid = Math.Max(wid, 60)
         End If
