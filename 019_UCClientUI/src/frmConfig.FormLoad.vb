@@ -562,7 +562,7 @@ L1:
             If InStr(Command(), "-devicesource", CompareMethod.Text) <> 0 Then
                 ' Mid$ from position 4 drops the first three characters of the type name, so
                 ' "DevSip" looks in the "Sip" folder.
-                sClass = String.Concat("c:\source\suite.25\devices\", CStr(Mid$(m_DevType, 4)), "\bin\", m_DevType, ".dll")
+                sClass = String.Concat("c:\source\suite.25\devices\", Mid$(m_DevType, 4), "\bin\", m_DevType, ".dll")
             Else
                 sClass = String.Concat(My.Application.Info.DirectoryPath, "\", m_DevType, ".dll")
             End If
