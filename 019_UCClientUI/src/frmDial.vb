@@ -464,7 +464,7 @@ PROC_ERR:
         DealError(Err.Description & "  @  modDialing.ShowTrayTelNo")
         Resume Next
 PROC_EXIT:
-        gTrayMenu.TrayIcon.ShowBalloonTip(5000, QT(sCaption, False, "", ""), vbNewLine & QT("Click here to dial:", False, "", "") & " " & sText & "       ", ToolTipIcon.None)
+        gTrayMenu.TrayIcon.ShowBalloonTip(BalloonTimeOut, QT(sCaption, False, "", ""), vbNewLine & QT("Click here to dial:", False, "", "") & " " & sText & "       ", ToolTipIcon.None)
         gTrayMenu.TrayIcon.Tag = "Dial(" & sText & ")"
 
     End Sub
