@@ -248,7 +248,7 @@ Public Module Common
   Public Sub SetComboId(c As ComboBox, sId As String)
     For i As Integer = 0 To c.Items.Count - 1
       Dim p As dbPacket = TryCast(c.Items(i), dbPacket)
-      If If(p Is Nothing, CStr(c.Items(i).ToString), p.Id).Equals(If(sId, ""), StringComparison.OrdinalIgnoreCase) Then
+      If If(p Is Nothing, c.Items(i).ToString, p.Id).Equals(If(sId, ""), StringComparison.OrdinalIgnoreCase) Then
         c.SelectedIndex = i
         Exit Sub
       End If
