@@ -4,7 +4,7 @@ Partial Module TextCommands
         On Error GoTo debug
         
         Dim bKey As String
-        Dim bAPIvm As dbEntity
+        Dim entDevice As dbEntity
         Dim sExtension As String
         Dim sPrevCall As String
         Dim sFullCall As String
@@ -179,16 +179,16 @@ Partial Module TextCommands
                 sFullCall = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\UcServer", "Api" & sState, "")
             End If
             If Len(sFullCall) = 0 Then
-                bAPIvm = gDefDevice.GetEntity(Packet.Value("Values\DeviceId"))
-                If Not (bAPIvm Is Nothing) Then oTenant = QuickValue("TENANT", bAPIvm("TenantId"), "ShortName")
+                entDevice = gDefDevice.GetEntity(Packet.Value("Values\DeviceId"))
+                If Not (entDevice Is Nothing) Then oTenant = QuickValue("TENANT", entDevice("TenantId"), "ShortName")
                 If Len(oTenant) = 0 Then oTenant = "{[-]}"
                 
                 sFullCall = sState & "{[9]}" & sExtension & "{[9]}" & bKey & "{[9]}" & Packet.Value("Values\CallId") & "{[9]}" & Packet.Value("Values\Direction", "{[-]}") & "{[9]}" & sPrevCall & "{[9]}" & _
                     Packet.Value("Values\Call\CalledContact\Tel", "{[-]}") & "{[9]}" & Packet.Value("Values\Call\Trunk", "{[-]}") & "{[9]}" & Packet.Value("Values\Call\Channel", "{[-]}")
                 
-                If Not (bAPIvm Is Nothing) Then
+                If Not (entDevice Is Nothing) Then
                     sFullCall = sFullCall & _
-                    bAPIvm("EquipmentId", "{[-]}") & "{[9]}" & Packet.Value("Values\HostCallId", "{[-]}") & "{[9]}" & bAPIvm("UserId", "{[-]}") & "{[9]}" & oTenant
+                    entDevice("EquipmentId", "{[-]}") & "{[9]}" & Packet.Value("Values\HostCallId", "{[-]}") & "{[9]}" & entDevice("UserId", "{[-]}") & "{[9]}" & oTenant
                 Else
                     sFullCall = sFullCall & "{[-]}{[9]}" & Packet.Value("Values\HostCallId", "{[-]}") & "{[9]}{[9]}{[9]}{[9]}"
                 End If
