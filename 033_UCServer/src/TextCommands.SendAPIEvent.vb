@@ -3,7 +3,7 @@ Partial Module TextCommands
     Public Sub SendAPIEvent(Session As ServerTcpSession, Packet As dbPacket, sChanges As String)
         On Error GoTo debug
         
-        Dim bKey As String
+        Dim sConnectionId As String
         Dim entDevice As dbEntity
         Dim sExtension As String
         Dim sPrevCall As String
@@ -95,7 +95,7 @@ Partial Module TextCommands
         End If
         
         sExtension = Packet.Value("Values\Contact\Tel")
-        bKey = Packet.Value("Id")
+        sConnectionId = Packet.Value("Id")
         sFullCall = ""
         
         Select Case UCase(Packet.Value("Event"))
@@ -103,7 +103,7 @@ Partial Module TextCommands
             
             ' REMOVE builds its message from the stored connection entity rather than packet
             ' values.
-            oEntity = gDefConnection.GetEntity(bKey)
+            oEntity = gDefConnection.GetEntity(sConnectionId)
             
             Dim oDevice As dbEntity
             oDevice = gDefDevice.GetEntity(oEntity("DeviceId"))
@@ -116,7 +116,7 @@ Partial Module TextCommands
             End If
             If Len(sFullCall) = 0 Then
                 ' CallHistoryId is preferred, falling back to CallId when absent.
-                sFullCall = "CLEA{[9]}" & sExtension & "{[9]}" & bKey & "{[9]}" & oEntity("CallHistoryId", oEntity("CallId"))
+                sFullCall = "CLEA{[9]}" & sExtension & "{[9]}" & sConnectionId & "{[9]}" & oEntity("CallHistoryId", oEntity("CallId"))
                 If Not (oDevice Is Nothing) Then
                     oTenant = QuickValue("TENANT", oDevice("TenantId"), "ShortName")
                     If Len(oTenant) = 0 Then oTenant = "{[-]}"
@@ -139,7 +139,7 @@ Partial Module TextCommands
             ' The leading comma makes ",CallId" match only at the start of a change name, so
             ' HostCallId or _OriginalCallId changes do not trigger CCHG.
             If InStr("," & sChanges, ",CallId", CompareMethod.Text) > 0 AndAlso Len(Packet.Value("Values\_OriginalCallId")) > 0 Then
-                sFullCall = "CCHG{[9]}" & sExtension & "{[9]}" & bKey & "{[9]}" & Packet.Value("Values\_OriginalCallId") & "{[9]}" & Packet.Value("Values\CallId")
+                sFullCall = "CCHG{[9]}" & sExtension & "{[9]}" & sConnectionId & "{[9]}" & Packet.Value("Values\_OriginalCallId") & "{[9]}" & Packet.Value("Values\CallId")
                 SendAPI(Session, sFullCall, "")
                 Exit Sub
             End If
@@ -165,7 +165,7 @@ Partial Module TextCommands
                 If IsTrue(Packet.Value("Values\_Connected-" & Session.m_Session.Id)) Then
                     sState = "RECO"
                 Else
-                    oEntity = gDefConnection.Cache.GetEntity(bKey)
+                    oEntity = gDefConnection.Cache.GetEntity(sConnectionId)
                     oEntity("_Connected-" & Session.m_Session.Id) = "1"
                 End If
             End Select
@@ -183,7 +183,7 @@ Partial Module TextCommands
                 If Not (entDevice Is Nothing) Then oTenant = QuickValue("TENANT", entDevice("TenantId"), "ShortName")
                 If Len(oTenant) = 0 Then oTenant = "{[-]}"
                 
-                sFullCall = sState & "{[9]}" & sExtension & "{[9]}" & bKey & "{[9]}" & Packet.Value("Values\CallId") & "{[9]}" & Packet.Value("Values\Direction", "{[-]}") & "{[9]}" & sPrevCall & "{[9]}" & _
+                sFullCall = sState & "{[9]}" & sExtension & "{[9]}" & sConnectionId & "{[9]}" & Packet.Value("Values\CallId") & "{[9]}" & Packet.Value("Values\Direction", "{[-]}") & "{[9]}" & sPrevCall & "{[9]}" & _
                     Packet.Value("Values\Call\CalledContact\Tel", "{[-]}") & "{[9]}" & Packet.Value("Values\Call\Trunk", "{[-]}") & "{[9]}" & Packet.Value("Values\Call\Channel", "{[-]}")
                 
                 If Not (entDevice Is Nothing) Then
@@ -227,7 +227,7 @@ Partial Module TextCommands
             Exit Sub
         Else
             If GetBrandingText("PartnerId") = "TENFOLD" Then
-                oEntity = gDefConnection.Cache.GetEntity(bKey)
+                oEntity = gDefConnection.Cache.GetEntity(sConnectionId)
                 SendAPI(Session, sFullCall, oEntity)
             Else
                 SendAPI(Session, sFullCall, "")
