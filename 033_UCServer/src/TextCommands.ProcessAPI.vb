@@ -294,7 +294,7 @@ Partial Module TextCommands
                 End Select
 
             Case "_AI"
-alabel:
+LoginAgent:
                 sAgent = apiParam(sText, 3, False)
                 sDev = apiParam(sText, 4, False)
 
@@ -321,7 +321,7 @@ alabel:
 
             Case "_AO", _
                 "_AL"
-                If Left(sSource, 4) = "_ALI" Then GoTo alabel
+                If Left(sSource, 4) = "_ALI" Then GoTo LoginAgent
                 sAgent = apiParam(sText, 3, False)
                 quickEntity = gDefDevice.Cache.GetItem(New dbFilter("ShortName=" & sAgent))
 
