@@ -12,20 +12,20 @@ ignore:
         'runtime value
         ent("_LastApiSend" + "-" + DirectCast(Session, ServerTcpSession).m_Session.Id) = sText
 
-        Dim io As Integer = ent("Values\_Sequence", 0)
+        Dim iSequence As Integer = ent("Values\_Sequence", 0)
 
         ' The @@@ default makes the first send count as changed, so the first entity sequence is
         ' 1.
         If ent("Values\_LastApiSend", "@@@") <> sText Then
-            io = io + 1
-            ent("Values\_Sequence") = io
+            iSequence = iSequence + 1
+            ent("Values\_Sequence") = iSequence
         End If
 
         ent("Values\_LastApiSend") = sText
 
 
         ' A non-empty sequence such as X5 leaves the session counter untouched.
-        SendAPI(Session, sText, "X" & io)
+        SendAPI(Session, sText, "X" & iSequence)
 
 
     End Sub
