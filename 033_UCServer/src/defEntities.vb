@@ -54,10 +54,10 @@ ErrHandler:
 
         ' Read before AddTypeFilter can write Filter\EntityType, so Reload gets the type the
         ' request arrived with.
-        Dim oldEntitType As String = Msg("Filter\EntityType", Msg("Entity"))
+        Dim oldEntityType As String = Msg("Filter\EntityType", Msg("Entity"))
         AddTypeFilter(Msg)
         Dim Res As Response = MyBase.ProcessSet(Msg)
-        Reload(oldEntitType)
+        Reload(oldEntityType)
         Return Res
         Exit Function
 ErrHandler:
