@@ -161,17 +161,17 @@ Class defLive
         If Msg.HasValue("NoPolicy") Then Exit Sub
         Dim Filter As dbPacket = Msg.SubPacket("Filter")
         Dim AsUser As String = Msg.Packet.Value("AsUser", "") 'it is calculated in the user with agent privileges side as if it is done in this side it contains all devices and users
-        Dim com1 As String = "", ContactTel As String = "", com3 As String = ""
+        Dim ExistsClause As String = "", ContactTel As String = "", WhereInUser As String = ""
         Dim ClassType As String = ""
-        Dim com4 As String = "", WhereNotInUser As String = "", WhereNotInDevice As String = ""
+        Dim WhereInDevice As String = "", WhereNotInUser As String = "", WhereNotInDevice As String = ""
 
-        If Len(com3) > 0 And Len(com4) > 0 Then
-            com3 = " and ( Connection.UserId in (" & Left(com3, Len(com3) - 2) & ")"
-            com4 = " or Connection.DeviceId in (" & Left(com4, Len(com4) - 2) & ") )"
-        ElseIf Len(com3) > 0 Then
-            com3 = " and Connection.UserId in (" & Left(com3, Len(com3) - 2) & ")"
-        ElseIf Len(com4) > 0 Then
-            com4 = " and Connection.DeviceId in (" & Left(com4, Len(com4) - 2) & ")"
+        If Len(WhereInUser) > 0 And Len(WhereInDevice) > 0 Then
+            WhereInUser = " and ( Connection.UserId in (" & Left(WhereInUser, Len(WhereInUser) - 2) & ")"
+            WhereInDevice = " or Connection.DeviceId in (" & Left(WhereInDevice, Len(WhereInDevice) - 2) & ") )"
+        ElseIf Len(WhereInUser) > 0 Then
+            WhereInUser = " and Connection.UserId in (" & Left(WhereInUser, Len(WhereInUser) - 2) & ")"
+        ElseIf Len(WhereInDevice) > 0 Then
+            WhereInDevice = " and Connection.DeviceId in (" & Left(WhereInDevice, Len(WhereInDevice) - 2) & ")"
         End If
 
         If Len(WhereNotInUser) > 0 Then
@@ -181,16 +181,16 @@ Class defLive
             WhereNotInDevice = " and Connection.DeviceId not in (" & Left(WhereNotInDevice, Len(WhereNotInDevice) - 2) & ")"
         End If
 
-        If Len(com3 & com4 & WhereNotInUser & WhereNotInDevice) > 0 Then
-            com1 = " AND " & IIf(Name = "CALL", " EXISTS (SELECT * FROM CONNECTION WHERE CALL.ID = CONNECTION.CALLID ", "(") & com3 & com4 & WhereNotInUser & WhereNotInDevice
+        If Len(WhereInUser & WhereInDevice & WhereNotInUser & WhereNotInDevice) > 0 Then
+            ExistsClause = " AND " & IIf(Name = "CALL", " EXISTS (SELECT * FROM CONNECTION WHERE CALL.ID = CONNECTION.CALLID ", "(") & WhereInUser & WhereInDevice & WhereNotInUser & WhereNotInDevice
             ' Drops the " and" that directly follows the opening bracket, e.g. " AND ( and
             ' Connection.UserId in (...)" becomes " AND ( Connection.UserId in (...)".
-            If UCase(Left(com1, 10)) = " AND ( AND" Then com1 = " AND (" & Mid(com1, 11)
+            If UCase(Left(ExistsClause, 10)) = " AND ( AND" Then ExistsClause = " AND (" & Mid(ExistsClause, 11)
         End If
 
         Dim com As dbPacket, sCom As dbPacket, sCom1 As dbPacket
         Dim I As Integer, J As Integer
-        com3 = "" : com4 = ""
+        WhereInUser = "" : WhereInDevice = ""
         I = 1
         ' Filter.Count is re-read on each pass because a ContactTel entry appends a new Condition
         ' to Filter.
@@ -213,10 +213,10 @@ Class defLive
                     If UCase(sCom1.Name) = "CONNECTION.USERID" Then
                         ' A value already in the list is not added again. Each entry ends with ",
                         ' ", e.g. "'u1', 'u2', ".
-                        If InStr(com3, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then com3 = com3 & "'" & SqlText(sCom1.InnerText) & "', "
+                        If InStr(WhereInUser, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then WhereInUser = WhereInUser & "'" & SqlText(sCom1.InnerText) & "', "
                         sCom.Remove(sCom1)
                     ElseIf UCase(sCom1.Name) = "CONNECTION.DEVICEID" Then
-                        If InStr(com4, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then com4 = com4 & "'" & SqlText(sCom1.InnerText) & "', "
+                        If InStr(WhereInDevice, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then WhereInDevice = WhereInDevice & "'" & SqlText(sCom1.InnerText) & "', "
                         sCom.Remove(sCom1)
                     Else
                         J = J + 1
@@ -227,9 +227,9 @@ Class defLive
                 While J <= sCom.Count
                     sCom1 = sCom(J)
                     Select Case UCase(sCom1.Name)
-                        Case "USERID" : If InStr(com3, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then com3 = com3 & "'" & SqlText(sCom1.InnerText) & "', "
+                        Case "USERID" : If InStr(WhereInUser, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then WhereInUser = WhereInUser & "'" & SqlText(sCom1.InnerText) & "', "
                             sCom.Remove(sCom1)
-                        Case "DEVICEID" : If InStr(com4, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then com4 = com4 & "'" & SqlText(sCom1.InnerText) & "', "
+                        Case "DEVICEID" : If InStr(WhereInDevice, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then WhereInDevice = WhereInDevice & "'" & SqlText(sCom1.InnerText) & "', "
                             sCom.Remove(sCom1)
                         Case "CLASSTYPE" : ClassType = SqlText(sCom1.InnerText)
                             sCom.Remove(sCom1)
@@ -246,24 +246,24 @@ Class defLive
         End While
 
         ' Left(..., Len - 2) strips the trailing ", ", e.g. "'u1', 'u2', " becomes "'u1', 'u2'".
-        If Len(com3) > 0 Then com3 = " and Connection.UserId in (" & Left(com3, Len(com3) - 2) & ") "
-        If Len(com4) > 0 Then com4 = " and Connection.DeviceId in (" & Left(com4, Len(com4) - 2) & ") "
+        If Len(WhereInUser) > 0 Then WhereInUser = " and Connection.UserId in (" & Left(WhereInUser, Len(WhereInUser) - 2) & ") "
+        If Len(WhereInDevice) > 0 Then WhereInDevice = " and Connection.DeviceId in (" & Left(WhereInDevice, Len(WhereInDevice) - 2) & ") "
         If Len(ContactTel) > 0 Then ContactTel = " and Connection.ContactTel in (" & Left(ContactTel, Len(ContactTel) - 2) & ") "
-        If Len(com3 & com4 & ContactTel) > 0 Then
-            If Len(com1) = 0 Then
+        If Len(WhereInUser & WhereInDevice & ContactTel) > 0 Then
+            If Len(ExistsClause) = 0 Then
                 ' For CALL the conditions go inside an EXISTS subquery over that call's
                 ' connections. Otherwise they form a bracketed group, closed on the line below.
-                com1 = " AND " & IIf(Name = "CALL", " EXISTS (SELECT * FROM CONNECTION WHERE CALL.ID = CONNECTION.CALLID ", "(") & com3 & com4 & ContactTel
+                ExistsClause = " AND " & IIf(Name = "CALL", " EXISTS (SELECT * FROM CONNECTION WHERE CALL.ID = CONNECTION.CALLID ", "(") & WhereInUser & WhereInDevice & ContactTel
             Else
-                com1 = com1 & com3 & com4 & ContactTel
+                ExistsClause = ExistsClause & WhereInUser & WhereInDevice & ContactTel
             End If
             ' ClassType is only applied together with at least one user, device or number
             ' condition.
-            If Len(ClassType) > 0 Then com1 = com1 & " AND CONNECTION.CLASSTYPE = '" & ClassType & "' "
+            If Len(ClassType) > 0 Then ExistsClause = ExistsClause & " AND CONNECTION.CLASSTYPE = '" & ClassType & "' "
         End If
-        If Len(com1) > 0 Then com1 = com1 & ") "
+        If Len(ExistsClause) > 0 Then ExistsClause = ExistsClause & ") "
         ' Always written, as an empty string when no condition was built.
-        Msg.Packet.Value("Exists") = com1
+        Msg.Packet.Value("Exists") = ExistsClause
 
         If Name = "CALL" Then
             ' External and Recorded fall back to stored settings when the filter does not give
