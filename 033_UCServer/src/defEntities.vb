@@ -188,58 +188,58 @@ Class defLive
             If UCase(Left(ExistsClause, 10)) = " AND ( AND" Then ExistsClause = " AND (" & Mid(ExistsClause, 11)
         End If
 
-        Dim com As dbPacket, sCom As dbPacket, sCom1 As dbPacket
+        Dim OrCondition As dbPacket, FilterItem As dbPacket, SubItem As dbPacket
         Dim I As Integer, J As Integer
         WhereInUser = "" : WhereInDevice = ""
         I = 1
         ' Filter.Count is re-read on each pass because a ContactTel entry appends a new Condition
         ' to Filter.
         While I <= Filter.Count 'first adds all the filtering options, and removes filter options used for other purpose
-            sCom = Filter(I)
-            If UCase(sCom.Name) = "CONTACTTEL" Then
-                com = New dbPacket("Condition")
-                com.Attribute("Operator") = "Or"
-                sCom1 = sCom.Clone("CallerTel")
-                com.Append(sCom1)
-                sCom1 = sCom.Clone("CalledTel")
-                com.Append(sCom1)
-                Filter.Append(com)
-                Filter.Remove(sCom)
+            FilterItem = Filter(I)
+            If UCase(FilterItem.Name) = "CONTACTTEL" Then
+                OrCondition = New dbPacket("Condition")
+                OrCondition.Attribute("Operator") = "Or"
+                SubItem = FilterItem.Clone("CallerTel")
+                OrCondition.Append(SubItem)
+                SubItem = FilterItem.Clone("CalledTel")
+                OrCondition.Append(SubItem)
+                Filter.Append(OrCondition)
+                Filter.Remove(FilterItem)
                 I = I - 1
-            ElseIf UCase(sCom.Name) = "CONDITION.OR" Then
+            ElseIf UCase(FilterItem.Name) = "CONDITION.OR" Then
                 J = 1
-                While J <= sCom.Count
-                    sCom1 = sCom(J)
-                    If UCase(sCom1.Name) = "CONNECTION.USERID" Then
+                While J <= FilterItem.Count
+                    SubItem = FilterItem(J)
+                    If UCase(SubItem.Name) = "CONNECTION.USERID" Then
                         ' A value already in the list is not added again. Each entry ends with ",
                         ' ", e.g. "'u1', 'u2', ".
-                        If InStr(WhereInUser, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then WhereInUser = WhereInUser & "'" & SqlText(sCom1.InnerText) & "', "
-                        sCom.Remove(sCom1)
-                    ElseIf UCase(sCom1.Name) = "CONNECTION.DEVICEID" Then
-                        If InStr(WhereInDevice, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then WhereInDevice = WhereInDevice & "'" & SqlText(sCom1.InnerText) & "', "
-                        sCom.Remove(sCom1)
+                        If InStr(WhereInUser, "'" & SqlText(SubItem.InnerText) & "'") = 0 Then WhereInUser = WhereInUser & "'" & SqlText(SubItem.InnerText) & "', "
+                        FilterItem.Remove(SubItem)
+                    ElseIf UCase(SubItem.Name) = "CONNECTION.DEVICEID" Then
+                        If InStr(WhereInDevice, "'" & SqlText(SubItem.InnerText) & "'") = 0 Then WhereInDevice = WhereInDevice & "'" & SqlText(SubItem.InnerText) & "', "
+                        FilterItem.Remove(SubItem)
                     Else
                         J = J + 1
                     End If
                 End While
-            ElseIf UCase(sCom.Name) = "CONNECTION" Then
+            ElseIf UCase(FilterItem.Name) = "CONNECTION" Then
                 J = 1
-                While J <= sCom.Count
-                    sCom1 = sCom(J)
-                    Select Case UCase(sCom1.Name)
-                        Case "USERID" : If InStr(WhereInUser, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then WhereInUser = WhereInUser & "'" & SqlText(sCom1.InnerText) & "', "
-                            sCom.Remove(sCom1)
-                        Case "DEVICEID" : If InStr(WhereInDevice, "'" & SqlText(sCom1.InnerText) & "'") = 0 Then WhereInDevice = WhereInDevice & "'" & SqlText(sCom1.InnerText) & "', "
-                            sCom.Remove(sCom1)
-                        Case "CLASSTYPE" : ClassType = SqlText(sCom1.InnerText)
-                            sCom.Remove(sCom1)
+                While J <= FilterItem.Count
+                    SubItem = FilterItem(J)
+                    Select Case UCase(SubItem.Name)
+                        Case "USERID" : If InStr(WhereInUser, "'" & SqlText(SubItem.InnerText) & "'") = 0 Then WhereInUser = WhereInUser & "'" & SqlText(SubItem.InnerText) & "', "
+                            FilterItem.Remove(SubItem)
+                        Case "DEVICEID" : If InStr(WhereInDevice, "'" & SqlText(SubItem.InnerText) & "'") = 0 Then WhereInDevice = WhereInDevice & "'" & SqlText(SubItem.InnerText) & "', "
+                            FilterItem.Remove(SubItem)
+                        Case "CLASSTYPE" : ClassType = SqlText(SubItem.InnerText)
+                            FilterItem.Remove(SubItem)
                         ' A comma list becomes quoted items, e.g. "100,200" gives "'100','200', ".
-                        Case "CONTACTTEL" : ContactTel = "'" & Replace(SqlText(sCom1.InnerText), ",", "','") & "', "
-                            sCom.Remove(sCom1)
+                        Case "CONTACTTEL" : ContactTel = "'" & Replace(SqlText(SubItem.InnerText), ",", "','") & "', "
+                            FilterItem.Remove(SubItem)
                         Case Else : J = J + 1
                     End Select
                 End While
-                Filter.Remove(sCom)
+                Filter.Remove(FilterItem)
                 I = I - 1
             End If
             I = I + 1
