@@ -142,11 +142,11 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Public Sub New(ByRef TcpSession As TcpClient)
+    Public Sub New(ByRef ConnClient As TcpClient)
         MyBase.New()
         On Error GoTo ErrorHandler
 
-        m_Socket = TcpSession.Client
+        m_Socket = ConnClient.Client
         m_qiCommand = New QueueInfo("Session", New Queue(Of QueueMessage), New Threading.ManualResetEvent(False))
         m_Session = gDefSession.AddNew
         m_Session.HostSession = Me
@@ -154,7 +154,7 @@ ErrorHandler:
         Valid = True
         Monitor.CheckMatch("ADD", "SESSION", m_Session, "ID,", Nothing)
 
-        m_TLS = New SslStream(TcpSession.GetStream(), False)
+        m_TLS = New SslStream(ConnClient.GetStream(), False)
         m_TLS.BeginAuthenticateAsServer(serverCertificate, False, SslProtocols.Tls Or SslProtocols.Tls11 Or SslProtocols.Tls12, True, AddressOf DoAuthenticateAsServer, m_TLS)
         Exit Sub
 ErrorHandler:
