@@ -24,7 +24,7 @@ dstart:
         Dim oFilter As dbPacket = Msg.SubPacket("Filter", True)
         Dim oFields As dbPacket = Msg.SubPacket("Fields", False)
         Dim oSort As dbPacket = Msg.SubPacket("Sort", False)
-        Dim iMax As Integer = Msg("MaxRows", 1000)
+        Dim iMax As Integer = Msg("MaxRows", Defaults.MaxRows)
         Dim iPage As Integer = Math.Max(Msg("PageNo", 1), 1)
         Dim oEntities As dbPacket
         Dim oOut As New dbPacket("Packet")
