@@ -321,7 +321,7 @@ edone:
 
         ProcessCustom("PREDELETE", Msg)
         oFilter = Msg.SubPacket("Filter", False)
-        nCount = Msg("MaxRows", 1000)
+        nCount = Msg("MaxRows", Defaults.MaxRows)
 
         If Storage = "LIVE" Then
             Dim bNoLock As Boolean = False
