@@ -287,7 +287,7 @@ ErrorHandler:
             Dim client As New System.Net.Sockets.TcpClient, nPortNo As Integer
             On Error GoTo ErrorHandler
 
-            nPortNo = 21050
+            nPortNo = Session.DefaultPort
             If InStr(sServer, ":") > 0 Then
                 nPortNo = Val(Mid(sServer, InStr(sServer, ":") + 1))
                 sServer = Left(sServer, InStr(sServer, ":") - 1)
