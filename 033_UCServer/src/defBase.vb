@@ -256,7 +256,7 @@ dstart:
                     xFilter.Remove("Device.ShortName")
                     If oD Is Nothing Then
                         oD = New dbEntity("DEVICE")
-                        oD("Id") = "eeeeeeee-eeee-eeee-eeee-eeeeeeeeeeee"
+                        oD("Id") = Guids.BadId
                     End If
                     xFilter.AppendValues("DeviceId=" & oD.Id)
                 Else
