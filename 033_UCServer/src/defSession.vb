@@ -346,7 +346,7 @@ ErrorHandler:
             End If
 
         ElseIf sShortName = "#" Then
-            dbPacket.Value("PolicyId") = "10000000-1000-1000-1000-100000000c01"
+            dbPacket.Value("PolicyId") = Guids.DefaultPolicyId
             If Not IIf(bLoopback, gUserAnonymousLocal, gUserAnonymousInet) Then
                 Return New Response("FAILURE", "INVALIDUSER")
             End If
@@ -371,7 +371,7 @@ ErrorHandler:
                 If Len(Msg("Tenant")) = 0 Then
                     dbUser = gDefUser.GetEntity("ShortName", sShortName)
                     'We are here because sUPN was not passed in
-                    If dbUser("TenantId") <> "ffffffff-ffff-ffff-ffff-ffffffffffff" Then
+                    If dbUser("TenantId") <> Guids.AllTenantsId Then
                         Return New Response("FAILURE", "NOPERMISSION", QT("A valid tenant name is required", False))
                     End If
                 Else
@@ -384,7 +384,7 @@ ErrorHandler:
                     End If
                     dbUser = gDefUser.GetEntity("ShortName", sShortName, "TenantId", dbTenant.Id)
                     sExtData = sExtData & "<TenantId>" & dbTenant.Id & "</TenantId>"
-                    If dbTenant.Id <> "ffffffff-ffff-ffff-ffff-ffffffffffff" Then
+                    If dbTenant.Id <> Guids.AllTenantsId Then
                         Msg.m_TcpSession.TenantId = dbTenant.Id
                         Msg.m_TcpSession.m_Session("TenantId") = dbTenant.Id
                     End If
