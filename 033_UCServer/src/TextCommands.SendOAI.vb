@@ -8,15 +8,15 @@ ErrorHandler:
         Resume Next
 SkipErrorHandler:
 
-        Dim sDevice As dbEntity
+        Dim eDevice As dbEntity
         ' Returns "" when either the device or its connection for this call is not found.
-        sDevice = gDefDevice.GetEntity("ShortName", sExt, "", "")
-        If sDevice Is Nothing Then
+        eDevice = gDefDevice.GetEntity("ShortName", sExt, "", "")
+        If eDevice Is Nothing Then
             Return ""
         End If
 
         Dim eConnection As dbEntity
-        eConnection = gDefConnection.GetEntity("DeviceId", sDevice.Id, "CallId", sCall)
+        eConnection = gDefConnection.GetEntity("DeviceId", eDevice.Id, "CallId", sCall)
         If eConnection Is Nothing Then
             Return ""
         End If
