@@ -26,7 +26,7 @@ Body:
 
         sEntity = UCase(sEntity)
 
-        Dim bMatches() As String = sChanges.Split(",")
+        Dim aChanges() As String = sChanges.Split(",")
         Dim sDefaultFields As String = ""
         Dim lSendUpdate As New List(Of tSendUpdate)
 
@@ -38,7 +38,7 @@ Body:
                         sDefaultFields = "*"
                     Else
                         sDefaultFields = ""
-                        For Each sMatch In bMatches
+                        For Each sMatch In aChanges
                             ' A monitor whose Events include Settings takes every changed field.
                             ' Events "State,Settings" with changes "Name,Tel" give "Name,Tel,".
                             If Len(sMatch) > 0 AndAlso (InStr("," & Monitor.Events & ",", "," & sMatch & ",", CompareMethod.Text) Or InStr("," & Monitor.Events & ",", ",Settings,", CompareMethod.Text)) Then
