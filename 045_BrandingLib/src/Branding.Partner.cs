@@ -210,8 +210,7 @@ namespace BrandingLib
 								int red = Convert.ToInt32(array[1].Substring(array[1].IndexOf("=") + 1));
 								int green = Convert.ToInt32(array[2].Substring(array[2].IndexOf("=") + 1));
 								int blue = Convert.ToInt32(array[3].Substring(array[3].IndexOf("=") + 1));
-								Color argbColor = Color.FromArgb(alpha, red, green, blue);
-								color = argbColor;
+								color = Color.FromArgb(alpha, red, green, blue);
 							}
 						}
 					}
