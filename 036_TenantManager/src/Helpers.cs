@@ -18,8 +18,7 @@ namespace TenantManager
             // No identity means admin rights cannot be proven, so this reports false.
             if (identity == null) return false;
             WindowsPrincipal principal = new WindowsPrincipal(identity);
-            bool returnstatus = principal.IsInRole(WindowsBuiltInRole.Administrator);
-            return returnstatus;
+            return principal.IsInRole(WindowsBuiltInRole.Administrator);
         }
 
         public static string GalnotecFileVersion(string fileVersion)
@@ -62,8 +61,7 @@ namespace TenantManager
             // Empty input returns null, not an empty array; callers must check for null.
             if (parmChars.Length == 0) return null;
 
-            string[] arguments = (new string(parmChars)).Split('\n');
-            return arguments;
+            return (new string(parmChars)).Split('\n');
         }
 
         public static string SelectServer()
