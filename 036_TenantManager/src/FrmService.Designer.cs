@@ -285,9 +285,7 @@ namespace TenantManager
             string[] files = Directory.GetFiles(path);
             string expectedExePath = $"{path}{Path.DirectorySeparatorChar}{Settings.Default.ServiceExe}";
 
-            bool exeFound = files.Contains(expectedExePath, StringComparer.InvariantCultureIgnoreCase);
-
-            return exeFound;
+            return files.Contains(expectedExePath, StringComparer.InvariantCultureIgnoreCase);
         }
 
         private void cbServerinstance_SelectedValueChanged(object sender, EventArgs e)
