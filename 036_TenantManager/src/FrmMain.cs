@@ -222,7 +222,7 @@ namespace TenantManager
             }
 
             // Reapplies the current filter, since rebinding makes every row visible again.
-            ApplyFilter2(txt_filter.Text);
+            ApplyFilter(txt_filter.Text);
         }
 
         void dgv_RowPrePaint(object sender, DataGridViewRowPrePaintEventArgs e)
@@ -508,7 +508,7 @@ namespace TenantManager
 
         private void txt_filter_TextChanged(object sender, EventArgs e)
         {
-            ApplyFilter2(txt_filter.Text);
+            ApplyFilter(txt_filter.Text);
         }
 
 
@@ -536,7 +536,7 @@ namespace TenantManager
             }
         }
 
-        private void ApplyFilter2(string filter)
+        private void ApplyFilter(string filter)
         {
 
 
