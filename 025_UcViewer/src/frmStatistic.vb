@@ -200,7 +200,7 @@ PROC_ERR:
         Dim Row As dbRow
         Dim Rows As dbRows
         ' This is Static, so the value persists across calls and is True only on the first call.
-        Static initialized As Boolean = True
+        Static bFirst As Boolean = True
         Dim strInRows As String = ","
         Dim ExtractId As String
         Dim iColumn As Integer
@@ -225,7 +225,7 @@ PROC_ERR:
                 Grid.Rows(iRow).Tag = ExtractId
                 ' Rows on the first snapshot show white as the initial load. Rows that appear on
                 ' later snapshots show green as additions.
-                If initialized Then objColor = Color.White Else objColor = Color.FromArgb(0, 255, 0)
+                If bFirst Then objColor = Color.White Else objColor = Color.FromArgb(0, 255, 0)
             End If
 
             ' This holds the comma-wrapped indices of the rows seen in this snapshot, for example
@@ -236,7 +236,7 @@ PROC_ERR:
             GridUpdateRow(iRow, Row, objColor)
         Next Row
 
-        initialized = False
+        bFirst = False
 
         '	find unfound Rows
         For iRow = 0 To Grid.Rows.Count - 1
