@@ -40,8 +40,8 @@ Public Class frmLoad
         If gRunAsMdi = False Then gfrmMain = New frmMain
         Dim lIcon As Bitmap = libBranding.GetBrandingImage("UCCONFIG32")
         If Not lIcon Is Nothing Then
-            Me.Icon = Drawing.Icon.FromHandle(CType(lIcon, Bitmap).GetHicon())
-            If gfrmMain IsNot Nothing Then gfrmMain.Icon = Drawing.Icon.FromHandle(CType(lIcon, Bitmap).GetHicon())
+            Me.Icon = Drawing.Icon.FromHandle(lIcon.GetHicon())
+            If gfrmMain IsNot Nothing Then gfrmMain.Icon = Drawing.Icon.FromHandle(lIcon.GetHicon())
         End If
 
         Dim lRes As UCClient.dbResult
