@@ -48,7 +48,7 @@ Cont_:
       m_NewValues.SubPacket("Settings", True) = New dbPacket
     End If
 
-    AddChildNodes(tn, CType(m_NewValues.SubPacket("Settings"), dbPacket))
+    AddChildNodes(tn, m_NewValues.SubPacket("Settings"))
     tn.Expand()
 
     ' Remove the second tab
