@@ -140,7 +140,7 @@ Public Class frmLoad
                         btnStart.FlatStyle = FlatStyle.System
                         ' Sent only when the user is not an administrator. FlatStyle.System is set
                         ' first so that the system draws the button that receives this message.
-                        SendMessage(btnStart.Handle, 5644&, 0&, -1&)
+                        SendMessage(btnStart.Handle, Win32.BCM_SETSHIELD, 0&, -1&)
                     End If
                 Else
                     btnStart_Click(Nothing, Nothing)
