@@ -23,7 +23,7 @@ Partial Public Class frmMain
     Private Sub siteCountry_SelectedValueChanged(sender As Object, e As EventArgs) Handles siteCountry.SelectedIndexChanged
         ' Resume Next in the handler continues from the line after the error, so after DealError
         ' reports a failure the rest of the method still runs.
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
         Dim cmd As OleDb.OleDbCommand
         Dim co1 As OleDb.OleDbDataReader
         Dim lo As Location
@@ -59,7 +59,7 @@ Partial Public Class frmMain
             On Error Resume Next
             lo.DialingRule = Trim(co1.Item("DialingRule") & "")
             lo.OverlayCode = Trim(co1.Item("OverlayCode") & "")
-            On Error GoTo suffering
+            On Error GoTo ErrorHandler
             ' For country code "1", only the first character of the dialling rule is kept,
             ' followed by "X". "1NXX" becomes "1X", and an empty rule becomes " X".
             If lc.Code = "1" Then
@@ -93,12 +93,12 @@ Partial Public Class frmMain
         End If
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  siteCountry_SelectedValueChanged")
         Resume Next
     End Sub
     Private Sub pbx_TextChanged(sender As Object, e As EventArgs) Handles pbxTrunk.TextChanged, pbxIP.TextChanged, pbxAutoCreate.CheckedChanged, pbxPassword.TextChanged, pbxUser.TextChanged, pbxLastTrunk.TextChanged, pbxFirstTrunk.TextChanged, pbxPort.TextChanged, pbxTsapiServer.TextChanged, pbxTsapiPassword.TextChanged, pbxTsapiUser.TextChanged, pbxTsapiStream.TextChanged, pbxIP2.TextChanged, pbxVersion.SelectedIndexChanged, pbxMUX.CheckedChanged, pbxDemoNumbers.TextChanged, pbxDemoDuration.TextChanged, pbxDemoExts.TextChanged, pbxDemoAuto.CheckedChanged, pbxDirectoryUser.TextChanged, pbxDirMode.SelectedIndexChanged, pbxTrunkLength.TextChanged, pbxAwPassword.TextChanged, pbxAwUser.TextChanged, pbxFastDevs.TextChanged
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
 
         ' Any edit to a PBX field marks the form as changed and enables its Save and Cancel
         ' buttons.
@@ -106,46 +106,46 @@ suffering:
         pbxButtons.Enabled = True
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  pbx_TextChanged")
         Resume Next
     End Sub
     Public Sub pbxDirMode_SelectedIndexChanged(sender As Object, e As EventArgs) Handles pbxDirMode.SelectedIndexChanged
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
 
         ' The directory user only applies when the mode's Id is not "SINGLE", compared without
         ' regard to case.
         pbxDirectoryUser.Enabled = (UCase(pbxDirMode.SelectedItem.Id) <> "SINGLE")
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  pbxDirMode_SelectedIndexChanged")
         Resume Next
     End Sub
     Private Sub tapi_TextChanged(sender As Object, e As EventArgs) Handles tapMode1.CheckedChanged, tapMode2.CheckedChanged, tapNumberName.CheckedChanged, tapRepresentTransfer.CheckedChanged
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
 
         bDirty = True
         tapButtons.Enabled = True
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  tap_TextChanged")
         Resume Next
     End Sub
 
     Private Sub btnClassic_Click(sender As Object, e As EventArgs) Handles btnClassic2.Click, btnClassic.Click
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
 
         ShowWizard(False)
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  btnClassic_Click")
         Resume Next
     End Sub
     Public Sub ShowWizard(bShow As Boolean)
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
 
         bWizard = bShow
         pnlFull.Visible = bWizard
@@ -215,12 +215,12 @@ suffering:
 
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  ShowWizard")
         Resume Next
     End Sub
     Public Sub ShowWizardPanel(sPage As String)
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
         Dim p As Panel
 
         ' The form is shown first so the panels can be laid out even when this is called before
@@ -318,13 +318,13 @@ suffering:
         Call ItemClick(sPage)
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  ShowWizardPanel")
         Resume Next
     End Sub
 
     Private Sub btnWizardNext_Click(sender As Object, e As EventArgs) Handles btnWizardNext2.Click, btnWizardNext.Click
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
 
         ' The branding value "NONE" skips the licensing page. When the value is missing, "*" is
         ' used, so licensing is shown.
@@ -335,18 +335,18 @@ suffering:
         End If
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  btnWizardNext_Click")
         Resume Next
     End Sub
 
     Private Sub extClose_Click(sender As Object, e As EventArgs) Handles extClose.Click
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
 
         Me.Close()
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  extClose_Click")
         Resume Next
     End Sub
@@ -356,7 +356,7 @@ suffering:
 #Region "Client Events"
 
     Public Sub State_Updated(sMonitor As String, Packet As dbPacket)
-        On Error GoTo suffering
+        On Error GoTo ErrorHandler
         Dim s As String
 
         ' Updates can arrive on another thread. BeginInvoke re-runs this method on the UI thread
@@ -429,7 +429,7 @@ suffering:
 
         Exit Sub
 
-suffering:
+ErrorHandler:
         DealError(Err.Description & "  @  State_Updated")
         Resume Next
     End Sub
