@@ -7,7 +7,7 @@ Public Class editDeviceDG
     End Sub
 
     Private Sub editUser_DrawValues() Handles MyBase.DrawValues
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
         Panel1.Parent = TabPage1
         Panel1.Location = New Point(0, 0)
         TabPage1.Text = "Agent"
@@ -44,20 +44,20 @@ Public Class editDeviceDG
 
 
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDG.DrawValues")
         Resume Next
     End Sub
 
     Private Sub cmb_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbTenantId.SelectedIndexChanged
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
         Dim s As String
         ' The saved field name is the control name without its three-letter prefix, so cmbTenantId
         ' stores "TenantId". Renaming a control changes the stored key.
         s = Mid(sender.name, 4)
         m_NewValues.Value(s, True) = CType(sender, ComboBox).SelectedItem.Id
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDE.cmb_SelectedIndexChanged")
         Resume Next
     End Sub
@@ -68,7 +68,7 @@ hell:
                     txtShortName.TextChanged, _
                     txtName.TextChanged, _
                     txtState.TextChanged
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
         Dim s As String
         ' For example, txtShortName stores "ShortName" and txtDDI stores "DDI".
         s = Mid(sender.name, 4)
@@ -81,14 +81,14 @@ hell:
             chkUsePbxName.Font = New Font(chkUsePbxName.Font, FontStyle.Bold)
         End If
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDG.txt_TextChanged")
         Resume Next
     End Sub
 
     Private Sub chk_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
         Handles chkUsePbxName.CheckStateChanged, chkDontMonitor.CheckStateChanged, chkHide.CheckStateChanged
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
         Dim s As String
         s = Mid(sender.name, 4)
         ' Checked is stored as "1" and unchecked as an empty string.
@@ -97,17 +97,17 @@ hell:
             chkUsePbxName.Font = New Font(chkUsePbxName.Font, FontStyle.Regular)
         End If
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDG.chk_CheckStateChanged")
         Resume Next
     End Sub
 
     Private Sub editDevice_SaveValues() Handles MyBase.SaveValues
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
         ' The save is cancelled when the number is empty or only spaces.
         m_Cancel = (Len(Trim(txtShortName.Text)) = 0)
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDE.editDevice_SaveValues")
         Resume Next
     End Sub

@@ -5,7 +5,7 @@ Public Class editDeviceDV
 
     Private Sub editUser_DrawValues() Handles MyBase.DrawValues
         ' Any error is reported and the next statement still runs.
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
 
         Panel1.Parent = Me.TabPage1
         Panel1.Location = New System.Drawing.Point(0, 0)
@@ -47,13 +47,13 @@ Public Class editDeviceDV
         End If
 
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDV.DrawValues")
         Resume Next
     End Sub
 
     Private Sub cmb_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbTenantId.SelectedIndexChanged
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
 
         ' Mid from position 4 strips the three-letter control prefix, so "cmbTenantId" stores the
         ' field "TenantId". Renaming a control renames the stored field.
@@ -61,13 +61,13 @@ hell:
         m_NewValues.Value(field, True) = CType(sender, ComboBox).SelectedItem.Id
 
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDV.cmb_SelectedIndexChanged")
         Resume Next
     End Sub
 
     Private Sub txt_TextChanged(sender As Object, e As EventArgs) Handles txtState.TextChanged, cmbDepartment.TextChanged, txtShortName.TextChanged, txtName.TextChanged
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
 
         Dim field As String = Mid(sender.name, 4)
         m_NewValues.Value(field, True) = sender.text
@@ -81,13 +81,13 @@ hell:
         End If
 
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDV.txt_TextChanged")
         Resume Next
     End Sub
 
     Private Sub chk_CheckStateChanged(sender As Object, e As EventArgs) Handles chkDontMonitor.CheckStateChanged, chkUsePbxName.CheckStateChanged, chkHide.CheckStateChanged
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
 
         Dim field As String = Mid(sender.name, 4)
         ' Checked is stored as "1" and unchecked as an empty string.
@@ -98,19 +98,19 @@ hell:
         End If
 
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDV.chk_CheckStateChanged")
         Resume Next
     End Sub
 
     Private Sub editDevice_SaveValues() Handles MyBase.SaveValues
-        On Error GoTo hell
+        On Error GoTo ErrorHandler
 
         ' A number that is empty or only spaces cancels the save.
         m_Cancel = (Len(Trim(txtShortName.Text)) = 0)
 
         Exit Sub
-hell:
+ErrorHandler:
         DealError(Err.Description & "  @  editDeviceDV.editDevice_SaveValues")
         Resume Next
     End Sub
