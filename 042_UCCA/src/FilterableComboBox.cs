@@ -39,10 +39,10 @@ namespace UCCA
         public FilterableComboBox() : base()
         {
             AllItems = new Collection<object>();
-            DropDownClosed += ComboBoxEx_DropDownClosed;
+            DropDownClosed += FilterableComboBox_DropDownClosed;
         }
 
-        private void ComboBoxEx_DropDownClosed(object sender, EventArgs e)
+        private void FilterableComboBox_DropDownClosed(object sender, EventArgs e)
         {
             string strSelectedtext = lastFilter;
             try
