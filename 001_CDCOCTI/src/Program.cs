@@ -28,7 +28,7 @@ namespace CDCOCTI {
         // process already holds this name.
         Mutex m = new Mutex(true, mutexname, out createdNew);
 
-        var cdcPhoneID = "";
+        var tapiLogFile = "";
 
         if (!createdNew) {
           // myApp is already running...
@@ -45,7 +45,7 @@ namespace CDCOCTI {
 
               // This path is only set when a FileAppender exists; otherwise it stays empty when
               // handed to logcheck.setValues below.
-              cdcPhoneID = Path.Combine(appdatapath, @"CTI Data Connector for Salesforce 5\logs\cdcsfeTAPI.log");
+              tapiLogFile = Path.Combine(appdatapath, @"CTI Data Connector for Salesforce 5\logs\cdcsfeTAPI.log");
 
               // Only the file name of the configured log is kept, and it is moved into the user's
               // documents folder.
@@ -142,7 +142,7 @@ namespace CDCOCTI {
           string regKey = SWUtil.getAppConfig("RegKey", "RestartPhraseOccs");
 
           System.Collections.Generic.List<string> listOfSearchStrings = SWUtil.splitByBlank(SWUtil.getAppConfig("RestartPhrases", ""));
-          ocTI.logcheck.setValues(cdcPhoneID, timerangeInMins, noOfOccsInTimerange, noOfSecsToCheck, regPath, regKey, listOfSearchStrings, 12);
+          ocTI.logcheck.setValues(tapiLogFile, timerangeInMins, noOfOccsInTimerange, noOfSecsToCheck, regPath, regKey, listOfSearchStrings, 12);
           
           // The process polls every 2.5 seconds. doStopMe is the only normal way out of this loop.
           while (!ocTI.doStopMe) {
