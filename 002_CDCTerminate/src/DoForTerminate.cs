@@ -227,19 +227,19 @@ namespace CDCTerminate
             try
             {
                 string octiBaseRegPath = Path.Combine(CDCBaseRegPath, "OCTI");
-                RegistryKey rkSessionCDC = Registry.CurrentUser.OpenSubKey(octiBaseRegPath, true);
-                if (rkSessionCDC != null)
+                RegistryKey rkSessionOCTI = Registry.CurrentUser.OpenSubKey(octiBaseRegPath, true);
+                if (rkSessionOCTI != null)
                 { /* read all values */
                     RegistryKey rkSession = Registry.CurrentUser.OpenSubKey(CDCBaseRegPath, true);
                     if (rkSession != null)
                     {
-                        string[] valueNames = rkSessionCDC.GetValueNames();
+                        string[] valueNames = rkSessionOCTI.GetValueNames();
                         foreach (string valueName in valueNames)
                         {
                             /* sync CDC registry -> save value */
-                            string val = (string)rkSessionCDC.GetValue(valueName);
+                            string val = (string)rkSessionOCTI.GetValue(valueName);
                             rkSession.SetValue(valueName, val);
-                            rkSessionCDC.DeleteValue(valueName);
+                            rkSessionOCTI.DeleteValue(valueName);
                         }// for all values
                     }
                     else
