@@ -306,8 +306,7 @@ namespace CDCTerminate
 
         private static string getCDCTerminatePath()
         {
-            string s = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location); // Pfad on local System, ASSUMPTION: CDCTerminate resides in same dir as CDC!
-            return s;
+            return Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location); // Pfad on local System, ASSUMPTION: CDCTerminate resides in same dir as CDC!
         }
 
         /// <summary>
