@@ -107,7 +107,6 @@ TidyUpAndExit:
                 End If
             End If
 
-            ' msg44916
             'Store the best comparison result in the comparison table within the call
             If iResult >= Comparisons.Value("MatchPerc", 0) Then
                 Comparisons.Value("MatchPerc") = iResult
@@ -750,7 +749,6 @@ ERROR_CompareCallsFuzzy:
         'Match the trunk to the link
 
         For Each xChan As dbPacket In Channels
-            ' msg44916
             DiagOutput(4, xChan.DebugOutput(""))
             ' The first channel entry whose trunk range holds the trunk decides the result. A
             ' channel outside that entry's range leaves the function through Exit Function with 0.
