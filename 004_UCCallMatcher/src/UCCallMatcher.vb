@@ -578,7 +578,7 @@ ERROR_DiagOutput:
         Dim bpartytotal As Integer = 0
         Dim durationcommon As Integer = 0
         Dim datecommon As Integer = 1
-        Dim daysince As Long
+        Dim secsapart As Long
 
         'Direction - need to be opposite
         If Call1.Direction = "I" Then
@@ -695,17 +695,17 @@ ERROR_DiagOutput:
         'Duration - Needs to be similar
         If Call1.Duration > 0 Then
             total += 6
-            daysince = Math.Abs(Call1.Duration - Call2.Duration)
+            secsapart = Math.Abs(Call1.Duration - Call2.Duration)
             ' The duration gap in seconds scores 6 under 5, 4 under 9, and 2 otherwise. It is
             ' counted only when Call1 has a duration.
-            durationcommon = IIf(daysince < 5, 6, IIf(daysince < 9, 4, 2))
+            durationcommon = IIf(secsapart < 5, 6, IIf(secsapart < 9, 4, 2))
         End If
 
         'Date - Need to be similar
         total += 6
-        daysince = Math.Abs(DateDiff("s", Call1.Start, Call2.Start))
+        secsapart = Math.Abs(DateDiff("s", Call1.Start, Call2.Start))
         ' The start-time gap scores 6 under 5 seconds, 4 under 15, 3 under 30, and 1 otherwise.
-        datecommon = IIf(daysince < 5, 6, IIf(daysince < 15, 4, IIf(daysince < 30, 3, 1)))
+        datecommon = IIf(secsapart < 5, 6, IIf(secsapart < 15, 4, IIf(secsapart < 30, 3, 1)))
 
         'Exit if no match on direction or party address types
         If dircomparetotal = 0 Or cpartytotal = 0 Or bpartytotal = 0 Then Return 10
