@@ -17,7 +17,7 @@ Module modHttpServer
     Public dbTimeout As Integer = 15000
     Public CurrPath As String
     Public gNotInstalled As Boolean = False
-    Public encIso As System.Text.Encoding = System.Text.Encoding.GetEncoding("utf-8")
+    Public encUtf8 As System.Text.Encoding = System.Text.Encoding.GetEncoding("utf-8")
 
     Sub Main()
         On Error GoTo eh
@@ -632,7 +632,7 @@ over:
         If Len(pathHTML) = 0 Then Return ""
         Dim sFile As String = LocalFile(pathHTML & sFilename)
         If Len(sFile) = 0 Then Return ""
-        Return File.ReadAllText(sFile, encIso)
+        Return File.ReadAllText(sFile, encUtf8)
     End Function
 
     ' The file that a path with backslashes names, each part matched whatever its case (pages are asked for upper case).
