@@ -200,8 +200,8 @@ namespace Galnotec
 					builtMessage.Append(eventCache.ThreadId + "\t");
 
 				// Standard DML event sources
-				if (id > 1000)
-					builtMessage.Append("User#" + (id - 1000) + "\t");
+				if (id > (int)EventSources.Users)
+					builtMessage.Append("User#" + (id - (int)EventSources.Users) + "\t");
 				else
 				{
 					EventSources e = (EventSources)id;
