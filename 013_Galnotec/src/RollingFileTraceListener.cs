@@ -506,14 +506,14 @@ namespace Galnotec
 			while (numToDelete > 0)
 			{
 				var tmpOldest = "";
-				var maxLastWrite = DateTimeOffset.MaxValue;
+				var oldestCreationTime = DateTimeOffset.MaxValue;
 				foreach (var tmpLogFile in Directory.EnumerateFiles(settings.location, tmpPattern))
 				{
-					var tmpWriteTime = File.GetCreationTimeUtc(tmpLogFile);
-					if (tmpWriteTime < maxLastWrite)
+					var tmpCreationTime = File.GetCreationTimeUtc(tmpLogFile);
+					if (tmpCreationTime < oldestCreationTime)
 					{
 						tmpOldest = tmpLogFile;
-						maxLastWrite = tmpWriteTime;
+						oldestCreationTime = tmpCreationTime;
 					}
 				}
 
