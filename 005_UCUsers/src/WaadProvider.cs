@@ -128,8 +128,7 @@ namespace UCUsers
             var context = new CallContext(accessToken, Guid.NewGuid());
             OnLog(String.Format("Created WAAD Graph CallContext. API v{0}. Domain = {1}", context.ApiVersion, context.GraphApiDomainName), 1);
 
-            var graphConnection = new GraphConnection(context);
-            return graphConnection;
+            return new GraphConnection(context);
         }
 
         private string getAccessToken()
