@@ -824,7 +824,7 @@ namespace PartnerGateway
                     {
                         if (action.Perform == CdcEnums.Action.ACTION_HOLDCALL)
                         {
-                            Engine.Log(TraceEventType.Information, 6, string.Format("User {0} Unhold", this.UCDeviceIdentifier));
+                            Engine.Log(TraceEventType.Information, (int)Engine.LogLevel.Calls, string.Format("User {0} Unhold", this.UCDeviceIdentifier));
                             string connectionId = action.GalnotecConnId;
 
                             dbResult r = null;
@@ -839,7 +839,7 @@ namespace PartnerGateway
                             }
                             else
                             {
-                                Engine.Log(TraceEventType.Error, 6, "Cannot Unhold without a Held/HeldXfer connection");
+                                Engine.Log(TraceEventType.Error, (int)Engine.LogLevel.Calls, "Cannot Unhold without a Held/HeldXfer connection");
                             }
                         }
                         else if (action.Perform == CdcEnums.Action.ACTION_DIALINGCALL)
@@ -853,7 +853,7 @@ namespace PartnerGateway
                         }
                         else
                         {
-                            Engine.Log(TraceEventType.Error, 6, "Cannot Answer without a Ringing connection");
+                            Engine.Log(TraceEventType.Error, (int)Engine.LogLevel.Calls, "Cannot Answer without a Ringing connection");
                         }
                     }
                 }
@@ -986,7 +986,7 @@ namespace PartnerGateway
                 }
                 if (!command.Processed)
                 {
-                    Engine.Log(TraceEventType.Error, 6, "Cannot Hold without a Connected connection");
+                    Engine.Log(TraceEventType.Error, (int)Engine.LogLevel.Calls, "Cannot Hold without a Connected connection");
                     command.Processed = true;
                 }
             }
@@ -1022,7 +1022,7 @@ namespace PartnerGateway
                 }
                 if (!command.Processed)
                 {
-                    Engine.Log(TraceEventType.Error, 6, "Cannot Begin Transfer without a Connected connection");
+                    Engine.Log(TraceEventType.Error, (int)Engine.LogLevel.Calls, "Cannot Begin Transfer without a Connected connection");
                     command.Processed = true;
                 }
             }
@@ -1048,7 +1048,7 @@ namespace PartnerGateway
                             string state = existingAction.GalnotecState.ToUpperInvariant();
                             if (!(state == "RINGBACK") && !(state == "CONNECTED") && !(state == "HELD") && !(state == "HELDXFER"))
                             {
-                                Engine.Log(TraceEventType.Error, 6, "Cannot End Transfer without a Ringback/Connected/Held/HeldXfer connection");
+                                Engine.Log(TraceEventType.Error, (int)Engine.LogLevel.Calls, "Cannot End Transfer without a Ringback/Connected/Held/HeldXfer connection");
                             }
                             else
                             {
@@ -1057,7 +1057,7 @@ namespace PartnerGateway
                                                       select a.GalnotecConnId).FirstOrDefault();
                                 if (otherConnId == null)
                                 {
-                                    Engine.Log(TraceEventType.Warning, 6, "Cannot End Transfer without a Transfering connection.");
+                                    Engine.Log(TraceEventType.Warning, (int)Engine.LogLevel.Calls, "Cannot End Transfer without a Transfering connection.");
                                 }
                                 else
                                 {
@@ -1098,7 +1098,7 @@ namespace PartnerGateway
                         }
                         else
                         {
-                            Engine.Log(TraceEventType.Error, 6, "Cannot Transfer without a Connected/Held connection");
+                            Engine.Log(TraceEventType.Error, (int)Engine.LogLevel.Calls, "Cannot Transfer without a Connected/Held connection");
                             return;
                         }
                         dbResult r = null;
