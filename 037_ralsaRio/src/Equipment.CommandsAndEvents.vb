@@ -335,7 +335,7 @@ L1:
 L0:     DealError(Err.Description & " @ CpEventHandler") : Resume Next
 L1:
         Dim Device As tDevice : Dim Callinfo As CteApi.tQueryCall
-        Dim Event_Renamed As New dbPacket("Packet")
+        Dim EventPacket As New dbPacket("Packet")
         Dim Rc As Short
         Dim Id As Integer
         Dim GotCallInfo As Boolean = False
@@ -368,13 +368,13 @@ L1:
                 Device = GetDevice(EventData.deviceId, 0)
                 sState = "CONFERENCED" : sCallId = EventData.callId
                 ' Lets the conference take over the slot of its second call.
-                Event_Renamed.Value("PreviousConnection") = Device.ShortName & "-" & EventData.callId2
+                EventPacket.Value("PreviousConnection") = Device.ShortName & "-" & EventData.callId2
 
             Case CteApi.tEventTypes.CONSTCONNECTEDEVT
                 Dim EventData As CteApi.tCpConnectedEvt = CType(GetEvent(EventMsg, GetType(CteApi.tCpConnectedEvt), EventOffset), CteApi.tCpConnectedEvt)
                 Device = GetDevice(EventData.deviceId, 0)
                 sState = "CONNECTED" : sCallId = EventData.callId
-                Event_Renamed.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
+                EventPacket.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
 
             Case CteApi.tEventTypes.CONSTDIGITEVT
                 Dim EventData As CteApi.tCpDigitEvt = CType(GetEvent(EventMsg, GetType(CteApi.tCpDigitEvt), EventOffset), CteApi.tCpDigitEvt)
@@ -383,10 +383,10 @@ L1:
                     sState = "DialedDigit" : sCallId = EventData.callId
 
                     ' With ConnectedDigits on, digits keep being collected after answer.
-                    Event_Renamed.Value("Force") = IIf(m_ConnectedDigits, "1", "")
-                    Event_Renamed.Value("Digit") = EventData.digit(0)
-                    Event_Renamed.Value("Private\Count") = EventData.digitCount
-                    Event_Renamed.Value("Private\Direction") = EventData.digitDirection
+                    EventPacket.Value("Force") = IIf(m_ConnectedDigits, "1", "")
+                    EventPacket.Value("Digit") = EventData.digit(0)
+                    EventPacket.Value("Private\Count") = EventData.digitCount
+                    EventPacket.Value("Private\Direction") = EventData.digitDirection
                 End If
 
             Case CteApi.tEventTypes.CONSTDISPLAYEVT
@@ -397,8 +397,8 @@ L1:
                 sState = "CLEARED" : sCallId = EventData.callId
                 ' Trunk names start with "L" and clear at once. Other devices clear after
                 ' ClearDelay.
-                If Left(Device.ShortName, 1) <> "L" Then Event_Renamed.Value("Delay") = m_ClearDelay
-                Event_Renamed.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
+                If Left(Device.ShortName, 1) <> "L" Then EventPacket.Value("Delay") = m_ClearDelay
+                EventPacket.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
             Case CteApi.tEventTypes.CONSTDISTRIBUTEEVT
                 Return 0
             Case CteApi.tEventTypes.CONSTHELDEVT
@@ -410,11 +410,11 @@ L1:
                 Dim EventData As CteApi.tCpInitiatedEvt = CType(GetEvent(EventMsg, GetType(CteApi.tCpInitiatedEvt), EventOffset), CteApi.tCpInitiatedEvt)
                 Device = GetDevice(EventData.deviceId, 0)
                 sState = "DIALTONE" : sCallId = EventData.callId
-                Event_Renamed.Value("CallerTel") = ZTrim(New [String](EventData.callInfo.callDn))
+                EventPacket.Value("CallerTel") = ZTrim(New [String](EventData.callInfo.callDn))
                 ' Bit 1 of callKind set means internal, which leaves External empty.
-                Event_Renamed.Value("External") = IIf(EventData.callInfo.callKind.bitfield And 1, "", "1")
-                Event_Renamed.Value("Private\Callkind") = EventData.callInfo.callKind.bitfield
-                Event_Renamed.Value("Private\OrigDevice") = EventData.callInfo.origDeviceId
+                EventPacket.Value("External") = IIf(EventData.callInfo.callKind.bitfield And 1, "", "1")
+                EventPacket.Value("Private\Callkind") = EventData.callInfo.callKind.bitfield
+                EventPacket.Value("Private\OrigDevice") = EventData.callInfo.origDeviceId
 
             Case CteApi.tEventTypes.CONSTINTERCEPTEVT
             Case CteApi.tEventTypes.CONSTMONITORSTARTEVT
@@ -427,25 +427,25 @@ L1:
                 Dim EventData As CteApi.tCpOfferedEvt = CType(GetEvent(EventMsg, GetType(CteApi.tCpOfferedEvt), EventOffset), CteApi.tCpOfferedEvt)
                 Device = GetDevice(EventData.deviceId, 0)
                 sState = "RINGING" : sCallId = EventData.callId
-                Event_Renamed.Value("CalledTel") = ZTrim(New [String](EventData.callInfo.callDn))
-                Event_Renamed.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
+                EventPacket.Value("CalledTel") = ZTrim(New [String](EventData.callInfo.callDn))
+                EventPacket.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
                 If EventData.externalLine > 0 Then _
-                        Event_Renamed.Value("Trunk") = "L" & EventData.externalLine
-                Event_Renamed.Value("Private\InternalLine") = EventData.internalLine
-                Event_Renamed.Value("Private\PreviousDevice") = EventData.prevDeviceId
+                        EventPacket.Value("Trunk") = "L" & EventData.externalLine
+                EventPacket.Value("Private\InternalLine") = EventData.internalLine
+                EventPacket.Value("Private\PreviousDevice") = EventData.prevDeviceId
 
-                Event_Renamed.Value("Private\Callkind") = EventData.callInfo.callKind.bitfield
+                EventPacket.Value("Private\Callkind") = EventData.callInfo.callKind.bitfield
                 ' The ringing state is stored in the table but not raised.
-                Event_Renamed.Value("DontSend") = "1"
+                EventPacket.Value("DontSend") = "1"
             Case CteApi.tEventTypes.CONSTORIGINATEDEVT
                 Dim EventData As CteApi.tCpOriginatedEvt = CType(GetEvent(EventMsg, GetType(CteApi.tCpOriginatedEvt), EventOffset), CteApi.tCpOriginatedEvt)
                 Device = GetDevice(EventData.deviceId, 0)
                 sState = "DIALING" : sCallId = EventData.callId
-                Event_Renamed.Value("CallerTel") = ZTrim(New [String](EventData.callInfo.callDn))
-                Event_Renamed.Value("External") = IIf(EventData.callInfo.callKind.bitfield And 1, "", "1")
-                Event_Renamed.Value("Private\OrigDevice") = EventData.callInfo.origDeviceId
-                Event_Renamed.Value("Private\Callkind") = EventData.callInfo.callKind.bitfield
-                Event_Renamed.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
+                EventPacket.Value("CallerTel") = ZTrim(New [String](EventData.callInfo.callDn))
+                EventPacket.Value("External") = IIf(EventData.callInfo.callKind.bitfield And 1, "", "1")
+                EventPacket.Value("Private\OrigDevice") = EventData.callInfo.origDeviceId
+                EventPacket.Value("Private\Callkind") = EventData.callInfo.callKind.bitfield
+                EventPacket.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
 
                 ' The reply arrives as QUERYCALLRESP and adds party details to this call.
                 Rc = CteApi.mtQueryCall(EventData.deviceId, EventData.callId, Id)
@@ -454,9 +454,9 @@ L1:
                 Dim EventData As CteApi.tCpRejectEvt = CType(GetEvent(EventMsg, GetType(CteApi.tCpRejectEvt), EventOffset), CteApi.tCpRejectEvt)
                 Device = GetDevice(EventData.deviceId, 0)
                 sCallId = EventData.callId
-                Event_Renamed.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
+                EventPacket.Value("Cause") = CteApi.cteGetText("Reason", EventData.reason)
                 sState = "DISCONNECTED"
-                Event_Renamed.Value("RedirectingDevice") = ZTrim(New [String](EventData.rejectingDn))
+                EventPacket.Value("RedirectingDevice") = ZTrim(New [String](EventData.rejectingDn))
                 Return 0
 
             Case CteApi.tEventTypes.CONSTSPLITCONFERENCECALLEVT
@@ -474,10 +474,10 @@ L1:
                 ' queried again.
                 Dim Conn As Connection = GetConnection(Device.ShortName, Device.ShortName & "-" & EventData.callId)
                 If (Conn IsNot Nothing) AndAlso IsTrue(Conn.Value("_DigitXfer")) Then
-                    Event_Renamed.Value("CallerTel") = Conn.Value("CalledTel")
-                    Event_Renamed.Value("CallerName") = Conn.Value("CalledName")
-                    Event_Renamed.Value("CalledTel") = Conn.Value("CallerTel")
-                    Event_Renamed.Value("CalledName") = Conn.Value("CallerName")
+                    EventPacket.Value("CallerTel") = Conn.Value("CalledTel")
+                    EventPacket.Value("CallerName") = Conn.Value("CalledName")
+                    EventPacket.Value("CalledTel") = Conn.Value("CallerTel")
+                    EventPacket.Value("CalledName") = Conn.Value("CallerName")
                     sState = "UPDATE"
                 Else
                     sState = "CONNECTED"
@@ -491,9 +491,9 @@ L1:
                 ' callId. The call is always queried under callId2.
                 If EventData.callId2 = 0 Then
                     sState = "CLEARED"
-                    Event_Renamed.Value("Delay") = m_ClearDelay
+                    EventPacket.Value("Delay") = m_ClearDelay
                 ElseIf EventData.callId <> EventData.callId2 Then
-                    Event_Renamed.Value("PreviousConnection") = Device.ShortName & "-" & EventData.callId
+                    EventPacket.Value("PreviousConnection") = Device.ShortName & "-" & EventData.callId
                     sState = "UPDATE"
                 Else
                     sState = "UPDATE"
@@ -505,7 +505,7 @@ L1:
                 Dim EventData As CteApi.tCpUnholdEvt = CType(GetEvent(EventMsg, GetType(CteApi.tCpUnholdEvt), EventOffset), CteApi.tCpUnholdEvt)
                 Device = GetDevice(EventData.deviceId, 0)
                 sState = "CONNECTED"
-                Event_Renamed.Value("Cause") = "Retrieved"
+                EventPacket.Value("Cause") = "Retrieved"
                 sCallId = EventData.callId
         End Select
 
@@ -513,32 +513,32 @@ L1:
         If GotCallInfo Then
             ' Call-info events change data only, never state.
             sState = "UPDATE"
-            Event_Renamed.Value("External") = IIf(Callinfo.callKind.bitfield And 1, "", "1")
-            Event_Renamed.Value("Private\Callkind") = Callinfo.callKind.bitfield
+            EventPacket.Value("External") = IIf(Callinfo.callKind.bitfield And 1, "", "1")
+            EventPacket.Value("Private\Callkind") = Callinfo.callKind.bitfield
             Dim sDnis As String = ZTrim(New [String](Callinfo.dnisDigits))
-            Event_Renamed.Value("Private\Dnis") = sDnis
+            EventPacket.Value("Private\Dnis") = sDnis
             ' Bit 2 set means incoming: the far end is the caller, and DNIS is preferred over this
             ' end as the called number.
             If (Callinfo.callKind.bitfield And 2) > 0 Then
-                Event_Renamed.Value("CallerTel") = ZTrim(New [String](Callinfo.farEnd.dn))
-                Event_Renamed.Value("CallerName") = ZTrim(New [String](Callinfo.farEnd.name))
+                EventPacket.Value("CallerTel") = ZTrim(New [String](Callinfo.farEnd.dn))
+                EventPacket.Value("CallerName") = ZTrim(New [String](Callinfo.farEnd.name))
                 If Len(sDnis) > 0 Then
-                    Event_Renamed.Value("CalledTel") = sDnis
+                    EventPacket.Value("CalledTel") = sDnis
                 Else
-                    Event_Renamed.Value("CalledTel") = ZTrim(New [String](Callinfo.myEnd.dn))
-                    Event_Renamed.Value("CalledName") = ZTrim(New [String](Callinfo.myEnd.name))
+                    EventPacket.Value("CalledTel") = ZTrim(New [String](Callinfo.myEnd.dn))
+                    EventPacket.Value("CalledName") = ZTrim(New [String](Callinfo.myEnd.name))
                 End If
             Else
-                Event_Renamed.Value("CallerTel") = ZTrim(New [String](Callinfo.myEnd.dn))
-                Event_Renamed.Value("CallerName") = ZTrim(New [String](Callinfo.myEnd.name))
-                Event_Renamed.Value("CalledTel") = ZTrim(New [String](Callinfo.farEnd.dn))
-                Event_Renamed.Value("CalledName") = ZTrim(New [String](Callinfo.farEnd.name))
+                EventPacket.Value("CallerTel") = ZTrim(New [String](Callinfo.myEnd.dn))
+                EventPacket.Value("CallerName") = ZTrim(New [String](Callinfo.myEnd.name))
+                EventPacket.Value("CalledTel") = ZTrim(New [String](Callinfo.farEnd.dn))
+                EventPacket.Value("CalledName") = ZTrim(New [String](Callinfo.farEnd.name))
             End If
-            Event_Renamed.Value("LocalState") = CteApi.cteGetText("LocalState", Callinfo.callState.state)
+            EventPacket.Value("LocalState") = CteApi.cteGetText("LocalState", Callinfo.callState.state)
             If Callinfo.lineInfo.externalLine > 0 Then _
-                    Event_Renamed.Value("Trunk") = "L" & Callinfo.lineInfo.externalLine
+                    EventPacket.Value("Trunk") = "L" & Callinfo.lineInfo.externalLine
             ' A CalledTel of "0" or text with no leading digits is blanked.
-            If Val(Event_Renamed.Value("CalledTel", "1")) = 0 Then Event_Renamed.Value("CalledTel") = ""
+            If Val(EventPacket.Value("CalledTel", "1")) = 0 Then EventPacket.Value("CalledTel") = ""
         End If
 
         ' Address info
@@ -547,28 +547,28 @@ L1:
 
         ' Device names starting with "L" are trunks and are also reported as Trunk.
         sTrunk = Device.ShortName
-        If Left(sTrunk, 1) = "L" Then Event_Renamed.Value("Trunk") = sTrunk
-        Event_Renamed.Value("Call") = sCallId
+        If Left(sTrunk, 1) = "L" Then EventPacket.Value("Trunk") = sTrunk
+        EventPacket.Value("Call") = sCallId
 
         Dim sTarget As String
-        If InStr(Event_Renamed.Value("CallerTel"), ";") > 0 Then
+        If InStr(EventPacket.Value("CallerTel"), ";") > 0 Then
             ' Example: "12;345678" becomes "12#345678", which is longer than 6 characters, so it
             ' becomes "012#345678".
-            sTarget = Replace(Event_Renamed.Value("CallerTel"), ";", "#")
+            sTarget = Replace(EventPacket.Value("CallerTel"), ";", "#")
             If Len(sTarget) > 6 Then sTarget = "0" & sTarget
-            Event_Renamed.Value("CallerTel") = sTarget
+            EventPacket.Value("CallerTel") = sTarget
         End If
 
         If m_Debug <> 0 Then _
                 DiagnosticsOutput("Conn: " & sTrunk & "," & sTrunk & "-" & sCallId & "," & sState & "," & _
-                                   Event_Renamed.DebugOutput)
-        PostConnectionEvent(sTrunk, sTrunk & "-" & sCallId, sState, Event_Renamed)
+                                   EventPacket.DebugOutput)
+        PostConnectionEvent(sTrunk, sTrunk & "-" & sCallId, sState, EventPacket)
 
         ' Double post any events that always overlap.
         If sState = "DIALING" Then
             ' Same connection id, so the slot goes from DIALING straight to RINGBACK.
             sState = "RINGBACK"
-            PostConnectionEvent(sTrunk, sTrunk & "-" & sCallId, sState, Event_Renamed)
+            PostConnectionEvent(sTrunk, sTrunk & "-" & sCallId, sState, EventPacket)
         End If
 
     End Function

@@ -96,34 +96,34 @@ Public Class Equipment
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ PostEquipmentInformation") : Resume Next
 L1:
-        Dim Event_Renamed As New dbPacket
-        Event_Renamed.Value("Values\Text") = sText
+        Dim EventPacket As New dbPacket
+        EventPacket.Value("Values\Text") = sText
         If m_Debug > 0 Then DiagnosticsOutput(sText)
 
         DebugOutput("All", "Info: " & sText)
-        PostEquipmentEvent("Information", Event_Renamed)
+        PostEquipmentEvent("Information", EventPacket)
     End Sub
 
     Public Sub PostEquipmentError(ByVal sText As String)
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ PostEquipmentError") : Resume Next
 L1:
-        Dim Event_Renamed As New dbPacket
-        Event_Renamed.Value("Values\Text") = sText
-        Event_Renamed.Value("Translate") = "1"
+        Dim EventPacket As New dbPacket
+        EventPacket.Value("Values\Text") = sText
+        EventPacket.Value("Translate") = "1"
         DebugOutput("Error", sText)
-        PostEquipmentEvent("Error", Event_Renamed)
+        PostEquipmentEvent("Error", EventPacket)
     End Sub
 
     Public Sub PostEquipmentState(ByVal sState As String)
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & " @ PostEquipmentState") : Resume Next
 L1:
-        Dim Event_Renamed As New dbPacket
-        Event_Renamed.Value("Values\State") = sState
+        Dim EventPacket As New dbPacket
+        EventPacket.Value("Values\State") = sState
 
         DebugOutput("All", "State: " & sState)
-        PostEquipmentEvent("Update", Event_Renamed)
+        PostEquipmentEvent("Update", EventPacket)
     End Sub
 
     ''' <summary>
@@ -391,17 +391,17 @@ L1:
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & "  @  RaisePoolEvent") : Resume Next
 L1:
-        Dim Event_Renamed As dbPacket = state
-        RaiseEvent EquipmentEvent(Event_Renamed)
+        Dim EventPacket As dbPacket = state
+        RaiseEvent EquipmentEvent(EventPacket)
     End Sub
 
     Public Sub RaiseDelayEvent(ByVal state As Object)
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & "  @  RaiseDelayEvent") : Resume Next
 L1:
-        Dim Event_Renamed As dbPacket = state
-        Threading.Thread.Sleep(Event_Renamed.Value("Delay"))
-        RaiseEvent EquipmentEvent(Event_Renamed)
+        Dim EventPacket As dbPacket = state
+        Threading.Thread.Sleep(EventPacket.Value("Delay"))
+        RaiseEvent EquipmentEvent(EventPacket)
     End Sub
 
     Public Sub RaiseDelayCommand(ByVal state As Object)
