@@ -408,9 +408,9 @@ L1:
         On Error GoTo L0 : GoTo L1
 L0:     DealError(Err.Description & "  @  RaiseDelayCommand") : Resume Next
 L1:
-        Dim Command_Renamed As dbPacket = state
-        Threading.Thread.Sleep(Command_Renamed.Value("Delay"))
-        ConnectionCommand(Command_Renamed)
+        Dim CommandPacket As dbPacket = state
+        Threading.Thread.Sleep(CommandPacket.Value("Delay"))
+        ConnectionCommand(CommandPacket)
     End Sub
 
     ''' <summary>
