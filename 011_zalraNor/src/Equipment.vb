@@ -1012,15 +1012,15 @@ ErrorLabel:
                 ' These three events describe the device itself rather than a call. They post a
                 ' device update and never touch the connection table. The device number comes from
                 ' the local party block at byte 1388, not from the monitor name.
-                Dim xDevice As dbPacket = GetDevice("", mte, 1388)
+                Dim xDevice As dbPacket = GetDevice("", mte, Mitai.offDevice3_1388)
                 sDevice = xDevice.Value("Tel")
                 xPacket.Value("Name") = xDevice.Value("Name")
-                sEvent = Mitai.GetCallText(mte, "DeviceState", 4)
+                sEvent = Mitai.GetCallText(mte, "DeviceState", Mitai.offDevState4)
                 xPacket.Value("State") = sEvent
                 PostDeviceEvent("Update", sDevice, xPacket)
                 Exit Sub
             Case 3015 '"PeerOnline, "
-                Dim xDevice As dbPacket = GetDevice("", mte, 1388)
+                Dim xDevice As dbPacket = GetDevice("", mte, Mitai.offDevice3_1388)
                 xPacket.Value("Name") = xDevice.Value("Name")
                 xPacket.Value("State") = "ONHOOK"
                 PostDeviceEvent("Update", xDevice.Value("Tel"), xPacket)
@@ -1029,7 +1029,7 @@ ErrorLabel:
                 ThreadPool.QueueUserWorkItem(AddressOf SnapshotAgent, xDevice.Value("Tel"))
                 Exit Sub
             Case 3017 '"PeerOffline, "
-                Dim xDevice As dbPacket = GetDevice("", mte, 1388)
+                Dim xDevice As dbPacket = GetDevice("", mte, Mitai.offDevice3_1388)
                 xPacket.Value("Name") = xDevice.Value("Name")
                 xPacket.Value("State") = "OFFLINE"
                 PostDeviceEvent("Update", xDevice.Value("Tel"), xPacket)
@@ -1039,12 +1039,12 @@ ErrorLabel:
                 'Establish device, connection id
                 sConnId = Mitai.GetInteger(mte, 0, 4) & ""
                 sEvent = "UPDATE" : sPreConnection = ""
-                xPacket.Value("QuickState") = Replace(Mitai.mtGetText(2018, Mitai.GetInteger(mte, 4, 4)), "State", "")
-                sRelative = Mitai.GetCallText(mte, "Relative", 8)
-                xPacket.Value("Cause") = Mitai.GetCallText(mte, "Cause", 8)
+                xPacket.Value("QuickState") = Replace(Mitai.mtGetText(2018, Mitai.GetInteger(mte, Mitai.offDevState4, 4)), "State", "")
+                sRelative = Mitai.GetCallText(mte, "Relative", Mitai.offRelative8)
+                xPacket.Value("Cause") = Mitai.GetCallText(mte, "Cause", Mitai.offCause8)
                 xPacket.Value("Relative") = sRelative
                 xPacket.Value("Private\Event") = Mitai.mtGetText(2013, mte.Type)
-                xPacket.Value("Private\WorkTimerActive") = Mitai.GetInteger(mte, 24, 4)
+                xPacket.Value("Private\WorkTimerActive") = Mitai.GetInteger(mte, Mitai.offWorkTimerActive24, 4)
                 Select Case mte.Type
                     Case 3022 '"Original, "
                         sEvent = "UPDATE"
@@ -1052,7 +1052,7 @@ ErrorLabel:
                         sEvent = "CLEARED"
                     Case 3034 '"HardInfo, "
                         sEvent = "UPDATE"
-                        xPacket.Value("CalledTel") = ZTrim(System.Text.Encoding.UTF8.GetString(mte.Data, 1788, 30))
+                        xPacket.Value("CalledTel") = ZTrim(System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offDigits_1788, 30))
                     Case 3008 '"CallProgress, "
                         Select Case UCase(xPacket.Value("Cause"))
                             ' A blind transfer is done in two steps. TRANSFERBLIND starts a
@@ -1104,7 +1104,7 @@ ErrorLabel:
                             ' __TCall holds the trunk number without the "L", e.g. "5" for "L5".
                             xPacket.Value("__TCall") = Mid(sDevice, 2)
                         End If
-                        xPacket.Value("Call") = sGettingCall & System.Text.Encoding.UTF8.GetString(mte.Data, 2068, 20)
+                        xPacket.Value("Call") = sGettingCall & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2068, 20)
                     Case 3012 '"RedirectExit, "
                         ' The held copy of a redirected call is cleared. Its slot is freed at
                         ' once; only the Remove event waits half a second.
@@ -1183,11 +1183,11 @@ ErrorLabel:
                         ' Party blocks in the event data: remote at byte 28, other at 708, local
                         ' at 1388. The prefix chosen above decides which key names each block
                         ' lands under; e.g. "Caller" gives CallerTel and CallerName.
-                        xPacket.Merge(GetDevice(sRemotePre, mte, 28), False)
-                        xPacket.Merge(GetDevice(sOtherPre, mte, 708), False)
-                        xPacket.Merge(GetDevice(sLocalPre, mte, 1388), False)
+                        xPacket.Merge(GetDevice(sRemotePre, mte, Mitai.offDevice1_28), False)
+                        xPacket.Merge(GetDevice(sOtherPre, mte, Mitai.offDevice2_708), False)
+                        xPacket.Merge(GetDevice(sLocalPre, mte, Mitai.offDevice3_1388), False)
                         xPacket.Value("Parties") = Mitai.GetInteger(mte, 22, 4)
-                        xPacket.Value("Call") = sGettingCall & System.Text.Encoding.UTF8.GetString(mte.Data, 2068, 20)
+                        xPacket.Value("Call") = sGettingCall & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2068, 20)
                     Case 3003, 3004, 3005, 3006, 3007, 3009, 3010, 3014, 3016
                         sRemotePre = "Remote"
                         sOtherPre = "Other"
@@ -1283,8 +1283,8 @@ ErrorLabel:
                                         sRemotePre = "Called"
                                         sLocalPre = "Caller"
                                     Case "TRANSFERREDCALL"
-                                        Dim xParty As dbPacket, sTempConn As String = Mitai.GetInteger(mte, 216, 4) & ""
-                                        xParty = GetDevice("Caller", mte, 28)
+                                        Dim xParty As dbPacket, sTempConn As String = Mitai.GetInteger(mte, Mitai.offConn216, 4) & ""
+                                        xParty = GetDevice("Caller", mte, Mitai.offDevice1_28)
                                         If Not xParty Is Nothing And Len(xParty.Value("CallerTel")) = 0 Then
                                             SyncLock Connections.SyncRoot
                                                 For i0 As Integer = 1 To UBound(Connections)
@@ -1296,7 +1296,7 @@ ErrorLabel:
                                                         If Connections(i0).Value("Direction") = "O" And Connections(i0).Value("Device") = xParty.Value("Trunk") Then
                                                             xPacket.Value("CallerTel") = Connections(i0).Value("CalledTelLiteral")
                                                             xPacket.Value("CallerName") = Connections(i0).Value("CalledName")
-                                                            xPacket.Value("CalledTelLiteral") = GetDevice(sLocalPre, mte, 1388).Value("CalledTel")
+                                                            xPacket.Value("CalledTelLiteral") = GetDevice(sLocalPre, mte, Mitai.offDevice3_1388).Value("CalledTel")
                                                             Exit For
                                                         End If
                                                     End If
@@ -1312,18 +1312,18 @@ ErrorLabel:
                         ' which value is kept. Legacy mode and trunk devices merge the remote
                         ' block first; all others merge the local block first.
                         If m_LegacyCalled Or Left(sDevice, 1) = "L" Then
-                            xPacket.Merge(GetDevice(sRemotePre, mte, 28), False)
-                            xPacket.Merge(GetDevice(sOtherPre, mte, 708), False)
-                            xPacket.Merge(GetDevice(sLocalPre, mte, 1388), False)
+                            xPacket.Merge(GetDevice(sRemotePre, mte, Mitai.offDevice1_28), False)
+                            xPacket.Merge(GetDevice(sOtherPre, mte, Mitai.offDevice2_708), False)
+                            xPacket.Merge(GetDevice(sLocalPre, mte, Mitai.offDevice3_1388), False)
                         Else
-                            xPacket.Merge(GetDevice(sLocalPre, mte, 1388), False)
-                            xPacket.Merge(GetDevice(sOtherPre, mte, 708), False)
-                            xPacket.Merge(GetDevice(sRemotePre, mte, 28), False)
+                            xPacket.Merge(GetDevice(sLocalPre, mte, Mitai.offDevice3_1388), False)
+                            xPacket.Merge(GetDevice(sOtherPre, mte, Mitai.offDevice2_708), False)
+                            xPacket.Merge(GetDevice(sRemotePre, mte, Mitai.offDevice1_28), False)
                         End If
                         ' The call identifier is the 20 bytes at 2068. A "Q" is put in front for
                         ' queued calls, so a queued record and an answered record of the same call
                         ' keep different Call values.
-                        xPacket.Value("Call") = sGettingCall & System.Text.Encoding.UTF8.GetString(mte.Data, 2068, 20)
+                        xPacket.Value("Call") = sGettingCall & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2068, 20)
                     Case 3026
                         xPacket.Value("Event") = "ResilientDevice"
                         Exit Sub
@@ -1339,14 +1339,14 @@ ErrorLabel:
                             Case 3023 '"RouteEvent, "
                                 xPacket.Value("Private\Event") = "RoutingDevice"
                         End Select
-                        xPacket.Merge(GetDevice(sRemotePre, mte, 28), False)
-                        xPacket.Merge(GetDevice(sOtherPre, mte, 708), False)
-                        xPacket.Merge(GetDevice(sLocalPre, mte, 1388), False)
+                        xPacket.Merge(GetDevice(sRemotePre, mte, Mitai.offDevice1_28), False)
+                        xPacket.Merge(GetDevice(sOtherPre, mte, Mitai.offDevice2_708), False)
+                        xPacket.Merge(GetDevice(sLocalPre, mte, Mitai.offDevice3_1388), False)
 
-                        xPacket.Value("Private\QueuePosition") = Mitai.GetInteger(mte, 796, 2)
-                        xPacket.Value("Private\OverflowAddress") = Mitai.GetNumber(mte, 798)
+                        xPacket.Value("Private\QueuePosition") = Mitai.GetInteger(mte, Mitai.offQueuePos796, 2)
+                        xPacket.Value("Private\OverflowAddress") = Mitai.GetNumber(mte, Mitai.offOverflow798)
 
-                        xPacket.Value("Call") = sGettingCall & System.Text.Encoding.UTF8.GetString(mte.Data, 2068, 20)
+                        xPacket.Value("Call") = sGettingCall & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2068, 20)
                         Exit Sub
                     Case Else
                         sDevice = sDevice
