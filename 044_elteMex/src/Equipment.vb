@@ -1648,7 +1648,7 @@ HandleError:
         Dim dp2 As dbPacket
         Select Case mte.Type
             Case 3016
-                dp2 = GetDevice("", mte, 1364)
+                dp2 = GetDevice("", mte, Mitai.noffDevice3_1364)
 
                 ' This event names its device through the Local party block at offset 1364, not
                 ' through the monitor map.
@@ -1657,7 +1657,7 @@ HandleError:
 
                 If m_Devices.TryGetValue(sDevice, d) Then
                     dp.Value("Name") = dp2.Value("Name")
-                    Dim sDevState As String = Mitai.GetCallText(mte, "DeviceState", 4)
+                    Dim sDevState As String = Mitai.GetCallText(mte, "DeviceState", Mitai.offDevState4)
                     ' A FAILED state keeps the last known state and does not move the device to
                     ' this system. Any other state records which system now reports it.
                     If sDevState = "FAILED" Then
@@ -1674,7 +1674,7 @@ HandleError:
                 End If
 
             Case 3015 ' device in service
-                dp2 = GetDevice("", mte, 1364)
+                dp2 = GetDevice("", mte, Mitai.noffDevice3_1364)
 
                 If m_Devices.TryGetValue(sDevice, d) Then
                     dp.Value("Name") = dp2.Value("Name")
@@ -1691,7 +1691,7 @@ HandleError:
                 End If
             Case 3017 ' device out of service
 
-                dp2 = GetDevice("", mte, 1364)
+                dp2 = GetDevice("", mte, Mitai.noffDevice3_1364)
 
 
                 If m_Devices.TryGetValue(sDevice, d) Then
@@ -1713,22 +1713,22 @@ HandleError:
         sState = Mitai.GetInteger(mte, 0, 4) & ""
         eEvent = "UPDATE"
         sPrevConn = ""
-        dp.Value("QuickState") = Replace(Mitai.mtGetText(2018, Mitai.GetInteger(mte, 4, 4)), "State", "")
-        Dim sRel As String = Mitai.GetCallText(mte, "Relative", 8)
-        Dim sCause As String = Mitai.GetCallText(mte, "Cause", 8)
+        dp.Value("QuickState") = Replace(Mitai.mtGetText(2018, Mitai.GetInteger(mte, Mitai.offDevState4, 4)), "State", "")
+        Dim sRel As String = Mitai.GetCallText(mte, "Relative", Mitai.offRelative8)
+        Dim sCause As String = Mitai.GetCallText(mte, "Cause", Mitai.offCause8)
 
         dp.Value("Cause") = sCause
         dp.Value("Relative") = sRel
 
         dp.Value("Private\Event") = Mitai.mtGetText(2013, mte.Type)
-        dp.Value("Private\WorkTimerActive") = Mitai.GetInteger(mte, 24, 4)
+        dp.Value("Private\WorkTimerActive") = Mitai.GetInteger(mte, Mitai.offWorkTimerActive24, 4)
 
 
         Select Case mte.Type
 
             Case 3022 ' party verified
                 eEvent = "UPDATE"
-                dp.Value("AccountCode") = ZTrim(System.Text.Encoding.UTF8.GetString(mte.Data, 2121, 13))
+                dp.Value("AccountCode") = ZTrim(System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offAccountCode_2121, 13))
                 dp.Value("Private\Verified") = Mitai.GetInteger(mte, 42, 4)
 
             Case 3001
@@ -1736,7 +1736,7 @@ HandleError:
 
             Case 3034 ' dialed digit
                 eEvent = "UPDATE"
-                dp.Value("CalledTel") = ZTrim(System.Text.Encoding.UTF8.GetString(mte.Data, 1788, 30))
+                dp.Value("CalledTel") = ZTrim(System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offDigits_1788, 30))
             Case 3008
                 Select Case UCase(dp.Value("Cause"))
 
@@ -1795,12 +1795,12 @@ HandleError:
                 End If
 
 
-                dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, 2032, 20)
+                dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2032, 20)
 
             Case 3012
 
                 If sRel = "L" Then
-                    dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, 2032, 20)
+                    dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2032, 20)
                     PostConnectionEvent(sDevice, mte.MonitorId & "-H" & sDevice & sSubDevice, "UPDATE", dp)
 
 
@@ -1907,11 +1907,11 @@ HandleError:
                 End Select
 
 
-                dp.Merge(GetDevice(sFirst, mte, 28))
-                dp.Merge(GetDevice(sSecond, mte, 696))
-                dp.Merge(GetDevice(sThird, mte, 1364))
+                dp.Merge(GetDevice(sFirst, mte, Mitai.offDevice1_28))
+                dp.Merge(GetDevice(sSecond, mte, Mitai.offDevice2_696))
+                dp.Merge(GetDevice(sThird, mte, Mitai.noffDevice3_1364))
                 dp.Value("Parties") = Mitai.GetInteger(mte, 22, 4)
-                dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, 2032, 20)
+                dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2032, 20)
 
             Case 3003, 3004, 3005, 3006, 3007, 3009, 3010, 3014, 3016
 
@@ -1965,7 +1965,7 @@ HandleError:
                                 sThird = "Called"
                                 Dim sCallId As String
                                 Dim sCset As String
-                                sCallId = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, 2032, 20)
+                                sCallId = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2032, 20)
                                 sCset = ""
                                 ' Answering by pickup clears the other devices' RINGING records of
                                 ' the same call. The list is built first, as "device,id;" (for
@@ -2059,8 +2059,8 @@ HandleError:
                                 ' When the transferred caller has no number, it is copied from the
                                 ' outgoing record on the same trunk whose id ends in "-" & sTrans.
                                 ' For example, sTrans "42" matches "7-42".
-                                Dim sTrans As String = Mitai.GetInteger(mte, 216, 4) & ""
-                                Dim dtCaller As dbPacket = GetDevice("Caller", mte, 28)
+                                Dim sTrans As String = Mitai.GetInteger(mte, Mitai.offConn216, 4) & ""
+                                Dim dtCaller As dbPacket = GetDevice("Caller", mte, Mitai.offDevice1_28)
                                 If Not dtCaller Is Nothing And Len(dtCaller.Value("CallerTel")) = 0 Then
                                     SyncLock Connections.SyncRoot
                                         For I As Integer = 1 To UBound(Connections)
@@ -2076,7 +2076,7 @@ HandleError:
                                                         dp.Value("CallerName") = Connections(I).Value("CalledName")
 
 
-                                                        dp.Value("CalledTelLiteral") = GetDevice(sThird, mte, 1364).Value("CalledTel")
+                                                        dp.Value("CalledTelLiteral") = GetDevice(sThird, mte, Mitai.noffDevice3_1364).Value("CalledTel")
 
                                                         Exit For
                                                     End If
@@ -2097,18 +2097,18 @@ HandleError:
                 ' the device is a trunk. Which value is kept for a shared key therefore depends on
                 ' this order.
                 If m_LegacyCalled Or Left(sDevice, 1) = "L" Then
-                    dp.Merge(GetDevice(sFirst, mte, 28))
-                    dp.Merge(GetDevice(sSecond, mte, 696))
-                    dp.Merge(GetDevice(sThird, mte, 1364))
+                    dp.Merge(GetDevice(sFirst, mte, Mitai.offDevice1_28))
+                    dp.Merge(GetDevice(sSecond, mte, Mitai.offDevice2_696))
+                    dp.Merge(GetDevice(sThird, mte, Mitai.noffDevice3_1364))
                 Else
-                    dp.Merge(GetDevice(sThird, mte, 1364))
-                    dp.Merge(GetDevice(sSecond, mte, 696))
-                    dp.Merge(GetDevice(sFirst, mte, 28))
+                    dp.Merge(GetDevice(sThird, mte, Mitai.noffDevice3_1364))
+                    dp.Merge(GetDevice(sSecond, mte, Mitai.offDevice2_696))
+                    dp.Merge(GetDevice(sFirst, mte, Mitai.offDevice1_28))
                 End If
 
                 ' SCN prefixes "Q" to the 20-byte call id, so a queued leg never shares a Call
                 ' value with its answered leg.
-                dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, 2032, 20)
+                dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2032, 20)
                 If dp.Value("Cause") = "Answered" Then
                     dp.Value("Reason") = "Answered"
                     dp.Value("ReasonDevice") = dp.Value("RemoteTel")
@@ -2141,15 +2141,15 @@ HandleError:
 
 
                 End Select
-                dp.Merge(GetDevice(sFirst, mte, 28))
-                dp.Merge(GetDevice(sSecond, mte, 696))
-                dp.Merge(GetDevice(sThird, mte, 1364))
-                dp.Value("Private\QueuePosition") = Mitai.GetInteger(mte, 796, 2)
+                dp.Merge(GetDevice(sFirst, mte, Mitai.offDevice1_28))
+                dp.Merge(GetDevice(sSecond, mte, Mitai.offDevice2_696))
+                dp.Merge(GetDevice(sThird, mte, Mitai.noffDevice3_1364))
+                dp.Value("Private\QueuePosition") = Mitai.GetInteger(mte, Mitai.offQueuePos796, 2)
 
-                dp.Value("Private\OverflowAddress") = Mitai.GetNumber(mte, 798)
+                dp.Value("Private\OverflowAddress") = Mitai.GetNumber(mte, Mitai.offOverflow798)
 
 
-                dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, 2032, 20)
+                dp.Value("Call") = SCN & System.Text.Encoding.UTF8.GetString(mte.Data, Mitai.offCallId2032, 20)
                 Exit Sub
 
 
