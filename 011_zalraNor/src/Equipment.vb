@@ -107,25 +107,25 @@ ErrorLabel:
             IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Mitai")
             Result = Mitai.mtInit(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Mitai")
             IsInit = True
-            PostEquipmentInformation("Initialization:" & Mitai.mtGetText(2012, Result))
+            PostEquipmentInformation("Initialization:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
         End If
 
         Result = Mitai.mtOpenPBX(m_hPBX, m_Ip, gAddrCommsErrorProc)
-        PostEquipmentInformation("Open:" & Mitai.mtGetText(2012, Result))
+        PostEquipmentInformation("Open:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
 
         If Result = 0 Then
             Result = Mitai.mtSetCallback(m_hPBX, gAddrEventProc1)
-            PostEquipmentInformation("Callbacks:" & Mitai.mtGetText(2012, Result))
+            PostEquipmentInformation("Callbacks:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
             Result = Mitai.mtActivateCallbacks(m_hPBX)
-            PostEquipmentInformation("Activate:" & Mitai.mtGetText(2012, Result))
+            PostEquipmentInformation("Activate:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
 
             If Result = 0 Then
                 Result = Mitai.mtFeatureMonitor(m_hPBX, hAcd, 2006)
-                PostEquipmentInformation("Monitor ACD:" & Mitai.mtGetText(2012, Result))
+                PostEquipmentInformation("Monitor ACD:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
                 ' Monitor handles are kept in m_Monitors so Disconnect can stop them.
                 If Result = 0 Then m_Monitors.Value("Acd") = hAcd
                 Result = Mitai.mtFeatureMonitor(m_hPBX, hTrunks, 2007)
-                PostEquipmentInformation("Monitor Trunks:" & Mitai.mtGetText(2012, Result))
+                PostEquipmentInformation("Monitor Trunks:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
                 If Result = 0 Then m_Monitors.Value("Trunks") = hTrunks
 
                 ' Result here is the trunk monitor's. An ACD monitor failure is logged but does
@@ -224,7 +224,7 @@ ErrorLabel:
         If Result = 0 Then
             Return New dbResult("SUCCESS")
         Else
-            Return New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(2012, Result))
+            Return New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
         End If
 
 
@@ -276,7 +276,7 @@ ErrorLabel:
         If Result = 0 Then
             FeatureCommand = New UCClient.dbResult("SUCCESS")
         Else
-            FeatureCommand = New UCClient.dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(2012, Result))
+            FeatureCommand = New UCClient.dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
         End If
 
         Return FeatureCommand
@@ -502,7 +502,7 @@ ErrorLabel:
                 PostEquipmentInformation("Monitor success: " & sDevice & "  (trunk)")
                 xResult.Value("State") = "ONLINE"
             Else
-                PostEquipmentInformation("Monitor fail: " & sDevice & "  (trunk) - " & Mitai.mtGetText(2012, Result))
+                PostEquipmentInformation("Monitor fail: " & sDevice & "  (trunk) - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
                 xResult.Value("State") = "OFFLINE"
             End If
             PostDeviceEvent("Update", sDevice, xResult)
@@ -525,7 +525,7 @@ Case9212:
                 If Result = 0 Then
                     PostEquipmentInformation("Monitor success: " & sDevice & "  (voice set)")
                 Else
-                    PostEquipmentInformation("Monitor fail: " & sDevice & "  (voice set) - " & Mitai.mtGetText(2012, Result))
+                    PostEquipmentInformation("Monitor fail: " & sDevice & "  (voice set) - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
                 End If
                 SyncLock m_Monitors
                     m_Monitors.Value("Dev" & sDevice) = hDevice
@@ -544,7 +544,7 @@ Case9212:
                         If Result = 0 Then
                             PostEquipmentInformation("Monitor success: " & sDevice & "-" & sDevice2 & "  (intersect)")
                         Else
-                            PostEquipmentInformation("Monitor fail: " & sDevice & "-" & sDevice2 & "  (intersect) - " & Mitai.mtGetText(2012, Result))
+                            PostEquipmentInformation("Monitor fail: " & sDevice & "-" & sDevice2 & "  (intersect) - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
                         End If
                         sDevice2 = Replace(Replace(sDevice2, "*", "_"), "#", "_")
                         SyncLock m_Monitors
@@ -576,7 +576,7 @@ Case9210:
                             If Result = 0 Then
                                 PostEquipmentInformation("Monitor success: " & sDevice & ":" & ChrW(65 + i) & " " & xA)
                             Else
-                                PostEquipmentInformation("Monitor fail: " & sDevice & ":" & ChrW(65 + i) & " " & xA & " - " & Mitai.mtGetText(2012, Result))
+                                PostEquipmentInformation("Monitor fail: " & sDevice & ":" & ChrW(65 + i) & " " & xA & " - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
                             End If
                             SyncLock m_Monitors
                                 m_Monitors.Value("Dev" & sDevice & ":" & i) = hDevice2
@@ -600,7 +600,7 @@ Case9210:
                 If Result = 0 Then
                     PostEquipmentInformation("Monitor success: " & sDevice & "  " & xA)
                 Else
-                    PostEquipmentInformation("Monitor fail: " & sDevice & "  " & xA & " - " & Mitai.mtGetText(2012, Result))
+                    PostEquipmentInformation("Monitor fail: " & sDevice & "  " & xA & " - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
                     PostDeviceEvent("Update", sDevice, New UCClient.dbPacket("Packet", "State=OFFLINE"))
                 End If
                 SyncLock m_Monitors
@@ -770,7 +770,7 @@ ErrorLabel:
         If Result = 0 Then
             AgentCommand = New UCClient.dbResult("SUCCESS")
         Else
-            AgentCommand = New UCClient.dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(2012, Result))
+            AgentCommand = New UCClient.dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
         End If
         Return AgentCommand
 ErrorLabel:
@@ -846,7 +846,7 @@ ErrorLabel:
         If Result = 0 Then
             ConnectionCommand = New dbResult("PENDING")
         Else
-            ConnectionCommand = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(2012, Result))
+            ConnectionCommand = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
         End If
         Return ConnectionCommand
 ErrorLabel:
@@ -1039,11 +1039,11 @@ ErrorLabel:
                 'Establish device, connection id
                 sConnId = Mitai.GetInteger(mte, 0, 4) & ""
                 sEvent = "UPDATE" : sPreConnection = ""
-                xPacket.Value("QuickState") = Replace(Mitai.mtGetText(2018, Mitai.GetInteger(mte, Mitai.offDevState4, 4)), "State", "")
+                xPacket.Value("QuickState") = Replace(Mitai.mtGetText(Mitai.SX_STATE, Mitai.GetInteger(mte, Mitai.offDevState4, 4)), "State", "")
                 sRelative = Mitai.GetCallText(mte, "Relative", Mitai.offRelative8)
                 xPacket.Value("Cause") = Mitai.GetCallText(mte, "Cause", Mitai.offCause8)
                 xPacket.Value("Relative") = sRelative
-                xPacket.Value("Private\Event") = Mitai.mtGetText(2013, mte.Type)
+                xPacket.Value("Private\Event") = Mitai.mtGetText(Mitai.SX_EVENT, mte.Type)
                 xPacket.Value("Private\WorkTimerActive") = Mitai.GetInteger(mte, Mitai.offWorkTimerActive24, 4)
                 Select Case mte.Type
                     Case 3022 '"Original, "
