@@ -171,17 +171,17 @@ HandleError:
             System.IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Mitai")
             gResult = Mitai.mtInit(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Mitai")
             Initialized = True
-            PostEquipmentInformation("Initialization:" & Mitai.mtGetText(2012, gResult))
+            PostEquipmentInformation("Initialization:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
         End If
 
         gResult = Mitai.mtOpenPBX(m_hPBX1, m_Ip, gAddrCommsErrorProc)
-        PostEquipmentInformation("Open 1: " & Mitai.mtGetText(2012, gResult))
+        PostEquipmentInformation("Open 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
         ' A non-zero result from opening the first address means failure, so the second address is
         ' tried on the same handle.
         If gResult Then
             PostEquipmentInformation("Connecting to " & m_Ip)
             gResult = Mitai.mtOpenPBX(m_hPBX1, m_Ip2, gAddrCommsErrorProc)
-            PostEquipmentInformation("Open 2: " & Mitai.mtGetText(2012, gResult))
+            PostEquipmentInformation("Open 2: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
             If gResult = 0 Then
                 ' Swaps the addresses so later reopens in MonitorTimer go to the address that
                 ' answered.
@@ -195,18 +195,18 @@ HandleError:
         bFail1 = False
 
         gResult = Mitai.mtSetCallback(m_hPBX1, gAddrEventProc1)
-        PostEquipmentInformation("Callbacks 1: " & Mitai.mtGetText(2012, gResult))
+        PostEquipmentInformation("Callbacks 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
         gResult = Mitai.mtActivateCallbacks(m_hPBX1)
-        PostEquipmentInformation("Activate 1: " & Mitai.mtGetText(2012, gResult))
+        PostEquipmentInformation("Activate 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
         If gResult = 0 Then
 
             gResult = Mitai.mtFeatureMonitor(m_hPBX1, iResult, 2006)
-            PostEquipmentInformation("Monitor ACD 1: " & Mitai.mtGetText(2012, gResult))
+            PostEquipmentInformation("Monitor ACD 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
             If gResult = 0 Then
                 m_MonACD1 = iResult
             End If
             gResult = Mitai.mtFeatureMonitor(m_hPBX1, iResult, 2007)
-            PostEquipmentInformation("Monitor Trunks 1: " & Mitai.mtGetText(2012, gResult))
+            PostEquipmentInformation("Monitor Trunks 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
             If gResult = 0 Then
                 m_MonTrunk1 = iResult
             End If
@@ -342,7 +342,7 @@ HandleError:
             ' Failing keeps the last open result for both systems, so a repeated identical failure
             ' is logged only once.
             If Failing <> iResult Then
-                PostEquipmentInformation("Open 1: " & Mitai.mtGetText(2012, iResult))
+                PostEquipmentInformation("Open 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             End If
             Failing = iResult
             If iResult Then
@@ -351,21 +351,21 @@ HandleError:
             bFail1 = False
 
             iResult = Mitai.mtSetCallback(m_hPBX1, gAddrEventProc1)
-            PostEquipmentInformation("Callbacks 1: " & Mitai.mtGetText(2012, iResult))
+            PostEquipmentInformation("Callbacks 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             iResult = Mitai.mtActivateCallbacks(m_hPBX1)
-            PostEquipmentInformation("Activate 1: " & Mitai.mtGetText(2012, iResult))
+            PostEquipmentInformation("Activate 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult Then
                 m_hPBX1 = 0
                 Return True
             End If
 
             iResult = Mitai.mtFeatureMonitor(m_hPBX1, iMon, 2006)
-            PostEquipmentInformation("Monitor ACD 1: " & Mitai.mtGetText(2012, iResult))
+            PostEquipmentInformation("Monitor ACD 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult = 0 Then
                 m_MonACD1 = iMon
             End If
             iResult = Mitai.mtFeatureMonitor(m_hPBX1, iMon, 2007)
-            PostEquipmentInformation("Monitor Trunks 1: " & Mitai.mtGetText(2012, iResult))
+            PostEquipmentInformation("Monitor Trunks 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult = 0 Then
                 m_MonTrunk1 = iMon
             End If
@@ -374,7 +374,7 @@ HandleError:
             dLast = Now
             iResult = Mitai.mtOpenPBX(m_hPBX2, m_Ip2, gAddrCommsErrorProc)
             If Failing <> iResult Then
-                PostEquipmentInformation("Open 2: " & Mitai.mtGetText(2012, iResult))
+                PostEquipmentInformation("Open 2: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             End If
             Failing = iResult
             If iResult Then
@@ -382,9 +382,9 @@ HandleError:
             End If
             bFail2 = False
             iResult = Mitai.mtSetCallback(m_hPBX2, gAddrEventProc2)
-            PostEquipmentInformation("Callbacks 2: " & Mitai.mtGetText(2012, iResult))
+            PostEquipmentInformation("Callbacks 2: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             iResult = Mitai.mtActivateCallbacks(m_hPBX2)
-            PostEquipmentInformation("Activate 2: " & Mitai.mtGetText(2012, iResult))
+            PostEquipmentInformation("Activate 2: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult Then
 
                 m_hPBX2 = 0
@@ -393,12 +393,12 @@ HandleError:
             End If
 
             iResult = Mitai.mtFeatureMonitor(m_hPBX2, iMon, 2006)
-            PostEquipmentInformation("Monitor ACD 2: " & Mitai.mtGetText(2012, iResult))
+            PostEquipmentInformation("Monitor ACD 2: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult = 0 Then
                 m_MonACD2 = iMon
             End If
             iResult = Mitai.mtFeatureMonitor(m_hPBX2, iMon, 2007)
-            PostEquipmentInformation("Monitor Trunks 2: " & Mitai.mtGetText(2012, iResult))
+            PostEquipmentInformation("Monitor Trunks 2: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult = 0 Then
                 m_MonTrunk2 = iMon
             End If
@@ -504,7 +504,7 @@ HandleError:
             If iResult = 0 Then
                 Disconnect = New dbResult("SUCCESS")
             Else
-                Disconnect = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(2012, iResult))
+                Disconnect = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             End If
         End If
 
@@ -578,7 +578,7 @@ HandleError:
         If I = 0 Then
             FeatureCommand = New dbResult("SUCCESS")
         Else
-            FeatureCommand = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(2012, I))
+            FeatureCommand = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(Mitai.SX_ERROR_CODE, I))
         End If
 
         Exit Function
@@ -999,7 +999,7 @@ HandleError:
                 e.Value("State") = "ONLINE"
             Else
                 If bFirst Then
-                    PostEquipmentInformation("Monitor fail: " & dev.ShortName & "  (trunk) - " & Mitai.mtGetText(2012, iResult))
+                    PostEquipmentInformation("Monitor fail: " & dev.ShortName & "  (trunk) - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
                 End If
                 e.Value("State") = "OFFLINE"
             End If
@@ -1035,7 +1035,7 @@ VoiceSet:
                     If iResult = 0 Or iResult = 1283L Then
                         PostEquipmentInformation("Monitor success: " & dev.ShortName & "  (voice set)")
                     Else
-                        PostEquipmentInformation("Monitor fail: " & dev.ShortName & "  (voice set) - " & Mitai.mtGetText(2012, iResult))
+                        PostEquipmentInformation("Monitor fail: " & dev.ShortName & "  (voice set) - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
                     End If
                 End If
                 If k > 1 Then
@@ -1048,7 +1048,7 @@ VoiceSet:
                             If iResult = 0 Or iResult = 1283L Then
                                 PostEquipmentInformation("Monitor success: " & dev.ShortName & "-" & sIntersect & "  (intersect)")
                             Else
-                                PostEquipmentInformation("Monitor fail: " & dev.ShortName & "-" & sIntersect & "  (intersect) - " & Mitai.mtGetText(2012, iResult))
+                                PostEquipmentInformation("Monitor fail: " & dev.ShortName & "-" & sIntersect & "  (intersect) - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
                             End If
                         End If
                         ' "*" and "#" become "_" in the stored name, so ProcessEvent never reports
@@ -1085,7 +1085,7 @@ GroupBox:
                                     ' "B", and so on.
                                     PostEquipmentInformation("Monitor success: " & dev.ShortName & ":" & ChrW(65 + I) & " " & sClass)
                                 Else
-                                    PostEquipmentInformation("Monitor fail: " & dev.ShortName & ":" & ChrW(65 + I) & " " & sClass & " - " & Mitai.mtGetText(2012, iResult))
+                                    PostEquipmentInformation("Monitor fail: " & dev.ShortName & ":" & ChrW(65 + I) & " " & sClass & " - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
                                 End If
                             End If
                             If iPbx = 2 Then
@@ -1114,7 +1114,7 @@ GroupBox:
                     If iResult = 0 Or iResult = 1283L Then
                         PostEquipmentInformation("Monitor success: " & dev.ShortName & ":" & ChrW(64 + I) & " " & sClass)
                     Else
-                        PostEquipmentInformation("Monitor fail: " & dev.ShortName & ":" & ChrW(64 + I) & " " & sClass & " - " & Mitai.mtGetText(2012, iResult))
+                        PostEquipmentInformation("Monitor fail: " & dev.ShortName & ":" & ChrW(64 + I) & " " & sClass & " - " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
                     End If
                 End If
                 PostDeviceEvent("Update", dev.ShortName, New dbPacket("Packet", "State=OFFLINE"))
@@ -1333,7 +1333,7 @@ HandleError:
         If iResult = 0 Then
             AgentCommand = New dbResult("SUCCESS")
         Else
-            AgentCommand = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(2012, iResult))
+            AgentCommand = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
         End If
 
         Exit Function
@@ -1452,7 +1452,7 @@ HandleError:
         If iResult = 0 Then
             ConnectionCommand = New dbResult("PENDING")
         Else
-            ConnectionCommand = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(2012, iResult))
+            ConnectionCommand = New dbResult("FAILURE", "UNDERLYING", Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
         End If
 
         Exit Function
@@ -1713,14 +1713,14 @@ HandleError:
         sState = Mitai.GetInteger(mte, 0, 4) & ""
         eEvent = "UPDATE"
         sPrevConn = ""
-        dp.Value("QuickState") = Replace(Mitai.mtGetText(2018, Mitai.GetInteger(mte, Mitai.offDevState4, 4)), "State", "")
+        dp.Value("QuickState") = Replace(Mitai.mtGetText(Mitai.SX_STATE, Mitai.GetInteger(mte, Mitai.offDevState4, 4)), "State", "")
         Dim sRel As String = Mitai.GetCallText(mte, "Relative", Mitai.offRelative8)
         Dim sCause As String = Mitai.GetCallText(mte, "Cause", Mitai.offCause8)
 
         dp.Value("Cause") = sCause
         dp.Value("Relative") = sRel
 
-        dp.Value("Private\Event") = Mitai.mtGetText(2013, mte.Type)
+        dp.Value("Private\Event") = Mitai.mtGetText(Mitai.SX_EVENT, mte.Type)
         dp.Value("Private\WorkTimerActive") = Mitai.GetInteger(mte, Mitai.offWorkTimerActive24, 4)
 
 
