@@ -120,11 +120,11 @@ ErrorLabel:
             PostEquipmentInformation("Activate:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
 
             If Result = 0 Then
-                Result = Mitai.mtFeatureMonitor(m_hPBX, hAcd, 2006)
+                Result = Mitai.mtFeatureMonitor(m_hPBX, hAcd, Mitai.SX_ALL_ACD_DEVICES)
                 PostEquipmentInformation("Monitor ACD:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
                 ' Monitor handles are kept in m_Monitors so Disconnect can stop them.
                 If Result = 0 Then m_Monitors.Value("Acd") = hAcd
-                Result = Mitai.mtFeatureMonitor(m_hPBX, hTrunks, 2007)
+                Result = Mitai.mtFeatureMonitor(m_hPBX, hTrunks, Mitai.SX_ALL_TRUNKS)
                 PostEquipmentInformation("Monitor Trunks:" & Mitai.mtGetText(Mitai.SX_ERROR_CODE, Result))
                 If Result = 0 Then m_Monitors.Value("Trunks") = hTrunks
 
@@ -244,18 +244,18 @@ ErrorLabel:
                 sState = Packet.Value("State")
                 ' An empty State or OFF turns the feature off; any other text turns it on.
                 If Len(sState) = 0 Or UCase(sState) = "OFF" Then
-                    Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, 2015, 0)
+                    Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, Mitai.SX_FEAT_DND, 0)
                 Else
-                    Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, 2015, 1)
+                    Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, Mitai.SX_FEAT_DND, 1)
                 End If
             Case "FORWARD"
                 sDevice = Packet.Value("Device")
                 sState = Packet.Value("State")
                 If Len(sState) = 0 Or UCase(sState) = "OFF" Then
-                    Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, 2090, 0, "")
+                    Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, Mitai.SX_FEAT_CFALWAYS, 0, "")
                 Else
                     ' For FORWARD, the State text itself is the forward destination.
-                    Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, 2090, 1, sState)
+                    Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, Mitai.SX_FEAT_CFALWAYS, 1, sState)
                 End If
             Case "MAKEBUSY"
                 sDevice = Packet.Value("Device")
@@ -264,10 +264,10 @@ ErrorLabel:
                 ' turns make busy off. A number such as "3" turns it on with reason code 3. Only
                 ' the reason code call decides the result.
                 If Val(sState) = 0 Or UCase(sState) = "OFF" Then     '2003 -> makebusy; 2114 -> reason code
-                    Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, 2003, 0, "")
+                    Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 0, "")
                 Else
-                    Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, 2003, 1)
-                    Result = Mitai.mtAlterDeviceFeatureInteger(m_hPBX, sDevice, 2114, 1, CInt(Val(sState)))
+                    Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 1)
+                    Result = Mitai.mtAlterDeviceFeatureInteger(m_hPBX, sDevice, Mitai.SX_FEAT_ACD_MKBSY_CODE, 1, CInt(Val(sState)))
                 End If
             Case Else
                 Return New dbResult("FAILURE", "COMMANDNOTSUPPORTED")
@@ -745,24 +745,24 @@ ErrorLabel:
 
         Select Case UCase(Packet.Value("Command"))
             Case "AGENTLOGIN"
-                Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, 2031, 1, sAgent)
+                Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, Mitai.SX_FEAT_ACD_LOGIN, 1, sAgent)
             Case "AGENTSTATE"
                 Select Case UCase(Packet.Value("AgentState"))
                     Case "AVAILABLE"
-                        Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, 2003, 0)    'makebusy(2003); reason code (2114)
+                        Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 0)    'makebusy(2003); reason code (2114)
                     Case "BUSY"
-                        Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, 2003, 1)
+                        Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 1)
                     Case "BREAK"
-                        Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, 2003, 1)
+                        Result = Mitai.mtAlterDeviceFeature(m_hPBX, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 1)
                         ' Break sets make busy and then the reason; only the reason call decides
                         ' success.
-                        Result = Mitai.mtAlterDeviceFeatureInteger(m_hPBX, sDevice, 2114, 1, CInt(Val(Packet.Value("Reason"))))
+                        Result = Mitai.mtAlterDeviceFeatureInteger(m_hPBX, sDevice, Mitai.SX_FEAT_ACD_MKBSY_CODE, 1, CInt(Val(Packet.Value("Reason"))))
                     Case "WRAPUP"
                         ' WRAPUP changes nothing on the switch and is reported as SUCCESS.
                         Exit Select
                 End Select
             Case "AGENTLOGOUT"
-                Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, 2031, 0, "")
+                Result = Mitai.mtAlterDeviceFeatureString(m_hPBX, sDevice, Mitai.SX_FEAT_ACD_LOGIN, 0, "")
             Case Else
                 Return New dbResult("FAILURE", "COMMANDNOTSUPPORTED")
         End Select
