@@ -200,12 +200,12 @@ HandleError:
         PostEquipmentInformation("Activate 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
         If gResult = 0 Then
 
-            gResult = Mitai.mtFeatureMonitor(m_hPBX1, iResult, 2006)
+            gResult = Mitai.mtFeatureMonitor(m_hPBX1, iResult, Mitai.SX_ALL_ACD_DEVICES)
             PostEquipmentInformation("Monitor ACD 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
             If gResult = 0 Then
                 m_MonACD1 = iResult
             End If
-            gResult = Mitai.mtFeatureMonitor(m_hPBX1, iResult, 2007)
+            gResult = Mitai.mtFeatureMonitor(m_hPBX1, iResult, Mitai.SX_ALL_TRUNKS)
             PostEquipmentInformation("Monitor Trunks 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, gResult))
             If gResult = 0 Then
                 m_MonTrunk1 = iResult
@@ -359,12 +359,12 @@ HandleError:
                 Return True
             End If
 
-            iResult = Mitai.mtFeatureMonitor(m_hPBX1, iMon, 2006)
+            iResult = Mitai.mtFeatureMonitor(m_hPBX1, iMon, Mitai.SX_ALL_ACD_DEVICES)
             PostEquipmentInformation("Monitor ACD 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult = 0 Then
                 m_MonACD1 = iMon
             End If
-            iResult = Mitai.mtFeatureMonitor(m_hPBX1, iMon, 2007)
+            iResult = Mitai.mtFeatureMonitor(m_hPBX1, iMon, Mitai.SX_ALL_TRUNKS)
             PostEquipmentInformation("Monitor Trunks 1: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult = 0 Then
                 m_MonTrunk1 = iMon
@@ -392,12 +392,12 @@ HandleError:
                 Return True
             End If
 
-            iResult = Mitai.mtFeatureMonitor(m_hPBX2, iMon, 2006)
+            iResult = Mitai.mtFeatureMonitor(m_hPBX2, iMon, Mitai.SX_ALL_ACD_DEVICES)
             PostEquipmentInformation("Monitor ACD 2: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult = 0 Then
                 m_MonACD2 = iMon
             End If
-            iResult = Mitai.mtFeatureMonitor(m_hPBX2, iMon, 2007)
+            iResult = Mitai.mtFeatureMonitor(m_hPBX2, iMon, Mitai.SX_ALL_TRUNKS)
             PostEquipmentInformation("Monitor Trunks 2: " & Mitai.mtGetText(Mitai.SX_ERROR_CODE, iResult))
             If iResult = 0 Then
                 m_MonTrunk2 = iMon
@@ -536,17 +536,17 @@ HandleError:
         Select Case UCase(Packet.Value("Feature"))
             Case "DND"
                 If Len(sState) = 0 Or UCase(sState) = "OFF" Then
-                    I = Mitai.mtAlterDeviceFeature(iPbx, sDevice, &H7DF, 0)
+                    I = Mitai.mtAlterDeviceFeature(iPbx, sDevice, Mitai.SX_FEAT_DND, 0)
                 Else
-                    I = Mitai.mtAlterDeviceFeature(iPbx, sDevice, &H7DF, 1)
+                    I = Mitai.mtAlterDeviceFeature(iPbx, sDevice, Mitai.SX_FEAT_DND, 1)
 
                 End If
 
             Case "FORWARD"
                 If Len(sState) = 0 Or UCase(sState) = "OFF" Then
-                    I = Mitai.mtAlterDeviceFeatureString(iPbx, sDevice, &H82A, 0, "")
+                    I = Mitai.mtAlterDeviceFeatureString(iPbx, sDevice, Mitai.SX_FEAT_CFALWAYS, 0, "")
                 Else
-                    I = Mitai.mtAlterDeviceFeatureString(iPbx, sDevice, &H82A, 1, sState)
+                    I = Mitai.mtAlterDeviceFeatureString(iPbx, sDevice, Mitai.SX_FEAT_CFALWAYS, 1, sState)
 
 
                 End If
@@ -556,12 +556,12 @@ HandleError:
                 ' make-busy. A non-zero number sets make-busy and is sent as the reason code.
                 If Val(sState) = 0 Or UCase(sState) = "OFF" Then
 
-                    I = Mitai.mtAlterDeviceFeatureString(iPbx, sDevice, &H7D3, 0, "")
+                    I = Mitai.mtAlterDeviceFeatureString(iPbx, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 0, "")
 
                 Else
 
-                    I = Mitai.mtAlterDeviceFeature(iPbx, sDevice, &H7D3, 1)
-                    I = Mitai.mtAlterDeviceFeatureInteger(iPbx, sDevice, &H842, 1, CInt(Val(sState)))
+                    I = Mitai.mtAlterDeviceFeature(iPbx, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 1)
+                    I = Mitai.mtAlterDeviceFeatureInteger(iPbx, sDevice, Mitai.SX_FEAT_ACD_MKBSY_CODE, 1, CInt(Val(sState)))
                 End If
             Case "ACCOUNTCODE"
                 Dim pcmd As New dbPacket
@@ -1301,21 +1301,21 @@ HandleError:
             Case "AGENTLOGIN"
 
 
-                iResult = Mitai.mtAlterDeviceFeatureString(iPBX, sDevice, &H7EF, 1, sUser)
+                iResult = Mitai.mtAlterDeviceFeatureString(iPBX, sDevice, Mitai.SX_FEAT_ACD_LOGIN, 1, sUser)
 
 
             Case "AGENTSTATE"
 
                 Select Case UCase(Packet.Value("AgentState"))
                     Case "AVAILABLE"
-                        iResult = Mitai.mtAlterDeviceFeature(iPBX, sDevice, &H7D3, 0)
+                        iResult = Mitai.mtAlterDeviceFeature(iPBX, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 0)
 
                     Case "BUSY"
 
-                        iResult = Mitai.mtAlterDeviceFeature(iPBX, sDevice, &H7D3, 1)
+                        iResult = Mitai.mtAlterDeviceFeature(iPBX, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 1)
                     Case "BREAK"
-                        iResult = Mitai.mtAlterDeviceFeature(iPBX, sDevice, &H7D3, 1)
-                        iResult = Mitai.mtAlterDeviceFeatureInteger(iPBX, sDevice, &H842, 1, CInt(Val(Packet.Value("Reason"))))
+                        iResult = Mitai.mtAlterDeviceFeature(iPBX, sDevice, Mitai.SX_FEAT_ACD_MAKE_BUSY, 1)
+                        iResult = Mitai.mtAlterDeviceFeatureInteger(iPBX, sDevice, Mitai.SX_FEAT_ACD_MKBSY_CODE, 1, CInt(Val(Packet.Value("Reason"))))
                     ' WRAPUP sends nothing and returns SUCCESS.
                     Case "WRAPUP"
 
@@ -1324,7 +1324,7 @@ HandleError:
             Case "AGENTLOGOUT"
 
 
-                iResult = Mitai.mtAlterDeviceFeatureString(iPBX, sDevice, &H7EF, 0, "")
+                iResult = Mitai.mtAlterDeviceFeatureString(iPBX, sDevice, Mitai.SX_FEAT_ACD_LOGIN, 0, "")
 
             Case Else
                 Return New dbResult("FAILURE", "COMMANDNOTSUPPORTED")
