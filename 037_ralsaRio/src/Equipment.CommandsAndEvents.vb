@@ -586,7 +586,7 @@ L1:
 
         sDn = "" : sDevice = ""
         Select Case EventMsg.eventType
-            Case 1287
+            Case CteApi.DEVICE_DO_NOT_DISTURB
                 Dim EventData As CteApi.tDeviceDoNotDisturbEvt = CType(GetEvent(EventMsg, GetType(CteApi.tDeviceDoNotDisturbEvt), EventOffset), CteApi.tDeviceDoNotDisturbEvt)
                 Device = GetDevice(EventData.deviceId, 0)
                 If 0 = EventData.State Then
@@ -595,7 +595,7 @@ L1:
                     Vars.Value("DndState") = "ON"
                 End If
                 sDn = "UPDATE"
-            Case 1282
+            Case CteApi.DEVICE_MSG_WAITING
                 Dim EventData As CteApi.tDeviceMsgWaitingEvt = CType(GetEvent(EventMsg, GetType(CteApi.tDeviceMsgWaitingEvt), EventOffset), CteApi.tDeviceMsgWaitingEvt)
                 Device = GetDevice(EventData.deviceId, 0)
                 ' Message waiting uses the reverse sense of DND: state 1 is OFF.
@@ -606,27 +606,27 @@ L1:
                 End If
                 sDn = "UPDATE"
 
-            Case 1280, 1281
+            Case CteApi.DEVICE_ENABLE_CALL_FORWARD, CteApi.DEVICE_DISABLE_CALL_FORWARD
                 Dim EventData As CteApi.tDeviceEnableCallForwardEvt = CType(GetEvent(EventMsg, GetType(CteApi.tDeviceEnableCallForwardEvt), EventOffset), CteApi.tDeviceEnableCallForwardEvt)
                 Device = GetDevice(EventData.deviceId, 0)
-                If (EventMsg.eventType = 1281) Then
+                If (EventMsg.eventType = CteApi.DEVICE_DISABLE_CALL_FORWARD) Then
                     Vars.Value("ForwardState") = "OFF"
                 Else
                     Vars.Value("ForwardState") = ZTrim(New [String](EventData.dn))
                 End If
                 sDn = "UPDATE"
-            Case 1288, 1289
+            Case CteApi.DEVICE_DISABLED, CteApi.DEVICE_ENABLED
                 Dim EventData As CteApi.tDeviceEnabledEvt = CType(GetEvent(EventMsg, GetType(CteApi.tDeviceEnabledEvt), EventOffset), CteApi.tDeviceEnabledEvt)
                 Device = GetDevice(EventData.deviceId, 0)
-                ' 1288 is reported as OFFLINE and 1289 as ONLINE.
-                If (EventMsg.eventType = 1288) Then
+                ' DEVICE_DISABLED is reported as OFFLINE and DEVICE_ENABLED as ONLINE.
+                If (EventMsg.eventType = CteApi.DEVICE_DISABLED) Then
                     sDn = "UPDATE" : Vars.Value("State") = "OFFLINE"
                 Else
                     sDn = "UPDATE" : Vars.Value("State") = "ONLINE"
                 End If
                 sDn = "UPDATE"
             ' No sDn is set, so nothing is posted for this type.
-            Case 1292
+            Case CteApi.DEVICE_DN_CALL_INFO
                 Dim EventData As CteApi.tDeviceDnCallInfoEvt = CType(GetEvent(EventMsg, GetType(CteApi.tDeviceDnCallInfoEvt), EventOffset), CteApi.tDeviceDnCallInfoEvt)
                 ' The client will get the snapshot information to determine the state.
         End Select
