@@ -141,7 +141,7 @@ L1:
 
             Device.AcquireId = -1
             Dim Rc As Short : Dim tempId As Integer
-            Rc = CteApi.mtAcquire(sDevice, 15, tempId)
+            Rc = CteApi.mtAcquire(sDevice, CteApi.M_MAX_PRIORITY, tempId)
             If m_Debug > 2 Then DiagnosticsOutput("Acquiring: " & sDevice & "=" & Rc)
         ElseIf Device.AcquireId = -1 Then
             If m_Debug > 2 Then DiagnosticsOutput("Acquiring2: " & sDevice)
@@ -207,7 +207,7 @@ L1:
                 Cmd.TransId = Id
 
             Case "HOLD"
-                Rc = CteApi.mtHoldCall(Cmd.Device.AcquireId, Cn1, 19, Id)
+                Rc = CteApi.mtHoldCall(Cmd.Device.AcquireId, Cn1, CteApi.M_HOLD_NORMAL, Id)
             Case "MAKECALL"
                 Rc = CteApi.mtMakeCall(Cmd.Device.AcquireId, Parent, "I", _
                     Id)
@@ -222,7 +222,7 @@ L1:
             ' The current call is held first, then Destination is dialled as the consultation
             ' call.
             Case "SETUPTRANSFER"
-                Rc = CteApi.mtHoldCall(Cmd.Device.AcquireId, Cn1, 19, Id)
+                Rc = CteApi.mtHoldCall(Cmd.Device.AcquireId, Cn1, CteApi.M_HOLD_NORMAL, Id)
                 Rc = CteApi.mtMakeCall(Cmd.Device.AcquireId, Parent, "I", Id)
             Case "UNHOLD"
                 Rc = CteApi.mtUnholdCall(Cmd.Device.AcquireId, Cn1, Id)
