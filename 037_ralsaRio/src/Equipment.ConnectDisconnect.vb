@@ -28,7 +28,7 @@ L1:
 L0:     DealError(Err.Description & " @ Connect_Worker") : Resume Next
 L1:
         Dim i As Integer
-        Dim vSo16Bit(15) As Byte
+        Dim IpAddressBytes(15) As Byte
         Dim sIp As String = m_Config.Value("Ip", "")
         Dim Config As New dbPacket
         i = 0
@@ -38,12 +38,12 @@ L1:
         ' longest that fits.
         If Len(sIp) > 0 Then
             While Len(sIp) > 0
-                vSo16Bit(i) = AscW(sIp)
+                IpAddressBytes(i) = AscW(sIp)
                 sIp = Mid(sIp, 2)
                 i += 1
             End While
-            vSo16Bit(i) = 0
-            CteApi.mlSetIpcNetworkAddress(vSo16Bit(0))
+            IpAddressBytes(i) = 0
+            CteApi.mlSetIpcNetworkAddress(IpAddressBytes(0))
         End If
         Dim Rc As Short
 
