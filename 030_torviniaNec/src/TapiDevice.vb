@@ -190,9 +190,9 @@ PROC_ERR:
 		Select Case UCase(Packet.Value("Command"))
 			Case "ANSWER"
 				nRes = TSPI_lineAnswer(RequestId, nCall, "", 0)
-				' On result &H80000018 a CLEARED event is posted for the call, and the reply
+				' On result LINEERR_INVALCALLHANDLE a CLEARED event is posted for the call, and the reply
 				' becomes NOTAVAILABLE.
-				If nRes = &H80000018 Then gEquipment.PostConnectionEvent(Address, Address & "-" & nCall, "CLEARED", Nothing)
+				If nRes = LINEERR_INVALCALLHANDLE Then gEquipment.PostConnectionEvent(Address, Address & "-" & nCall, "CLEARED", Nothing)
 			Case "CONFERENCECOMPLETE"
 				nRes = TSPI_lineCompleteTransfer(RequestId, nCall, nConsult, 0, nConfCall, 2)
 			Case "DEFLECT"
@@ -200,7 +200,7 @@ PROC_ERR:
 				If nRes = &H8000001C Then
 					GoTo ALL_DONE
 					nRes = TSPI_lineBlindTransfer(RequestId, nCall, sDest, 0)
-				ElseIf nRes = &H80000018 Then
+				ElseIf nRes = LINEERR_INVALCALLHANDLE Then
 					gEquipment.PostConnectionEvent(Address, Address & "-" & nCall, "CLEARED", Nothing)
 				End If
 			Case "DIAL"
@@ -218,7 +218,7 @@ TRUNKED_DIAL:
 				nRes = TSPI_lineDial(RequestId, nCall, sDest, 0)
 			Case "HANGUP"
 				nRes = TSPI_lineDrop(RequestId, nCall, "", 0)
-				If nRes = &H80000018 Then gEquipment.PostConnectionEvent(Address, Address & "-" & nCall, "CLEARED", Nothing)
+				If nRes = LINEERR_INVALCALLHANDLE Then gEquipment.PostConnectionEvent(Address, Address & "-" & nCall, "CLEARED", Nothing)
 			Case "HOLD"
 				If TSPI_lineHold Is Nothing Then GoTo SKIP_HOLD
 				GoTo DO_HOLD
@@ -308,7 +308,7 @@ SKIP_FASTCALL:
 				End If
 
 			Case "TRANSFERBLIND"
-				' When blind transfer is missing or returns &H80000049, a consultation transfer is
+				' When blind transfer is missing or returns LINEERR_OPERATIONUNAVAIL, a consultation transfer is
 				' set up, and the "/" suffix marks the consult record as blind.
 				If TSPI_lineBlindTransfer Is Nothing Then GoTo DO_PICKUP
 DO_BLIND:
@@ -316,7 +316,7 @@ DO_BLIND:
 				sDest = "$000" & Mid(sDest, 2)
 SKIP_TRUNK_BLIND:
 				nRes = TSPI_lineBlindTransfer(RequestId, nCall, sDest, 0)
-				If nRes = &H80000049 Then GoTo DO_PICKUP
+				If nRes = LINEERR_OPERATIONUNAVAIL Then GoTo DO_PICKUP
 			Case "TRANSFERVM"
 				GoTo SKIP_TRANSFERVM
 				Dim pCommand As String = "DCSr" & sDest
@@ -356,7 +356,7 @@ DO_PICKUP:
 				If nRes = &H8000001C Then
 					GoTo DO_ANSWER
 					nRes = TSPI_lineAnswer(RequestId, nCall, "", 0)
-				ElseIf nRes = &H80000018 Then
+				ElseIf nRes = LINEERR_INVALCALLHANDLE Then
 					gEquipment.PostConnectionEvent(Address, Address & "-" & nCall, "CLEARED", Nothing)
 				End If
 DO_ANSWER:
@@ -373,7 +373,7 @@ DO_ANSWER:
 			' consult was calling.
 			Case "TRANSFERCOMPLETESH"
 				sCall = Packet.Value("Consultation", "")
-				nRes = &H80000018
+				nRes = LINEERR_INVALCALLHANDLE
 				Dim nConn As Integer
 				For nConn = 1 To UBound(gEquipment.Connections)
 					If gEquipment.Connections(nConn).Id = sCall Then
@@ -397,7 +397,7 @@ ALL_DONE:
 		If gEquipment.m_Debug >= 5 Then DiagnosticsOutput("ConnRes", Hex(nRes), "", "")
 		' Any non-negative result counts as success.
 		If nRes >= 0 Then aRes = New dbResult("SUCCESS") : Return aRes
-		If nRes = &H80000018 Then aRes = New dbResult("FAILURE", "NOTAVAILABLE") : Return aRes
+		If nRes = LINEERR_INVALCALLHANDLE Then aRes = New dbResult("FAILURE", "NOTAVAILABLE") : Return aRes
 		aRes = New dbResult("FAILURE", "UNDERLYING", "Error: " & Hex(nRes))
 		Return aRes
 
