@@ -1273,7 +1273,7 @@ Err_Handler:
             Threading.Thread.Sleep(1)
 
             Select Case dwMsg
-                Case 500, LINE_REPLY
+                Case LINE_NEWCALL, LINE_REPLY
                     GoTo EndLineEvent
                 Case LINE_CALLINFO
                     sState = "UPDATE"
