@@ -1292,15 +1292,15 @@ Err_Handler:
                     ' unlisted value is ignored.
                     If dwParam1 = 262144 Then PostEquipmentState("DISCONNECTED")
                     Select Case dwParam1
-                        Case 64
+                        Case LINEDEVSTATE_INSERVICE
                             PostDeviceEvent("Update", sDevice, New UCClient.dbValues("State=ONHOOK"))
-                        Case 128
+                        Case LINEDEVSTATE_OUTOFSERVICE
                             PostDeviceEvent("Update", sDevice, New UCClient.dbValues("State=OFFLINE"))
                         Case 1048576
                             PostDeviceEvent("Update", sDevice, New UCClient.dbValues("State=OFFLINE"))
                     End Select
                     GoTo EndLineEvent
-                Case 0
+                Case LINE_ADDRESSSTATE
                     Snapshot(sDevice)
                     GoTo EndLineEvent
                 Case LINE_DEVSPECIFIC
@@ -1331,9 +1331,9 @@ Err_Handler:
                     Select Case dwParam2
                         Case 128
                             oUcCall.Value("Cause") = "BADADDRESS" ' Call Failed, Incorrect Number
-                        Case 131072
+                        Case LINEDISCONNECTMODE_BLOCKED
                             oUcCall.Value("Cause") = "BLOCKED"    ' Extension is Set to Not Receive Calls
-                        Case 32
+                        Case LINEDISCONNECTMODE_BUSY
                             oUcCall.Value("Cause") = "BUSY"       ' Extension Busy
                         Case 512
                             oUcCall.Value("Cause") = "CONGESTION" ' All Trunks are in use
@@ -1347,7 +1347,7 @@ Err_Handler:
                             oUcCall.Value("Cause") = "PICKUP"     ' Extension has been picked up - Call Failed
                         Case 2
                             oUcCall.Value("Cause") = "UNKNOWN"    ' Call failure due to unknown reason
-                        Case 1
+                        Case LINEDISCONNECTMODE_NORMAL
                             ' Extension is on hook, normal hang up
                         Case 16384
                             oUcCall.Value("Cause") = "OUTOFORDER" ' Line out of order
@@ -1376,12 +1376,12 @@ Err_Handler:
                     If dwParam2 = 2 Then sState = "CLEARED"
                 Case LINECALLSTATE_ONHOLD
                     sState = "HELD"
-                Case 2048
+                Case LINECALLSTATE_CONFERENCED
                     sState = "CONFERENCED"
-                Case 4096
+                Case LINECALLSTATE_ONHOLDPENDCONF
                     sState = "HELDXFER"
                     oUcCall.Value("Cause") = "Conference"
-                Case 8192
+                Case LINECALLSTATE_ONHOLDPENDTRANSFER
                     sState = "HELDXFER"
                     oUcCall.Value("Cause") = "Consultation"
                 Case 10001
