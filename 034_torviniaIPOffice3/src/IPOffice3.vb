@@ -42,7 +42,7 @@ Public Module IPOffice3
     Public Function TapiConnect() As dbResult
         ' On any error DealError reports it and Resume Next continues with the following
         ' statement, so one failing step does not stop the rest.
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         Dim status As Integer
         ' DLCommsEvent registers with the literal handle 1, so this value must stay in step with
@@ -67,7 +67,7 @@ Public Module IPOffice3
 
         Return New dbResult("FAILURE", "COMMANDNOTSUPPORTED")
 
-Error_Renamed:
+ErrorHandler:
         DealError(Err.Description & " @ TapiConnect")
         Resume Next
 
@@ -78,14 +78,14 @@ Error_Renamed:
     '------------------------------------------------------------------------
 
     Public Sub TapiDisconnect()
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         If m_DevLinkState <> 0 Then DLClose(1)
         m_DevLinkState = 0
 
         Exit Sub
 
-Error_Renamed:
+ErrorHandler:
         DealError(Err.Description & " @ TapiDisconnect")
         Resume Next
 
@@ -95,7 +95,7 @@ Error_Renamed:
     ' Call back for dev link event, triggered on each socket change
 
     Sub DLCommsEvent(ByVal pbxh As Integer, ByVal comms_state As Integer, ByVal parm1 As Integer)
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         ' comms_state 0 means the link is up, and call records are requested only then; any other
         ' state posts an equipment message instead.
@@ -113,7 +113,7 @@ Error_Renamed:
 
         Exit Sub
 
-Error_Renamed:
+ErrorHandler:
         DealError(Err.Description & " @ DLCommsEvent")
         Resume Next
 
@@ -123,7 +123,7 @@ Error_Renamed:
     ' Call back for call event
 
     Sub CallLogEvent(ByVal pbxh As Integer, ByVal info As String)
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         Dim sCallId As String
         Dim sCallRef As String
@@ -268,7 +268,7 @@ Error_Renamed:
 
         Exit Sub
 
-Error_Renamed:
+ErrorHandler:
         DealError(Err.Description & " @ CallLogEvent")
         Resume Next
 
@@ -280,7 +280,7 @@ Error_Renamed:
     ''' without its marks: for a,|b,c|,d field 2 is b,c and field 3 is d.
     ''' </summary>
     Function dlParam(ByVal sText As String, ByVal iParam As Integer) As Object
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         Dim bQuoted As Boolean
         Dim i As Integer
@@ -313,7 +313,7 @@ Error_Renamed:
 
         Exit Function
 
-Error_Renamed:
+ErrorHandler:
         DealError(Err.Description & "  @  dlParam")
         Resume Next
 
@@ -325,7 +325,7 @@ Error_Renamed:
     '********************************************************
 
     Public Function TapiInit(ByVal sAddress As String) As String
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         Dim sFile As String
 
@@ -354,7 +354,7 @@ Error_Renamed:
 
         Return sFile
 
-Error_Renamed:
+ErrorHandler:
         DealError(Err.Description & " @ TapiInit")
         Resume Next
 
@@ -367,7 +367,7 @@ Error_Renamed:
     Public Function TapiValidateAddress(ByVal iLine As Integer, ByRef sAddress As String, ByRef sName As String) As String
         ' sAddress and sName are ByRef, so the caller's values are replaced; every address is
         ' reported as EXT.
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
         ' no name for now
 
         sAddress = DigitsOnly(sAddress, False)
@@ -375,7 +375,7 @@ Error_Renamed:
 
         Return "EXT"    ' default to on premis line 
 
-Error_Renamed:
+ErrorHandler:
         DealError(Err.Description & " @ TapiValidateAddress")
         Resume Next
 
@@ -390,7 +390,7 @@ Error_Renamed:
     End Sub
 
     Public Sub DevSpecific(ByVal htLine As Integer, ByVal htCall As Integer, ByVal dwMsg As Integer, ByVal dwParam1 As Integer, ByVal dwParam2 As Integer, ByVal dwParam3 As Integer)
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         ' Only this exact trio of values is taken as a reset; all other messages are ignored.
         If (htLine = -1) And (htCall = -2) And (dwMsg = -3) Then
@@ -402,7 +402,7 @@ Error_Renamed:
 
         Exit Sub
 
-Error_Renamed:
+ErrorHandler:
         DealError(Err.Description & "  @  IPOffice3.DevSpecific")
         Resume Next
 
@@ -414,7 +414,7 @@ Error_Renamed:
     ''' + 0 = 111, giving oo; z alone is 135, moved to 39.
     ''' </summary>
     Function EncryptPassword(ByVal sText As String) As String
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         Dim i As Integer, c As Integer, e As String
 
@@ -439,7 +439,7 @@ Error_Renamed:
 
         Exit Function
 
-Error_Renamed:
+ErrorHandler:
         DealError(Err.Description & "  @  IPOffice3.EncryptPassword")
         Resume Next
 
