@@ -1415,49 +1415,49 @@ L1:
             Case LINE_CALLSTATE
                 ' State change of a call.
                 Select Case dwParam1
-                    Case 16384 ' Disconnected
+                    Case LINECALLSTATE_DISCONNECTED
                         sState = "DISCONNECTED"
-                    Case 1 ' Idle
+                    Case LINECALLSTATE_IDLE
                         sState = "CLEARED"
-                    Case 2 ' Offering
+                    Case LINECALLSTATE_OFFERING
                         sState = "RINGING"
                     ' Accepted and special-info states leave sState empty, which posts an Update
                     ' that keeps the stored state.
-                    Case 4 ' Accepted
-                    Case 8 ' Dial tone
+                    Case LINECALLSTATE_ACCEPTED
+                    Case LINECALLSTATE_DIALTONE
                         sState = "DIALTONE"
                         ' Dial the pending transfer destination on the consultation call
                         If hDevice = tDev.hMakeCall Then
                             e = lineDial(hDevice, tDev.xferDest, 0)
                         End If
-                    Case 16 ' Dialing
+                    Case LINECALLSTATE_DIALING
                         sState = "DIALING"
-                    Case 32 ' Ringback
+                    Case LINECALLSTATE_RINGBACK
                         sState = "RINGBACK"
-                    Case 64 ' Busy
+                    Case LINECALLSTATE_BUSY
                         sState = "BUSY"
                     Case 128 ' Special info
-                    Case 256 ' Connected
+                    Case LINECALLSTATE_CONNECTED
                         sState = "CONNECTED"
                         ' A CONNECTED state with bit 2 of dwParam2 set is reported as CLEARED.
                         If dwParam2 And 2 Then
                             sState = "CLEARED"
                         End If
 
-                    Case 512 ' Proceeding
+                    Case LINECALLSTATE_PROCEEDING
                         sState = "NETWORK"
-                    Case 1024 ' On hold
+                    Case LINECALLSTATE_ONHOLD
                         sState = "HELD"
 
-                    Case 2048 ' Conferenced
+                    Case LINECALLSTATE_CONFERENCED
                         sState = "CONFERENCED"
-                    Case 4096 ' On hold pending transfer
+                    Case LINECALLSTATE_ONHOLDPENDCONF
                         sState = "HELDXFER"
                         Vars.Value("Cause") = "Conference"
-                    Case 8192 ' On hold pending conference
+                    Case LINECALLSTATE_ONHOLDPENDTRANSFER
                         sState = "HELDXFER"
                         Vars.Value("Cause") = "Consultation"
-                    Case 32768 ' Unknown
+                    Case LINECALLSTATE_UNKNOWN
                         sState = "Unknown"
                         If gPbxType = "NEC" Then
                             ' NEC needs to know that the connection has gone
@@ -1507,7 +1507,7 @@ L1:
 
             Case LINE_CALLINFO
                 Select Case dwParam1
-                    Case 2048, 4096, 8192
+                    Case LINECALLINFOSTATE_NUMOWNERINCR, LINECALLINFOSTATE_NUMOWNERDECR, LINECALLINFOSTATE_NUMMONITORS
                         GoTo Finished
                 End Select
                 Vars = GetCallInfo(hDevice, Ext)
@@ -1552,12 +1552,12 @@ L1:
                 Vars.Value("Event") = "AgentState"
                 Vars.Value("Agent") = "A" & Ext
                 Select Case dwParam3 ' Can be one of LINEAGENTSTATUS_xxx (tapi.h)
-                    Case 1 'LINEAGENTSTATUS_LOGGEDOFF
+                    Case LINEAGENTSTATE_LOGGEDOFF
                         Vars.Value("State") = "LOGGEDOUT"
-                    Case 2 'LINEAGENTSTATUS_NOTREADY
+                    Case LINEAGENTSTATE_NOTREADY
                         Vars.Value("State") = "WRAPUP"
                         Vars.Value("Reason") = "NotReady"
-                    Case 4 'LINEAGENTSTATUS_READY
+                    Case LINEAGENTSTATE_READY
                         Vars.Value("State") = "AVAILABLE"
                     Case 8 'LINEAGENTSTATUS_BUSYACD
                         Vars.Value("State") = "BUSY"
@@ -1588,9 +1588,9 @@ L1:
                     If dwParam1 = 131072 Then Vars.Value("Event") = "Snapshot"
                 End If
                 Select Case dwParam1
-                    Case 64 ' In service
+                    Case LINEDEVSTATE_INSERVICE
                         PostDeviceEvent("Update", Ext, New dbValues("State=ONHOOK"))
-                    Case 128 ' Out of service
+                    Case LINEDEVSTATE_OUTOFSERVICE
                         PostDeviceEvent("Update", Ext, New dbValues("State=OFFLINE"))
                     Case 262144 ' Reinitialize
                         Vars.Value("Event") = "PbxReinit"
