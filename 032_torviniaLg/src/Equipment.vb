@@ -1179,7 +1179,7 @@ alles_fout:
         If m_Debug > 1 Then Common.DiagnosticsOutput(String.Format("MasterLineEvent: Device={0}, htLine={1}, htCall={2}, dwMsg={3}, dwParam1={4}, dwParam2={5}, dwParam3={6}", Dev, CInt(htLine), CInt(htCall), CInt(dwMsg), CInt(dwParam1), CInt(dwParam2), CInt(dwParam3)), "", "", "")
 
         Select Case dwMsg
-            Case 8
+            Case LINE_LINEDEVSTATE
             Case LINE_REMOVE
                 If Len(Dev) = 0 Then Exit Sub
                 t = GetDevice(Dev)
@@ -1189,7 +1189,7 @@ alles_fout:
                 t.Close()
                 PostDeviceEvent("Update", Dev, New UCClient.dbValues("State=OFFLINE"))
 
-            Case 12
+            Case LINE_REPLY
 
             Case LINE_CREATE
                 ' A created line takes the next free index, m_NumLines before the increment, and
@@ -1293,7 +1293,7 @@ alles_fout:
             ' Device-state values are compared as whole values, so a value combining several of
             ' them matches none of these cases.
             Select Case Line_State
-                Case 500, 12
+                Case LINE_NEWCALL, LINE_REPLY
                 Case LINE_CLOSE
                     Dim Dev As TapiDevice
                     Dev = GetDevice(sDevice, False) : Dev.Close()
@@ -1301,7 +1301,7 @@ alles_fout:
                 Case LINE_LINEDEVSTATE
                     If Line_StateA = 262144 Then
                         PostEquipmentState("DISCONNECTED")
-                    ElseIf Line_StateA = 128 And False Then
+                    ElseIf Line_StateA = LINEDEVSTATE_OUTOFSERVICE And False Then
                         Static dtLastOutOfService As Date = Nothing
                         Static iOutOfServiceCount As Integer = 0
                         If DateDiff(DateInterval.Second, dtLastOutOfService, Now) < 2 Then
@@ -1318,9 +1318,9 @@ alles_fout:
                         Snapshot(sDevice)
                     End If
                     Select Case Line_StateA
-                        Case 64
+                        Case LINEDEVSTATE_INSERVICE
                             PostDeviceEvent("Update", sDevice, New UCClient.dbValues("State=ONHOOK"))
-                        Case 128
+                        Case LINEDEVSTATE_OUTOFSERVICE
                             PostDeviceEvent("Update", sDevice, New UCClient.dbValues("State=OFFLINE"))
                         Case 1048576
                             PostDeviceEvent("Update", sDevice, New UCClient.dbValues("State=OFFLINE"))
@@ -1356,15 +1356,15 @@ alles_fout:
                                 sConn = "DISCONNECTED"
                                 Select Case Line_StateB
                                     Case 128 : Pkt.Value("Cause") = "BADADDRESS"
-                                    Case 131072 : Pkt.Value("Cause") = "BLOCKED"
-                                    Case 32 : Pkt.Value("Cause") = "BUSY"
+                                    Case LINEDISCONNECTMODE_BLOCKED : Pkt.Value("Cause") = "BLOCKED"
+                                    Case LINEDISCONNECTMODE_BUSY : Pkt.Value("Cause") = "BUSY"
                                     Case 512 : Pkt.Value("Cause") = "CONGESTION"
                                     Case 1024 : Pkt.Value("Cause") = "INCOMPATIBLE"
                                     Case 64 : Pkt.Value("Cause") = "NOANSWER"
                                     Case 4096 : Pkt.Value("Cause") = "NODIALTONE"
                                     Case 8 : Pkt.Value("Cause") = "PICKUP"
                                     Case 2 : Pkt.Value("Cause") = "UNKNOWN"
-                                    Case 1
+                                    Case LINEDISCONNECTMODE_NORMAL
                                     Case 16384 : Pkt.Value("Cause") = "OUTOFORDER"
                                     ' Line_StateB 1 sets no cause. Any unlisted value is passed on
                                     ' as a number, e.g. 256 becomes "REASON-256".
@@ -1391,7 +1391,7 @@ alles_fout:
                             Case LINECALLSTATE_RINGBACK
                                 sConn = "RINGBACK"
 
-                            Case 64 : sConn = "BUSY"
+                            Case LINECALLSTATE_BUSY : sConn = "BUSY"
                             Case LINECALLSTATE_CONNECTED
                                 sConn = "CONNECTED"
                                 Dim ConnA As Connection
@@ -1417,14 +1417,14 @@ alles_fout:
                                     End If
                                 End If
 
-                            Case 1024 : sConn = "HELD"
-                            Case 2048 : sConn = "CONFERENCED"
-                            Case 4096 : sConn = "HELDXFER"
+                            Case LINECALLSTATE_ONHOLD : sConn = "HELD"
+                            Case LINECALLSTATE_CONFERENCED : sConn = "CONFERENCED"
+                            Case LINECALLSTATE_ONHOLDPENDCONF : sConn = "HELDXFER"
                                 Pkt.Value("Cause") = "Conference"
-                            Case 8192 : sConn = "HELDXFER"
+                            Case LINECALLSTATE_ONHOLDPENDTRANSFER : sConn = "HELDXFER"
                                 Pkt.Value("Cause") = "Consultation"
                             Case 10001 : sConn = "RINGING"
-                            Case 32768 : sConn = "UNKNOWN"
+                            Case LINECALLSTATE_UNKNOWN : sConn = "UNKNOWN"
                             Case 1073742080 : sConn = "CONNECTED"
                             ' Call states not listed produce no event; Exit Sub also releases
                             ' mrSync.
@@ -1676,7 +1676,7 @@ alles_fout:
         End If
 
         If Line_Info.dwCalledIDOffset > 0 Then
-            If (False And (Line_Status.dwCallState = 8 Or Line_Status.dwCallState = 16)) = False Then
+            If (False And (Line_Status.dwCallState = LINECALLSTATE_DIALTONE Or Line_Status.dwCallState = LINECALLSTATE_DIALING)) = False Then
                 Pkt.Value("CalledTel") = getCallText(Line_Info.Text, Line_Info.dwCalledIDOffset - lInfoBase, Line_Info.dwCalledIDSize)
             End If
         End If
