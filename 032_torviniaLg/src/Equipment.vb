@@ -1171,12 +1171,12 @@ alles_fout:
     ''' </summary>
     Public Sub MasterLineEvent(ByVal htLine As Integer, ByVal htCall As Integer, ByVal dwMsg As Integer, ByVal dwParam1 As Integer, ByVal dwParam2 As Integer, ByVal dwParam3 As Integer)
         On Error GoTo alles_fout
-        Dim Dev As String = m_Directory.Value("Ind" & CInt(htLine))
+        Dim Dev As String = m_Directory.Value("Ind" & htLine)
         Dim t As TapiDevice
         Dim NewIndex As Integer
         Dim ret As Integer
 
-        If m_Debug > 1 Then Common.DiagnosticsOutput(String.Format("MasterLineEvent: Device={0}, htLine={1}, htCall={2}, dwMsg={3}, dwParam1={4}, dwParam2={5}, dwParam3={6}", Dev, CInt(htLine), CInt(htCall), CInt(dwMsg), CInt(dwParam1), CInt(dwParam2), CInt(dwParam3)), "", "", "")
+        If m_Debug > 1 Then Common.DiagnosticsOutput(String.Format("MasterLineEvent: Device={0}, htLine={1}, htCall={2}, dwMsg={3}, dwParam1={4}, dwParam2={5}, dwParam3={6}", Dev, htLine, htCall, dwMsg, dwParam1, dwParam2, dwParam3), "", "", "")
 
         Select Case dwMsg
             Case LINE_LINEDEVSTATE
