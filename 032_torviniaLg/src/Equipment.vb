@@ -134,7 +134,7 @@ alles_fout:
 
         Dim Dwn() As Byte
         Dim MyEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
-        Dim sHuh As String = ""
+        Dim sHtml As String = ""
 
         Dwn = System.Text.Encoding.UTF8.GetBytes("IPKTS=50&PWD=RD&PASSWORD=" & m_Config.Value("Password", Nothing))
         Dim wrq As HttpWebRequest = WebRequest.Create("http://" & m_Config.Value("Ip", Nothing) & "/systempwd.htm")
@@ -149,7 +149,7 @@ alles_fout:
         Dim sr As StreamReader
         If Not wrs Is Nothing Then
             sr = New StreamReader(wrs.GetResponseStream(), MyEncoding)
-            sHuh = sr.ReadToEnd()
+            sHtml = sr.ReadToEnd()
             sr.Close()
         End If
         wrs.Close()
@@ -167,13 +167,13 @@ alles_fout:
         wrs = wrq.GetResponse()
         If Not wrs Is Nothing Then
             sr = New StreamReader(wrs.GetResponseStream(), MyEncoding)
-            sHuh = sr.ReadToEnd()
+            sHtml = sr.ReadToEnd()
             sr.Close()
         End If
         wrs.Close()
 
         Dim iDoc1 As IHTMLDocument2 = New HTMLDocumentClass
-        iDoc1.write(sHuh)
+        iDoc1.write(sHtml)
         iDoc1.close()
 
         Dim Table1 As IHTMLTable = iDoc1.all.item("rsTable")
