@@ -132,18 +132,18 @@ alles_fout:
 
         If Len(m_Config.Value("Password", Nothing)) = 0 Then Exit Sub
 
-        Dim Dwn() As Byte
+        Dim bPostData() As Byte
         Dim MyEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
         Dim sHtml As String = ""
 
-        Dwn = System.Text.Encoding.UTF8.GetBytes("IPKTS=50&PWD=RD&PASSWORD=" & m_Config.Value("Password", Nothing))
+        bPostData = System.Text.Encoding.UTF8.GetBytes("IPKTS=50&PWD=RD&PASSWORD=" & m_Config.Value("Password", Nothing))
         Dim wrq As HttpWebRequest = WebRequest.Create("http://" & m_Config.Value("Ip", Nothing) & "/systempwd.htm")
         wrq.Method = "POST"
         wrq.ContentType = "application/x-www-form-urlencoded"
-        wrq.ContentLength = Dwn.Length
+        wrq.ContentLength = bPostData.Length
         Dim swr As Stream = wrq.GetRequestStream()
         If swr Is Nothing Then Exit Sub
-        swr.Write(Dwn, 0, Dwn.Length)
+        swr.Write(bPostData, 0, bPostData.Length)
         swr.Close()
         Dim wrs As HttpWebResponse = wrq.GetResponse()
         Dim sr As StreamReader
@@ -154,15 +154,15 @@ alles_fout:
         End If
         wrs.Close()
 
-        Dwn = System.Text.Encoding.UTF8.GetBytes("IPKTS=2&RD=124")
+        bPostData = System.Text.Encoding.UTF8.GetBytes("IPKTS=2&RD=124")
 
         wrq = WebRequest.Create("http://" & m_Config.Value("Ip", Nothing) & "/admmenu.htm")
         wrq.Method = "POST"
         wrq.ContentType = "application/x-www-form-urlencoded"
-        wrq.ContentLength = Dwn.Length
+        wrq.ContentLength = bPostData.Length
         swr = wrq.GetRequestStream()
         If swr Is Nothing Then Exit Sub
-        swr.Write(Dwn, 0, Dwn.Length)
+        swr.Write(bPostData, 0, bPostData.Length)
         swr.Close()
         wrs = wrq.GetResponse()
         If Not wrs Is Nothing Then
