@@ -871,10 +871,10 @@ ErrorHandler:
 	Public Sub PostConnectionEvent(ByVal sDevice As String, ByVal sOther As String, ByVal sState As String, ByVal sOtherState As String, ByVal xVals As dbPacket)
 		On Error GoTo ErrorHandler
 		Dim iDev As Boolean = IsTrunk(sDevice)
-		Dim iOthr As Boolean = IsTrunk(sOther)
+		Dim bOtherIsTrunk As Boolean = IsTrunk(sOther)
 
 
-		If iOthr Then xVals.Value("Call") = sOther
+		If bOtherIsTrunk Then xVals.Value("Call") = sOther
 
 		xVals.Value("PreviousConnection") = sDevice & "-"
 		If sState = "RINGBACK" Then
@@ -894,11 +894,11 @@ NoOtherEvent:
 		If Len(sOtherState) = 0 Then Exit Sub
 
 
-		If iOthr Then xVals.Value("Trunk") = sOther
+		If bOtherIsTrunk Then xVals.Value("Trunk") = sOther
 
 		xVals.Value("PreviousConnection") = sOther & "-"
 		' Post an event for the connection to sOther
-		PostConnectionEvent(sOther, sOther & "-" & IIf(iOthr, "", sDevice), sOtherState, xVals)
+		PostConnectionEvent(sOther, sOther & "-" & IIf(bOtherIsTrunk, "", sDevice), sOtherState, xVals)
 		Exit Sub
 ErrorHandler:
 		DealError(Err.Description & " @ PostConnectionEvent2")
