@@ -870,7 +870,7 @@ ErrorHandler:
 
 	Public Sub PostConnectionEvent(ByVal sDevice As String, ByVal sOther As String, ByVal sState As String, ByVal sOtherState As String, ByVal xVals As dbPacket)
 		On Error GoTo ErrorHandler
-		Dim iDev As Boolean = IsTrunk(sDevice)
+		Dim bDeviceIsTrunk As Boolean = IsTrunk(sDevice)
 		Dim bOtherIsTrunk As Boolean = IsTrunk(sOther)
 
 
@@ -883,11 +883,11 @@ ErrorHandler:
 		End If
 
 		'Post an event for the connection to sDevice
-		PostConnectionEvent(sDevice, sDevice & "-" & IIf(iDev, "", sOther), sState, xVals)
+		PostConnectionEvent(sDevice, sDevice & "-" & IIf(bDeviceIsTrunk, "", sOther), sState, xVals)
 NoOtherEvent:
 
 		'For all calls, remove virtual connection unless it is to trunk or network
-		If Len(sOther) > 0 And Not iDev Then
+		If Len(sOther) > 0 And Not bDeviceIsTrunk Then
 			PostConnectionEvent(sDevice, sDevice & "-", "CLEARED", Nothing)
 		End If
 
