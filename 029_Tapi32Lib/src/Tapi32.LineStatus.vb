@@ -12,7 +12,7 @@ Partial Public Class Tapi32
 
         oD = FetchObject(HLine)
         If (oD Is Nothing) Then
-            Return -2147483605
+            Return LINEERR_INVALLINEHANDLE
         End If
         Dim fwdvalue As String = oD.oObject.Value("ForwardState")
         Dim dndvalue As String = oD.oObject.Value("DndState")
@@ -58,7 +58,7 @@ Partial Public Class Tapi32
             ' As in the other getters, the needed size is reported 1000 bytes above the real need:
             ' 64 becomes 1064.
             Marshal.WriteInt32(lpAddressStatus + 4, laddrSt.dwUsedSize + 1000)
-            lineGetAddressStatus = -2147483571
+            lineGetAddressStatus = LINEERR_STRUCTURETOOSMALL
         End If
         Exit Function
 errbut:
@@ -75,7 +75,7 @@ errbut:
 
         oD = FetchObject(hLine)
         If (oD Is Nothing) Then
-            Return -2147483605
+            Return LINEERR_INVALLINEHANDLE
         End If
         DebugOutput(1, oD.oObject.DebugOutput(""))
         Dim ec As String = UCase(oD.oObject.Value("AgentState"))
@@ -96,13 +96,13 @@ errbut:
         ' 256.
         Select Case ec
             Case "AVAILABLE"
-                status.dwState = 4
+                status.dwState = LINEAGENTSTATE_READY
             Case "BREAK"
-                status.dwState = 2
+                status.dwState = LINEAGENTSTATE_NOTREADY
             Case "BUSY"
                 status.dwState = 8
             Case "LOGGEDOUT"
-                status.dwState = 1
+                status.dwState = LINEAGENTSTATE_LOGGEDOFF
             Case "WRAPUP"
                 status.dwState = 128
             Case Else
@@ -123,7 +123,7 @@ errbut:
         Else
             DebugOutput(1, "Structure too small: lineGetAgentStatus - Given: {0}, Needed: {1}", dwStructSize, status.dwUsedSize)
             Marshal.WriteInt32(lpAgentStatus + 4, status.dwUsedSize + 1000)
-            lineGetAgentStatus = -2147483571
+            lineGetAgentStatus = LINEERR_STRUCTURETOOSMALL
         End If
         Exit Function
 errbut:
@@ -136,11 +136,11 @@ errbut:
         Dim oD As Tapi32.TapiObject
         oD = FetchObject(hCall)
         If (oD Is Nothing) Then
-            Return -2147483624
+            Return LINEERR_INVALCALLHANDLE
         End If
         Dim oO = oD.oObject
         If (oO Is Nothing) Then
-            Return -2147483575
+            Return LINEERR_OPERATIONUNAVAIL
         End If
         ' Caller 
 
@@ -241,14 +241,14 @@ errbut:
         Select Case UCase(oO.value("Call\Reason"))
             Case "TRANSFER"
                 ' Same as blind if no specific flag for consultative specified in ucweb
-                lInfo.dwReason = 256
+                lInfo.dwReason = LINECALLREASON_TRANSFER
                 DebugOutput(1, "Transferred: {0}", hCall)
             Case "PICKUP"
-                lInfo.dwReason = 16
+                lInfo.dwReason = LINECALLREASON_PICKUP
             Case "REDIRECT"
-                lInfo.dwReason = 64
+                lInfo.dwReason = LINECALLREASON_REDIRECT
             Case Else
-                lInfo.dwReason = 1
+                lInfo.dwReason = LINECALLREASON_DIRECT
         End Select
         ' Oak reads the direction from the call packet instead of the top-level value.
         If m_Special = specialOak Then
@@ -260,21 +260,21 @@ errbut:
         ' incoming ones.
         Select Case direction
             Case "O"
-                lInfo.dwOrigin = 1
+                lInfo.dwOrigin = LINECALLORIGIN_OUTBOUND
                 peer = calledNumber
                 peerName = calledName
             Case "I"
                 lInfo.dwOrigin = 128
                 ' A missing External flag reads as "0", so the call counts as internal.
                 If (Val(oO.value("Call\External", "0")) = 0) Then
-                    lInfo.dwOrigin = 2
+                    lInfo.dwOrigin = LINECALLORIGIN_INTERNAL
                 Else
-                    lInfo.dwOrigin = 4
+                    lInfo.dwOrigin = LINECALLORIGIN_EXTERNAL
                 End If
                 peer = callerNumber
                 peerName = callerName
             Case "N"
-                lInfo.dwOrigin = 2
+                lInfo.dwOrigin = LINECALLORIGIN_INTERNAL
                 ' For internal calls the peer is whichever party is not the connected number.
                 If callerNumber = connectedNumber Then
                     peer = calledNumber
@@ -287,11 +287,11 @@ errbut:
                 ' With no direction, the call counts as incoming only when the called number
                 ' equals a non-empty connected number.
                 If Len(connectedNumber) > 0 AndAlso calledNumber = connectedNumber Then
-                    lInfo.dwOrigin = 4
+                    lInfo.dwOrigin = LINECALLORIGIN_EXTERNAL
                     peer = callerNumber
                     peerName = callerName
                 Else
-                    lInfo.dwOrigin = 1
+                    lInfo.dwOrigin = LINECALLORIGIN_OUTBOUND
                     peer = calledNumber
                     peerName = calledName
                 End If
@@ -346,7 +346,7 @@ errbut:
             If m_Special = specialTSP Then
                 Return 0
             Else
-                lineGetCallInfo = -2147483571
+                lineGetCallInfo = LINEERR_STRUCTURETOOSMALL
             End If
         End If
         Exit Function
@@ -363,7 +363,7 @@ errbut:
         oD = FetchObject(hCall)
         DebugOutput(1, "lineGetCallStatusFetchE: {0}", hCall & "," & lpCallStatus.ToString())
         If (oD Is Nothing) Then
-            Return -2147483624
+            Return LINEERR_INVALCALLHANDLE
         End If
         Dim dwStructSize As Integer
         If lpCallStatus <> 0 Then
@@ -390,7 +390,7 @@ errbut:
             DebugOutput(1, "Structure too small: lineGetCallStatus - Given: {0}, Needed: {1}", dwStructSize, sInfo.dwUsedSize)
             Marshal.WriteInt32(lpCallStatus + 4, sInfo.dwUsedSize + 1000)
 
-            lineGetCallStatus = -2147483571
+            lineGetCallStatus = LINEERR_STRUCTURETOOSMALL
         End If
         Exit Function
 errbut:
