@@ -211,7 +211,7 @@ Partial Public Class Tapi32
             ' Devices are only reported when at least 1 real device is available (not the app pseudo devices!)
             If m_Special = specialADP AndAlso _
                 m_DeviceList(0).Id = "ffffffff-ffff-ffff-ffff-ffffffffffff" Then
-                Return &H80000049
+                Return LINEERR_OPERATIONUNAVAIL
             End If
 
             Marshal.WriteInt32(New IntPtr(lpdwNumDevs), Me.m_DeviceList.Length)
@@ -310,12 +310,12 @@ HandleError:
 
         Dim oData As New UCClient.dbPacket
         If oDev Is Nothing Then
-            Return &H8000002B
+            Return LINEERR_INVALLINEHANDLE
         End If
 
         ' An empty destination is rejected before any connection object is created.
         If Len(lpszDestAddress) = 0 Then
-            Return &H80000032
+            Return LINEERR_INVALPARAM
         End If
 
         ConnID = GetGuid(False)
@@ -381,7 +381,7 @@ HandleError:
 
 HandleError:
         HandleError("Tapi32.lineMakeCall", Err)
-        Return &H80000048
+        Return LINEERR_OPERATIONFAILED
     End Function
 
     Public Sub lineMakeCall2(ByVal state As Object)
@@ -514,7 +514,7 @@ HandleError:
         Dim oDev As UCClient.dbPacket
         oDev = GetDeviceFromIndex(dwDeviceID)
         If oDev Is Nothing OrElse Not oDev.Valid Then
-            Return &H80000002
+            Return LINEERR_BADDEVICEID
         End If
 
         ' The seat is counted before the server is asked. The request is for the new total, not
@@ -560,7 +560,7 @@ HandleError:
         End If
 
         If lLine < 0 Then
-            Return &H80000048
+            Return LINEERR_OPERATIONFAILED
         End If
 
         ' For FullTSP the callback instance is kept on the line, to be used as its TSP handle.
