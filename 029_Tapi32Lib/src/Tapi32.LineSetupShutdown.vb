@@ -641,7 +641,7 @@ Err_Handler:
 
     Public Function Unsupported(ByVal sText As String) As Integer
         DebugOutput(1, "Unsupported: {0}", sText)
-        Return -2147483575
+        Return LINEERR_OPERATIONUNAVAIL
     End Function
 
     Private Sub m_Entities_Updated(ByVal sEntityId As String, ByVal _Entity As UCClient.Entity, ByVal sChanges As String) Handles m_Entities.Updated
