@@ -1196,23 +1196,23 @@ L1:
             Case "ANSWER"
                 ' The call privilege is raised before every operation. Its result is not checked,
                 ' and only the operation's return value decides the result.
-                lineSetCallPrivilege(hDevice, 4)
+                lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
                 meth = lineAnswer(hDevice, 0, 0)
-                If meth = &H80000018 Then TestDeleteCall(hDevice, Packet.Value("Device"), meth)
+                If meth = LINEERR_INVALCALLHANDLE Then TestDeleteCall(hDevice, Packet.Value("Device"), meth)
             Case "CONFERENCECOMPLETE"
 
             Case "DEFLECT"
-                lineSetCallPrivilege(hDevice, 4)
+                lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
                 meth = lineRedirect(hDevice, sDest, 0)
-                If meth = &H80000018 Then TestDeleteCall(hDevice, Packet.Value("Device"), meth)
+                If meth = LINEERR_INVALCALLHANDLE Then TestDeleteCall(hDevice, Packet.Value("Device"), meth)
             Case "HANGUP"
-                lineSetCallPrivilege(hDevice, 4)
+                lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
                 meth = lineDrop(hDevice, 0, 0)
-                If meth = &H80000018 Then TestDeleteCall(hDevice, Packet.Value("Device"), meth)
+                If meth = LINEERR_INVALCALLHANDLE Then TestDeleteCall(hDevice, Packet.Value("Device"), meth)
             Case "HOLD"
-                lineSetCallPrivilege(hDevice, 4)
+                lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
                 meth = lineHold(hDevice)
-                If meth = &H80000018 Then TestDeleteCall(hDevice, Packet.Value("Device"), meth)
+                If meth = LINEERR_INVALCALLHANDLE Then TestDeleteCall(hDevice, Packet.Value("Device"), meth)
 
             Case "MAKECALL", "FEATURE"
                 tDev = GetDevice(Packet.Value("Device"))
@@ -1233,19 +1233,19 @@ L1:
             Case "PICKUP"
                 Return New dbResult("FAILURE", "COMMANDNOTSUPPORTED")
             Case "TRANSFERCANCEL"
-                lineSetCallPrivilege(hConsultation, 4)
+                lineSetCallPrivilege(hConsultation, LINECALLPRIVILEGE_OWNER)
                 If hConsultation <> hDevice Then
                     meth = lineDrop(hConsultation, 0, 0)
                 End If
 
                 ' Aastra leaves the original call held when a transfer is cancelled.
                 If gPbxType <> "Aastra" Then
-                    lineSetCallPrivilege(hDevice, 4)
+                    lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
                     meth = lineUnhold(hDevice)
                 End If
                 ' meth holds whichever operation ran last, which is the unhold, or the drop on
                 ' Aastra.
-                If meth = &H80000018 Then TestDeleteCall(If(gPbxType <> "Aastra", hDevice, hConsultation), Packet.Value("Device"), meth)
+                If meth = LINEERR_INVALCALLHANDLE Then TestDeleteCall(If(gPbxType <> "Aastra", hDevice, hConsultation), Packet.Value("Device"), meth)
             Case "SETUPTRANSFER"
                 ' Put the call on hold and get a consultation call
                 ' on which the transfer destination is dialled
@@ -1253,41 +1253,41 @@ L1:
                 If tDev2 Is Nothing Then Return New dbResult("FAILURE", "NOENTITY")
                 If tDev2.hLine = 0 Then Return New dbResult("FAILURE", "NOSESSION")
 
-                lineSetCallPrivilege(hDevice, 4)
+                lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
                 meth = lineSetupTransfer(hDevice, tDev2.hMakeCall, 0)
                 ' A positive result is an asynchronous request id. The destination is kept only
                 ' when the request was accepted, and is dialled later when the consultation call
                 ' reaches dial tone.
                 If meth > 0 Then tDev2.xferDest = sDest
-                If meth = &H80000018 Then
+                If meth = LINEERR_INVALCALLHANDLE Then
                     TestDeleteCall(hDevice, Packet.Value("Device"), meth)
                 End If
             Case "UNHOLD"
-                lineSetCallPrivilege(hDevice, 4)
+                lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
                 meth = lineUnhold(hDevice)
-                If meth = &H80000018 Then
+                If meth = LINEERR_INVALCALLHANDLE Then
                     TestDeleteCall(hDevice, Packet.Value("Device"), meth)
                 End If
             Case "SENDMESSAGE"
             Case "SENDDTMF"
                 ' Send key tones representing digits from
                 ' 0-9, #, *, A-D.
-                lineSetCallPrivilege(hDevice, 4)
+                lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
                 meth = lineGenerateDigits(hDevice, 2, Packet.Value("DTMF"), 0)
-                If meth = &H80000018 Then
+                If meth = LINEERR_INVALCALLHANDLE Then
                     TestDeleteCall(hDevice, Packet.Value("Device"), meth)
                 End If
             Case "TRANSFERBLIND"
-                lineSetCallPrivilege(hDevice, 4)
+                lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
                 meth = lineBlindTransfer(hDevice, sDest, 0)
-                If meth = &H80000018 Then
+                If meth = LINEERR_INVALCALLHANDLE Then
                     TestDeleteCall(hDevice, Packet.Value("Device"), meth)
                 End If
             Case "TRANSFERCOMPLETE"
-                lineSetCallPrivilege(hDevice, 4)
-                lineSetCallPrivilege(hConsultation, 4)
+                lineSetCallPrivilege(hDevice, LINECALLPRIVILEGE_OWNER)
+                lineSetCallPrivilege(hConsultation, LINECALLPRIVILEGE_OWNER)
                 meth = lineCompleteTransfer(hDevice, hConsultation, hConference, 1)
-                If meth = &H80000018 Then
+                If meth = LINEERR_INVALCALLHANDLE Then
                     TestDeleteCall(hDevice, Packet.Value("Device"), meth)
                     TestDeleteCall(hConsultation, Packet.Value("Device"), meth)
                 End If
@@ -1899,7 +1899,7 @@ L0:     DealError(Err.Description & " @ TestDeleteCall") : Resume Next
 L1:
         Select Case errcode
             ' Send cleared event if the operation is not available on the call
-            Case &H80000018
+            Case LINEERR_INVALCALLHANDLE
                 PostConnectionEvent(Ext, hDevice, "CLEARED")
         End Select
     End Sub
