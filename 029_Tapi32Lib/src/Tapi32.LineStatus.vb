@@ -138,32 +138,32 @@ errbut:
         If (oD Is Nothing) Then
             Return LINEERR_INVALCALLHANDLE
         End If
-        Dim oO = oD.oObject
-        If (oO Is Nothing) Then
+        Dim oConnection = oD.oObject
+        If (oConnection Is Nothing) Then
             Return LINEERR_OPERATIONUNAVAIL
         End If
         ' Caller 
 
-        Dim callerNumber As String = oO.value("Call\CallerContact\Tel")
-        Dim callerName As String = oO.value("Call\CallerContact\DisplayName")
+        Dim callerNumber As String = oConnection.value("Call\CallerContact\Tel")
+        Dim callerName As String = oConnection.value("Call\CallerContact\DisplayName")
         ' Called 
-        Dim calledNumber As String = oO.value("Call\CalledContact\Tel")
-        Dim calledName As String = oO.value("Call\CalledContact\DisplayName")
+        Dim calledNumber As String = oConnection.value("Call\CalledContact\Tel")
+        Dim calledName As String = oConnection.value("Call\CalledContact\DisplayName")
         ' ADP and Rander get no names. Every other mode prefers the literal called number and
         ' falls back to Tel when it is absent.
         If (m_Special = specialADP) Or (m_Special = specialRander) Then
             callerName = ""
             calledName = ""
         Else
-            calledNumber = oO.value("Call\CalledContact\LiteralTel", calledNumber)
+            calledNumber = oConnection.value("Call\CalledContact\LiteralTel", calledNumber)
         End If
         ' Connected
-        Dim connectedNumber As String = oO.value("Contact\Tel")
-        Dim connectedName As String = oO.value("Contact\DisplayName")
+        Dim connectedNumber As String = oConnection.value("Contact\Tel")
+        Dim connectedName As String = oConnection.value("Contact\DisplayName")
         If m_Special = specialDivalto Then
 
             ' Reformat Numbers
-            Dim dev As UCClient.dbPacket = m_Entities.Item(oO.value("DeviceId"))
+            Dim dev As UCClient.dbPacket = m_Entities.Item(oConnection.value("DeviceId"))
             Dim locationId As Integer = dev.value("Equipment\LocationAreaId", 0)
             Dim loc = gLocations.SubPacket("Loc" & locationId)
             Dim internationalAccess As String
@@ -216,7 +216,7 @@ errbut:
         ' The recording id is appended after "#", so caller 123 with id 456 is reported as
         ' "123#456".
         If m_Special = specialADP Then
-            Dim telld As String = oO.value("Call\HostRecordingId")
+            Dim telld As String = oConnection.value("Call\HostRecordingId")
             If Len(telld) > 0 Then
                 callerNumber = callerNumber + "#" + telld
             End If
@@ -238,7 +238,7 @@ errbut:
         lInfo.dwCallerIDNameOffset = AddNextData(bWide, lInfo.mem, dwNeedSize, dwDataSize, callerName, 999) + 344
         lInfo.dwCallerIDNameSize = dwDataSize
 
-        Select Case UCase(oO.value("Call\Reason"))
+        Select Case UCase(oConnection.value("Call\Reason"))
             Case "TRANSFER"
                 ' Same as blind if no specific flag for consultative specified in ucweb
                 lInfo.dwReason = LINECALLREASON_TRANSFER
@@ -252,9 +252,9 @@ errbut:
         End Select
         ' Oak reads the direction from the call packet instead of the top-level value.
         If m_Special = specialOak Then
-            direction = UCase(oO.value("Call\Direction"))
+            direction = UCase(oConnection.value("Call\Direction"))
         Else
-            direction = UCase(oO.value("Direction"))
+            direction = UCase(oConnection.value("Direction"))
         End If
         ' The peer is the far party: the called party for outgoing calls and the caller for
         ' incoming ones.
@@ -266,7 +266,7 @@ errbut:
             Case "I"
                 lInfo.dwOrigin = 128
                 ' A missing External flag reads as "0", so the call counts as internal.
-                If (Val(oO.value("Call\External", "0")) = 0) Then
+                If (Val(oConnection.value("Call\External", "0")) = 0) Then
                     lInfo.dwOrigin = LINECALLORIGIN_INTERNAL
                 Else
                     lInfo.dwOrigin = LINECALLORIGIN_EXTERNAL
@@ -299,7 +299,7 @@ errbut:
 
         ' AM never gets a connected ID. Other modes get one only in states that have a far party.
         If m_Special <> specialAM Then
-            Select Case oO.value("State")
+            Select Case oConnection.value("State")
                 Case "CONNECTED", "CONFERENCED", "HELD", "HELDXFER", "BUSY", "DISCONNECTED", "PARKED"
                     lInfo.dwConnectedIDFlags = 12
                     lInfo.dwConnectedIDOffset = AddNextData(bWide, lInfo.mem, dwNeedSize, dwDataSize, peer, 999) + 344
@@ -310,8 +310,8 @@ errbut:
         End If
 
         ' Only the digits of the trunk are kept. A trunk with no digits gives 0.
-        lInfo.dwTrunk = Val(DigitsOnly(oO.value("Call\Trunk"), False))
-        lInfo.dwCallID = GetCallId(oO.Value("CallId"))
+        lInfo.dwTrunk = Val(DigitsOnly(oConnection.value("Call\Trunk"), False))
+        lInfo.dwCallID = GetCallId(oConnection.Value("CallId"))
         ' A call id of 0 is rejected before anything is written to the caller's buffer.
         If lInfo.dwCallID = 0 Then
             TapiDef.HandleError("Tapi32", "Null CallId")
