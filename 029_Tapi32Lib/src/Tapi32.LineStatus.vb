@@ -216,9 +216,9 @@ errbut:
         ' The recording id is appended after "#", so caller 123 with id 456 is reported as
         ' "123#456".
         If m_Special = specialADP Then
-            Dim telld As String = oConnection.value("Call\HostRecordingId")
-            If Len(telld) > 0 Then
-                callerNumber = callerNumber + "#" + telld
+            Dim sRecordingId As String = oConnection.value("Call\HostRecordingId")
+            If Len(sRecordingId) > 0 Then
+                callerNumber = callerNumber + "#" + sRecordingId
             End If
         End If
 
