@@ -381,8 +381,8 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        DebugOutput(1, "lineGetNewCalls: {0}", CStr(hLine & "," & dwAddressID & "," & _
-                            dwSelect & "," & lpCallList.ToString))
+        DebugOutput(1, "lineGetNewCalls: {0}", hLine & "," & dwAddressID & "," & _
+                            dwSelect & "," & lpCallList.ToString)
 
         Dim tmpStruct As New TapiDef.LINECALLLIST
 
