@@ -5,7 +5,7 @@ Partial Public Class Tapi32
     Private d As String
 
     Public Function lineGetAddressStatus(bWide As Boolean, HLine As Integer, dwAddressID As Integer, lpAddressStatus As Long) As Integer
-        On Error GoTo errbut
+        On Error GoTo ErrorHandler
         DebugOutput(1, "lineGetAddressStatus: {0}", HLine & "," & dwAddressID & "," & lpAddressStatus.ToString() & IIf(bWide, ",Wide", ",Ansi"))
 
         Dim oD As Tapi32.TapiObject
@@ -61,14 +61,14 @@ Partial Public Class Tapi32
             lineGetAddressStatus = LINEERR_STRUCTURETOOSMALL
         End If
         Exit Function
-errbut:
+ErrorHandler:
         ' The error is logged and execution resumes at the statement after the one that failed, so
         ' the function goes on to fill and size-check the structure.
         TapiDef.HandleError("Tapi32.lineGetAddressStatus", Err())
         Resume Next
     End Function
     Public Function lineGetAgentStatus(bWide As Boolean, hLine As Integer, dwAddressID As Integer, lpAgentStatus As Long) As Integer
-        On Error GoTo errbut
+        On Error GoTo ErrorHandler
         DebugOutput(1, "lineGetAgentStatus: {0}", hLine & "," & dwAddressID & "," & lpAgentStatus.ToString())
 
         Dim oD As Tapi32.TapiObject
@@ -126,12 +126,12 @@ errbut:
             lineGetAgentStatus = LINEERR_STRUCTURETOOSMALL
         End If
         Exit Function
-errbut:
+ErrorHandler:
         TapiDef.HandleError("Tapi32.lineGetAgentStatus", Err())
         Resume Next
     End Function
     Public Function lineGetCallInfo(bWide As Boolean, hCall As Integer, lpCallInfo As Long) As Integer
-        On Error GoTo errbut
+        On Error GoTo ErrorHandler
         DebugOutput(1, "lineGetCallInfo: {0}", hCall & "," & lpCallInfo.ToString() & IIf(bWide, ",Wide", ",Ansi"))
         Dim oD As Tapi32.TapiObject
         oD = FetchObject(hCall)
@@ -350,13 +350,13 @@ errbut:
             End If
         End If
         Exit Function
-errbut:
+ErrorHandler:
         TapiDef.HandleError("Tapi32.lineGetCallInfo", Err())
         Resume Next
     End Function
 
     Public Function lineGetCallStatus(hCall As Integer, lpCallStatus As Long) As Integer
-        On Error GoTo errbut
+        On Error GoTo ErrorHandler
         DebugOutput(1, "lineGetCallStatus: {0}", hCall & "," & lpCallStatus.ToString())
         DebugOutput(1, "lineGetCallStatusFetchB: {0}", hCall & "," & lpCallStatus.ToString())
         Dim oD As Tapi32.TapiObject
@@ -393,7 +393,7 @@ errbut:
             lineGetCallStatus = LINEERR_STRUCTURETOOSMALL
         End If
         Exit Function
-errbut:
+ErrorHandler:
         TapiDef.HandleError("Tapi32.lineGetCallStatus", Err())
         Resume Next
     End Function
