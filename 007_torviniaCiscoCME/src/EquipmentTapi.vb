@@ -59,7 +59,7 @@ Block1:
 
         SyncLock mrSync
             Select Case dwMsg
-                Case 0
+                Case TapiDef.LINE_ADDRESSSTATE
                 Case TapiDef.LINE_DEVSPECIFICFEATURE
                     If gEquipment.m_Debug > 0 Then
                         DiagnosticsOutput(String.Format("DevSpecificFeature: htLine={0}, htCall={1}, dwMsg={2}, dwParam1={3}, dwParam2={4}, dwParam3={5}", htLine, htCall, Hex(dwMsg), Hex(dwParam1), Hex(dwParam2), Hex(dwParam3)))
@@ -110,13 +110,13 @@ Block1:
                             PostDeviceEvent("Update", sDevice, New UCClient.dbValues("MessageState=OFF"))
                         Case 4
                             SetDevState(sDevice, "ONLINE")
-                        Case 128
+                        Case TapiDef.LINEDEVSTATE_OUTOFSERVICE
                             SetDevState(sDevice, "OFFLINE")
                         Case 1048576
                     End Select
                 ' Message 1 is handled as a call update. Setting dwParam1 to -1 selects Case -1
                 ' below, which posts UPDATE with fresh call info.
-                Case 1
+                Case TapiDef.LINE_CALLINFO
                     sState = "UPDATE"
                     dwParam1 = -1
                     GoTo CallState
