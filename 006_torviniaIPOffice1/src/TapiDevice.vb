@@ -381,7 +381,7 @@ Failed:
         ' counts as success.
         If iResult >= 0 Then
             Return New dbResult("SUCCESS")
-        ElseIf iResult = -2147483624 Then
+        ElseIf iResult = LINEERR_INVALCALLHANDLE Then
             Return New dbResult("FAILURE", "NOTAVAILABLE")
         Else
             Return New dbResult("FAILURE", "UNDERLYING", "Error: " & Hex(iResult))
@@ -461,11 +461,11 @@ Failed:
         End If
 
         Select Case LineCallStatus.dwCallState
-            Case 2
+            Case LINECALLSTATE_OFFERING
                 pkt("QuickState") = "RINGING"
             Case LINECALLSTATE_DIALTONE, LINECALLSTATE_DIALING
                 pkt("QuickState") = "DIALTONE"
-            Case 1024
+            Case LINECALLSTATE_ONHOLD
                 pkt("QuickState") = "HELD"
             ' Any state not listed, idle included, reports CONNECTED.
             Case Else
