@@ -442,7 +442,7 @@ Failed:
                 pkt("Cause") = "UNPARK"
             Case LINECALLREASON_REDIRECT
                 pkt("Cause") = "REDIRECT"
-            Case 512
+            Case TapiCommon.LineCallReason.LINECALLREASON_REMINDER
                 pkt("Cause") = "RECALL"
             Case LINECALLREASON_TRANSFER
                 pkt("Cause") = "TRANSFER"
