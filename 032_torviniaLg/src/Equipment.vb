@@ -1633,7 +1633,7 @@ alles_fout:
                 Pkt.Value("Cause") = "UNPARK"
             Case LINECALLREASON_REDIRECT
                 Pkt.Value("Cause") = "REDIRECT"
-            Case 512
+            Case TapiCommon.LineCallReason.LINECALLREASON_REMINDER
                 Pkt.Value("Cause") = "RECALL"
             Case LINECALLREASON_TRANSFER
                 Pkt.Value("Cause") = "TRANSFER"
