@@ -437,7 +437,7 @@ L1:
 		' NOTAVAILABLE, and any other negative code is returned in hex.
 		If lResult >= 0 Then
 			Return New dbResult("SUCCESS")
-		ElseIf lResult = -2147483624 Then
+		ElseIf lResult = TapiDef.LINEERR_INVALCALLHANDLE Then
 			Return New dbResult("FAILURE", "NOTAVAILABLE")
 		Else
 			Return New dbResult("FAILURE", "UNDERLYING", "Error: " & Hex(lResult))
