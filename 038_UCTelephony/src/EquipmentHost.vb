@@ -867,7 +867,7 @@ derror:
         End Select
 
       Case "CONNECTION"
-        Dim xDevice4 As dbPacket = Nothing
+        Dim xAgentPacket As dbPacket = Nothing
         Dim sPreviousConnection As String
         sDevice = Packet.Value("Device")
         ' Use Select Case so all cases are evaluated
@@ -878,23 +878,23 @@ derror:
           Case "UPDATE"
             If AgentsUsed Then
               sAgent = Agents.Value("Device" & sDevice)
-              If Len(sAgent) > 0 Then xDevice4 = Packet.Clone("")
+              If Len(sAgent) > 0 Then xAgentPacket = Packet.Clone("")
             Else
               sAgent = ""
             End If
             UpdateConnection(Packet)
             If Len(sAgent) > 0 Then
-              xDevice4.Value("device") = sAgent
-              xDevice4.Value("RealConnection") = xDevice4.Value("Connection")
-              xDevice4.Value("Connection") = sAgent & ":" & xDevice4.Value("Connection")
-              sPreviousConnection = xDevice4.Value("PreviousConnection")
+              xAgentPacket.Value("device") = sAgent
+              xAgentPacket.Value("RealConnection") = xAgentPacket.Value("Connection")
+              xAgentPacket.Value("Connection") = sAgent & ":" & xAgentPacket.Value("Connection")
+              sPreviousConnection = xAgentPacket.Value("PreviousConnection")
               If Len(sPreviousConnection) > 0 Then
                 ' A previous id starting with "#" is a transfer marker and must stay unprefixed.
                 If Left(sPreviousConnection, 1) <> "#" Then
-                  xDevice4.Value("PreviousConnection") = sAgent & ":" & sPreviousConnection
+                  xAgentPacket.Value("PreviousConnection") = sAgent & ":" & sPreviousConnection
                 End If
               End If
-              UpdateConnection(xDevice4)
+              UpdateConnection(xAgentPacket)
             End If
 
           Case "REMOVE"
@@ -912,10 +912,10 @@ derror:
             If AgentsUsed Then
               sAgent = Agents.Value("Device" & sDevice)
               If Len(sAgent) > 0 Then
-                xDevice4 = Packet.Clone("")
-                xDevice4.Value("device") = sAgent
-                xDevice4.Value("Connection") = sAgent & ":" & xDevice4.Value("Connection")
-                RemoveConnection(xDevice4)
+                xAgentPacket = Packet.Clone("")
+                xAgentPacket.Value("device") = sAgent
+                xAgentPacket.Value("Connection") = sAgent & ":" & xAgentPacket.Value("Connection")
+                RemoveConnection(xAgentPacket)
               End If
             End If
 
