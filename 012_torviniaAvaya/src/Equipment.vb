@@ -646,7 +646,7 @@ N:      Common.DealError(Err.Description & " @ DebugTsapi")
     Public Sub ProcessTsapi(ByVal sBuff As String, ByVal sPriv As String)
         On Error GoTo N
         Dim Packet As New dbPacket
-        Dim lState As Long, lBuffLen As Long, lInvokeId As Long, lEventClass As Long, lPosition As Long
+        Dim lState As Long, lDevice As Long, lInvokeId As Long, lEventClass As Long, lPosition As Long
         Dim lCode As Long, rc As Integer
         Dim Vars As New dbPacket("Values")
         Dim sValue As String, sTemp As String, sExt As String
@@ -871,11 +871,11 @@ MonitorFailure:
                         Dim itOut As Tsapi.avConnection = Nothing
                         If sExt = "TRANSFERBLIND" Then
                             lState = Tsapi.tsapiGetNum(Mid(sBuff, 13, 4))
-                            lBuffLen = ZTrim(Mid(sBuff, 17, 16))
+                            lDevice = ZTrim(Mid(sBuff, 17, 16))
                             itIn.callId = Val(sTemp)
-                            itIn.Device = lBuffLen & ""
+                            itIn.Device = lDevice & ""
                             itOut.callId = lState
-                            itOut.Device = lBuffLen & ""
+                            itOut.Device = lDevice & ""
                             lCode = Tsapi.cstaTransferCall(m_hPbx, Me.NextInvokeId("TransferCompleteX:" & CStr(itIn.callId)), itIn, itOut, 0)
                         End If
                     Case 127
