@@ -646,7 +646,7 @@ N:      Common.DealError(Err.Description & " @ DebugTsapi")
     Public Sub ProcessTsapi(ByVal sBuff As String, ByVal sPriv As String)
         On Error GoTo N
         Dim Packet As New dbPacket
-        Dim lState As Long, lDevice As Long, lInvokeId As Long, lEventClass As Long, lPosition As Long
+        Dim lCallId As Long, lDevice As Long, lInvokeId As Long, lEventClass As Long, lPosition As Long
         Dim lCode As Long, rc As Integer
         Dim Vars As New dbPacket("Values")
         Dim sValue As String, sTemp As String, sExt As String
@@ -870,11 +870,11 @@ MonitorFailure:
                         Dim itIn As Tsapi.avConnection = Nothing
                         Dim itOut As Tsapi.avConnection = Nothing
                         If sExt = "TRANSFERBLIND" Then
-                            lState = Tsapi.tsapiGetNum(Mid(sBuff, 13, 4))
+                            lCallId = Tsapi.tsapiGetNum(Mid(sBuff, 13, 4))
                             lDevice = ZTrim(Mid(sBuff, 17, 16))
                             itIn.callId = Val(sTemp)
                             itIn.Device = lDevice & ""
-                            itOut.callId = lState
+                            itOut.callId = lCallId
                             itOut.Device = lDevice & ""
                             lCode = Tsapi.cstaTransferCall(m_hPbx, Me.NextInvokeId("TransferCompleteX:" & CStr(itIn.callId)), itIn, itOut, 0)
                         End If
