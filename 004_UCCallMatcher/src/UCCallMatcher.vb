@@ -493,7 +493,6 @@ ERROR_MonitorEvent:
         Dim uFilter As New dbFilter("ClassType=SM")
         Dim uRes As dbResult
 
-        ' msg44916
         Select Case sCmd
             Case "CONNECTED"
                 'request call matching license
