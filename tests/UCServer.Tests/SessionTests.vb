@@ -120,7 +120,14 @@ Public Class SessionTests
       Dim sUser As String = Client.Value(u.Login("ivan", "pw4"), "UserId")
       u.Request("<Command>DeviceLogin</Command><Entity>User</Entity><Id>" & sUser & "</Id><DeviceId>" & sDev1 & "</DeviceId>")
       Assert.Contains("<Result>SUCCESS</Result>", u.Request("<Command>DeviceLogin</Command><Entity>User</Entity><Id>" & sUser & "</Id><DeviceId>" & sDev2 & "</DeviceId>"))
-      Assert.Equal("732", Client.Value(u.Request("<Command>Get</Command><Entity>User</Entity><Id>" & sUser & "</Id>"), "RegisteredDevices"))
+      ' RegisteredDevices is written by a queued Set, so it may land a little after the reply.
+      Dim sDevices As String = ""
+      For i As Integer = 1 To 20
+        sDevices = Client.Value(u.Request("<Command>Get</Command><Entity>User</Entity><Id>" & sUser & "</Id>"), "RegisteredDevices")
+        If sDevices = "732" Then Exit For
+        Threading.Thread.Sleep(250)
+      Next
+      Assert.Equal("732", sDevices)
     End Using
   End Sub
 End Class
