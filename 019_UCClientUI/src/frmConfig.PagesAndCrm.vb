@@ -140,11 +140,11 @@ SkipErrorHandler:
 
                 ' This partner sees the version without the build number or branding suffix.
                 If UCase(libBranding.GetBrandingText("PartnerId", "")) = "WELRIREX" Then
-                    lVersion.Text = Major & "." & Minor
+                    lVersion.Text = GetVersion()
                 Else
                     ' The dash is added only when branding text exists, giving "2.6.12 (Build:
                     ' 17148)" when it is empty.
-                    lVersion.Text = Major & "." & Minor & " (" & QT("Build:", False, "", "") & " " & Revision & IIf(Len(sBranding) > 0, "-", "") & sBranding & ")"
+                    lVersion.Text = GetVersion() & " (" & QT("Build:", False, "", "") & " " & Revision & IIf(Len(sBranding) > 0, "-", "") & sBranding & ")"
                 End If
                 verUrl.Text = libBranding.GetBrandingText("ProductUrl", "")
 
@@ -152,7 +152,7 @@ SkipErrorHandler:
                 lCopyright.Text = QT("Copyright", False, "", "") & " © 2011-2016" & IIf(Len(sCopyright) > 0, " - ", "") & sCopyright
 
                 verGrid.Rows.Clear()
-                verGrid.Rows.Add(New Object() {libBranding.GetBrandingImage("Versions16"), "Core", Major & "." & Minor & "." & Revision, sBranding})
+                verGrid.Rows.Add(New Object() {libBranding.GetBrandingImage("Versions16"), "Core", GetVersionFull(), sBranding})
                 System.Threading.ThreadPool.QueueUserWorkItem(AddressOf FileCheck, sFile)
 
             Case "LOG"

@@ -77,7 +77,7 @@ Succeeded:
     Dim iVers As Integer = libBranding.GetBrandingInteger("BrandingVersion", 0)
     ' The version is fixed at 2.6.12.17148, with the branding version appended when positive. For
     ' example, BrandingVersion 3 gives "Version: 2.6.12.17148.3".
-    verLabel.Text = QT("Version:") & " " & Major & "." & CStr(Minor) & "." & CStr(Revision) & IIf(iVers > 0, "." & iVers, "")
+    verLabel.Text = QT("Version:") & " " & GetVersionFull() & IIf(iVers > 0, "." & iVers, "")
 
     siteLanguage.Items.Clear()
     mainLanguage.Items.Clear()
