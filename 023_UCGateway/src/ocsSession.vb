@@ -78,8 +78,7 @@ ErrorHandler:
         frm.list.Items.Add(Now & "  " & sText)
         If Disconnected AndAlso InStr(frm.Text, " (Disconnected)") = 0 Then
             SendText("Client disconnected: " & Mid(Devices, 2))
-            ' Strips any earlier suffix before adding it, so repeated calls show it only once.
-            frm.Text = Replace(frm.Text, " (Disconnected)", "") & " (Disconnected)"
+            frm.Text &= " (Disconnected)"
         End If
         Exit Sub
 ErrorHandler:
