@@ -117,6 +117,13 @@ L1:
         m_NewValues.Value(xCol, True) = sender.text
     End Sub
 
+    ''' <summary>The name of an add-in that is not installed, from its file: "addinFoo.dll" gives "Foo".</summary>
+    Private Shared Function AddinName(xFile As String) As String
+        Dim xName As String = Path.GetFileName(xFile)
+        If StrComp(Strings.Left(xName, 5), "addin", CompareMethod.Text) = 0 Then xName = Mid$(xName, 6)
+        Return Strings.Left(xName, InStr(xName & ".", ".") - 1)
+    End Function
+
     Public Delegate Sub Delegate_LoadAb(state As Object)
     Public Sub LoadAb(state As Object)
         On Error GoTo L0
@@ -144,11 +151,7 @@ L1:
                 aT = Nothing
                 aT = Ass.GetExportedTypes()
                 If aT Is Nothing Then
-                    ' For "addinFoo.dll" this gives "Foo.dll", and the next line cuts it at the
-                    ' first dot to "Foo".
-                    xName = Path.GetFileName(xFile)
-                    If StrComp(Strings.Left(xName, 5), "addin", CompareMethod.Text) = 0 Then xName = Mid$(xName, 6)
-                    xName = Strings.Left(xName, InStr(xName & ".", ".") - 1)
+                    xName = AddinName(xFile)
                     Dim xx As New dbPacket("App", "Name=" & xName & ",Filename=" & Replace(xFile, My.Application.Info.DirectoryPath & "\", ""))
                     xx.Value("Description") = xName & " - not installed"
                     xP.Append(xx)
@@ -335,9 +338,7 @@ L1:
                 aT = Nothing
                 aT = Ass.GetExportedTypes()
                 If aT Is Nothing Then
-                    xName = Path.GetFileName(xFile)
-                    If StrComp(Strings.Left(xName, 5), "addin", CompareMethod.Text) = 0 Then xName = Mid$(xName, 6)
-                    xName = Strings.Left(xName, InStr(xName & ".", ".") - 1)
+                    xName = AddinName(xFile)
                     Dim xx As New dbPacket("App", "Name=" & xName & ",Filename=" & Replace(xFile, My.Application.Info.DirectoryPath & "\", ""))
                     xx.Value("Description") = xName & " - not installed"
                     xP.Append(xx)
