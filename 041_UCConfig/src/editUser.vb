@@ -144,10 +144,7 @@ Public Class editUser
                     On Error GoTo eh
                     gSession.DownloadFile(m_Entity.Value("Photo", Nothing), sFN)
                 End If
-                ' A copy of the image is shown, so the file is not kept open.
-                Dim oldImg As Image = picImage.Image
-                picImage.Image = LoadImageCopy(sFN)
-                If oldImg IsNot Nothing Then oldImg.Dispose()
+                ShowPhoto(sFN)
             End If
         End If
 
@@ -170,11 +167,14 @@ eh:
         End Try
     End Function
 
-    Private Function LoadImageCopy(sPath As String) As Image
+    ''' <summary>Shows a copy of the image, so the file is not kept open; the photo shown before is freed once the new one has loaded.</summary>
+    Private Sub ShowPhoto(sPath As String)
+        Dim oldImg As Image = picImage.Image
         Using img As Image = Image.FromFile(sPath)
-            Return New Bitmap(img)
+            picImage.Image = New Bitmap(img)
         End Using
-    End Function
+        If oldImg IsNot Nothing Then oldImg.Dispose()
+    End Sub
 
     Private Sub cmb_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbTenantId.SelectedIndexChanged
         On Error GoTo eh
@@ -286,9 +286,7 @@ eh:
         ' Stores the file name returned by the server, not the local path.
         m_NewValues.Value("Photo", Nothing) = res.Value("Filename", Nothing)
 
-        Dim prevImg As Image = picImage.Image
-        picImage.Image = LoadImageCopy(dlg.FileName)
-        If prevImg IsNot Nothing Then prevImg.Dispose()
+        ShowPhoto(dlg.FileName)
         OK_Button_Click(Nothing, Nothing)
 
         Exit Sub
