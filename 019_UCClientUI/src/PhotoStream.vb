@@ -7,6 +7,7 @@ Class PhotoStream
     Implements IStream
     Private m_Image As Image
     Private m_Position As Integer
+    Private m_Bytes() As Byte
 
     Sub New(ByVal _Image As Image)
         m_Image = _Image
@@ -25,14 +26,13 @@ Class PhotoStream
     End Sub
 
     ''' <summary>
-    ''' Each call re-encodes the whole image and copies up to cb bytes, from the current position,
-    ''' into pv starting at index 0. The position then advances by the number of bytes copied.
+    ''' The first call encodes the image once; each call copies up to cb bytes, from the current
+    ''' position, into pv starting at index 0. The position then advances by the number of bytes copied.
     ''' </summary>
     Public Sub Read(ByVal pv() As Byte, ByVal cb As Integer, ByVal pcbRead As System.IntPtr) Implements System.Runtime.InteropServices.ComTypes.IStream.Read
-        Dim ic As New ImageConverter
-        Dim imBytes() As Byte = CType(ic.ConvertTo(m_Image, GetType(Byte())), Byte())
-        Dim count As Integer = Math.Min(cb, imBytes.Length - m_Position)
-        Array.Copy(imBytes, m_Position, pv, 0, count)
+        If m_Bytes Is Nothing Then m_Bytes = CType(New ImageConverter().ConvertTo(m_Image, GetType(Byte())), Byte())
+        Dim count As Integer = Math.Min(cb, m_Bytes.Length - m_Position)
+        Array.Copy(m_Bytes, m_Position, pv, 0, count)
         m_Position += count
         ' Reports the number of bytes copied as the count read.
         If pcbRead <> System.IntPtr.Zero Then Runtime.InteropServices.Marshal.WriteInt32(pcbRead, count)
