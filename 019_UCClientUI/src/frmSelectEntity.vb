@@ -118,14 +118,8 @@ L1:
         ' restricted to ClassType DE, DA or DV, which replaces any caller filter.
         If m_Fields Is Nothing Then
             Select Case m_EntityType
-                Case "DEVICE"
+                Case "DEVICE", "EXTENSION"
                     m_Fields = New dbFields("Id,ShortName,Name,State")
-                Case "EXTENSION"
-                    m_Fields = New dbFields("Id,ShortName,Name,State")
-                    m_EntityType = "DEVICE"
-                    m_Filter = New dbFilter("ClassType", "DE")
-                    m_Filter.Add("ClassType", "DA")
-                    m_Filter.Add("ClassType", "DV")
                 Case "USER"
                     m_Fields = New dbFields("Id,ShortName,Name,State")
                 Case "CONNECTION"
@@ -141,7 +135,8 @@ L1:
                 Case Else
                     m_Fields = New dbFields("Id,Name,State")
             End Select
-        ElseIf m_EntityType = "EXTENSION" Then
+        End If
+        If m_EntityType = "EXTENSION" Then
             m_EntityType = "DEVICE"
             m_Filter = New dbFilter("ClassType", "DE")
             m_Filter.Add("ClassType", "DA")
