@@ -140,15 +140,12 @@ ErrHandler:
 
             bytes_read = binReader.Read(buff, 0, 12)
             If (bytes_read <> 12) Then
-                binReader.Close()
                 Return -99
             End If
             If System.Text.Encoding.UTF8.GetString(buff, 0, 4) <> "RIFF" Then
-                binReader.Close()
                 Return -97
             End If
             If System.Text.Encoding.UTF8.GetString(buff, 8, 4) <> "WAVE" Then
-                binReader.Close()
                 Return -96
             End If
             Console.WriteLine("File format check OK, file is a RIFF WAVE")
@@ -162,8 +159,6 @@ ErrHandler:
                 bytes_read = binReader.Read(buff, 0, 8)
                 If (bytes_read <> 8) Then
                     Console.WriteLine("Incomplete chunk header")
-                    binReader.Close()
-                    binWriter.Close()
                     Return -99
                 End If
 
@@ -195,8 +190,6 @@ ErrHandler:
                     binWriter.Write(buff, 0, bytes_read)
                 End While
             End While
-            If Not binWriter Is Nothing Then binWriter.Close()
-            binReader.Close()
         Catch fnfe As IO.FileNotFoundException
             Return -98
         Catch dnfe As IO.DirectoryNotFoundException
