@@ -212,7 +212,7 @@ L1:
             ' The callback runs only when no window is set, whether or not event mode also queued
             ' the message.
             If gEventProc IsNot Nothing Then
-                gEventProc.DynamicInvoke(CUInt(hDevice And &HFFFFFFFFL), CUInt(iMessage And &HFFFFFFFFL), CUInt(hInstance And &HFFFFFFFFL), CType(CULng(iParam1 And &HFFFFFFFFL), UIntPtr), CType(CULng(iParam2 And &HFFFFFFFFL), UIntPtr), CType(CULng(iParam3 And &HFFFFFFFFL), UIntPtr))
+                InvokeEventProc(hDevice, iMessage, hInstance, iParam1, iParam2, iParam3)
             End If
         End If
     End Sub

@@ -14,6 +14,10 @@ Partial Public Module TapiDef
 
     ''' <summary>The caller's callback (lineInitializeEx), or Nothing when it takes messages otherwise.</summary>
     Public gEventProc As [Delegate]
+    ''' <summary>Calls gEventProc with the callback's own types: three UIntegers, then three UIntPtrs.</summary>
+    Friend Sub InvokeEventProc(hDevice As Integer, iMessage As Integer, hInstance As Integer, iParam1 As Integer, iParam2 As Integer, iParam3 As Integer)
+        gEventProc.DynamicInvoke(CUInt(hDevice And &HFFFFFFFFL), CUInt(iMessage And &HFFFFFFFFL), CUInt(hInstance And &HFFFFFFFFL), CType(CULng(iParam1 And &HFFFFFFFFL), UIntPtr), CType(CULng(iParam2 And &HFFFFFFFFL), UIntPtr), CType(CULng(iParam3 And &HFFFFFFFFL), UIntPtr))
+    End Sub
     ''' <summary>Numbers the messages queued for lineGetMessage.</summary>
     Public glmCounter As Integer
     ''' <summary>The log level (registry value Debug): DebugOutput writes levels up to it.</summary>

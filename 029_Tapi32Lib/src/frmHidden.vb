@@ -20,7 +20,7 @@ Start:
                 ' for the callback.
                 Marshal.Copy(cds.lpData, int, 0, 6)
                 DebugOutput(2, "WndEvent: " & int(0) & ", Msg: " & int(1) & ", Inst: " & int(2) & ", P1: " & int(3) & ", P2: " & int(4) & ", P3: " & int(5) & ", ThreadId: " & System.Threading.Thread.CurrentThread.ManagedThreadId)
-                gEventProc.DynamicInvoke(CUInt(int(0) And &HFFFFFFFFL), CUInt(int(1) And &HFFFFFFFFL), CUInt(int(2) And &HFFFFFFFFL), CType(CULng(int(3) And &HFFFFFFFFL), UIntPtr), CType(CULng(int(4) And &HFFFFFFFFL), UIntPtr), CType(CULng(int(5) And &HFFFFFFFFL), UIntPtr))
+                InvokeEventProc(int(0), int(1), int(2), int(3), int(4), int(5))
             End If
             Exit Sub
         End If
