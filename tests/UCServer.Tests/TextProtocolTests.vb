@@ -107,14 +107,8 @@ Public Class TextProtocolTests
       Assert.Contains("HTTP/1.1 101 Switching Protocols", sAnswer)
       Assert.Contains("Sec-WebSocket-Accept: s3pPLMBiTxaQ9kYGzzhZRbK+xOo=", sAnswer)
       ' A masked text frame carries a request; the answer comes in a text frame
-      Dim b() As Byte = Encoding.UTF8.GetBytes("<Packet><RequestId>W1</RequestId><Command>Get</Command><Entity>User</Entity><Filter><ShortName>SYSTEM</ShortName></Filter></Packet>")
-      Dim aMask() As Byte = {1, 2, 3, 4}
-      Dim aFrame As New List(Of Byte) From {&H81, &HFE, CByte(b.Length \ 256), CByte(b.Length Mod 256)}
-      aFrame.AddRange(aMask)
-      For i As Integer = 0 To b.Length - 1
-        aFrame.Add(b(i) Xor aMask(i Mod 4))
-      Next
-      s.Write(aFrame.ToArray, 0, aFrame.Count)
+      Dim aFrame() As Byte = WsFrame("<Packet><RequestId>W1</RequestId><Command>Get</Command><Entity>User</Entity><Filter><ShortName>SYSTEM</ShortName></Filter></Packet>")
+      s.Write(aFrame, 0, aFrame.Length)
       sAnswer = ReadUntil(s, "</Packet>")
       Assert.DoesNotContain("<Packet", sAnswer.Substring(0, 1))
       Assert.Contains("<RequestId>W1</RequestId><Result>SUCCESS</Result>", sAnswer)
