@@ -599,9 +599,7 @@ N:      Common.DealError(Err.Description & " @ Connect")
                 For i = 0 To lPrivLen - 1
                     sBuff = sBuff & ChrW(Data(i))
                 Next
-                For i = 0 To UBound(Priv)
-                    sPriv = sPriv & ChrW(Priv(i))
-                Next
+                sPriv = Tsapi.Bytes.GetString(Priv)
                 SyncLock local
                     ProcessTsapi(sBuff, sPriv)
                 End SyncLock

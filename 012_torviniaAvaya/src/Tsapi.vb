@@ -63,7 +63,7 @@ Public Module Tsapi
     ''' <summary>
     ''' Latin-1 maps bytes 0-255 to the characters 0-255 and back, one to one.
     ''' </summary>
-    Private ReadOnly Bytes As Text.Encoding = Text.Encoding.GetEncoding(28591)
+    Friend ReadOnly Bytes As Text.Encoding = Text.Encoding.GetEncoding(28591)
 
     ''' <summary>
     ''' Sends the private data an att* encoder built, as an escape service request.
