@@ -1088,7 +1088,7 @@ ErrorLabel:
                         ' trunk, skipping the one being reported.
                         If Left(sDevice, 1) = "L" AndAlso Val(Mid(sDevice, 2)) > 0 Then
                             '> caller is a trunk
-                            SyncLock Connections.SyncRoot
+                            SyncLock mrConn
                                 For i As Integer = 1 To UBound(Connections)
                                     If Not Connections(i) Is Nothing AndAlso Len(Connections(i).Id) Then
                                         If Connections(i).Id = mte.MonitorId & "-" & sConnId Then Continue For '> skip the current connection
@@ -1286,7 +1286,7 @@ ErrorLabel:
                                         Dim xParty As dbPacket, sTempConn As String = Mitai.GetInteger(mte, Mitai.offConn216, 4) & ""
                                         xParty = GetDevice("Caller", mte, Mitai.offDevice1_28)
                                         If Not xParty Is Nothing And Len(xParty.Value("CallerTel")) = 0 Then
-                                            SyncLock Connections.SyncRoot
+                                            SyncLock mrConn
                                                 For i0 As Integer = 1 To UBound(Connections)
                                                     If Not Connections(i0) Is Nothing AndAlso Len(Connections(i0).Id) Then
                                                         ' The connection number is matched as the part after
