@@ -830,7 +830,6 @@ L1:
             ' first quotient is -1, so the result is FF, padded with FF up to minsize.
             iNext = Int(iTemp / &H100)
             sValue = ChrW(iTemp - iNext * &H100) & sValue
-            If iNext = -1 And Len(sValue) >= minsize Then Exit Do 'Error - keep iTemp
             iTemp = iNext
             ' With minsize -1 and a value of 0 the loop never runs, so the content is empty with
             ' length 0.

@@ -650,7 +650,6 @@ NoDealError:
             ' Int rounds down, so a negative value reaches -1 and is padded with &HFF up to the
             ' size, plus one &HFF more if the top byte would read as positive. -1 packs as the
             ' single byte &HFF and -300 with a size of 2 as &HFE &HD4.
-            If iUpper = -1 And Len(sValue) >= minsize Then Exit While
             iLower = iUpper
         End While
         If iValue < 0 And AscW(sValue) < &H80 Then sValue = ChrW(&HFF) & sValue
