@@ -300,7 +300,6 @@ L1:
 		GoTo L1
 L0:		DealError(Err.Description & " @ CiscoDevice.ConnectionCommand")
 		Return New dbResult("FAILURE", "UNDERLYING", Err.Description)
-		Resume Next
 L1:
 		Dim lResult As Integer
 		Dim iConsult As Integer
