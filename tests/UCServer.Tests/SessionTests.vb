@@ -58,6 +58,18 @@ Public Class SessionTests
     End Using
   End Sub
 
+  ''' <summary>The user's record once bDone holds for it, asked again for up to 5 s: a DeviceLogin or DeviceLogout
+  ''' writes CurrentTel and RegisteredDevices by a queued Set, which may land a little after the reply.</summary>
+  Private Shared Function GetUserUntil(u As Client, sUser As String, bDone As Func(Of String, Boolean)) As String
+    Dim sGet As String = ""
+    For i As Integer = 1 To 20
+      sGet = u.Request("<Command>Get</Command><Entity>User</Entity><Id>" & sUser & "</Id>")
+      If bDone(sGet) Then Exit For
+      Threading.Thread.Sleep(250)
+    Next
+    Return sGet
+  End Function
+
   <Fact> Public Sub DeviceLoginMakesTheDeviceTheUsersCurrentTelUntilLogout()
     CreateUser("erin", "pw3", "10000000-1000-1000-1000-100000000c01")
     Using a As New Client, u As New Client
@@ -66,9 +78,9 @@ Public Class SessionTests
       Dim sUser As String = Client.Value(u.Login("erin", "pw3"), "UserId")
       Dim sIds As String = "<Entity>User</Entity><Id>" & sUser & "</Id><DeviceId>" & sDev & "</DeviceId>"
       Assert.Contains("<Result>SUCCESS</Result>", u.Request("<Command>DeviceLogin</Command>" & sIds))
-      Assert.Contains("<CurrentTel>701</CurrentTel>", u.Request("<Command>Get</Command><Entity>User</Entity><Id>" & sUser & "</Id>"))
+      Assert.Contains("<CurrentTel>701</CurrentTel>", GetUserUntil(u, sUser, Function(sGet) sGet.Contains("<CurrentTel>701</CurrentTel>")))
       Assert.Contains("<Result>SUCCESS</Result>", u.Request("<Command>DeviceLogout</Command>" & sIds))
-      Assert.DoesNotContain("<CurrentTel>701</CurrentTel>", u.Request("<Command>Get</Command><Entity>User</Entity><Id>" & sUser & "</Id>"))
+      Assert.DoesNotContain("<CurrentTel>701</CurrentTel>", GetUserUntil(u, sUser, Function(sGet) Not sGet.Contains("<CurrentTel>701</CurrentTel>")))
     End Using
   End Sub
 
@@ -120,14 +132,7 @@ Public Class SessionTests
       Dim sUser As String = Client.Value(u.Login("ivan", "pw4"), "UserId")
       u.Request("<Command>DeviceLogin</Command><Entity>User</Entity><Id>" & sUser & "</Id><DeviceId>" & sDev1 & "</DeviceId>")
       Assert.Contains("<Result>SUCCESS</Result>", u.Request("<Command>DeviceLogin</Command><Entity>User</Entity><Id>" & sUser & "</Id><DeviceId>" & sDev2 & "</DeviceId>"))
-      ' RegisteredDevices is written by a queued Set, so it may land a little after the reply.
-      Dim sDevices As String = ""
-      For i As Integer = 1 To 20
-        sDevices = Client.Value(u.Request("<Command>Get</Command><Entity>User</Entity><Id>" & sUser & "</Id>"), "RegisteredDevices")
-        If sDevices = "732" Then Exit For
-        Threading.Thread.Sleep(250)
-      Next
-      Assert.Equal("732", sDevices)
+      Assert.Equal("732", Client.Value(GetUserUntil(u, sUser, Function(sGet) Client.Value(sGet, "RegisteredDevices") = "732"), "RegisteredDevices"))
     End Using
   End Sub
 End Class
