@@ -177,7 +177,7 @@ over:
         Else
             If Request.HttpMethod = "OPTIONS" Then
                 Console.WriteLine("Options: " & sFilename)
-                Response.AppendHeader("Access-Control-Allow-Origin", Request.Headers("Origin"))
+                Response.AppendHeader("Access-Control-Allow-Origin", "*")
                 Response.AppendHeader("Access-Control-Allow-Headers", "content-type, x-access-token, x-refresh-token, x-domain")
                 Response.AppendHeader("Access-Control-Allow-Credentials", "true")
                 Output = Response.OutputStream

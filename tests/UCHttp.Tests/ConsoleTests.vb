@@ -104,6 +104,14 @@ Public Class ConsoleTests
     Assert.Contains("<Name>System</Name>", r.Content.ReadAsStringAsync.Result)
   End Sub
 
+  <Fact> Public Sub PreflightAnswersAnyOriginRatherThanTheCallersOwn()
+    Using c As New HttpClient()
+      Dim m As New HttpRequestMessage(New HttpMethod("OPTIONS"), ConsoleFixture.Web & "/V1/Users")
+      m.Headers.Add("Origin", "http://intranet.example")
+      Assert.Equal({"*"}, c.SendAsync(m).Result.Headers.GetValues("Access-Control-Allow-Origin"))
+    End Using
+  End Sub
+
   <Fact> Public Sub HomeRedirectsToInitializeOrToTheWizard()
     Assert.Equal("/Initialize.htm", f.Send("/").Headers.Location.OriginalString)
     Assert.Equal("/config/wizard/", f.Send("/", , f.Login("SYSTEM_PASSWORD_PLACEHOLDER")).Headers.Location.OriginalString)
