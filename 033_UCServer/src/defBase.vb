@@ -120,13 +120,14 @@ dstart:
             If Msg.HasSession() AndAlso Not Msg.m_TcpSession.Secured Then
                 If UCase(Msg("Entity")) = "COMPUTER" Then
                 ElseIf UCase(Msg("Entity")) = "SESSION" Then
-                ElseIf Msg("RequestId") = "iosApp" Then
-                    Msg.m_TcpSession.Secured = True
                 ElseIf InStr(",GETID,LOGIN,LOGINNT,LOGINSERVICE,REQUESTRESOURCE,PING,TEXTINIT,TEXTCOMMAND,", "," & Msg("Command") & ",", vbTextCompare) = 0 Then
                     Return New Response("FAILURE", "NOTLOGGEDIN")
                 End If
             End If
         End If
+
+        ' The general definition reads the table that the client names: only a plain name goes into its SQL
+        If Name = "GENERAL" AndAlso System.Text.RegularExpressions.Regex.IsMatch(Msg("Entity", "", False), "\W") Then Return New Response("FAILURE", "NOENTITY")
 
         Select Case Msg("Command", Msg("Event", "", True), True)
             Case "GET"
@@ -168,6 +169,7 @@ derror:
         DealErrorSvr(Err.Description & "  @  ProcessCount")
         Resume Next
 dstart:
+        PreProcessFilter(Msg)
 
         Dim nCount As Int64 = 0
         Dim oEnts As dbPacket

@@ -64,4 +64,16 @@ Public Class EntityTests
       Assert.Equal("0", Client.Value(a.Request("<Command>Count</Command><Entity>Contact</Entity><Filter><Tel>5550100</Tel></Filter>"), "Count"))
     End Using
   End Sub
+
+  <Fact> Public Sub ACountOfATenantsSessionTakesItsTenantOnly()
+    Using a As New Client, h As New Client
+      a.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
+      Dim sTenant As String = Client.Value(a.Request("<Command>Create</Command><Entity>Tenant</Entity><Values><ShortName>T6</ShortName><Name>T6</Name></Values>"), "Id")
+      a.Request("<Command>Create</Command><Entity>Contact</Entity><Values><Name>Ann</Name><Tel>5550600</Tel><TenantId>" & sTenant & "</TenantId></Values>")
+      a.Request("<Command>Create</Command><Entity>Contact</Entity><Values><Name>Bob</Name><Tel>5550600</Tel></Values>")
+      Dim sSid As String = Client.Value(h.Request("<Command>GetId</Command><Entity>Session</Entity>"), "SessionId")
+      h.Request("<Command>LoginService</Command><Application>Tests</Application><Tenant>T6</Tenant><Password>" & UCClient.Common.EncodeHash(UCase("Tests:SVC:" & sSid)) & "</Password>")
+      Assert.Equal("1", Client.Value(h.Request("<Command>Count</Command><Entity>Contact</Entity><Filter><Tel>5550600</Tel></Filter>"), "Count"))
+    End Using
+  End Sub
 End Class

@@ -32,6 +32,14 @@ Public Class SessionTests
     End Using
   End Sub
 
+  <Fact> Public Sub NoRequestIdOpensTheGate()
+    Using c As New Client
+      c.Send("<Packet><RequestId>iosApp</RequestId><Command>Get</Command><Entity>Device</Entity></Packet>")
+      Assert.Contains("<ErrorCode>NOTLOGGEDIN</ErrorCode>", c.Receive("<RequestId>iosApp</RequestId>"))
+      Assert.Contains("<ErrorCode>NOTLOGGEDIN</ErrorCode>", c.Request("<Command>Get</Command><Entity>Device</Entity>"))
+    End Using
+  End Sub
+
   <Fact> Public Sub ServiceLoginIsAHashOverTheSessionId()
     Using c As New Client
       Dim sId As String = Client.Value(c.Request("<Command>GetId</Command><Entity>Session</Entity>"), "SessionId")
