@@ -198,7 +198,7 @@ L5:
         On Error Resume Next
         Dim oFileSecurity As FileSecurity = File.GetAccessControl(sFile)
 
-        oFileSecurity.AddAccessRule(New FileSystemAccessRule("Users", FileSystemRights.FullControl, AccessControlType.Allow))
+        oFileSecurity.AddAccessRule(New FileSystemAccessRule(System.Security.Principal.WindowsIdentity.GetCurrent().User, FileSystemRights.FullControl, AccessControlType.Allow))
         File.SetAccessControl(sFile, oFileSecurity)
     End Sub
 
