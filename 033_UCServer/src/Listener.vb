@@ -113,6 +113,7 @@ Friend Class ServerTcpSession
     Public Secured As Boolean = False
     Public TenantId As String = ""
     Public IsUTC As Boolean = False
+    Private m_FrameRest() As Byte = {}
 
     Public Sub New(ByVal ConnSocket As Socket, Optional bReceive As Boolean = True)
         MyBase.New()
@@ -251,11 +252,15 @@ ErrorHandler:
         Dim lLength As Long
         Dim iPos As Integer = 0
         Dim pck As dbPacket
-        If iLength < 4 Then Exit Sub ''Bad input not valid 4 char starting
+        ' The bytes of a frame that an earlier read left unfinished come first; a frame that is still short (its
+        ' 4-byte head or its declared length not all here) waits in m_FrameRest for the next read
+        m_ByteBlock = m_FrameRest.Concat(m_ByteBlock.Take(iLength)).ToArray()
+        iLength = m_ByteBlock.Length
         m_LastData = Now
-        While iLength > 0
+        While iLength >= 4
             sPacket = New Text.StringBuilder
             lLength = m_ByteBlock(iPos) + (m_ByteBlock(iPos + 1) * 256)
+            If lLength + 4 > iLength Then Exit While
             iPos += 4
             For i As Integer = iPos To iPos + lLength - 1
                 sPacket.Append(ChrW(m_ByteBlock(i)))
@@ -268,6 +273,7 @@ ErrorHandler:
             pck.Value("Tag") = m_Tag
             Queue.EnqueuePacket(pck, Me, m_qiCommand)
         End While
+        m_FrameRest = m_ByteBlock.Skip(iPos).ToArray()
         Exit Sub
 ErrorHandler:
         DealErrorSvr(Err.Description & "  @  ServerTcpSession.OnReceive3")
