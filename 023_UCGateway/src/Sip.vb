@@ -196,7 +196,9 @@ L1:
         Dim nId As String = GetGuid(False)
         If eDevice Is Nothing Then Return ""
 
-        scSession.dbCommand("DEVICE", "MakeCall", New dbValues("Id=" & eDevice.Id & ",Destination=" & sDest & ",NewConnectionId=" & nId), "IGNORE")
+        Dim xValues As New dbValues("Id=" & eDevice.Id & ",NewConnectionId=" & nId)
+        xValues.Add("Destination", sDest)
+        scSession.dbCommand("DEVICE", "MakeCall", xValues, "IGNORE")
 
         Dim xPacket = New dbPacket
         xPacket = New dbPacket("OriginatedEvent")
@@ -231,7 +233,9 @@ L1:
         Dim eDevice As Entity = GetDevice(sDevice)
         If eDevice Is Nothing Then Return ""
         If gNoForward Then Return "OK"
-        scSession.dbCommand("DEVICE", "Feature", New dbValues("Id=" & eDevice.Id & ",Feature=Forward,State=" & sState), "IGNORE")
+        Dim xValues As New dbValues("Id=" & eDevice.Id & ",Feature=Forward")
+        xValues.Add("State", sState)
+        scSession.dbCommand("DEVICE", "Feature", xValues, "IGNORE")
         Return "OK"
     End Function
 
@@ -271,7 +275,9 @@ L1:
         On Error GoTo L0 : GoTo L1
 L0:         Common.DealError(Err.Description & "  @  Sip.sipConsult") : Resume Next
 L1:
-        scSession.dbCommand("CONNECTION", "SetupTransfer", New dbValues("Id=" & sConnection & ",Destination=" & sDest), "IGNORE")
+        Dim xValues As New dbValues("Id=" & sConnection)
+        xValues.Add("Destination", sDest)
+        scSession.dbCommand("CONNECTION", "SetupTransfer", xValues, "IGNORE")
         Return "OK"
     End Function
 
@@ -279,7 +285,9 @@ L1:
         On Error GoTo L0 : GoTo L1
 L0:         Common.DealError(Err.Description & "  @  Sip.sipDeflect") : Resume Next
 L1:
-        scSession.dbCommand("CONNECTION", "Deflect", New dbValues("Id=" & sConnection & ",Destination=" & sDest), "IGNORE")
+        Dim xValues As New dbValues("Id=" & sConnection)
+        xValues.Add("Destination", sDest)
+        scSession.dbCommand("CONNECTION", "Deflect", xValues, "IGNORE")
         Return "OK"
     End Function
 
@@ -287,7 +295,9 @@ L1:
         On Error GoTo L0 : GoTo L1
 L0:         Common.DealError(Err.Description & "  @  Sip.sipSendDtmf") : Resume Next
 L1:
-        scSession.dbCommand("CONNECTION", "SendDtmf", New dbValues("Id=" & sConnection & ",Dtmf=" & sDest), "IGNORE")
+        Dim xValues As New dbValues("Id=" & sConnection)
+        xValues.Add("Dtmf", sDest)
+        scSession.dbCommand("CONNECTION", "SendDtmf", xValues, "IGNORE")
         Return "OK"
     End Function
 
@@ -295,7 +305,9 @@ L1:
         On Error GoTo L0 : GoTo L1
 L0:         Common.DealError(Err.Description & "  @  Sip.sipTransferBlind") : Resume Next
 L1:
-        scSession.dbCommand("CONNECTION", "TransferBlind", New dbValues("Id=" & sConnection & ",Destination=" & sDest), "IGNORE")
+        Dim xValues As New dbValues("Id=" & sConnection)
+        xValues.Add("Destination", sDest)
+        scSession.dbCommand("CONNECTION", "TransferBlind", xValues, "IGNORE")
         Return "OK"
     End Function
 

@@ -106,4 +106,18 @@ Public Class GatewayTests
             scSession.Close()
         End Using
     End Sub
+
+    <Fact> Public Sub ADialledPauseStaysInTheMakeCallDestination()
+        Dim sEq As String = srv.Create("Equipment", "<Name>P</Name><ClassType>EP</ClassType>")
+        srv.Create("Device", "<ShortName>301</ShortName><ClassType>DE</ClassType><EquipmentId>" & sEq & "</EquipmentId>")
+        Using h As Client = srv.Service("Tel")
+            h.Request("<Command>Host</Command><Entity>Device</Entity><Hosts><Host><ShortName>301</ShortName><HostId>H301</HostId></Host></Hosts>")
+            scSession = New Session
+            Assert.True(scSession.AutoConnect("127.0.0.1:" & srv.Port, "Tests", "system", "SYSTEM_PASSWORD_PLACEHOLDER", "").Success)
+            gDevices = scSession.dbGetEntities("DEVICE")
+            sipMakeCall("301", "9,0612345678")
+            Assert.Contains("<Destination>9,0612345678</Destination>", h.Receive("<Command>MakeCall</Command>"))
+            scSession.Close()
+        End Using
+    End Sub
 End Class
