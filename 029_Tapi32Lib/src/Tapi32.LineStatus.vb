@@ -35,9 +35,9 @@ Partial Public Class Tapi32
         laddrSt.dwUsedSize = 64
         laddrSt.dwNeededSize = laddrSt.dwUsedSize
 
-        ' One forward-all entry is advertised only when DND is not OFF. It is placed at offset 64,
-        ' right after the 64-byte fixed part.
-        If dndvalue <> "OFF" Then
+        ' One forward-all entry is advertised only when forwarding or DND is not OFF (lineForward sets
+        ' DND as forward-all without a number). It is placed at offset 64, right after the 64-byte fixed part.
+        If fwdvalue <> "OFF" Or dndvalue <> "OFF" Then
             laddrSt.dwForwardNumEntries = 1
             laddrSt.dwForwardSize = 32
             laddrSt.dwForwardOffset = 64

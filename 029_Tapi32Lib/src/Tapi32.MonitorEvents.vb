@@ -429,7 +429,7 @@ errorhandler:
         If m_Special = specialTSP Then
             If m_AsyncProc IsNot Nothing Then
                 DebugOutput(2, "AsyncReply: " & dwRequestId & "=" & iParam2)
-                m_AsyncProc.Invoke(CUInt(dwRequestId), CUInt(iParam2))
+                m_AsyncProc.Invoke(CUInt(dwRequestId), iParam2)
             End If
 
         Else

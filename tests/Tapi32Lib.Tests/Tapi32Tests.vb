@@ -70,4 +70,27 @@ Public Class Tapi32Tests
         p.WaitForExit()
         Assert.Contains("0 127.0.0.1:21559 127.0.0.1:21558", sOut)
     End Sub
+
+    <Fact> Public Sub ALineForwardedWithoutDndShowsItsForwardEntry()
+        Dim Tapi As New Tapi32Lib.Tapi32
+        Dim hLine As Integer = Tapi.AddObject("Line", New dbPacket("Device", "Id=d1,ForwardState=204,DndState=OFF"), 0, 0, 0)
+        Dim p As IntPtr = Buffer(64)
+        Assert.Equal(0, Tapi.lineGetAddressStatus(False, hLine, 0, p.ToInt64))
+        Assert.Equal(1, Marshal.ReadInt32(p, 36))                   ' dwForwardNumEntries
+    End Sub
+
+    <Fact> Public Sub TheProviderGetsAFailedRequestsResult()
+        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony", "Server", "127.0.0.1:21559")
+        Dim Results As New System.Collections.Concurrent.BlockingCollection(Of Integer)
+        Dim Completion As New Interfaces.AsyncCompletion_Delegate(Sub(dwRequestId, lResult) Results.Add(lResult))
+        Dim Tapi As New Tapi32Lib.Tapi32
+        Tapi.providerInit(&H20000, 0, 0, 0, 1, 0, Marshal.GetFunctionPointerForDelegate(Completion).ToInt64, 0)
+        Tapi.providerEnumDevices(0, Buffer(4).ToInt64, Buffer(4).ToInt64, 0, 0, 0)
+        Tapi.SendDelayedReply(7, 0, 7, &H80000048, 0)               ' LINEERR_OPERATIONFAILED
+        Dim iResult As Integer
+        Assert.True(Results.TryTake(iResult, 5000))
+        Assert.Equal(&H80000048, iResult)
+        Tapi.providerShutdown(&H20000, 0)
+        GC.KeepAlive(Completion)
+    End Sub
 End Class
