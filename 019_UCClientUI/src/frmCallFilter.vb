@@ -91,6 +91,13 @@ Failed:
         Dim dt As DateTime
         sFilterText = ""
 
+        ' The day ids are 0 (Sunday) to 6, then 7 for weekdays and 8 for weekends. DatePart(dw) counts
+        ' Sunday as 1 under the default first day of the week, so it is lowered by one to match.
+        If cmbDay.SelectedIndex > 0 Then sFilterText &= ", " & cmbDay.Text
+        xFilter.Value("Day") = cmbDay.SelectedItem.id
+        If Len(cmbDay.SelectedItem.id) > 0 Then
+            xFilter.SubPacket("Day").Attribute("Expression") = IIf(Val(cmbDay.SelectedItem.id) < 7, "DatePart(dw,CallHistory.Start)-1", "CASE WHEN DatePart(dw,CallHistory.Start) IN (1,7) THEN 8 ELSE 7 END")
+        End If
         If cmbDirection.SelectedIndex = -1 Then cmbDirection.SelectedIndex = 0
         ' Index 0 of each combo is "No filter" with an empty id, so only a real choice adds
         ' summary text.

@@ -64,6 +64,8 @@ Namespace SqlServerOnMariaDb
                         "(select character_maximum_length from information_schema.columns where table_schema=database() and table_name=$1 and column_name=$2)", RX)
       s = Regex.Replace(s, "\bnewid\(\s*\)", "uuid()", RX)
       s = Regex.Replace(s, "\bgetdate\(\s*\)", "now()", RX)
+      s = Regex.Replace(s, "\bDatePart\(\s*hh\s*,", "hour(", RX)
+      s = Regex.Replace(s, "\bDatePart\(\s*dw\s*,", "dayofweek(", RX)
       s = Regex.Replace(s, "\bgetutcdate\(\s*\)", "utc_timestamp()", RX)
       s = Regex.Replace(s, "\blen\(", "char_length(", RX)
       s = Regex.Replace(s, "\bisnull\(", "ifnull(", RX)

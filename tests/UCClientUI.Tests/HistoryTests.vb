@@ -42,4 +42,18 @@ Public Class HistoryTests
     Assert.Equal("30", xDuration.InnerText)
     Assert.StartsWith("Outbound, Not answered, External calls, >=30", res.Packet.Value("FilterText"))
   End Sub
+
+  <Fact> Public Sub FilterDialogKeepsTheDayPicked()
+    Dim history As New CallHistory
+    history.Initialize("CallHistory", New dbFilter("All"))
+    ServerFixture.OnForm("frmCallFilter", Sub(dlg)
+                                            CType(Member(dlg, "cmbDay"), ComboBox).SelectedIndex = 2
+                                            CType(Member(dlg, "OK"), Button).PerformClick()
+                                          End Sub)
+    Dim res As dbResult = history.ConfigureFilter("", Nothing)
+
+    Assert.True(res.Success)
+    Assert.Equal("1", res.Packet.SubPacket("Filter").Value("Day"))
+    Assert.Equal("Monday", res.Packet.Value("FilterText"))
+  End Sub
 End Class
