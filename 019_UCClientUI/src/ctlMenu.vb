@@ -104,7 +104,8 @@ L0:     DealError(Err.Description & "  @  ctlMenu.menuButton_Click")
         Else
             HomePage.Visible = False
         End If
-        Select Case UCase(sMenu)
+        ' A menu may carry parameters after its name, as in "Profile,Profile=Meeting".
+        Select Case UCase(Strings.Left(sMenu, InStr(sMenu & ",", ",") - 1))
             Case "MAINMENU"
                 RenderBanner("Main menu", , MenuItem("Layout"))
                 ' sKeep is a comma-separated list of item keys for MenuItem. Branding can replace
@@ -205,6 +206,7 @@ L0:     DealError(Err.Description & "  @  ctlMenu.menuButton_Click")
                 sKeep = ""
 
             Case "PROFILE"
+                sKeep = GetParam(sMenu, "Profile")
                 RenderBanner(sKeep, MenuItem("Availability"))
                 With MenuButtons(1)
                     .Text = "Activate"
