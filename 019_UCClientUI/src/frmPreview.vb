@@ -326,7 +326,7 @@ skiperror:
     End Select
 
     ' This hides buttons left visible by an earlier render.
-    For iLoop As Integer = iActions To 8
+    For iLoop As Integer = iActions To UBound(btnActions)
       btnActions(iLoop).Visible = False
     Next
 
