@@ -336,7 +336,7 @@ Partial Public Class frmConfig
             End If
         Next
 
-        If Not gSession.User Is Nothing Then
+        If Not gSession Is Nothing AndAlso Not gSession.User Is Nothing Then
             '********************************************************************************************************************
             ' Availability Events
             '--------------------------------------------------------------------------------------------------------------------

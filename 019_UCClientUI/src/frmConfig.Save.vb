@@ -442,7 +442,7 @@ eventstart:
 
         ' Availability settings are sent only while a user is signed in. The result is not
         ' checked.
-        If Not gSession.User Is Nothing Then
+        If Not gSession Is Nothing AndAlso Not gSession.User Is Nothing Then
             m_AvailabilityEvents.Value("DeskDevice") = setDeviceAddress.Text
             ' The mobile device entry goes to SoftDevice when it is a softphone and to
             ' SecondDevice otherwise. The other key is set to empty.
@@ -464,10 +464,12 @@ eventstart:
 
         ' The profile is uploaded only when the User subtree differs from the snapshot taken at
         ' the start.
-        If sProfileUser <> m_Config.SubPacket("User").OuterXml And Not gSession.User Is Nothing Then
+        If sProfileUser <> m_Config.SubPacket("User").OuterXml AndAlso Not gSession Is Nothing AndAlso Not gSession.User Is Nothing Then
             Dim saveUserProfile As New dbValues
             saveUserProfile.Value("Name") = "User profile: " & gSession.User.Value("Name", gSession.User.Value("ShortName"))
             saveUserProfile.Append(m_Config.SubPacket("User").Clone("Settings"))
+            ' The password stays in the local settings: a profile that comes back is applied without it.
+            saveUserProfile.Remove("Settings\Password")
             gSession.dbSet("USERPROFILE", New dbFilter("UserId=" & gSession.User.Id), saveUserProfile, New dbOptions("CanCreate"), "IGNORE")
         End If
 
