@@ -652,7 +652,7 @@ HandleError:
                     Return xResult
                 End If
             Else
-                xResult = Login(sApplication, sUser, sPassword)
+                xResult = gSession.Login(sApplication, sUser, sPassword)
 
                 If xResult.Success Then
                     Return xResult
@@ -953,7 +953,8 @@ HandleError:
                     Dim sPath As String
 
                     sPath = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Retell\Sense", "clientInstallFolder", "C:\Program Files\Retell\SenseCalls\Bin\")
-                    sFilename = "-c" & sFilename & " -uadmin -p<RECORDER_PASSWORD>"
+                    ' The player takes its account on its command line; the account is a setting, the built-in one by default.
+                    sFilename = "-c" & sFilename & " -u" & GetSetting("Machine\RecorderUser", "admin") & " -p" & GetSetting("Machine\RecorderPassword", "<RECORDER_PASSWORD>")
 
                     System.Diagnostics.Process.Start(sPath & "bin\SensePlayer.exe", sFilename)
 
