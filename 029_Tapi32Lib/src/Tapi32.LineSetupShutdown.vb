@@ -59,7 +59,7 @@ Err_Handler:
 
         ' No call handle is returned here. The picked-up call appears later as its own connection.
         Marshal.WriteInt32(lphCall, 0)
-        SendDelayedReply(-1, pTO.LineInstance, dwRequestId, 0, 0)
+        SendDelayedReply(dwRequestId, pTO.LineInstance, dwRequestId, 0, 0)
         Return dwRequestId
 
 

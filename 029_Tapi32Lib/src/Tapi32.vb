@@ -168,7 +168,7 @@ ErrHandler:
 
         m_Session.Send(rc)
 
-        SendDelayedReply(-1, oTapi.LineInstance, dwRequestId, 0, ERROR_SUCCESS)
+        SendDelayedReply(dwRequestId, oTapi.LineInstance, dwRequestId, 0, ERROR_SUCCESS)
 
         Return dwRequestId
 

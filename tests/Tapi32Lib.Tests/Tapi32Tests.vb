@@ -93,4 +93,20 @@ Public Class Tapi32Tests
         Tapi.providerShutdown(&H20000, 0)
         GC.KeepAlive(Completion)
     End Sub
+
+    <Fact> Public Sub TheProviderGetsItsPickupRequestCompleted()
+        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony", "Server", "127.0.0.1:21559")
+        Dim Requests As New System.Collections.Concurrent.BlockingCollection(Of UInteger)
+        Dim Completion As New Interfaces.AsyncCompletion_Delegate(Sub(dwRequestId, lResult) Requests.Add(dwRequestId))
+        Dim Tapi As New Tapi32Lib.Tapi32
+        Tapi.providerInit(&H20000, 0, 0, 0, 1, 0, Marshal.GetFunctionPointerForDelegate(Completion).ToInt64, 0)
+        Tapi.providerEnumDevices(0, Buffer(4).ToInt64, Buffer(4).ToInt64, 0, 0, 0)
+        Dim hLine As Integer = Tapi.AddObject("Line", New dbPacket("Device", "Id=d1"), 0, 0, 0)
+        Assert.Equal(9, Tapi.linePickup(9, False, hLine, 0, Buffer(4).ToInt64, "201", 0))
+        Dim iRequest As UInteger
+        Assert.True(Requests.TryTake(iRequest, 5000))
+        Assert.Equal(9UI, iRequest)
+        Tapi.providerShutdown(&H20000, 0)
+        GC.KeepAlive(Completion)
+    End Sub
 End Class
