@@ -72,6 +72,13 @@ Public Class UacstaTests
     End Try
   End Sub
 
+  <Fact> Public Sub ConnectAfterDisconnectListensAgain()
+    Listen(21418)
+    m_Eq.Disconnect()
+    Assert.Equal("SUCCESS", m_Eq.Connect().Value("Result"))
+    Assert.True(Phones("secret", "201=Alice")("201").Registered)
+  End Sub
+
   <Fact> Public Sub DirectoryHoldsTheRegisteredLines()
     Listen(21411)
     Phones("secret", "201=Alice", "202=Bob")
