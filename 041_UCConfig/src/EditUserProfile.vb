@@ -179,6 +179,8 @@ Cont_:
     Dim sValue As String
     sValue = xValue.ToString
     sValue = InputBox(xValue.Name, QT("Enter new value for <1>", False, xValue.Name, ""), sValue)
+    ' An empty value, which InputBox also returns on Cancel, leaves the entry unchanged.
+    If Len(sValue) = 0 Then Exit Sub
     xValue.InnerText = sValue
     tvwSettings.SelectedNode.Text = xValue.Name & "=" & sValue
 

@@ -91,4 +91,26 @@ Public Class EditorTests
     Assert.Equal("Block", x.Value("Mode"))
     Assert.Equal("", x.Value("Server"))
   End Sub
+
+  <Fact> Public Sub CancelledValueEditKeepsTheSetting()
+    Dim x As New dbPacket("Values")
+    x.Value("Name") = "Cancelled edit"
+    x.Value("Settings\Ring") = "bell.wav"
+    Dim d As editUserProfile = Nothing, sValue As String = Nothing
+    ' The value prompt (a plain modal form) is answered with Cancel.
+    P.Dialog = Sub(f) If f.GetType Is GetType(Form) AndAlso f.Visible Then f.DialogResult = DialogResult.Cancel
+    Try
+      P.Run(Sub()
+              d = New editUserProfile
+              d.ShowCreate(x)
+              d.tvwSettings.SelectedNode = d.tvwSettings.Nodes(0).Nodes(0)
+              d.btnEdit.PerformClick()
+              sValue = d.m_NewValues.Value("Settings\Ring")
+            End Sub)
+    Finally
+      P.Dialog = Nothing
+      P.Run(Sub() d?.Close())
+    End Try
+    Assert.Equal("bell.wav", sValue)
+  End Sub
 End Class
