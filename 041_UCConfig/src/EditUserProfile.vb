@@ -121,6 +121,7 @@ Cont_:
 
     m_NewValues.SubPacket("Settings", True).Merge(dbr.FirstEntity.SubPacket("Settings"), False)
     ' Copied back into m_Entity so the redraw shows the merged settings.
+    If m_Entity Is Nothing Then m_Entity = New dbValues
     m_Entity.SubPacket("Settings", True) = m_NewValues.SubPacket("Settings")
     editUserProfile_DrawValues()
 

@@ -113,4 +113,38 @@ Public Class EditorTests
     End Try
     Assert.Equal("bell.wav", sValue)
   End Sub
+
+  <Fact> Public Sub MergeIntoAProfileWithoutAnEntityKeepsTheMergedSettings()
+    Dim sId As String = gSession.dbCreate("USERPROFILE", New dbValues("Name=Merge source")).Value("Id")
+    ' The source profile's settings go straight to its row: the server's Create keeps no Settings sub-packet.
+    Using c As New SqlServerOnMariaDb.SqlCommand("Update UserProfile Set Settings=@s Where Id=@id", New SqlServerOnMariaDb.SqlConnection("Server=(local)\UCSERVER;Database=uc_cfg_test"))
+      CObj(c.Parameters).AddWithValue("@s", "<Settings><Settings><Ring>chime.wav</Ring></Settings></Settings>")
+      CObj(c.Parameters).AddWithValue("@id", sId)
+      c.ExecuteNonQuery()
+    End Using
+    ' The profile picker is answered with the source profile's row and OK.
+    P.Dialog = Sub(f)
+                 If f.GetType.Name <> "frmSelectEntity" OrElse Not f.Visible Then Return
+                 Dim g As DataGridView = f.Controls.Find("Grid", True)(0)
+                 Dim r As DataGridViewRow = g.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(o) CStr(o.Tag) = sId)
+                 If r Is Nothing Then Return
+                 g.ClearSelection()
+                 r.Selected = True
+                 CType(f.Controls.Find("OK", True)(0), Button).PerformClick()
+               End Sub
+    Dim d As editUserProfile = Nothing, sValue As String = Nothing
+    Try
+      P.Run(Sub()
+              d = New editUserProfile
+              d.Show()
+              GetType(editUserProfile).GetMethod("btnMerge_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d, New Object() {Nothing, EventArgs.Empty})
+              sValue = d.m_NewValues.Value("Settings\Ring")
+            End Sub)
+    Finally
+      P.Dialog = Nothing
+      P.Run(Sub() d?.Close())
+      gSession.dbDelete("USERPROFILE", New dbFilter("Id", sId))
+    End Try
+    Assert.Equal("chime.wav", sValue)
+  End Sub
 End Class
