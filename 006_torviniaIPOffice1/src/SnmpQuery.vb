@@ -62,8 +62,9 @@ err_:
 
         For i As Integer = 1 To Bytes.Length - 1
             If (i <= (Bytes.Length - 6) AndAlso _
-                Bytes(i) = 1 And Bytes(i + 1) = 1 And Bytes(i + 2) = 1 And Bytes(i + 3) = 1 And Bytes(i + 4) = 1) Then  'O ID
+                Bytes(i) = 1 AndAlso Bytes(i + 1) = 1 AndAlso Bytes(i + 2) = 1 AndAlso Bytes(i + 3) = 1 AndAlso Bytes(i + 4) = 1) Then  'O ID
 
+                If (i + 8 < Bytes.Length AndAlso Bytes(i + 8) >= 128) Then i += 1 ' a row of 128 or more takes two bytes
                 If (i + 10 < Bytes.Length AndAlso Bytes(i + 9) = 2) Then
                     Dim iLen As Integer = CInt(Bytes(i + 10))
                     If (i + 10 + iLen >= Bytes.Length) Then

@@ -127,6 +127,18 @@ Public Class DriverJobTests
         End Try
     End Sub
 
+    ''' <summary>The IP Office directory's SNMP answer gives the row's short name, also for row 200, whose index takes two bytes in the OID.</summary>
+    <Fact> Public Sub IpOfficeDirectoryRowsGiveTheirNames()
+        Dim t As Type = Reflection.Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "torviniaIPOffice1.dll")).GetType("torviniaIPOffice1.SnmpQuery")
+        Dim q As IDisposable = CType(Activator.CreateInstance(t, "127.0.0.1", 161), IDisposable)
+        For Each sIndex As String In {ChrW(5), ChrW(&H81) & ChrW(&H48)}
+            Dim sOid As String = String.Concat(New Integer() {&H2B, 6, 1, 4, 1, &HB5, &H69, 2, 2, 1, 1, 1, 1, 1, 2, 1, 3}.Select(Function(b) ChrW(b))) & sIndex
+            Dim sPdu As String = CstaPbx.Tlv(&H30, CstaPbx.Tlv(2, ChrW(0)) & CstaPbx.Tlv(4, "public") & CstaPbx.Tlv(&HA2, CstaPbx.Tlv(2, ChrW(0)) & CstaPbx.Tlv(2, ChrW(0)) & CstaPbx.Tlv(2, ChrW(0)) & CstaPbx.Tlv(&H30, CstaPbx.Tlv(&H30, CstaPbx.Tlv(6, sOid) & CstaPbx.Tlv(4, "Anna")))))
+            Assert.Equal("Anna", t.GetMethod("ProcessResponse").Invoke(q, {sPdu.Select(Function(c) CByte(AscW(c))).ToArray()}))
+        Next
+        q.Dispose()
+    End Sub
+
     ''' <summary>An equipment changed to a PbxType that has a driver gets it: the host reads the change list of the server's update.</summary>
     <Fact> Public Sub EquipmentChangedToADriversPbxTypeLoadsIt()
         Assert.True(f.DemoConnected())
