@@ -836,6 +836,7 @@ L1:
             If iTemp = 0 And minsize = -1 Then Exit Do
         Loop
         If iValue < 0 AndAlso AscW(sValue) < &H80 Then sValue = ChrW(&HFF) & sValue
+        If iValue > 0 AndAlso (iType = 2 Or iType = 10) AndAlso AscW(sValue) >= &H80 Then sValue = ChrW(0) & sValue ' an INTEGER or ENUMERATED stays positive
 
         iLength = Len(sValue)
         csPack = ChrW(iType) & ChrW(iLength) & sValue

@@ -591,6 +591,7 @@ DealError:
             If j = 0 And minsize = -1 Then Exit While
         End While
         If iValue < 0 And AscW(sValue) < &H80 Then sValue = ChrW(&HFF) & sValue
+        If iValue > 0 AndAlso (iType = 2 Or iType = 10) AndAlso AscW(sValue) >= &H80 Then sValue = ChrW(0) & sValue ' an INTEGER or ENUMERATED stays positive
         iLen = Len(sValue)
         csPack = ChrW(iType) & ChrW(iLen) & sValue
         Exit Function

@@ -1,6 +1,6 @@
 Imports CstaPbx.Ber
 
-''' <summary>The drivers' own BER readers: an element longer than 127 bytes has a long-form length.</summary>
+''' <summary>The drivers' own BER readers (an element longer than 127 bytes has a long-form length) and writers.</summary>
 Public Class CstaParseTests
     Private Shared ReadOnly LongName As New String("x"c, 200)
 
@@ -19,6 +19,12 @@ Public Class CstaParseTests
         Assert.Equal("7", p.Value("Monitor"))
         Assert.Equal(LongName, p.Value("CallerTel"))
         Assert.Equal("202", p.Value("SubjectDevice"))
+    End Sub
+
+    <Fact> Public Sub SiemensAndTorvaDexPackAnIntegerAbove127WithALeadingZero()
+        ' Invoke id 200: C8 alone would read as -56 at the switch.
+        Assert.Equal(ChrW(2) & ChrW(2) & ChrW(0) & ChrW(200), torviniaSiemens.Csta.csPack(2, 200, 0))
+        Assert.Equal(ChrW(2) & ChrW(2) & ChrW(0) & ChrW(200), torvaDex.Csta.csPack(2, 200))
     End Sub
 
     <Fact> Public Sub SolvimexReadsTheTimeAsDayMonthYearOnAMonthFirstMachine()
