@@ -532,12 +532,11 @@ NumericValue:
                 End If
                 ' Agent values get an "A" prefix whether they decoded as text or number.
                 If sParam = "Agent" Then vValue = "A" & vValue
-                sParam = sStem & sParam
                 ' A repeated name gets a number, so a second Calls.Tel is stored as Calls.Tel2;
                 ' beyond 1000 copies the value is not stored. iChr is free to reuse here because
                 ' the next element reads it again.
                 For iChr = 1 To 1000 'Scan for unique param name
-                    sSuffix = sParam & IIf(iChr = 1, "", iChr)
+                    sSuffix = sStem & sParam & IIf(iChr = 1, "", iChr)
                     If Packet.Value(sSuffix, "#") & "" = "#" Then
                         Packet.Value(sSuffix, True) = vValue
                         Exit For

@@ -21,6 +21,14 @@ Public Class CstaParseTests
         Assert.Equal("202", p.Value("SubjectDevice"))
     End Sub
 
+    <Fact> Public Sub TorvaDexNamesAnUnlistedLeafAfterANamedOneUnderItsStemOnce()
+        ' A snapshot response whose calling device holds its number, then its name as an IA5 string.
+        Dim s24 As String = Tlv(&HA2, Num(2, 1) & Tlv(&H30, Num(2, &H4A) & Tlv(&H61, Tlv(&H80, "202") & Tlv(&H16, "Anna"))))
+        Dim p As dbPacket = torvaDex.Csta.ParseCsta(&HA2, s24)
+        Assert.Equal("202", p.Value("CallerTel"))
+        Assert.Equal("Anna", p.Value("CallerTel2"))
+    End Sub
+
     <Fact> Public Sub SiemensAndTorvaDexPackAnIntegerAbove127WithALeadingZero()
         ' Invoke id 200: C8 alone would read as -56 at the switch.
         Assert.Equal(ChrW(2) & ChrW(2) & ChrW(0) & ChrW(200), torviniaSiemens.Csta.csPack(2, 200, 0))
