@@ -68,13 +68,13 @@ L1:
             Case "MONITORSTART"
                 sDevice = GetTel(xMessage, "MonitorObject\DeviceObject", False)
                 xDeviceContext.Value("Dev" & sDevice) = xMessage.Value("MonitorObject\DeviceObject")
-                ocsSess.Devices = Replace(ocsSess.Devices, "," & sDevice & ",", "") & sDevice & ","
+                ocsSess.Devices = Replace(ocsSess.Devices, "," & sDevice & ",", ",") & sDevice & ","
                 sCommand = sipMonitorStart(sDevice)
                 SendText("Monitor start: " & sDevice)
 
             Case "MONITORSTOP"
                 sDevice = Replace(GetTel(xMessage, "monitorCrossRefID", True), "OCG-", "")
-                ocsSess.Devices = Replace(ocsSess.Devices, "," & sDevice & ",", "")
+                ocsSess.Devices = Replace(ocsSess.Devices, "," & sDevice & ",", ",")
                 SendText("Monitor stop: " & sDevice)
                 sCommand = sipMonitorStop("OCG-" & sDevice)
 

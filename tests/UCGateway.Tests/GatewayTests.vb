@@ -72,6 +72,10 @@ Public Class GatewayTests
             Assert.DoesNotContain("<holdCall />", ProcessSipMessage("<GetCSTAFeatures" & Csta & "><extensions><privateData><private>tel:202</private></privateData></extensions></GetCSTAFeatures>", ocs))
 
             Assert.Contains("<monitorCrossRefID>OCG-201</monitorCrossRefID>", ProcessSipMessage("<MonitorStart" & Csta & "><monitorObject><deviceObject>tel:201;phone-context=enterprise</deviceObject></monitorObject></MonitorStart>", ocs))
+            ' A device started again keeps its neighbours apart in the session's list.
+            ProcessSipMessage("<MonitorStart" & Csta & "><monitorObject><deviceObject>tel:202</deviceObject></monitorObject></MonitorStart>", ocs)
+            ProcessSipMessage("<MonitorStart" & Csta & "><monitorObject><deviceObject>tel:201;phone-context=enterprise</deviceObject></monitorObject></MonitorStart>", ocs)
+            Assert.Equal(",202,201,", ocs.Devices)
             Assert.Contains("MakeCallResponse", ProcessSipMessage("<MakeCall" & Csta & "><callingDevice>tel:201</callingDevice><calledDirectoryNumber>tel:202</calledDirectoryNumber></MakeCall>", ocs))
             Dim m As String = h.Receive("<Command>MakeCall</Command>")
             Assert.Contains("<HostId>H201</HostId>", m)
@@ -101,6 +105,7 @@ Public Class GatewayTests
             Assert.Contains("<DeliveredEvent", m_Events.Substring(m_Events.LastIndexOf("<?xml")))
 
             Assert.Contains("MonitorStopResponse", ProcessSipMessage("<MonitorStop" & Csta & "><monitorCrossRefID>OCG-201</monitorCrossRefID></MonitorStop>", ocs))
+            Assert.Equal(",202,", ocs.Devices)
             fe.Close()
             l.Stop()
             scSession.Close()
