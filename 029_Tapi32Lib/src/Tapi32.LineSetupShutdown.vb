@@ -596,7 +596,7 @@ Err_Handler:
         Resume Next
     End Function
 
-    Public Function phoneInitializeEx(ByVal lphPhoneApp As Long, ByVal hInstance As Integer, ByVal lpfnCallback As Long, ByVal lpszAppName As String, ByVal lpdwNumDevs As Integer, ByVal lpdwAPIVersion As Long, ByVal lpPhoneInitializeExParams As Long) As Integer
+    Public Function phoneInitializeEx(ByVal lphPhoneApp As Long, ByVal hInstance As Integer, ByVal lpfnCallback As Long, ByVal lpszAppName As String, ByVal lpdwNumDevs As Long, ByVal lpdwAPIVersion As Long, ByVal lpPhoneInitializeExParams As Long) As Integer
 
         On Error GoTo Err_Handler
 

@@ -42,6 +42,14 @@ Public Class Tapi32Tests
         Tapi.lineShutdown(Marshal.ReadInt32(hApp))
     End Sub
 
+    <Fact> Public Sub PhoneInitializeExWritesNoPhonesAtTheCallersCount()
+        Dim Tapi As New Tapi32Lib.Tapi32
+        Dim hApp As IntPtr = Buffer(4), iDevs As IntPtr = Buffer(4), iVersion As IntPtr = Buffer(4), Params As IntPtr = Buffer(24)
+        Marshal.WriteInt32(iDevs, 5)
+        Assert.Equal(0, Tapi.phoneInitializeEx(hApp.ToInt64, 0, 0, "Example", iDevs.ToInt64, iVersion.ToInt64, Params.ToInt64))
+        Assert.Equal(0, Marshal.ReadInt32(iDevs))
+    End Sub
+
     <Fact> Public Sub DialWithoutARequestIdRepliesToTheCallbackUnderANewOne()
         My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Telephony", "Server", "127.0.0.1:21559")
         Dim Replies As New System.Collections.Concurrent.BlockingCollection(Of ULong)
