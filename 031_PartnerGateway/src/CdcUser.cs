@@ -533,7 +533,10 @@ namespace PartnerGateway
 
         public void BumpQueueAt(DateTimeOffset time)
         {
-            if (this.bumpQueue != null)
+            // The queue thread disposes and replaces the source as it runs: it is read once, and a bump of one it has
+            // just disposed is dropped.
+            CancellationTokenSource bump = this.bumpQueue;
+            if (bump != null)
             {
                 if (!this.nextBump.HasValue || this.nextBump.Value > time)
                 {
@@ -541,13 +544,13 @@ namespace PartnerGateway
                     if (until.Ticks <= 0)
                     {
                         Engine.Log(TraceEventType.Verbose, 1000 + UserNumber, string.Format("Bumping queue now, bump was needed {0} ago", until));
-                        bumpQueue.Cancel();
+                        try { bump.Cancel(); } catch (ObjectDisposedException) { }
                     }
                     else
                     {
                         nextBump = time;
                         Engine.Log(TraceEventType.Verbose, 1000 + UserNumber, string.Format("Bumping queue in {0}", until));
-                        bumpQueue.CancelAfter(until);
+                        try { bump.CancelAfter(until); } catch (ObjectDisposedException) { }
                     }
                 }
                 else

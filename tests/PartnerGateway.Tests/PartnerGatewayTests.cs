@@ -104,6 +104,28 @@ namespace PartnerGateway.Tests
         }
 
         [Fact]
+        public void EnqueueingWhileTheWorkerDropsItsWaitDoesNotThrow()
+        {
+            var user = new CdcUser("u", "p", "", "dev-3", "1.0", "DEMO", 0, new Session());
+            FieldInfo wait = typeof(CdcUser).GetField("bumpQueue", BindingFlags.NonPublic | BindingFlags.Instance);
+            try
+            {
+                Assert.True(SpinWait.SpinUntil(() => wait.GetValue(user) != null, 5000));
+                object waiting = wait.GetValue(user);
+                // The source as the worker leaves it between disposing it and renewing it.
+                var dropped = new CancellationTokenSource();
+                dropped.Dispose();
+                wait.SetValue(user, dropped);
+                user.EnqueueAction(DateTimeOffset.UtcNow, CdcUser.UserActionName.Nothing);
+                wait.SetValue(user, waiting);
+            }
+            finally
+            {
+                user.Dispose();
+            }
+        }
+
+        [Fact]
         public void CrmCommandIsReadAndItsResultReportedToTheCrm()
         {
             var listener = new TcpListener(IPAddress.Loopback, 0);
