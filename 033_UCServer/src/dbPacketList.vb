@@ -243,8 +243,8 @@ ErrorHandler:  ' ===============================================================
           End If
         End If
       Next
-      ' When no record has this Id, a copy is appended instead.
-      m_xNode.AppendChild(Packet.XmlElement.Clone())
+      ' When no record has this Id, a copy is appended instead, if bAdd asks for it.
+      If bAdd Then m_xNode.AppendChild(Packet.XmlElement.Clone())
     End SyncLock
 
     Exit Sub

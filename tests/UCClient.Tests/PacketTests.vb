@@ -40,6 +40,15 @@ Public Class PacketTests
     Assert.Equal("RINGING", p.Value("State"))
   End Sub
 
+  <Fact> Public Sub ListReplaceAppendsAnUnknownIdOnlyWhenAsked()
+    Dim l As New dbPacketList(XmlHelper.CreateElement("Packet"))
+    l.Replace(New dbPacket("Item", "Id=x1,Name=First"), True)
+    l.Replace(New dbPacket("Item", "Id=x2,Name=Second"), False)
+    l.Replace(New dbPacket("Item", "Id=X1,Name=Changed"), False)
+    Assert.Equal(1, l.Count)
+    Assert.Equal("Changed", l.Packet.Value("!x1\Name"))
+  End Sub
+
   <Fact> Public Sub ResultReadsReplyAndFallsBackToErrorText()
     Dim r As New dbResult(UCDatabase.StringToPacket("<Packet><RequestId>7</RequestId><Result>SUCCESS</Result><Entities><Device><Id>d1</Id></Device><Device><Id>d2</Id></Device></Entities></Packet>"))
     Assert.True(r.Success)
