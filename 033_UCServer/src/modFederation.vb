@@ -41,13 +41,14 @@ Module modFederation 'Used only if Gateway server
                 Federations(0) = Nothing
             End If
             For i = 1 To UBound(Federations)
-                If Federations(i) Is Nothing OrElse Federations(i).m_Socket Is Nothing Then
+                If Federations(i) Is Nothing Then
                     If availableSlot = Nothing Then availableSlot = i
-                    'This entry has no connection, we don't need it right now
+                    'This slot is free
                 Else
                     ExistingFederationPacket = ResponsePacket("!" & Federations(i).Id)
                     If ExistingFederationPacket Is Nothing OrElse ExistingFederationPacket.Valid = False Then
-                        Federations(i).m_Socket.Close()
+                        If Not Federations(i).m_Socket Is Nothing Then Federations(i).m_Socket.Close()
+                        Federations(i) = Nothing
                     Else
                         If Not Federations(i).Packet.OuterXml = ExistingFederationPacket.OuterXml Then
                             'If the packets have changed then reconnect if we change the server
