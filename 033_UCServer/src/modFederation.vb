@@ -79,6 +79,7 @@ Module modFederation 'Used only if Gateway server
                     Federations(availableSlot).Packet = Packet
                     'Make sure that a direct domain is always upper case
                     Federations(availableSlot).Domain = UCase(Federations(availableSlot).Packet.Value("Domain"))
+                    Federations(availableSlot).Packet.Value("Domain") = Federations(availableSlot).Domain
                     Federations(availableSlot).Changed = True
                     availableSlot = Nothing
                 End If
