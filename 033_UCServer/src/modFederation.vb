@@ -59,6 +59,7 @@ Module modFederation 'Used only if Gateway server
                             Federations(i).Packet = ExistingFederationPacket
                             'Make sure that a direct domain is always upper case
                             Federations(i).Packet.Value("Domain") = UCase(Federations(i).Packet.Value("Domain"))
+                            Federations(i).Domain = Federations(i).Packet.Value("Domain")
                             Federations(i).Changed = True
                         End If
                         'We have now dealt with this federation, remove it from the packet
