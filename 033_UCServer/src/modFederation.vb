@@ -45,7 +45,7 @@ Module modFederation 'Used only if Gateway server
                     If availableSlot = Nothing Then availableSlot = i
                     'This slot is free
                 Else
-                    ExistingFederationPacket = ResponsePacket("!" & Federations(i).Id)
+                    ExistingFederationPacket = ResponsePacket("!" & Federations(i).Id, False)
                     If ExistingFederationPacket Is Nothing OrElse ExistingFederationPacket.Valid = False Then
                         If Not Federations(i).m_Socket Is Nothing Then Federations(i).m_Socket.Close()
                         Federations(i) = Nothing
