@@ -33,6 +33,8 @@ Class defMessage
                     Msg2.Packet.Value("Id") = "" & objRsp.Packet.Value("Id")
                     Msg2.Packet.Value("Legacy") = "" & Msg("Legacy")
                     Msg2.m_TcpSession = Msg.m_TcpSession
+                    Msg2.Packet.Value("Values\CreateUserId") = UserId
+                    Msg2.Packet.Value("Values\CreateTenantId") = Msg("Values\CreateTenantId")
                     Return ProcessOther(Msg2)
                 Else
                     Return objRsp
@@ -45,6 +47,8 @@ Class defMessage
                     Msg2.Packet.Value("Command") = "Send"
                     Msg2.Packet.Value("Id") = "" & Id
                     Msg2.m_TcpSession = Msg.m_TcpSession
+                    Msg2.Packet.Value("Values\CreateUserId") = UserId
+                    Msg2.Packet.Value("Values\CreateTenantId") = Msg("Values\CreateTenantId")
                     Return ProcessOther(Msg2)
                 Else
                     Return objRsp
@@ -53,8 +57,8 @@ Class defMessage
 
                 Dim Id As String = Msg("Id")
 
-                Dim tenantId As String = Msg.m_TcpSession.TenantId
-                FolderId = GetFolderId(UserId, "FS")
+                Dim tenantId As String = If(Msg.m_TcpSession IsNot Nothing, Msg.m_TcpSession.TenantId, Msg("Values\CreateTenantId"))
+                If Len(UserId) > 0 Then FolderId = GetFolderId(UserId, "FS")
 
                 Dim Msg2 As New QueueMessage
                 Msg2.Packet.Value("Id") = "" & Id
