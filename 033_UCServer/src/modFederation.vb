@@ -313,10 +313,11 @@ ErrorHandler:
             On Error GoTo ErrorHandler
 
             If Not m_Socket.Connected Then Exit Sub
+            bAlreadyConnected = True
             m_Socket.BeginReceive(m_ByteBlock, 0, 8192, Net.Sockets.SocketFlags.None, AddressOf DoReceive, m_Socket)
             KeepAlive = 8
             If bAlreadyConnected And HqGateway Then
-                HqSession = New ServerTcpSession(Federations(0).m_Socket, False)
+                HqSession = New ServerTcpSession(m_Socket, False)
                 HqSession.m_Session("Application") = "Online services"
             Else
                 Queue.QuickSet("FEDERATION", Id, New dbValues("Information=Connected"))
@@ -545,6 +546,7 @@ ErrorHandler:
         Friend Overrides Sub OnClose()
             Dim bReallyDisconnected As Boolean
             On Error GoTo ErrorHandler
+            bReallyDisconnected = HqSession IsNot Nothing
             If bReallyDisconnected And HqGateway Then
                 HqSession.OnClose()
             End If
