@@ -1085,7 +1085,7 @@ namespace UCUsers
                 lastOp = "checking oof state";
                 if (oof != null && oof.State == OofState.Scheduled && oof.Duration.StartTime < DateTime.UtcNow && oof.Duration.EndTime > DateTime.UtcNow)
                 {
-                    oof.InternalReply = new OofReply("in-schedule");
+                    oof.InternalReply = new OofReply((oof.InternalReply == null ? "" : oof.InternalReply.Message) + "<!--in-schedule-->");
                 }
                 else if (oof == null || oof.State == OofState.Disabled)
                 {
