@@ -238,12 +238,7 @@ L_ERR:
         End If
 
         If m_Tag = "TLS" Or m_Tag = "WSS" Then
-            Dim d(Len(sData) - 1) As Byte
-            Dim i As Integer
-
-            For i = 1 To Len(sData)
-                d(i - 1) = AscW(Mid$(sData, i, 1)) Mod 256
-            Next
+            Dim d() As Byte = System.Text.Encoding.UTF8.GetBytes(sData)
 
             On Error GoTo L_TLSERR
 

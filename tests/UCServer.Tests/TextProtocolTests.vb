@@ -165,6 +165,10 @@ Public Class TextProtocolTests
       Dim s As New Net.Security.SslStream(t.GetStream, False, Function() True)
       s.AuthenticateAsClient("localhost")
       Assert.Contains("<Result>SUCCESS</Result>", Say(s, "<Packet><RequestId>L1</RequestId><Command>Login</Command><User>system</User><Password>SYSTEM_PASSWORD_PLACEHOLDER</Password></Packet>", "</Packet>"))
+      ' An answer over TLS carries its text in UTF-8
+      Dim sName As String = "K" & ChrW(&H141) & "os " & ChrW(&H20AC)
+      Say(s, "<Packet><RequestId>L2</RequestId><Command>Create</Command><Entity>Device</Entity><Values><ShortName>634</ShortName><Name>" & sName & "</Name><ClassType>DE</ClassType></Values></Packet>", "</Packet>")
+      Assert.Contains("<Name>" & sName & "</Name>", Say(s, "<Packet><RequestId>L3</RequestId><Command>Get</Command><Entity>Device</Entity><Filter><ShortName>634</ShortName></Filter><Fields><Name/></Fields></Packet>", "</Packet>"))
       Dim ws As New Net.Security.SslStream(w.GetStream, False, Function() True)
       ws.AuthenticateAsClient("localhost")
       Assert.Contains("HTTP/1.1 402 Not Licensed", Say(ws, "GET / HTTP/1.1" & vbCrLf & "Upgrade: websocket" & vbCrLf & "Sec-WebSocket-Key: x" & vbCrLf, "Licensed" & vbCrLf & vbCrLf))
