@@ -20,6 +20,7 @@ namespace PartnerGateway
     public class CdcUser : IDisposable
     {
         string serviceUrl = string.Empty;
+        string lastKnownGoodUrl;
         int processingQueue = 0;
         Dictionary<string, string> settings;
         double serverDeltaSeconds = 0;
@@ -173,6 +174,7 @@ namespace PartnerGateway
                 this.SoftphoneVersion = softphoneVersion;
                 this.ProcessedCommands = new List<int>();
                 this.ucSession = session;
+                this.lastKnownGoodUrl = lastKnownGoodUrl;
 
                 this.actionQueue = new SortedList<DateTimeOffset, List<UserAction>>();
                 this.allowActionQueueAdding = true;
@@ -1372,6 +1374,11 @@ namespace PartnerGateway
             catch (Exception ex)
             {
                 Engine.Log(TraceEventType.Critical, 1000 + this.UserNumber, "Exception getting CTI Data Connector user web service url. Using last known good. Exception: " + ex.ToString());
+                CdcWebServiceUrl = lastKnownGoodUrl;
+                if (!IsQueued(UserActionName.GetWebServiceUrl))
+                {
+                    this.EnqueueAction(DateTimeOffset.UtcNow.AddMilliseconds(10000), UserActionName.GetWebServiceUrl);
+                }
             }
         }
 

@@ -159,6 +159,40 @@ namespace PartnerGateway.Tests
         }
 
         [Fact]
+        public void SwitchAnswerThatIsNoUrlKeepsTheLastKnownGoodUrlAndRetries()
+        {
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            // The switch answers GtAdU with a list instead of a URL string.
+            var sw = new HttpListener();
+            sw.Prefixes.Add($"http://127.0.0.1:{port}/");
+            sw.Start();
+            sw.BeginGetContext(ar =>
+            {
+                HttpListenerContext c = sw.EndGetContext(ar);
+                byte[] body = System.Text.Encoding.UTF8.GetBytes("temp([]);");
+                c.Response.OutputStream.Write(body, 0, body.Length);
+                c.Response.Close();
+            }, null);
+            engine.GetField("switchWebServiceUrl", BindingFlags.NonPublic | BindingFlags.Static)
+                .SetValue(null, $"http://127.0.0.1:{port}/Switch/Switch.asmx");
+            const string lastKnownGood = "http://127.0.0.1:1/CtiWebService/CtiWebService.asmx";
+            var user = new CdcUser("carol@acme", "pw", lastKnownGood, "dev-4", "1.0", "DEMO", 0, new Session());
+            try
+            {
+                Assert.True(SpinWait.SpinUntil(() => user.CdcWebServiceUrl == lastKnownGood, 15000));
+                Assert.True(SpinWait.SpinUntil(() => user.IsQueued(CdcUser.UserActionName.GetWebServiceUrl), 5000));
+            }
+            finally
+            {
+                user.Dispose();
+                sw.Close();
+            }
+        }
+
+        [Fact]
         public void CrmDialMakesTheCallOnTheUsersDevice()
         {
             const int port = 24491;
