@@ -43,7 +43,7 @@ Public Class ACD
 
         If Not xGroups Is Nothing Then
             For Each xGroup As dbPacket In xGroups.SubPackets
-                grdQueues.Rows.Add(Resources.resBlank, xGroup.Value("Name", Nothing), "Available", "6", "2", "0", "8")
+                grdQueues.Rows.Add(Resources.resBlank, True, xGroup.Value("Name", Nothing), "Available", "6", "2", "0", "8")
             Next
         End If
 
