@@ -2,6 +2,7 @@ Public Class frmContact_Deprecated
 
     Public Id As String = ""
     Public Packet As UCClient.dbPacket = Nothing
+    Dim m_Table As String = "COMPANY"  ' The table the record was read from, where Save and Delete write
 
 
 #Region "Form Life Cycle"
@@ -97,9 +98,10 @@ ehLoad:
 
         ' The CONTACT row is kept when its DirectoryId equals this fixed value or when the lookup
         ' failed. Otherwise the record is read again from COMPANY by Me.Id, which equals sId when
-        ' called from Load.
+        ' called from Load. A CONTACT row read is saved and deleted in CONTACT.
         If xInf.FirstEntity.Value("DirectoryId") = "10000000-1000-1000-1000-100000000c03" Or Not xInf.Success Then
             GetContactData = xInf.FirstEntity
+            If xInf.Success Then m_Table = "CONTACT"
         Else
             xInf = gSession.dbGet("COMPANY", New UCClient.dbFilter("Id", Me.Id))
             GetContactData = xInf.FirstEntity
@@ -225,12 +227,12 @@ ehSaveClose:
         xVal.Value("Notes", True) = Me.txtNotes.Text
 
 
-        ' An empty Id creates a new COMPANY record. Otherwise dbSet updates by Id and passes the
-        ' CanCreate option.
+        ' An empty Id creates a new COMPANY record. Otherwise dbSet updates by Id, in the table the
+        ' record was read from, and passes the CanCreate option.
         If (Len(Me.Id) = 0) Then
             res = gSession.dbCreate("COMPANY", xVal)
         Else
-            res = gSession.dbSet("COMPANY", New UCClient.dbFilter("Id", Me.Id), xVal, New UCClient.dbOptions("CanCreate"))
+            res = gSession.dbSet(m_Table, New UCClient.dbFilter("Id", Me.Id), xVal, New UCClient.dbOptions("CanCreate"))
         End If
 
         ' The form closes only when the create or set succeeds, so a failed save keeps the edits.
@@ -253,7 +255,7 @@ ehSaveClose:
 
         ' DefaultButton2 makes No the default, so pressing Enter does not delete.
         If MsgBox(QT("Are you sure you want to delete?"), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, gAppDisplayName) = MsgBoxResult.Yes Then
-            Dim res As UCClient.dbResult = gSession.dbDelete("COMPANY", New UCClient.dbFilter("Id", Me.Id))
+            Dim res As UCClient.dbResult = gSession.dbDelete(m_Table, New UCClient.dbFilter("Id", Me.Id))
             Me.Close()
         End If
 ExitSub:
