@@ -30,11 +30,13 @@ Public Class dbPacket
     m_xNode = XmlHelper.CreateElement(sType)
   End Sub
 
-  ''' <summary>A name and "A=1,B.C=2" pairs, as UCDatabase.DebugToPacket reads them.</summary>
+  ''' <summary>A name and "A=1,B.C=2" pairs, as UCDatabase.DebugToPacket reads them, or a packet or element to copy.</summary>
   Public Sub New(sType As String, sValues As Object)
     m_xNode = XmlHelper.CreateElement(sType)
     If TypeOf sValues Is dbPacket Then
       XmlHelper.CopyElement(m_xNode, CType(sValues, dbPacket).m_xNode)
+    ElseIf TypeOf sValues Is XmlElement Then
+      XmlHelper.CopyElement(m_xNode, CType(sValues, XmlElement))
     ElseIf sValues IsNot Nothing Then
       SetValues(CStr(sValues), False)
     End If

@@ -82,10 +82,15 @@ Public Class JobTests
     frm.Close()
   End Sub
 
-  <Fact> Public Sub ContactFormDeletesTheContactItOpened()
+  <Fact> Public Sub ContactFormSavesAndDeletesTheContactItOpened()
     AdminLogIn()
     Dim sId As String = f.Admin.dbCreate("CONTACT", New dbValues("DirectoryId=10000000-1000-1000-1000-100000000c03,Contact=Dora Ek")).Value("Id")
     Dim frm As frmContact_Deprecated = UCClientUi.ShowContact_Deprecated(sId, Nothing)
+    CType(ServerFixture.Member(frm, "txtName"), TextBox).Text = "Dora Eklund"
+    ServerFixture.Click(frm, "btnSave")
+    Assert.Equal("Dora Eklund", f.Admin.dbGet("CONTACT", New dbFilter("Id", sId)).FirstEntity.Value("Contact"))
+
+    frm = UCClientUi.ShowContact_Deprecated(sId, Nothing)
     ServerFixture.OnForm("MessageBoxForm", Sub(dlg) dlg.Controls.OfType(Of Button).First(Function(x) InStr(x.Text, "Yes") > 0).PerformClick())
     ServerFixture.Click(frm, "btnDelete")
     Assert.Equal("", f.Admin.dbGet("CONTACT", New dbFilter("Id", sId)).FirstEntity.Id)
