@@ -566,7 +566,7 @@ namespace TenantManager
 
         }
 
-        internal void CheckandsetService(string servicename, string param)
+        internal bool CheckandsetService(string servicename, string param)
         {
             try
             {
@@ -575,7 +575,7 @@ namespace TenantManager
                 {
                     string imagepath = (string) servicekey.GetValue("ImagePath");
                     string displayname = (string) servicekey.GetValue("DisplayName"); 
-                    StopService(servicename);
+                    bool stopped = StopService(servicename);
 
                     int pos = imagepath.LastIndexOf(".exe", StringComparison.InvariantCultureIgnoreCase);
                     string path = imagepath.Substring(0, pos + 4);
@@ -583,7 +583,7 @@ namespace TenantManager
 
                     ServiceInstaller.ChangeServiceSettings(_machinename, servicename, path2, displayname);
 
-                    StartService(servicename);
+                    return StartService(servicename) && stopped;
 
                 }
 
@@ -593,6 +593,7 @@ namespace TenantManager
             {
                 Console.WriteLine(exception.Message);
             }
+            return false;
 
 
 

@@ -65,14 +65,15 @@ namespace TenantManager
         {
             try
             {
+                bool ok = true;
                 foreach (var service in sm.LocalServices.Where(s => s.Port == ServiceManager.C_MasterPort).ToList())
                 {
                     var port = sm.GetNextFreePort(Settings.Default.PortLowerBound, Settings.Default.PortsNeeded);
-                    sm.CheckandsetService(service.ServiceName,
+                    ok &= sm.CheckandsetService(service.ServiceName,
                         $"-port={port} -dbname={service.DBName} -tenantname={service.TenantName}");
                 }
                 sm.Refresh();
-                return IsTenantFarm();
+                return ok && IsTenantFarm();
             }
             catch (Exception)
             {

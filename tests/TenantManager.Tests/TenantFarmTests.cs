@@ -57,6 +57,23 @@ namespace TenantManager.Tests
         }
 
         [Fact]
+        public void ConvertToTenantFarmFailsWhenTheServiceDoesNotStartAgain()
+        {
+            var svc = new Service { ServiceName = Name, DisplayName = Name, TenantName = "cstest", DBName = "uc_cs_tenant", Port = ServiceManager.C_MasterPort };
+            var sm = new TenantFarm("localhost", new Timer()).sm;
+            svc.ImagePath = sm.FormatImagePath(Path.Combine(dir, "UCServer.exe"), svc);
+            Assert.True(sm.InstallService(svc));
+            Assert.True(sm.StartService(Name));
+            File.Delete(Path.Combine(dir, "UCServer.exe"));
+
+            // Only this service is converted; the restart after the port change finds no program.
+            var farm = new TenantFarm("localhost", new Timer());
+            foreach (var other in farm.sm.LocalServices.Where(s => !string.Equals(s.ServiceName, Name, StringComparison.OrdinalIgnoreCase)).ToList()) farm.sm.LocalServices.Remove(other);
+            Assert.False(farm.ConvertToTenantFarm());
+            Assert.Equal(ServiceState.Stopped, ServiceInstaller.GetServiceStatus(Name));
+        }
+
+        [Fact]
         public void NextFreePortSkipsUsedTenantPortsAndBusyPorts()
         {
             var sm = new TenantFarm("localhost", new Timer()).sm;
