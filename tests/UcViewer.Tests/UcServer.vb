@@ -23,10 +23,11 @@ Public Class UcServer
         Admin.Login("system", "SYSTEM_PASSWORD_PLACEHOLDER")
     End Sub
 
-    ''' <summary>Stops the server, then starts it again (on a new database).</summary>
-    Public Sub Restart()
+    ''' <summary>Stops the server, runs whileDown, then starts it again (on a new database).</summary>
+    Public Sub Restart(whileDown As Action)
         m_Server.Kill()
         m_Server.WaitForExit()
+        whileDown()
         m_Server = ServerFixture.StartServer(AppDomain.CurrentDomain.BaseDirectory, Port, m_Database)
         Admin.Dispose()
         LogIn()

@@ -79,12 +79,11 @@ Public Class ViewerTests
     End Function
 
     <Fact> Public Sub StartLogsInAsServiceShowsTheLinkAndReconnects()
-        Assert.Contains("<Application>UC Viewer</Application>", srv.Admin.Request("<Command>Get</Command><Entity>Session</Entity>"))
+        Assert.True(UcServer.WaitUntil(Function() srv.Admin.Request("<Command>Get</Command><Entity>Session</Entity>").Contains("<Application>UC Viewer</Application>")))
         Assert.Equal("UC Viewer: Connected", fx.Ui(Function() fx.Main.Text))
-        srv.Restart()
-        Assert.True(UcServer.WaitUntil(Function() fx.Ui(Function() fx.Main.Text) = "UC Viewer: Disconnected"))
+        srv.Restart(Sub() Assert.True(UcServer.WaitUntil(Function() fx.Ui(Function() fx.Main.Text) = "UC Viewer: Disconnected")))
         Assert.True(UcServer.WaitUntil(Function() fx.Ui(Function() fx.Main.Text) = "UC Viewer: Connected", 40))
-        Assert.Contains("<Application>UC Viewer</Application>", srv.Admin.Request("<Command>Get</Command><Entity>Session</Entity>"))
+        Assert.True(UcServer.WaitUntil(Function() srv.Admin.Request("<Command>Get</Command><Entity>Session</Entity>").Contains("<Application>UC Viewer</Application>")))
     End Sub
 
     <Fact> Public Sub MonitorWindowColoursRowsAsTheyAreAddedUpdatedAndRemoved()
