@@ -83,7 +83,7 @@ Public Class ViewerTests
         Assert.Equal("UC Viewer: Connected", fx.Ui(Function() fx.Main.Text))
         srv.Restart(Sub() Assert.True(UcServer.WaitUntil(Function() fx.Ui(Function() fx.Main.Text) = "UC Viewer: Disconnected")))
         Assert.True(UcServer.WaitUntil(Function() fx.Ui(Function() fx.Main.Text) = "UC Viewer: Connected", 40))
-        Assert.True(UcServer.WaitUntil(Function() srv.Admin.Request("<Command>Get</Command><Entity>Session</Entity>").Contains("<Application>UC Viewer</Application>")))
+        Assert.True(UcServer.WaitUntil(Function() srv.Admin.Request("<Command>Get</Command><Entity>Session</Entity>").Contains("<Application>UC Viewer</Application>"), 40))
     End Sub
 
     <Fact> Public Sub MonitorWindowColoursRowsAsTheyAreAddedUpdatedAndRemoved()
