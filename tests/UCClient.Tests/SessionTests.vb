@@ -64,4 +64,16 @@ Public Class SessionTests
       Assert.Equal("202", r.Value("Called"))
     End Using
   End Sub
+
+  <Fact> Public Sub ServiceLinkOpenedAgainInTheBackgroundIsLoggedInAgain()
+    ' As the viewer's timer opens a link that AutoConnectService keeps (Connect with a request id).
+    Using svc As New Session
+      Dim r As dbResult = Nothing, done As New Threading.ManualResetEvent(False)
+      AddHandler svc.AsyncResponse, Sub(sId, x) If sId = "Connect" Then r = x : done.Set()
+      Assert.True(svc.AutoConnectService("127.0.0.1:" & Port, "Tests", "SVC", "").Success)
+      svc.Connect("127.0.0.1:" & Port, "Connect")
+      Assert.True(done.WaitOne(10000) AndAlso r.Success)
+      Assert.True(svc.dbGet("DEVICE", Nothing).Success)
+    End Using
+  End Sub
 End Class
