@@ -131,11 +131,7 @@ dstart:
             If aMatches.Count = 0 AndAlso Msg.HasValue("CanCreate") AndAlso (Len(Msg("CanCreate")) = 0 OrElse IsTrue(Msg("CanCreate"))) Then
                 If Len(oValues.Value("Id", "")) = 0 Then oValues.Value("Id") = Msg("Id", sId)
                 If Len(oValues.Value("HostId", "")) = 0 Then oValues.Value("HostId", False) = Msg("HostId", "")
-                Dim oRes As Response = ProcessCreate(Msg)
-                If oRes Is Nothing OrElse oRes.Result <> "SUCCESS" Then Return oRes
-                Dim oNew As dbEntity = Cache.GetItem(oRes.Packet.Value("Id"))
-                If oNew IsNot Nothing AndAlso Storage = "LIVE" AndAlso Len(Msg("Event", "")) > 0 Then oNew.HostSession = Msg.m_TcpSession
-                Return oRes
+                Return ProcessCreate(Msg)
             End If
 
             For Each oEnt As dbEntity In aMatches
@@ -213,6 +209,8 @@ dstart:
         If Len(Msg.m_TcpSession?.TenantId) > 0 AndAlso TenantFilter AndAlso Len(oValues.Value("TenantId", "")) = 0 Then oEnt("TenantId") = Msg.m_TcpSession.TenantId
         ApplyValues(oEnt, oValues)
         If Len(oValues.Value("HostId", "")) > 0 Then oEnt.HostId = oValues.Value("HostId", "")
+        ' A live entity that its host's event adds is hosted by that session before others can find it in the cache.
+        If Storage = "LIVE" AndAlso Len(Msg("Event", "")) > 0 Then oEnt.HostSession = Msg.m_TcpSession
 
         If Storage <> "LIVE" Then
             If Not WriteStored(oEnt, True) Then Return New Response("FAILURE", "DATAERROR", Database.DbError)
