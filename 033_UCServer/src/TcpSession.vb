@@ -46,7 +46,10 @@ Public Class TcpSession
             Exit Sub
         End If
 
-        DoReceiveData(iLength)
+        ' A WebSocket's switch to frames (TextCommands) holds this lock while it answers the handshake.
+        SyncLock Me
+            DoReceiveData(iLength)
+        End SyncLock
 
         On Error Resume Next
         m_Socket.BeginReceive(m_ByteBlock, 0, 8192, 0, New AsyncCallback(AddressOf DoReceive), m_Socket)
@@ -571,7 +574,9 @@ L_ERR:
             Exit Sub
         End If
 
-        DoReceiveData(iLen)
+        SyncLock Me
+            DoReceiveData(iLen)
+        End SyncLock
         sslStream.BeginRead(m_ByteBlock, 0, m_ByteBlock.Length, New AsyncCallback(AddressOf DoSslDataReceive), sslStream)
 L_EXIT:
         Exit Sub

@@ -137,13 +137,16 @@ Partial Module TextCommands
                         sText = sValue & "258EAFA5-E914-47DA-95CA-C5AB0DC85B11"
                         Key = System.Security.Cryptography.SHA1.Create().ComputeHash(System.Text.Encoding.ASCII.GetBytes(sText))
                         sText = Convert.ToBase64String(Key)
-                        SendWS(Msg.m_TcpSession, "HTTP/1.1 101 Switching Protocols")
-                        SendWS(Msg.m_TcpSession, "Upgrade: websocket")
-                        SendWS(Msg.m_TcpSession, "Connection: Upgrade")
-                        SendWS(Msg.m_TcpSession, "Sec-WebSocket-Accept: " & sText)
-                        SendWS(Msg.m_TcpSession, "")
-                        Msg.m_TcpSession.m_Tag &= "PACKET"
-                        Msg.m_TcpSession.m_Type = TcpSession.ClientSessionType.Packet
+                        ' The session's receiving waits on this lock: the frames that the client sends on the answer are read as frames.
+                        SyncLock Msg.m_TcpSession
+                            SendWS(Msg.m_TcpSession, "HTTP/1.1 101 Switching Protocols")
+                            SendWS(Msg.m_TcpSession, "Upgrade: websocket")
+                            SendWS(Msg.m_TcpSession, "Connection: Upgrade")
+                            SendWS(Msg.m_TcpSession, "Sec-WebSocket-Accept: " & sText)
+                            SendWS(Msg.m_TcpSession, "")
+                            Msg.m_TcpSession.m_Tag &= "PACKET"
+                            Msg.m_TcpSession.m_Type = TcpSession.ClientSessionType.Packet
+                        End SyncLock
                     Else
                         SendWS(Msg.m_TcpSession, "HTTP/1.1 402 Not Licensed")
                         SendWS(Msg.m_TcpSession, "")
