@@ -66,21 +66,27 @@ Namespace SqlServerOnMariaDb
     End Function
 
     Private m_Tables As List(Of String)
+    Private ReadOnly m_TablesLock As New Object
 
-    ''' <summary>The tables of the database, read once (and again after a table is created or dropped).</summary>
+    ''' <summary>
+    ''' The tables of the database, read once (and again after a table is created or dropped). A list that another
+    ''' thread reads while a table is made is dropped once the table is there, not kept.
+    ''' </summary>
     Friend Function Tables(bRead As Boolean) As List(Of String)
-      If Not bRead Then m_Tables = Nothing : Return Nothing
-      If m_Tables IsNot Nothing OrElse String.IsNullOrEmpty(MariaDb.Database) Then Return m_Tables
-      Dim aTables As New List(Of String)
-      Using c As MySqlConnection = OpenMariaDb(), cmd As New MySqlCommand("select table_name from information_schema.tables where table_schema=database()", c)
-        Using r As MySqlDataReader = cmd.ExecuteReader()
-          While r.Read()
-            aTables.Add(r.GetString(0))
-          End While
+      SyncLock m_TablesLock
+        If Not bRead Then m_Tables = Nothing : Return Nothing
+        If m_Tables IsNot Nothing OrElse String.IsNullOrEmpty(MariaDb.Database) Then Return m_Tables
+        Dim aTables As New List(Of String)
+        Using c As MySqlConnection = OpenMariaDb(), cmd As New MySqlCommand("select table_name from information_schema.tables where table_schema=database()", c)
+          Using r As MySqlDataReader = cmd.ExecuteReader()
+            While r.Read()
+              aTables.Add(r.GetString(0))
+            End While
+          End Using
         End Using
-      End Using
-      m_Tables = aTables
-      Return m_Tables
+        m_Tables = aTables
+        Return m_Tables
+      End SyncLock
     End Function
 
     ''' <summary>A pooled MariaDB connection, opened, for one command.</summary>
@@ -186,7 +192,6 @@ Namespace SqlServerOnMariaDb
     Private Function Prepared() As MySqlCommand
       If m_Connection Is Nothing Then Throw New InvalidOperationException("ExecuteReader: Connection property has not been initialized.")
       Dim aTables As List(Of String) = m_Connection.Tables(True)
-      If Regex.IsMatch(CommandText, "^\s*(create|drop|alter)\s+(table|database)", RegexOptions.IgnoreCase) Then m_Connection.Tables(False)
       Dim oCommand As New MySqlCommand(Dialect.Translate(CommandText, aTables)) With {.CommandTimeout = CommandTimeout}
       For Each p As MySqlParameter In m_Command.Parameters
         oCommand.Parameters.Add(p.Clone())
@@ -195,18 +200,25 @@ Namespace SqlServerOnMariaDb
       Return oCommand
     End Function
 
+    ''' <summary>The run's result. A statement that creates, alters or drops a table has the tables read again once it has
+    ''' run (a list that another thread read while it ran lacks the change).</summary>
+    Private Function Ran(Of T)(oResult As T) As T
+      If Regex.IsMatch(CommandText, "^\s*(create|drop|alter)\s+(table|database)", RegexOptions.IgnoreCase) Then m_Connection.Tables(False)
+      Return oResult
+    End Function
+
     Public Overrides Function ExecuteNonQuery() As Integer
       If String.IsNullOrWhiteSpace(CommandText) Then Return 0
       Dim oCommand As MySqlCommand = Prepared()
       Using c As MySqlConnection = oCommand.Connection
-        Return oCommand.ExecuteNonQuery()
+        Return Ran(oCommand.ExecuteNonQuery())
       End Using
     End Function
 
     Public Overrides Function ExecuteScalar() As Object
       Dim oCommand As MySqlCommand = Prepared()
       Using c As MySqlConnection = oCommand.Connection
-        Return oCommand.ExecuteScalar()
+        Return Ran(oCommand.ExecuteScalar())
       End Using
     End Function
 
@@ -214,7 +226,7 @@ Namespace SqlServerOnMariaDb
     Protected Overrides Function ExecuteDbDataReader(behavior As CommandBehavior) As DbDataReader
       Dim oCommand As MySqlCommand = Prepared()
       Try
-        Return oCommand.ExecuteReader(behavior Or CommandBehavior.CloseConnection)
+        Return Ran(oCommand.ExecuteReader(behavior Or CommandBehavior.CloseConnection))
       Catch
         oCommand.Connection.Dispose()
         Throw
