@@ -106,9 +106,12 @@ namespace Advapi32
             var info = new ProcessStartInfo { UseShellExecute = false, WorkingDirectory = Path.GetDirectoryName(exe) };
             if (Path.DirectorySeparatorChar == '/' && exe.EndsWith(".exe", StringComparison.OrdinalIgnoreCase))
             {
-                // A .NET service runs under Mono's service host, in the foreground, with a lock file of its own.
+                // A .NET service runs under Mono's service host, in the foreground, with a lock file of its own. The host
+                // exits at once while that file is there; one that Stop killed left it behind, as no instance runs now.
+                string lockFile = Path.Combine(Path.GetTempPath(), _name + ".lock");
+                File.Delete(lockFile);
                 info.FileName = "mono-service";
-                info.Arguments = "--debug \"-l:" + Path.Combine(Path.GetTempPath(), _name + ".lock") + "\" \"" + exe + "\" " + args;
+                info.Arguments = "--debug \"-l:" + lockFile + "\" \"" + exe + "\" " + args;
             }
             else
             {
